@@ -5,8 +5,8 @@ Partial Public Class GlobalSettings
 
 #Region "Design Variables"
 
-    Protected WithEvents ichkShowBHrs, ichkShowAHrs As System.Web.UI.WebControls.CheckBox
-    Protected WithEvents itxtDateEntOlder, itxtDateEntGreater As System.Web.UI.WebControls.TextBox
+    Protected WithEvents ichkShowBHrs As System.Web.UI.WebControls.CheckBox
+    Protected WithEvents itxtDateEntOlder As System.Web.UI.WebControls.TextBox
 
 #End Region
 
