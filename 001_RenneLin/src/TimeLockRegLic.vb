@@ -2,7 +2,7 @@
 ''' Module-level values are shared by every caller in the process, and each license check overwrites
 ''' them.
 ''' </summary>
-Module TimeLockRegLic
+Partial Module TimeLockRegLic
 
     Public gs_ProdCode As String
     ''' <summary>
@@ -20,29 +20,20 @@ Module TimeLockRegLic
     '
     '     Declarations required for the calls specific to this module.
     '
-    Private Declare Function CheckTimeLockInternal Lib "BQTimeLock2010.dll" (ByVal strCoName As String, ByVal strProdCode As String, ByVal strAppendChars As String, ByVal strAppName As String, ByVal lpszHelpFilePathName As String, ByVal lnHelpMapID As Integer, ByVal nFromUserManag As Integer) As Integer
 
-    Public Declare Function IsRegKeyOK Lib "BQTimeLock2010.dll" (ByVal strRegKey As String, ByVal strCoName As String, ByVal strProdCode As String, ByVal strAppendChars As String) As Integer
-    Public Declare Function IsLicKeyOk Lib "BQTimeLock2010.dll" Alias "IsLicKeyOk" (ByVal strLicKey As String, ByVal strNUsers As String, ByVal strCoName As String, ByVal strProdCode As String, ByVal strAppendChars As String) As Integer
-    Public Declare Function gf_WriteRegKey Lib "BQTimeLock2010.dll" (ByVal strRegKey As String, ByVal strAppCode As String, ByVal strAppendChars As String) As Integer
-    Public Declare Function RegisterEval Lib "BQTimeLock2010.dll" (ByVal strEvalKey As String, ByVal strAppCode As String, ByVal strAppChars As String) As Integer
     Public Declare Function GetDBConnectString Lib "BQConnection2010.dll" (ByVal strAppTitle As String, ByVal strAppPath As String, ByVal strConnectionString As String, ByVal strDBFilePath As String, ByVal strErrMsg As String, ByVal strRegKeySearched As String) As Integer
 
     ' WS Settings routines
-    Public Declare Function gf_CreateSQLDatabase Lib "BQNewDB2010.dll" (ByVal Version As String, ByVal ServerName As String, ByVal UserName As String, ByVal Password As String, ByVal DataFile As String, ByVal ErrMessage As String, ByVal strDefPath As String, ByVal strUseWinAuth As String) As Integer
-    Public Declare Function gf_CreateAccessDatabase Lib "BQNewDB2010.dll" (ByVal sVersion As String, ByVal sdataFile As String, ByVal strErrMessage As String, ByVal strPath As String) As Integer
 
     ''' <summary>
     ''' The A entry points take ANSI strings; lpReturnedString must be a pre-sized buffer because
     ''' Windows writes the value into it.
     ''' </summary>
-    Public Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     ''' <summary>
     ''' Passing 0 as the key sends a null pointer, which makes Windows return every key name in the
     ''' section, separated by null characters.
     ''' </summary>
     Public Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As Integer, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     ''' <summary>
     ''' With the Integer form, 0 sends a null pointer: a null key deletes the whole section, and a
     ''' null value deletes the key.
