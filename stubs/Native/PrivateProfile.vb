@@ -54,7 +54,7 @@ Partial Module TimeLockRegLic
                 lo_Lines.Insert(li_End, lpKeyName & "=" & lpString)
             End If
 
-            File.WriteAllLines(lpFileName.Replace("\", "/"), lo_Lines)
+            File.WriteAllLines((lpFileName & "").Replace("\", "/"), lo_Lines)
             Return 1
         Catch ex As Exception
             Return 0
@@ -62,7 +62,7 @@ Partial Module TimeLockRegLic
     End Function
 
     Private Function fo_ReadIni(ByVal ps_FileName As String) As List(Of String)
-        ps_FileName = ps_FileName.Replace("\", "/")
+        ps_FileName = (ps_FileName & "").Replace("\", "/")
         If File.Exists(ps_FileName) Then Return New List(Of String)(File.ReadAllLines(ps_FileName))
         Return New List(Of String)
     End Function
