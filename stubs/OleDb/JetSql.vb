@@ -50,9 +50,9 @@ Namespace System.Data.OleDb
         End Function
 
         Public Shared Function Translate(ByVal sql As String, ByVal connection As OleDbConnection) As String
-            Dim t As New Tokens(sql, connection)
-            t.Rewrite()
-            Return t.ToString()
+            Dim translation As New Tokens(sql, connection)
+            translation.Rewrite()
+            Return translation.ToString()
         End Function
 
         ' Kinds: W space, S string/date/guid literal, N number, I identifier (dotted, [bracketed]), Q ?, P other.
