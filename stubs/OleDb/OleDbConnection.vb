@@ -105,8 +105,15 @@ Namespace System.Data.OleDb
             Throw New NotSupportedException()
         End Sub
 
+        ' "Tables" lists the views (saved queries) as well, as Jet's does.
         Public Overrides Function GetSchema(ByVal collectionName As String) As DataTable
-            Return Inner.GetSchema(collectionName)
+            Dim schema As DataTable = Inner.GetSchema(collectionName)
+            If String.Equals(collectionName, "Tables", StringComparison.OrdinalIgnoreCase) Then
+                For Each view As DataRow In Inner.GetSchema("Views").Rows
+                    schema.Rows.Add(view("TABLE_CATALOG"), view("TABLE_SCHEMA"), view("TABLE_NAME"), "VIEW")
+                Next
+            End If
+            Return schema
         End Function
 
         Protected Overrides Function BeginDbTransaction(ByVal isolationLevel As IsolationLevel) As DbTransaction
