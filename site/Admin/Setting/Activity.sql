@@ -1,8 +1,8 @@
 -- Seed database (Setting/Activity.cdb) that a new data file imports its default activities, currencies, account types, security templates and report list from.
 CREATE TABLE ActivityBank (Code TEXT COLLATE NOCASE, Sub TEXT COLLATE NOCASE, ActivityDescription TEXT COLLATE NOCASE, Billable YESNO DEFAULT 0, PRIMARY KEY (Code, Sub));
-CREATE TABLE ChartOfAccounts (AccountTypeID INTEGER PRIMARY KEY, AccountTypeName TEXT COLLATE NOCASE);
-CREATE TABLE CurrencyBank (Country TEXT COLLATE NOCASE PRIMARY KEY, CurrentMultiplier DOUBLE, CurrencySymbol TEXT COLLATE NOCASE, DecimalChar TEXT COLLATE NOCASE, SeparatorChar TEXT COLLATE NOCASE);
-CREATE TABLE EmpSecurityTemplate (ModuleID INTEGER, SettingName TEXT COLLATE NOCASE, Settings TEXT COLLATE NOCASE, PRIMARY KEY (ModuleID, SettingName));
+CREATE TABLE ChartOfAccounts (AccountTypeID INT PRIMARY KEY, AccountTypeName TEXT COLLATE NOCASE);
+CREATE TABLE CurrencyBank (Country TEXT COLLATE NOCASE PRIMARY KEY, CurrentMultiplier DOUBLE DEFAULT 0, CurrencySymbol TEXT COLLATE NOCASE, DecimalChar TEXT COLLATE NOCASE, SeparatorChar TEXT COLLATE NOCASE);
+CREATE TABLE EmpSecurityTemplate (ModuleID INT DEFAULT 0, SettingName TEXT COLLATE NOCASE, Settings TEXT COLLATE NOCASE, PRIMARY KEY (ModuleID, SettingName));
 CREATE TABLE ReportList (ReportID TEXT COLLATE NOCASE PRIMARY KEY, isSystemReport YESNO DEFAULT 0, LastUpdated DATETIME, ReportFileName TEXT COLLATE NOCASE, ReportGroup TEXT COLLATE NOCASE, ReportName TEXT COLLATE NOCASE);
 INSERT INTO ActivityBank (Code, Sub, ActivityDescription, Billable) VALUES ('GEN', 'COMP', 'Comp Time', 0);
 INSERT INTO ActivityBank (Code, Sub, ActivityDescription, Billable) VALUES ('GEN', 'HOL', 'Holiday', 0);
