@@ -77,7 +77,7 @@ Public Class frmStartupOptions
                 Dim di As DirectoryInfo
                 Try
                     di = New System.IO.DirectoryInfo(CType(Session("gs_SettingPath"), String))
-                    mdlGProc.gp_ApplyFolderPermission(di)
+                    ControlHoursChecker.gp_ApplyFolderPermission(di)
                 Catch ex As Exception
 
                 End Try
@@ -95,23 +95,23 @@ Public Class frmStartupOptions
                     Else
                         ldtmTmp = ldtmTmp.AddDays(-1)
                     End If
-                    TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataMode", mdlGProc.DoEncrypt(ldtmTmp.ToShortDateString), Session("gs_SettingPath"))
+                    TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataMode", ControlHoursChecker.DoEncrypt(ldtmTmp.ToShortDateString), Session("gs_SettingPath"))
                     TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "BQAPPMODE", "Exists", Session("gs_SettingPath"))
 
                 Else
 
                     Try
-                        ldtmTmp = CDate(mdlGProc.DoDecrypt(lABC))
+                        ldtmTmp = CDate(ControlHoursChecker.DoDecrypt(lABC))
                         If DateDiff(DateInterval.Day, Now, ldtmTmp) > 30 + 1 Then
                             ldtmTmp = Now
                             ldtmTmp = ldtmTmp.AddDays(-1)
-                            TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataMode", mdlGProc.DoEncrypt(ldtmTmp.ToShortDateString), Session("gs_SettingPath"))
+                            TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataMode", ControlHoursChecker.DoEncrypt(ldtmTmp.ToShortDateString), Session("gs_SettingPath"))
                             TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "BQAPPMODE", "Exists", Session("gs_SettingPath"))
                         End If
                     Catch ex As Exception
                         ldtmTmp = Now
                         ldtmTmp = ldtmTmp.AddDays(-1)
-                        TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataMode", mdlGProc.DoEncrypt(ldtmTmp.ToShortDateString), Session("gs_SettingPath"))
+                        TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataMode", ControlHoursChecker.DoEncrypt(ldtmTmp.ToShortDateString), Session("gs_SettingPath"))
                         TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "BQAPPMODE", "Exists", Session("gs_SettingPath"))
                     End Try
                 End If
@@ -204,7 +204,7 @@ Public Class frmStartupOptions
                     Dim strFoldername As String = fi.DirectoryName
                     Try
                         di = New System.IO.DirectoryInfo(strFoldername)
-                        mdlGProc.gp_ApplyFolderPermission(di)
+                        ControlHoursChecker.gp_ApplyFolderPermission(di)
                     Catch ex As Exception
 
                     End Try
@@ -226,7 +226,7 @@ Public Class frmStartupOptions
                     Try
                         Dim di As DirectoryInfo
                         di = New System.IO.DirectoryInfo(strSampleDataPath)
-                        mdlGProc.gp_ApplyFolderPermission(di)
+                        ControlHoursChecker.gp_ApplyFolderPermission(di)
                     Catch ex As Exception
 
                     End Try
@@ -244,12 +244,12 @@ Public Class frmStartupOptions
         End If
 
 
-        mdlGProc.gp_ApplyFolderFilePermission(strDefaultDataFile)
+        ControlHoursChecker.gp_ApplyFolderFilePermission(strDefaultDataFile)
         If System.IO.Directory.Exists(strDefaultAttachmentPath) = False Then
             Try
                 System.IO.Directory.CreateDirectory(strDefaultAttachmentPath)
                 Try
-                    mdlGProc.gp_ApplyFolderFilePermission((strDefaultAttachmentPath))
+                    ControlHoursChecker.gp_ApplyFolderFilePermission((strDefaultAttachmentPath))
                 Catch ex As Exception
 
                 End Try
@@ -260,7 +260,7 @@ Public Class frmStartupOptions
         Try
             Dim di As DirectoryInfo
             di = New System.IO.DirectoryInfo(strDefaultAttachmentPath)
-            mdlGProc.gp_ApplyFolderPermission(di)
+            ControlHoursChecker.gp_ApplyFolderPermission(di)
         Catch ex As Exception
 
         End Try
@@ -281,7 +281,7 @@ Public Class frmStartupOptions
             conOLE.Open()
             Dim lsCheckValidDBMsg As String = fp_checkValidDB(conOLE)
             If lsCheckValidDBMsg <> "" Then
-                HttpContext.Current.Response.Write(mdlGProc.gf_BuildHTMLErrMsg(lsCheckValidDBMsg, "", ""))
+                HttpContext.Current.Response.Write(ControlHoursChecker.gf_BuildHTMLErrMsg(lsCheckValidDBMsg, "", ""))
                 HttpContext.Current.Response.End()
                 Exit Sub
             End If
@@ -300,7 +300,7 @@ Public Class frmStartupOptions
 
                 If Pwd <> "" Then
 
-                    Pwd = mdlGProc.DoDecrypt(Pwd)
+                    Pwd = ControlHoursChecker.DoDecrypt(Pwd)
                 Else
                     Pwd = "admin"
                 End If
@@ -326,7 +326,7 @@ Public Class frmStartupOptions
             Str = Str + "Error Source :-  " & ex.Source & "<BR><BR><BR>"
             Dim strSolution As String = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
 
-            HttpContext.Current.Response.Write(mdlGProc.gf_BuildHTMLErrMsg(Str, strSolution, ""))
+            HttpContext.Current.Response.Write(ControlHoursChecker.gf_BuildHTMLErrMsg(Str, strSolution, ""))
             HttpContext.Current.Response.End()
             Exit Sub
         End Try
@@ -336,9 +336,9 @@ Public Class frmStartupOptions
         If conOLE.State = ConnectionState.Open Then
             conOLE.Close()
             conOLE = Nothing
-            GENSettings = mdlGProc.DoEncrypt(Pwd)
+            GENSettings = ControlHoursChecker.DoEncrypt(Pwd)
             TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "Password", GENSettings, Session("gs_SettingPath"))
-            GENSettings = mdlGProc.DoEncrypt("WS2010E")
+            GENSettings = ControlHoursChecker.DoEncrypt("WS2010E")
             TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "ProdCode", GENSettings, Session("gs_SettingPath"))
             TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "BQAPPMODE", "Exists", Session("gs_SettingPath"))
             TimeLockRegLic.ff_WriteSettings("APPSETTINGS", "DataProvider", "JET", Session("gs_SettingPath"))

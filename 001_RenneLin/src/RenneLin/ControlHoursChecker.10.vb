@@ -245,7 +245,7 @@ Partial Public Module ControlHoursChecker
             Loop
             ' The last draft number is written back before returning, so the next call starts
             ' after it.
-            TimeLockRegLic.ff_WriteSettings("GENERAL", "LASTDRAFTINVNUM", strNextNum, HttpContext.Current.Session("gs_SettingPath"))
+            gf_WriteSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "GENERAL_LASTDRAFTINVNUM", strNextNum, False, "")
             gf_AutoIncrement = strNextNum
             Exit Function
         End If

@@ -123,7 +123,7 @@ Namespace RenneLin
                 lLateDays = DateDiff(DateInterval.Day, lDate, pDateAsOf)
                 lNextDate = lDate
             Else
-                lLateDays = DateDiff(DateInterval.Day, lLastInvNum, pDateAsOf)
+                lLateDays = DateDiff(DateInterval.Day, CDate(lLastInvNum), pDateAsOf)
                 lNextDate = lLastInvNum
             End If
 

@@ -464,7 +464,7 @@ Partial Public Class InvReview
                 Else
                     ' The global counter is compared with braces stripped and case ignored.
                     Dim LastProjectInvoice As String = Replace(Replace(CStr(Session("LastInvNum")), "{", ""), "}", "")
-                    If LastProjectInvoice.ToUpper = InvNum.ToUpper Then gf_AutoIncrement(Session, CType(Session("LastInvNum"), String), "LastInvNum", True, "INV")
+                    If LastProjectInvoice.ToUpper = InvNum.ToUpper Then gf_AutoIncrement(CType(Session("LastInvNum"), String), "LastInvNum", True, "INV")
                 End If
             End If
         End If

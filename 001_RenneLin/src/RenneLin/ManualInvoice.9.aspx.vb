@@ -163,7 +163,7 @@ Partial Public Class ManualInvoice
     Private Sub GetNewInvNumberMI()
         Dim ls_InvNum As String
         ' This throws if Session("LastInvNum") is missing, and this method has no Try to catch it.
-        ls_InvNum = gf_AutoIncrement(Session, Session("LastInvNum").ToString, "LastInvNum", False, "INV_NEXT")
+        ls_InvNum = gf_AutoIncrement(Session("LastInvNum").ToString, "LastInvNum", False, "INV_NEXT")
         If ls_InvNum <> "" Then
             ' The 95-character limit applies before the braces are stripped, so the braced form is
             ' also capped at 95.

@@ -112,7 +112,7 @@ Partial Public Class ManualInvoice
         Dim ls_LastInvNum As String
         ls_LastInvNum = Replace(Replace(Session("LastInvNum").ToString, "{", ""), "}", "")
         If ls_LastInvNum.ToUpper = InvNum.ToUpper Then
-            Call gf_AutoIncrement(Session, Session("LastInvNum"), "LastInvNum", True, "INV")
+            Call gf_AutoIncrement(Session("LastInvNum"), "LastInvNum", True, "INV")
         End If
         ff_Reverse = True
         lObj_command = Nothing

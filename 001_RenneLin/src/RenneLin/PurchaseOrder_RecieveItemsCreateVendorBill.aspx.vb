@@ -677,10 +677,10 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
     End Function
 
     Private Function ff_getVBNum() As String
-        OldVBNum = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "LASTVBNUM", " ", False, "")
+        OldVBNum = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "VB_LASTVBNUM", " ", False, "").Replace("{", "").Replace("}", "")
         If OldVBNum Is String.Empty Then
             OldVBNum = 1000
-            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "LASTVBNUM", OldVBNum, False, "")
+            gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "VB_LASTVBNUM", "{" & OldVBNum & "}", False, "")
         Else
             OldVBNum = CType(OldVBNum, Integer) + 1
         End If
