@@ -68,6 +68,7 @@ CREATE TABLE VendorBill (VendorBillID GUID COLLATE NOCASE PRIMARY KEY, ApprovalS
 CREATE TABLE WebUsers (EmployeeID TEXT COLLATE NOCASE, Misc1 TEXT COLLATE NOCASE, PRIMARY KEY (EmployeeID, Misc1));
 CREATE VIEW TimeExpense AS SELECT TEID AS ID, EmployeeID, ProjectID, ActivityID, TEDate, TEBillRate, TECostRate, TEBill, TEBillStatus, TEPosted, TEOT, isSub AS IsSub, TEXtraWork, TEFlag1, TEFlag2, TEFlag3, TEMemoExists, ApprovalStatus, TransactionID, VendorBillID FROM TimeEntry UNION ALL SELECT ELID, EmployeeID, ProjectID, ExpID, ELDate, ELCost * (1 + ELMarkup / 100.0), ELCost, ELBillable, ELBilled, ELPosted, 0, isSub, ELXtra, ELFlag1, ELFlag2, ELFlag3, ELMemoFlag, ApprovalStatus, TransactionID, VendorBillID FROM ExpenseLog;
 INSERT INTO Miscellaneous (VersionNum) VALUES ('11.00');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('MAX_RECORDS', '0');
 INSERT INTO ActivityGroup (AGID, AGDesc, IncludesAll) VALUES ('ALL', 'All Activities', -1);
 INSERT INTO ClientGroup (CGID, CGName, IncludesAll) VALUES ('ALL', 'All Clients', -1);
 INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IncludesAll) VALUES ('ALL', 'All Employees', 0, -1);
