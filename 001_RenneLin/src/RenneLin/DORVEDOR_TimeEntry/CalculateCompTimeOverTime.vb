@@ -1,0 +1,140 @@
+Imports System.Data.OleDb
+Imports System.Web
+Imports RenneLin.BQENUMS
+
+Namespace RenneLin.DORVEDOR_TimeEntry
+
+    ''' <summary>
+    ''' Splits the hours of a new time entry into the part within the employee's standard hours
+    ''' (aHours) and the part beyond them (ExtraHours), as fp_CompOTCheck in TC1.ascx.vb checks
+    ''' them. With the employee's AutoOTCheck the day (StandardDayHours) and week (StandardHours)
+    ''' totals are checked and the excess is overtime; without it the week total is checked and
+    ''' the excess is comp time. The default COMP/VAC/SICK/HOL activities are never split. The
+    ''' week starts on Session("FirstDayOfWeek").
+    ''' </summary>
+    Public Class CalculateCompTimeOverTime
+
+        Private _Connection As OleDbConnection
+        Private _DatabaseType As DORVEDOR_DataBaseType
+        Private _ActivityCode As String = ""
+        Private _EmployeeDataTable As DataTable
+        Private _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL As Boolean
+        Private _TimeEntryDate As Date
+        Private _aHours As Double
+        Private _ExtraHours As Double
+        Private _IsOTEntry As Integer
+        Private _IsCompTimeEntry As Integer
+
+        Public Sub New(ByVal Connection As OleDbConnection, ByVal DatabaseType As DORVEDOR_DataBaseType)
+            _Connection = Connection
+            _DatabaseType = DatabaseType
+        End Sub
+
+        Public WriteOnly Property ActivityCode() As String
+            Set(ByVal value As String)
+                _ActivityCode = value
+            End Set
+        End Property
+
+        Public WriteOnly Property EmployeeDataTable() As DataTable
+            Set(ByVal value As DataTable)
+                _EmployeeDataTable = value
+            End Set
+        End Property
+
+        Public WriteOnly Property IGNORE_OTRatesFor_COMP_VAC_SICK_HOL() As Boolean
+            Set(ByVal value As Boolean)
+                _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = value
+            End Set
+        End Property
+
+        Public WriteOnly Property TimeEntryDate() As Date
+            Set(ByVal value As Date)
+                _TimeEntryDate = value
+            End Set
+        End Property
+
+        Public Property aHours() As Double
+            Get
+                Return _aHours
+            End Get
+            Set(ByVal value As Double)
+                _aHours = value
+            End Set
+        End Property
+
+        Public ReadOnly Property ExtraHours() As Double
+            Get
+                Return _ExtraHours
+            End Get
+        End Property
+
+        Public ReadOnly Property IsOTEntry() As Integer
+            Get
+                Return _IsOTEntry
+            End Get
+        End Property
+
+        Public ReadOnly Property IsCompTimeEntry() As Integer
+            Get
+                Return _IsCompTimeEntry
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Hours already logged by the employee on the project and activity, or Nothing.
+        ''' </summary>
+        Public Function GetLoggedHours(ByVal EmployeeID As String, ByVal ProjectID As String, ByVal ActivityID As String) As Object
+            Dim result As Object = SumOfHours("ProjectID = ? AND ActivityID = ?", EmployeeID, ProjectID, ActivityID)
+            If IsDBNull(result) Then Return Nothing
+            Return result
+        End Function
+
+        Public Sub CalculateOverTimeCompTime()
+            Dim hours As Double = _aHours
+            _ExtraHours = 0 : _IsOTEntry = 0 : _IsCompTimeEntry = 0
+            If hours <= 0 OrElse _EmployeeDataTable Is Nothing OrElse _EmployeeDataTable.Rows.Count = 0 Then Exit Sub
+            Dim session As SessionState.HttpSessionState = HttpContext.Current.Session
+            If _ActivityCode = session("gs_DefaultGENVAC") & "" Or _ActivityCode = session("gs_DefaultGENSICK") & "" Or _
+               _ActivityCode = session("gs_DefaultGENHOL") & "" Or _ActivityCode = session("gs_DefaultGENCOMP") & "" Then Exit Sub
+
+            Dim employee As DataRow = _EmployeeDataTable.Rows(0)
+            Dim employeeID As String = employee("EmployeeID") & ""
+            Dim autoOT As String = UCase(employee("AutoOTCheck") & "")
+            Dim dayStandard As Double = Number(employee("StandardDayHours"))
+            Dim weekStandard As Double = Number(employee("StandardHours"))
+            Dim firstDay As Integer = CInt(Val(session("FirstDayOfWeek") & ""))
+            If firstDay < 1 Then firstDay = 1
+            Dim entryDate As Date = _TimeEntryDate.Date
+            Dim weekStart As Date = entryDate.AddDays(-((CInt(entryDate.DayOfWeek) + 1 - firstDay + 7) Mod 7))
+            Dim regular As Double = hours
+
+            If autoOT = "TRUE" OrElse Val(autoOT) <> 0 Then
+                If dayStandard > 0 Then regular = Math.Min(regular, Math.Max(0, dayStandard - Number(SumOfHours("TEDate = ?", employeeID, entryDate))))
+                If weekStandard > 0 Then regular = Math.Min(regular, Math.Max(0, weekStandard - Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
+                If regular < hours Then _IsOTEntry = -1
+            ElseIf weekStandard > 0 Then
+                regular = Math.Min(regular, Math.Max(0, weekStandard - Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
+                If regular < hours Then _IsCompTimeEntry = -1
+            End If
+
+            _ExtraHours = hours - regular
+            _aHours = regular
+        End Sub
+
+        Private Function SumOfHours(ByVal condition As String, ByVal ParamArray values() As Object) As Object
+            Dim command As New OleDbCommand("SELECT SUM(aHours) FROM TimeEntry WHERE EmployeeID = ? AND " & condition, _Connection)
+            For Each value As Object In values
+                command.Parameters.AddWithValue("@p" & command.Parameters.Count, value)
+            Next
+            Return command.ExecuteScalar()
+        End Function
+
+        Private Shared Function Number(ByVal value As Object) As Double
+            If value Is Nothing OrElse IsDBNull(value) OrElse value & "" = "" Then Return 0
+            Return CDbl(value)
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,153 @@
+Imports System.Data.OleDb
+Imports System.Web
+
+Namespace RenneLin.DORVEDOR_TimeEntry
+
+    ''' <summary>
+    ''' Bill and cost rate of a time entry. The employee's rates come first (the OT rates for an
+    ''' overtime entry, when set). A line of the project's active fee schedule that matches the
+    ''' activity (or its group) and the employee (or their group), as fp_getRatesfromSFS in
+    ''' frmVendorBills matches them, replaces them and supplies the minimum hours and the memo;
+    ''' its bill rate is multiplied by FSOTMulti for overtime. Overtime rates are not used for the
+    ''' COMP/VAC/SICK/HOL activities when IGNORE_OTRatesFor_COMP_VAC_SICK_HOL is set.
+    ''' </summary>
+    Public Class RatesForTimeEntry
+
+        Private _Connection As OleDbConnection
+        Private _ActivityTable As DataTable
+        Private _EmployeeTable As DataTable
+        Private _ProjectTable As DataTable
+        Private _IsOverTime As Boolean
+        Private _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL As Boolean
+        Private _BillRate As Double
+        Private _CostRate As Double
+        Private _FeeSchedMinHrs As String = ""
+        Private _Memo As String = ""
+
+        Public Sub New(ByVal Connection As OleDbConnection)
+            _Connection = Connection
+        End Sub
+
+        Public WriteOnly Property ActivityTable() As DataTable
+            Set(ByVal value As DataTable)
+                _ActivityTable = value
+            End Set
+        End Property
+
+        Public WriteOnly Property EmployeeTable() As DataTable
+            Set(ByVal value As DataTable)
+                _EmployeeTable = value
+            End Set
+        End Property
+
+        Public WriteOnly Property ProjectTable() As DataTable
+            Set(ByVal value As DataTable)
+                _ProjectTable = value
+            End Set
+        End Property
+
+        Public WriteOnly Property IsOverTime() As Boolean
+            Set(ByVal value As Boolean)
+                _IsOverTime = value
+            End Set
+        End Property
+
+        Public WriteOnly Property IGNORE_OTRatesFor_COMP_VAC_SICK_HOL() As Boolean
+            Set(ByVal value As Boolean)
+                _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = value
+            End Set
+        End Property
+
+        Public ReadOnly Property BillRate() As Double
+            Get
+                Return _BillRate
+            End Get
+        End Property
+
+        Public ReadOnly Property CostRate() As Double
+            Get
+                Return _CostRate
+            End Get
+        End Property
+
+        Public ReadOnly Property FeeSchedMinHrs() As String
+            Get
+                Return _FeeSchedMinHrs
+            End Get
+        End Property
+
+        Public ReadOnly Property Memo() As String
+            Get
+                Return _Memo
+            End Get
+        End Property
+
+        Public Sub GetRates(ByRef pBillRate As Double, ByRef pCostRate As Double)
+            GetRates()
+            pBillRate = _BillRate
+            pCostRate = _CostRate
+        End Sub
+
+        Public Sub GetRates()
+            _BillRate = 0 : _CostRate = 0 : _FeeSchedMinHrs = "" : _Memo = ""
+            Dim activityID As String = FirstValue(_ActivityTable, "ActivityID")
+            Dim employeeID As String = FirstValue(_EmployeeTable, "EmployeeID")
+            Dim session As SessionState.HttpSessionState = HttpContext.Current.Session
+            Dim overTime As Boolean = _IsOverTime AndAlso Not (_IGNORE_OTRatesFor_COMP_VAC_SICK_HOL AndAlso _
+                (activityID = session("gs_DefaultGENCOMP") & "" Or activityID = session("gs_DefaultGENVAC") & "" Or _
+                 activityID = session("gs_DefaultGENSICK") & "" Or activityID = session("gs_DefaultGENHOL") & ""))
+
+            If employeeID <> "" Then
+                Dim employee As DataRow = _EmployeeTable.Rows(0)
+                _BillRate = Number(employee("EmpBillRate"))
+                _CostRate = Number(employee("EmpCostRate"))
+                If overTime AndAlso Number(employee("EmpOTBillRate")) <> 0 Then _BillRate = Number(employee("EmpOTBillRate"))
+                If overTime AndAlso Number(employee("EmpOTCostRate")) <> 0 Then _CostRate = Number(employee("EmpOTCostRate"))
+            End If
+
+            Dim fsid As String = gf_GetCorrectFSID(FirstValue(_ProjectTable, "ProjectID"))
+            If fsid = "" Then Exit Sub
+            Dim command As New OleDbCommand("SELECT fsd.FSBillRate, fsd.FSCostRate, fsd.FSOTMulti, fsd.FSMinHours, fsd.FSMemo " & _
+                "FROM (FeeScheduleDetail AS fsd LEFT JOIN ActivityGroupDetail ON fsd.AGID = ActivityGroupDetail.AGID) " & _
+                "LEFT JOIN EmployeeGroupDetail ON fsd.EGID = EmployeeGroupDetail.EGID " & _
+                "WHERE fsd.FSID = ? AND (fsd.ActivityID = ? OR ActivityGroupDetail.ActivityID = ?) " & _
+                "AND (fsd.EmployeeID = ? OR EmployeeGroupDetail.EmployeeID = ?)", _Connection)
+            For Each value As String In New String() {fsid, activityID, activityID, employeeID, employeeID}
+                command.Parameters.AddWithValue("@p" & command.Parameters.Count, value)
+            Next
+            Dim reader As OleDbDataReader = command.ExecuteReader()
+            If reader.Read() Then
+                If Not IsDBNull(reader("FSBillRate")) Then
+                    _BillRate = Number(reader("FSBillRate"))
+                    If overTime AndAlso Number(reader("FSOTMulti")) <> 0 Then _BillRate = _BillRate * Number(reader("FSOTMulti"))
+                End If
+                If Not IsDBNull(reader("FSCostRate")) Then _CostRate = Number(reader("FSCostRate"))
+                _FeeSchedMinHrs = reader("FSMinHours") & ""
+                _Memo = reader("FSMemo") & ""
+            End If
+            reader.Close()
+        End Sub
+
+        ''' <summary>
+        ''' The fee schedule of the project when it is not InActive, else "".
+        ''' </summary>
+        Public Function gf_GetCorrectFSID(ByVal ProjectID As String) As String
+            Dim command As New OleDbCommand("SELECT Project.FSID FROM Project INNER JOIN FeeSchedule ON Project.FSID = FeeSchedule.FSID " & _
+                "WHERE Project.ProjectID = ? AND (FeeSchedule.Status <> 'InActive' OR FeeSchedule.Status IS NULL)", _Connection)
+            command.Parameters.AddWithValue("@ProjectID", ProjectID & "")
+            Return command.ExecuteScalar() & ""
+        End Function
+
+        Private Shared Function FirstValue(ByVal table As DataTable, ByVal column As String) As String
+            If table Is Nothing OrElse table.Rows.Count = 0 Then Return ""
+            Return table.Rows(0)(column) & ""
+        End Function
+
+        Private Shared Function Number(ByVal value As Object) As Double
+            If value Is Nothing OrElse IsDBNull(value) OrElse value & "" = "" Then Return 0
+            Return CDbl(value)
+        End Function
+
+    End Class
+
+End Namespace
