@@ -20,13 +20,8 @@ Namespace RenneLin.BQExpenseLog
         Private _ExpenseTable As DataTable
         Private _EmployeeTable As DataTable
         Private _ProjectTable As DataTable
-        Private _ExpenseID As String = ""
-        Private _EmployeeID As String = ""
-        Private _ProjectID As String = ""
         Private _Markup As Object = Nothing
         Private _OriginalAmount As Double = 0
-        Private _ReturnMessage As String = ""
-        Private _InsertedGUIDArray As String = ""
 
         Public Sub New(ByVal Connection As OleDbConnection, ByVal DatabaseType As DataBaseType)
             MyBase.New(DatabaseType)
@@ -39,7 +34,7 @@ Namespace RenneLin.BQExpenseLog
             End Get
             Set(ByVal value As DataTable)
                 _ExpenseTable = value
-                If value IsNot Nothing AndAlso value.Rows.Count > 0 Then _ExpenseID = value.Rows(0)("ExpID") & ""
+                If value IsNot Nothing AndAlso value.Rows.Count > 0 Then ExpenseID = value.Rows(0)("ExpID") & ""
             End Set
         End Property
 
@@ -49,7 +44,7 @@ Namespace RenneLin.BQExpenseLog
             End Get
             Set(ByVal value As DataTable)
                 _EmployeeTable = value
-                If value IsNot Nothing AndAlso value.Rows.Count > 0 Then _EmployeeID = value.Rows(0)("EmployeeID") & ""
+                If value IsNot Nothing AndAlso value.Rows.Count > 0 Then EmployeeID = value.Rows(0)("EmployeeID") & ""
             End Set
         End Property
 
@@ -59,26 +54,8 @@ Namespace RenneLin.BQExpenseLog
             End Get
             Set(ByVal value As DataTable)
                 _ProjectTable = value
-                If value IsNot Nothing AndAlso value.Rows.Count > 0 Then _ProjectID = value.Rows(0)("ProjectID") & ""
+                If value IsNot Nothing AndAlso value.Rows.Count > 0 Then ProjectID = value.Rows(0)("ProjectID") & ""
             End Set
-        End Property
-
-        Public ReadOnly Property ExpenseID() As String
-            Get
-                Return _ExpenseID
-            End Get
-        End Property
-
-        Public ReadOnly Property EmployeeID() As String
-            Get
-                Return _EmployeeID
-            End Get
-        End Property
-
-        Public ReadOnly Property ProjectID() As String
-            Get
-                Return _ProjectID
-            End Get
         End Property
 
         ''' <summary>
@@ -93,18 +70,11 @@ Namespace RenneLin.BQExpenseLog
             End Set
         End Property
 
-        Public ReadOnly Property ReturnMessage() As String
-            Get
-                Return _ReturnMessage
-            End Get
-        End Property
-
-        Public ReadOnly Property InsertedGUIDArray() As String
-            Get
-                Return _InsertedGUIDArray
-            End Get
-        End Property
-
+        Public Property ExpenseID As String = ""
+        Public Property EmployeeID As String = ""
+        Public Property ProjectID As String = ""
+        Public Property ReturnMessage As String = ""
+        Public Property InsertedGUIDArray As String = ""
         Public Property ELID As String = ""
         Public Property Description As String = ""
         Public Property Memo As String = ""
@@ -140,11 +110,11 @@ Namespace RenneLin.BQExpenseLog
         ''' reason in ReturnMessage when the project rules block it.
         ''' </summary>
         Public Function InsertExpenseLog(ByVal MoreOptions As String) As Boolean
-            _InsertedGUIDArray = ""
+            InsertedGUIDArray = ""
             Dim project As DataRow = _ProjectTable.Rows(0)
             Dim expense As DataRow = _ExpenseTable.Rows(0)
             If Flag(project("PreventTEEL")) <> 0 Then
-                _ReturnMessage = "Prevent TimeEntry/ExpenseEntry rule has been set for this project. Expense entry will not be saved."
+                ReturnMessage = "Prevent TimeEntry/ExpenseEntry rule has been set for this project. Expense entry will not be saved."
                 Return False
             End If
 
@@ -175,8 +145,8 @@ Namespace RenneLin.BQExpenseLog
             NewCommand("INSERT INTO ExpenseLog (" & RecordColumns & ", ELID, ELBilled, isSub, CreatedOn) VALUES (" & _
                        String.Join(",", Enumerable.Repeat("?", values.Count).ToArray()) & ")", values.ToArray()).ExecuteNonQuery()
             ELID = newELID.ToString
-            _InsertedGUIDArray = ELID
-            _ReturnMessage = "Data saved successfully."
+            InsertedGUIDArray = ELID
+            ReturnMessage = "Data saved successfully."
             Return True
         End Function
 
@@ -188,7 +158,7 @@ Namespace RenneLin.BQExpenseLog
             Dim values As New List(Of Object)(RecordValues())
             values.Add(New Guid(ELID))
             NewCommand("UPDATE ExpenseLog SET " & RecordColumns.Replace(",", "=?,") & "=? WHERE ELID=?", values.ToArray()).ExecuteNonQuery()
-            _ReturnMessage = "Data updated successfully."
+            ReturnMessage = "Data updated successfully."
             Return True
         End Function
 
@@ -204,13 +174,13 @@ Namespace RenneLin.BQExpenseLog
                 adapter.Fill(dt)
             End If
             If dt.Rows.Count = 0 Then
-                _ReturnMessage = "This Expense Entry does not exist."
+                ReturnMessage = "This Expense Entry does not exist."
                 Return False
             End If
             Dim row As DataRow = dt.Rows(0)
-            _EmployeeID = row("EmployeeID") & ""
-            _ProjectID = row("ProjectID") & ""
-            _ExpenseID = row("ExpID") & ""
+            EmployeeID = row("EmployeeID") & ""
+            ProjectID = row("ProjectID") & ""
+            ExpenseID = row("ExpID") & ""
             Description = row("ELDescription") & ""
             ELDate = row("ELDate")
             Units = Number(row("ELUnits"))
@@ -241,8 +211,8 @@ Namespace RenneLin.BQExpenseLog
             If pELID = "" Then pELID = ELID
             If Not GetExpenseEntryDetails(pELID) Then Exit Sub
             NewCommand("DELETE FROM ExpenseLog WHERE ELID=?", New Guid(pELID)).ExecuteNonQuery()
-            WriteToEventLogFile(HttpContext.Current.Session("gs_UserID").ToString, "Expense Log", "Delete", _ProjectID)
-            _ReturnMessage = "Data deleted successfully."
+            WriteToEventLogFile(HttpContext.Current.Session("gs_UserID").ToString, "Expense Log", "Delete", ProjectID)
+            ReturnMessage = "Data deleted successfully."
         End Sub
 
         ''' <summary>
@@ -253,17 +223,17 @@ Namespace RenneLin.BQExpenseLog
         Private Function IsBlocked() As Boolean
             Dim project As DataRow = _ProjectTable.Rows(0)
             Dim logged As Double, control As Double, present As Boolean
-            gp_CheckControlHoursUnits(HttpContext.Current.Session, _ProjectID, _EmployeeID, _ExpenseID, -1, logged, control, present, ELID, ELDate.ToString)
+            gp_CheckControlHoursUnits(HttpContext.Current.Session, ProjectID, EmployeeID, ExpenseID, -1, logged, control, present, ELID, ELDate.ToString)
             If present AndAlso control - (logged + Units) < 0 AndAlso Flag(project("StopatCtrlExp")) <> 0 Then
-                _ReturnMessage = "By recording this expense you have exceeded the assigned " & control & " units by " & (logged + Units - control) & " units. Please contact your supervisor."
+                ReturnMessage = "By recording this expense you have exceeded the assigned " & control & " units by " & (logged + Units - control) & " units. Please contact your supervisor."
                 Return True
             End If
             If Number(project("ProjectConAmt")) <> 0 AndAlso Flag(project("StopatLimit")) <> 0 Then
                 Dim spent As Double, full As Double
-                gp_ContractAmountSpent(_ProjectID, EvaluateTEBillableOnly, Flag(project("ExpPartofContract")) <> 0, spent, full)
+                gp_ContractAmountSpent(ProjectID, EvaluateTEBillableOnly, Flag(project("ExpPartofContract")) <> 0, spent, full)
                 If ELXtra = 0 AndAlso (Not EvaluateTEBillableOnly OrElse Billable <> 0) Then spent = spent + Units * ELCost - _OriginalAmount
                 If Number(project("ProjectConAmt")) < spent Then
-                    _ReturnMessage = "Settings for this project prevent entries when over-budget."
+                    ReturnMessage = "Settings for this project prevent entries when over-budget."
                     Return True
                 End If
             End If
@@ -273,7 +243,7 @@ Namespace RenneLin.BQExpenseLog
         ' Values in the order of RecordColumns.
         Private Function RecordValues() As Object()
             Dim amount As Double = Units * ELCost
-            Return New Object() {_EmployeeID, _ProjectID, _ExpenseID, TextOrNull(Description), ELDate, Units, ELCost, Markup, amount + amount * Markup / 100, _
+            Return New Object() {EmployeeID, ProjectID, ExpenseID, TextOrNull(Description), ELDate, Units, ELCost, Markup, amount + amount * Markup / 100, _
                                  Billable, ELPosted, TextOrNull(Memo), IIf(Memo <> "", -1, 0), Tax1, Tax2, Tax3, Reimbursable, ELPaid, ELXtra, _
                                  TextOrNull(Other1), TextOrNull(Other2), TextOrNull(Other3), IIf(ShowMemoOnInvoice, -1, 0), IIf(ShowMemoOnJournal, -1, 0), _
                                  TextOrNull(ApprovedBy), ApprovalStatus, System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())}

@@ -16,70 +16,20 @@ Namespace RenneLin.DORVEDOR_TimeEntry
 
         Private _Connection As OleDbConnection
         Private _DatabaseType As DORVEDOR_DataBaseType
-        Private _ActivityCode As String = ""
-        Private _EmployeeDataTable As DataTable
-        Private _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL As Boolean
-        Private _TimeEntryDate As Date
-        Private _aHours As Double
-        Private _ExtraHours As Double
-        Private _IsOTEntry As Integer
-        Private _IsCompTimeEntry As Integer
 
         Public Sub New(ByVal Connection As OleDbConnection, ByVal DatabaseType As DORVEDOR_DataBaseType)
             _Connection = Connection
             _DatabaseType = DatabaseType
         End Sub
 
-        Public WriteOnly Property ActivityCode() As String
-            Set(ByVal value As String)
-                _ActivityCode = value
-            End Set
-        End Property
-
-        Public WriteOnly Property EmployeeDataTable() As DataTable
-            Set(ByVal value As DataTable)
-                _EmployeeDataTable = value
-            End Set
-        End Property
-
-        Public WriteOnly Property IGNORE_OTRatesFor_COMP_VAC_SICK_HOL() As Boolean
-            Set(ByVal value As Boolean)
-                _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = value
-            End Set
-        End Property
-
-        Public WriteOnly Property TimeEntryDate() As Date
-            Set(ByVal value As Date)
-                _TimeEntryDate = value
-            End Set
-        End Property
-
-        Public Property aHours() As Double
-            Get
-                Return _aHours
-            End Get
-            Set(ByVal value As Double)
-                _aHours = value
-            End Set
-        End Property
-
-        Public ReadOnly Property ExtraHours() As Double
-            Get
-                Return _ExtraHours
-            End Get
-        End Property
-
-        Public ReadOnly Property IsOTEntry() As Integer
-            Get
-                Return _IsOTEntry
-            End Get
-        End Property
-
-        Public ReadOnly Property IsCompTimeEntry() As Integer
-            Get
-                Return _IsCompTimeEntry
-            End Get
-        End Property
+        Public Property ActivityCode As String = ""
+        Public Property EmployeeDataTable As DataTable
+        Public Property IGNORE_OTRatesFor_COMP_VAC_SICK_HOL As Boolean
+        Public Property TimeEntryDate As Date
+        Public Property aHours As Double
+        Public Property ExtraHours As Double
+        Public Property IsOTEntry As Integer
+        Public Property IsCompTimeEntry As Integer
 
         ''' <summary>
         ''' Hours already logged by the employee on the project and activity, or Nothing.
@@ -91,35 +41,35 @@ Namespace RenneLin.DORVEDOR_TimeEntry
         End Function
 
         Public Sub CalculateOverTimeCompTime()
-            Dim hours As Double = _aHours
-            _ExtraHours = 0 : _IsOTEntry = 0 : _IsCompTimeEntry = 0
-            If hours <= 0 OrElse _EmployeeDataTable Is Nothing OrElse _EmployeeDataTable.Rows.Count = 0 Then Exit Sub
+            Dim hours As Double = aHours
+            ExtraHours = 0 : IsOTEntry = 0 : IsCompTimeEntry = 0
+            If hours <= 0 OrElse EmployeeDataTable Is Nothing OrElse EmployeeDataTable.Rows.Count = 0 Then Exit Sub
             Dim session As SessionState.HttpSessionState = HttpContext.Current.Session
-            If _ActivityCode = session("gs_DefaultGENVAC") & "" Or _ActivityCode = session("gs_DefaultGENSICK") & "" Or _
-               _ActivityCode = session("gs_DefaultGENHOL") & "" Or _ActivityCode = session("gs_DefaultGENCOMP") & "" Then Exit Sub
+            If ActivityCode = session("gs_DefaultGENVAC") & "" Or ActivityCode = session("gs_DefaultGENSICK") & "" Or _
+               ActivityCode = session("gs_DefaultGENHOL") & "" Or ActivityCode = session("gs_DefaultGENCOMP") & "" Then Exit Sub
 
-            Dim employee As DataRow = _EmployeeDataTable.Rows(0)
+            Dim employee As DataRow = EmployeeDataTable.Rows(0)
             Dim employeeID As String = employee("EmployeeID") & ""
             Dim autoOT As String = UCase(employee("AutoOTCheck") & "")
             Dim dayStandard As Double = Number(employee("StandardDayHours"))
             Dim weekStandard As Double = Number(employee("StandardHours"))
             Dim firstDay As Integer = CInt(Val(session("FirstDayOfWeek") & ""))
             If firstDay < 1 Then firstDay = 1
-            Dim entryDate As Date = _TimeEntryDate.Date
+            Dim entryDate As Date = TimeEntryDate.Date
             Dim weekStart As Date = entryDate.AddDays(-((CInt(entryDate.DayOfWeek) + 1 - firstDay + 7) Mod 7))
             Dim regular As Double = hours
 
             If autoOT = "TRUE" OrElse Val(autoOT) <> 0 Then
                 If dayStandard > 0 Then regular = Math.Min(regular, Math.Max(0, dayStandard - Number(SumOfHours("TEDate = ?", employeeID, entryDate))))
                 If weekStandard > 0 Then regular = Math.Min(regular, Math.Max(0, weekStandard - Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
-                If regular < hours Then _IsOTEntry = -1
+                If regular < hours Then IsOTEntry = -1
             ElseIf weekStandard > 0 Then
                 regular = Math.Min(regular, Math.Max(0, weekStandard - Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
-                If regular < hours Then _IsCompTimeEntry = -1
+                If regular < hours Then IsCompTimeEntry = -1
             End If
 
-            _ExtraHours = hours - regular
-            _aHours = regular
+            ExtraHours = hours - regular
+            aHours = regular
         End Sub
 
         Private Function SumOfHours(ByVal condition As String, ByVal ParamArray values() As Object) As Object

@@ -14,98 +14,45 @@ Namespace RenneLin.DORVEDOR_TimeEntry
     Public Class RatesForTimeEntry
 
         Private _Connection As OleDbConnection
-        Private _ActivityTable As DataTable
-        Private _EmployeeTable As DataTable
-        Private _ProjectTable As DataTable
-        Private _IsOverTime As Boolean
-        Private _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL As Boolean
-        Private _BillRate As Double
-        Private _CostRate As Double
-        Private _FeeSchedMinHrs As String = ""
-        Private _Memo As String = ""
 
         Public Sub New(ByVal Connection As OleDbConnection)
             _Connection = Connection
         End Sub
 
-        Public WriteOnly Property ActivityTable() As DataTable
-            Set(ByVal value As DataTable)
-                _ActivityTable = value
-            End Set
-        End Property
-
-        Public WriteOnly Property EmployeeTable() As DataTable
-            Set(ByVal value As DataTable)
-                _EmployeeTable = value
-            End Set
-        End Property
-
-        Public WriteOnly Property ProjectTable() As DataTable
-            Set(ByVal value As DataTable)
-                _ProjectTable = value
-            End Set
-        End Property
-
-        Public WriteOnly Property IsOverTime() As Boolean
-            Set(ByVal value As Boolean)
-                _IsOverTime = value
-            End Set
-        End Property
-
-        Public WriteOnly Property IGNORE_OTRatesFor_COMP_VAC_SICK_HOL() As Boolean
-            Set(ByVal value As Boolean)
-                _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = value
-            End Set
-        End Property
-
-        Public ReadOnly Property BillRate() As Double
-            Get
-                Return _BillRate
-            End Get
-        End Property
-
-        Public ReadOnly Property CostRate() As Double
-            Get
-                Return _CostRate
-            End Get
-        End Property
-
-        Public ReadOnly Property FeeSchedMinHrs() As String
-            Get
-                Return _FeeSchedMinHrs
-            End Get
-        End Property
-
-        Public ReadOnly Property Memo() As String
-            Get
-                Return _Memo
-            End Get
-        End Property
+        Public Property ActivityTable As DataTable
+        Public Property EmployeeTable As DataTable
+        Public Property ProjectTable As DataTable
+        Public Property IsOverTime As Boolean
+        Public Property IGNORE_OTRatesFor_COMP_VAC_SICK_HOL As Boolean
+        Public Property BillRate As Double
+        Public Property CostRate As Double
+        Public Property FeeSchedMinHrs As String = ""
+        Public Property Memo As String = ""
 
         Public Sub GetRates(ByRef pBillRate As Double, ByRef pCostRate As Double)
             GetRates()
-            pBillRate = _BillRate
-            pCostRate = _CostRate
+            pBillRate = BillRate
+            pCostRate = CostRate
         End Sub
 
         Public Sub GetRates()
-            _BillRate = 0 : _CostRate = 0 : _FeeSchedMinHrs = "" : _Memo = ""
-            Dim activityID As String = FirstValue(_ActivityTable, "ActivityID")
-            Dim employeeID As String = FirstValue(_EmployeeTable, "EmployeeID")
+            BillRate = 0 : CostRate = 0 : FeeSchedMinHrs = "" : Memo = ""
+            Dim activityID As String = FirstValue(ActivityTable, "ActivityID")
+            Dim employeeID As String = FirstValue(EmployeeTable, "EmployeeID")
             Dim session As SessionState.HttpSessionState = HttpContext.Current.Session
-            Dim overTime As Boolean = _IsOverTime AndAlso Not (_IGNORE_OTRatesFor_COMP_VAC_SICK_HOL AndAlso _
+            Dim overTime As Boolean = IsOverTime AndAlso Not (IGNORE_OTRatesFor_COMP_VAC_SICK_HOL AndAlso _
                 (activityID = session("gs_DefaultGENCOMP") & "" Or activityID = session("gs_DefaultGENVAC") & "" Or _
                  activityID = session("gs_DefaultGENSICK") & "" Or activityID = session("gs_DefaultGENHOL") & ""))
 
             If employeeID <> "" Then
-                Dim employee As DataRow = _EmployeeTable.Rows(0)
-                _BillRate = Number(employee("EmpBillRate"))
-                _CostRate = Number(employee("EmpCostRate"))
-                If overTime AndAlso Number(employee("EmpOTBillRate")) <> 0 Then _BillRate = Number(employee("EmpOTBillRate"))
-                If overTime AndAlso Number(employee("EmpOTCostRate")) <> 0 Then _CostRate = Number(employee("EmpOTCostRate"))
+                Dim employee As DataRow = EmployeeTable.Rows(0)
+                BillRate = Number(employee("EmpBillRate"))
+                CostRate = Number(employee("EmpCostRate"))
+                If overTime AndAlso Number(employee("EmpOTBillRate")) <> 0 Then BillRate = Number(employee("EmpOTBillRate"))
+                If overTime AndAlso Number(employee("EmpOTCostRate")) <> 0 Then CostRate = Number(employee("EmpOTCostRate"))
             End If
 
-            Dim fsid As String = gf_GetCorrectFSID(FirstValue(_ProjectTable, "ProjectID"))
+            Dim fsid As String = gf_GetCorrectFSID(FirstValue(ProjectTable, "ProjectID"))
             If fsid = "" Then Exit Sub
             Dim command As New OleDbCommand("SELECT fsd.FSBillRate, fsd.FSCostRate, fsd.FSOTMulti, fsd.FSMinHours, fsd.FSMemo " & _
                 "FROM (FeeScheduleDetail AS fsd LEFT JOIN ActivityGroupDetail ON fsd.AGID = ActivityGroupDetail.AGID) " & _
@@ -118,12 +65,12 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             Dim reader As OleDbDataReader = command.ExecuteReader()
             If reader.Read() Then
                 If Not IsDBNull(reader("FSBillRate")) Then
-                    _BillRate = Number(reader("FSBillRate"))
-                    If overTime AndAlso Number(reader("FSOTMulti")) <> 0 Then _BillRate = _BillRate * Number(reader("FSOTMulti"))
+                    BillRate = Number(reader("FSBillRate"))
+                    If overTime AndAlso Number(reader("FSOTMulti")) <> 0 Then BillRate = BillRate * Number(reader("FSOTMulti"))
                 End If
-                If Not IsDBNull(reader("FSCostRate")) Then _CostRate = Number(reader("FSCostRate"))
-                _FeeSchedMinHrs = reader("FSMinHours") & ""
-                _Memo = reader("FSMemo") & ""
+                If Not IsDBNull(reader("FSCostRate")) Then CostRate = Number(reader("FSCostRate"))
+                FeeSchedMinHrs = reader("FSMinHours") & ""
+                Memo = reader("FSMemo") & ""
             End If
             reader.Close()
         End Sub
