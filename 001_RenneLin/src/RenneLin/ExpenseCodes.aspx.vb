@@ -619,7 +619,7 @@ Partial Class ExpenseCodes
       cmdUpdate.Visible = True
       lnkUpdate.Visible = True
       Dim pparam1 As Integer, pParam2 As String, pParam3 As Integer
-      pparam1 = enumObjects.Expense
+      pparam1 = FileAttachmentEntryType.Expense
       pParam2 = gridExp.SelectedItem.Cells(1).Text.Trim
       pParam3 = 0
       Dim liCount As String = gf_GetLinkFilesCount(CType(pparam1, Short), CType(pParam2, String), pParam3)
@@ -1624,7 +1624,7 @@ Partial Class ExpenseCodes
       If gridExp.SelectedIndex <> -1 Then
          Dim strHeader As String = ""
          strHeader = "<script language=Javascript> var Wnd=window.open('FileAttach/FileAttach.aspx?ID=" & gridExp.SelectedItem.Cells(1).Text
-         strHeader += "&Type=" & enumObjects.Expense & "'"
+         strHeader += "&Type=" & FileAttachmentEntryType.Expense & "'"
          If ID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(ExpenseCodes), "MyWin", strHeader & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
          End If
