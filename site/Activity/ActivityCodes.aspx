@@ -1,6 +1,6 @@
 <%@ Page Language="C#" Inherits="RenneLin.ActivityCodes" %>
 <html>
-<head id="Head1" runat="server"><title id="Title" runat="server">Activity Codes</title><script type="text/javascript" src="/RenneLin.js"></script></head>
+<head id="Head1" runat="server"><title>Activity Codes</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>
 <form id="Form1" runat="server">
 <asp:HiddenField ID="txtDecPlaces" runat="server" /><asp:HiddenField ID="txtBufferState" runat="server" />

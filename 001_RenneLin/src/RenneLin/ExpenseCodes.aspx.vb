@@ -1695,6 +1695,7 @@ Partial Class ExpenseCodes
 
    Protected Sub gridExp_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles gridExp.PreRender
       'Expand the footer row columns to whole page width so it displays the pager row
+      If gridExp.Controls.Count = 0 Then Exit Sub
       Dim tbl As Table = CType(gridExp.Controls(0), Table)
       Dim footerRow As TableRow = tbl.Rows(tbl.Rows.Count - 1)
       footerRow.Cells(0).Attributes.Add("colspan", tbl.Rows(1).Cells.Count.ToString)
