@@ -1486,11 +1486,11 @@ Partial Class ExpenseCodes
 
       strItemType = e.Item.Cells(iExpenseType).Text
 
-      If strItemType = 0 Then
+      If strItemType = "0" Then
          e.Item.Cells(14).Text = "Other Charge Item"
-      ElseIf strItemType = 1 Then
+      ElseIf strItemType = "1" Then
          e.Item.Cells(14).Text = "Inventory"
-      ElseIf strItemType = 2 Then
+      ElseIf strItemType = "2" Then
          e.Item.Cells(14).Text = "Non-Inventory"
       End If
 
