@@ -418,7 +418,7 @@ Partial Class EmployeeGroup
             arrLength = StringArr.Length
             If arrLength > 1 Then
 
-                For i = 0 To arrLength - 1
+                For i = 0 To arrLength - 2
                     If ff_ChechDupe(sEmpid, StringArr(i)) = False Then
                         eguid = System.Guid.NewGuid
                         sAllSQL = "INSERT INTO EmployeeGroupDetail(EGDetailID, EmployeeID, EGID,LastUpdated) " & _
