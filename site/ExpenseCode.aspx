@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ExpenseCodes" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.ExpenseCodes" %>
 <html>
 <head id="Head1" runat="server"><title>Expense Codes</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>

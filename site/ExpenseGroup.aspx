@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ExpenseGroup" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.ExpenseGroup" %>
 <html>
 <head><title>Expense Groups</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ActivityCodes" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.ActivityCodes" %>
 <html>
 <head id="Head1" runat="server"><title>Activity Codes</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ActivityGroup" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.ActivityGroup" %>
 <html>
 <head><title>Activity Groups</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>

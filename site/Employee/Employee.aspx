@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.Employee_Employee" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.Employee_Employee" %>
 <html>
 <head><title>Employees</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.EmployeeClone" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.EmployeeClone" %>
 <html>
 <head><title>Clone Employee</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.EmployeeGroup" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.EmployeeGroup" %>
 <html>
 <head><title>Employee Groups</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.Groups" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.Groups" %>
 <html>
 <head id="Head1" runat="server"><title>Groups</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>
