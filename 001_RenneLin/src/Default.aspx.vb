@@ -1,6 +1,6 @@
 Imports ControlHoursChecker
 
-Partial Class Mobile_Default
+Partial Public Class Mobile_Default
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

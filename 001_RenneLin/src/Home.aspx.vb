@@ -241,7 +241,7 @@ Public Class Home
                 strSummary &= "<tr><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " TEBill=-1", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " TEBill=0", "TimeSummary") & "</td><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " ELBillable=-1", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " ELBillable=0", "ExpenseSummary") & "</td></tr>"
 
                 dtNow = Now()
-                sd = DateAdd("D", -1 * DatePart("D", dtNow, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dtNow)
+                sd = DateAdd("D", -1 * DatePart("D", dtNow, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dtNow)
                 ed = sd.AddMonths(1)
                 strSummary &= "<tr><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " TEBill=-1", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " TEBill=0", "TimeSummary") & "</td><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " ELBillable=-1", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " ELBillable=0", "ExpenseSummary") & "</td></tr></table>"
 
@@ -286,7 +286,7 @@ Public Class Home
                 strSummary &= "<tr><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") & "</td><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " ELBilled='N'", "ExpenseSummary") & "</td></tr>"
 
                 dtNow = Now()
-                sd = DateAdd("D", -1 * DatePart("D", dtNow, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dtNow)
+                sd = DateAdd("D", -1 * DatePart("D", dtNow, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dtNow)
                 ed = sd.AddMonths(1)
                 strSummary &= "<tr><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") & "</td><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " ELBilled='N'", "ExpenseSummary") & "</td></tr></table>"
 
