@@ -26,7 +26,7 @@ Partial Public Class FolderList
         'RootFolder
         If Session("pIsAbsolutePath") = True Then
             Dim strTempRT As String = Server.MapPath(".")
-            strTempRT = strTempRT.Substring(0, strTempRT.IndexOf("\"))
+            strTempRT = Path.GetPathRoot(strTempRT).TrimEnd("\"c, "/"c)
 
             Session("pRootFolder") = strTempRT & "\" & Session("pRootFolder")
         Else

@@ -150,7 +150,7 @@ Public Class frmNewdatabase
                     lsDatabaseName &= ".mdb"
                 End If
 
-                If lsDatabaseName.Contains("\") = False Then
+                If lsDatabaseName.Contains("\") = False And lsDatabaseName.Contains("/") = False Then
                     lsDatabaseName = Server.MapPath(".").Substring(0, Server.MapPath(".").IndexOf(":") + 1) & "\BillQuickData\2010\" & lsDatabaseName
                 End If
 

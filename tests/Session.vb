@@ -1,0 +1,41 @@
+''' <summary>
+''' The program's first run through its own pages, once per site: Default.aspx sends the user to the start-up
+''' options, New makes a new data file (in a folder beside the web root, typed in the form) with its company,
+''' then the login as SUPERVISOR in the program's own evaluation.
+''' </summary>
+Public Class Session
+    Public Const CompanyName As String = "Test Company"
+    Public Const Password As String = "supervisor"
+    Private Shared ReadOnly Started As New HashSet(Of String)
+
+    ''' <summary>The folder the first run types for the data file, attachments and logs.</summary>
+    Public Shared Function DataFolder(site As Site) As String
+        Return site.Root & "-data/"
+    End Function
+
+    ''' <summary>Returns a browser logged in as SUPERVISOR on wbFrmMain.aspx, after the first run if the site has had none.</summary>
+    Public Shared Function LoginAsSupervisor(site As Site) As Browser
+        Dim b = site.NewClient()
+        SyncLock Started
+            If Started.Add(site.Root) Then FirstRun(b, site)
+        End SyncLock
+        b.Get("Default.aspx")
+        b.Click("cmdOK", New Dictionary(Of String, String) From {{"txtID", "SUPERVISOR"}, {"txtPW", Password}})
+        If Not b.Url.Contains("wbFrmMain.aspx") Then Throw New Exception("Login failed at " & b.Url & ": " & b.Html)
+        Return b
+    End Function
+
+    Private Shared Sub FirstRun(b As Browser, site As Site)
+        b.Get("Default.aspx")
+        b.Click("cmdOK")
+        b.Click("cmdOK", New Dictionary(Of String, String) From {
+            {"txtCompanyName", CompanyName}, {"txtDatabaseName", DataFolder(site) & "Company.mdb"},
+            {"txtFileAttachment", DataFolder(site) & "FileAttachment/"}, {"txtLogPath", DataFolder(site)}})
+        If Not b.Url.Contains("DBMode=NEW") Then Throw New Exception("First run failed at " & b.Url & ": " & b.Html)
+    End Sub
+End Class
+
+<CollectionDefinition("Site")>
+Public Class SiteCollection
+    Implements ICollectionFixture(Of Site)
+End Class
