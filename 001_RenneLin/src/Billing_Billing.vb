@@ -3,7 +3,7 @@ Imports System.IO.File
 Imports System.Data.SqlClient
 Imports RenneLin
 
-Partial Class Billing_Billing
+Partial Public Class Billing_Billing
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
