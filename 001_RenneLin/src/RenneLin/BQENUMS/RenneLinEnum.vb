@@ -111,3 +111,9 @@ Namespace RenneLin.BQExpenseLog
         Oracle
     End Enum
 End Namespace
+
+Namespace RenneLin
+    Public Enum FetchOrientation
+        FetchNext
+    End Enum
+End Namespace
