@@ -541,7 +541,7 @@ Partial Public Class Logviewer
                 ' to the span inclusive. For example, a range from November to February gives a
                 ' span of 3 and reads months 11, 12, 1 and 2, with the year going up at the roll
                 ' from 13 to 1.
-                Dim NumOfMonthSpan As Integer = DateDiff(DateInterval.Month, CType(gf_ConvertDateToString(ddFromDay.Text, ddFromMonth.Text, ddFromYear.Text), Date), CType(gf_ConvertDateToString(ddToDay.Text, ddToMonth.Text, ddToYear.Text), Date), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                Dim NumOfMonthSpan As Integer = DateDiff(DateInterval.Month, CType(gf_ConvertDateToString(ddFromDay.Text, ddFromMonth.Text, ddFromYear.Text), Date), CType(gf_ConvertDateToString(ddToDay.Text, ddToMonth.Text, ddToYear.Text), Date), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                 iMonthHolder = CType(ddFromMonth.Text, Integer)
                 iYearHolder = CType(ddFromYear.Text, Integer)
                 Dim iYearCount1 As Integer
@@ -750,7 +750,7 @@ Partial Public Class Logviewer
         ' Weekday with Sunday first returns 1 to 7, and the start is the date minus (weekday -
         ' begin day). For example, a Wednesday (4) gives the Sunday 3 days before when the begin
         ' day is 1, or the Monday 2 days before when it is 2.
-        weekdayStart = DateAdd("d", -Weekday(dSessionDate, FirstDayOfWeek.Sunday) + iBeginingWeekDay, dSessionDate)
+        weekdayStart = DateAdd("d", -Weekday(dSessionDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) + iBeginingWeekDay, dSessionDate)
 
         Select Case sBeginningDayOfWeek
             Case "2"
@@ -762,7 +762,7 @@ Partial Public Class Logviewer
         ' The end is the date plus (weekday - 1) days, or plus the full weekday when the week
         ' begins on Monday. For example, a Wednesday gives the following Saturday, or the
         ' following Sunday.
-        weekdayEnd = DateAdd(DateInterval.Day, Weekday(dSessionDate, FirstDayOfWeek.Sunday) - iBeginingWeekDay, dSessionDate)
+        weekdayEnd = DateAdd(DateInterval.Day, Weekday(dSessionDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - iBeginingWeekDay, dSessionDate)
     End Sub
 
     Private Sub lp_addToDataTable(ByRef myDataArray As Object, ByRef i As Integer)
