@@ -23,3 +23,4 @@ function chkBlankInvMsg(msg) {
     var h = document.getElementById('HiddenField1');
     h.value = document.getElementById('txtMsgOnInvoice').value != '' ? '' : confirm(msg) ? 'True' : 'False';
 }
+function gf_DisplayUpdateAddMessage(msg) { alert(msg.replace(/<br>/gi, '\n')); }
