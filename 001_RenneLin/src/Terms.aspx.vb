@@ -52,8 +52,8 @@ Partial Public Class Terms
         gridTerm.EditItemIndex = e.Item.ItemIndex
         EditIndex = CType(gridTerm.EditItemIndex + 2, Integer)
         BindGrid()
-        Session("TermID") = CType(gridTerm.Controls(0).Controls(EditIndex).FindControl("lblTermID"), Label).Text.Trim
-        Session("TermName") = CType(gridTerm.Controls(0).Controls(EditIndex).FindControl("txtEditName"), TextBox).Text.Trim
+        Session("TermID") = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("lblTermID"), Label).Text.Trim
+        Session("TermName") = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("txtEditName"), TextBox).Text.Trim
     End Sub
 
     Protected Sub gridTerm_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridTerm.ItemCommand

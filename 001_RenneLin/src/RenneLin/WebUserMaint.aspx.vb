@@ -680,7 +680,7 @@ Namespace RenneLin
 
 
                     strChkboxControlName = gridName.ID & "$ctl" & strCtlCount & "$" & chkBoxName
-                    chkbxControl = _Page.FindControl(strChkboxControlName)
+                    chkbxControl = gridName.Items(intCounter - intRowNo).FindControl(chkBoxName)
                     _value = _Datatable.Rows(intCounter).Item(column_name)
                     ' DBNull or 0 clears the box and a value equal to ColVal ticks it. Any other
                     ' value leaves the box as it was.
