@@ -860,7 +860,7 @@ Partial Public Class frmComp
             Dim l_iDecreasedWidth As Integer
             Dim l_iDecreasedHeight As Integer
             'Load the new image.
-            TheImg = Image.FromFile(l_sFileSavedAs)
+            TheImg = Image.FromStream(New MemoryStream(File.ReadAllBytes(l_sFileSavedAs)))
 
             'Get the new image's height.
             newHeight = TheImg.Height
