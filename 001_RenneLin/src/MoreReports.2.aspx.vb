@@ -162,7 +162,7 @@ Partial Public Class MoreReports
             End If
             lblReportName.Text = NodePath
             Session("LastSelectedReport") = NodePath
-            fp_GetFilterListNET_v11()
+            fp_GetFilterListNET()
             fp_ResetAll()
         End If
     End Sub

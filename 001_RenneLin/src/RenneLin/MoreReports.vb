@@ -5,7 +5,6 @@ Imports Jayrock.Json.Conversion
 Imports System.Web.HttpContext
 Imports Microsoft.VisualBasic
 '*******************************************************************************************
-Namespace RenneLin
 Partial Public Class MoreReports
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
@@ -48,4 +47,3 @@ Partial Public Class MoreReports
 
 
 End Class
-End Namespace
