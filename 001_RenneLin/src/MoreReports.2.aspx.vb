@@ -133,8 +133,8 @@ Partial Public Class MoreReports
                     ' This is the text after the last backslash, so "...\Reports\Sales" gives
                     ' "Sales". Value keeps only this name, and the populate handler rebuilds the
                     ' path from it.
-                    SubGrp.Text = subDir.Substring(subDir.LastIndexOf("\") + 1, subDir.Length - (subDir.LastIndexOf("\") + 1))
-                    SubGrp.Value = subDir.Substring(subDir.LastIndexOf("\") + 1, subDir.Length - (subDir.LastIndexOf("\") + 1))
+                    SubGrp.Text = subDir.Substring(subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1, subDir.Length - (subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1))
+                    SubGrp.Value = subDir.Substring(subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1, subDir.Length - (subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1))
 
                     SubGrp.Expanded = False
                     SubGrp.PopulateOnDemand = True
