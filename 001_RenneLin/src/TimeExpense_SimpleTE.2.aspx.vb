@@ -71,7 +71,7 @@ Partial Public Class TimeExpense_SimpleTE
             rtnMessage = "Time Entries with date prior to the closing date are not permitted."
             Return False
         Else
-            Dim li_DayDiff As Integer = DateDiff(DateInterval.Day, CDate(gbl_Date), Now.ToShortDateString)
+            Dim li_DayDiff As Integer = DateDiff(DateInterval.Day, CDate(gbl_Date), CDate(Now.ToShortDateString))
             If Session("giTEAdjustDateBeyondSystemSettings") = False Then
                 Dim li_DateOlder, li_DateGreater As Integer
                 li_DateGreater = Session("DATE_ENT_GREATER")

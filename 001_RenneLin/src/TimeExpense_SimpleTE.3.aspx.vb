@@ -150,7 +150,7 @@ Partial Public Class TimeExpense_SimpleTE
             rtnMessage = " Zero hour Time Entry is not allowed."
         Else
 
-            Dim intervalType As Integer = 4
+            Dim intervalType As DateInterval = 4
             ' DateDiff interval 4 is DateInterval.Day, so the result is today minus the entry date
             ' in whole days: an entry three days old gives 3, and one two days ahead gives -2.
             Dim number As Integer = DateDiff(intervalType, CType(dateValue, Date), CType(Now.ToShortDateString(), Date))

@@ -6,32 +6,11 @@ Imports System.Web.UI.HtmlControls
 Imports RenneLin.ControlHoursChecker
 #End Region
 
-Namespace RenneLin
 
     Partial Public Class TimeExpense_SimpleTE
         Inherits System.Web.UI.Page
 
 #Region "Part 4 of Page Routines"
-        Private dtNew As DataTable
-        Private fs_InsertedGUIDArray As String
-        Private fs_deletedGUIDArray As String
-        Private fs_notdeletedGUIDArray As String
-        Private fs_updatedGUIDArray As String
-        Private fs_notupdatedGUIDArray As String
-
-        Protected WithEvents cmdAttachFiles As Global.System.Web.UI.WebControls.ImageButton
-        Protected WithEvents lnkAttachFiles As Global.System.Web.UI.WebControls.LinkButton
-        Protected WithEvents chkSubmitted As Global.System.Web.UI.WebControls.CheckBox
-        Protected WithEvents txtEmpProj As Global.System.Web.UI.WebControls.TextBox
-        Protected WithEvents ddMonth As Global.System.Web.UI.WebControls.DropDownList
-        Protected WithEvents ddDay As Global.System.Web.UI.WebControls.DropDownList
-        Protected WithEvents ddYear As Global.System.Web.UI.WebControls.DropDownList
-        Protected WithEvents gridTESimple As Global.System.Web.UI.WebControls.GridView
-        Protected WithEvents txtBufferState As Global.System.Web.UI.WebControls.HiddenField
-        Protected WithEvents lblBillablePercentage As Global.System.Web.UI.WebControls.Label
-        Protected WithEvents lblBillableHours As Global.System.Web.UI.WebControls.Label
-        Protected WithEvents lblNonBillableHours As Global.System.Web.UI.WebControls.Label
-        Protected WithEvents lblTotHrs As Global.System.Web.UI.WebControls.Label
 
         Private Sub fp_Refresh()
 
@@ -380,4 +359,3 @@ Namespace RenneLin
 
     End Class
 
-End Namespace
