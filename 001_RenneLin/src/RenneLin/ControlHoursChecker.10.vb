@@ -524,8 +524,8 @@ Partial Public Module ControlHoursChecker
         pDayDD.DataBind()
         liItem = Nothing
 
-        ' The year range is fixed at 1980 through 2020.
-        For intYear As Integer = 1980 To 2020
+        ' The year range runs from 1980 to ten years past the current year.
+        For intYear As Integer = 1980 To Year(Now) + 10
             liItem = New ListItem()
             liItem.Text = CStr(intYear)
             liItem.Value = CStr(intYear)
