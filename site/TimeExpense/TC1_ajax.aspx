@@ -1,0 +1,1 @@
+TC1_AJAX.aspx
