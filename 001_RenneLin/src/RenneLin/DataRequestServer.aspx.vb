@@ -1,5 +1,5 @@
 Namespace RenneLin
-Partial Class ServerEnginesRpt_getProjects
+Partial Public Class ServerEnginesRpt_getProjects
     Inherits System.Web.UI.Page
     Private m_ProjectControl As Boolean = False
     Private m_FiltersON As Boolean = False

@@ -15,7 +15,7 @@ Imports Jayrock.Json
 Imports System.Configuration.ConfigurationManager
 
 Namespace RenneLin
-    Partial Class ServerEngines_getProjects
+    Partial Public Class ServerEngines_getProjects
         Inherits System.Web.UI.Page
         Implements IRequiresSessionState
 
