@@ -106,7 +106,7 @@ Partial Class PTO_PTOReview
             Case "THIS YEAR TO DATE"
                 Dim mFirstDayOfYear As Integer = CInt(DateInterval.Day)
                 Dim ys As Integer = 0
-                ldtStartdate = DateAdd(mFirstDayOfYear, ys - Today.DayOfYear + 1, Today)
+                ldtStartdate = DateAdd(CType(mFirstDayOfYear, DateInterval), ys - Today.DayOfYear + 1, Today)
                 ldtEndDate = Now.ToShortDateString
             Case "LAST 2 MONTHS"
                 larrTodayDate = DateAdd(DateInterval.Month, -1, Now)

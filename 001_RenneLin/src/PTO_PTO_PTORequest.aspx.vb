@@ -64,7 +64,7 @@ Partial Public Class PTO_PTORequest
             ldt_current_date = Now.ToString
             ldt_start_date = Now.ToString
             'first day of the months
-            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
             ldt_start_date = DateAdd(DateInterval.Day, -1 * ll_number_days, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Month, 1, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Day, -1, ldt_end_date)
@@ -72,7 +72,7 @@ Partial Public Class PTO_PTORequest
             ldt_current_date = DateAdd(DateInterval.Month, -1, Now).ToString
             ldt_start_date = DateAdd(DateInterval.Month, -1, Now).ToString
             'firstdayofthemonth
-            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
             ldt_start_date = DateAdd(DateInterval.Day, -1 * ll_number_days, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Month, 1, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Day, -1, ldt_end_date)
@@ -81,7 +81,7 @@ Partial Public Class PTO_PTORequest
             ldt_current_date = DateAdd(DateInterval.Month, -1, Now).ToString
             ldt_end_date = ldt_current_date
             'firstdayofthemonth
-            ll_number_days = Val(DatePart(DateInterval.Day, ldt_end_date, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+            ll_number_days = Val(DatePart(DateInterval.Day, ldt_end_date, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
             ldt_end_date = DateAdd(DateInterval.Day, -1 * ll_number_days, ldt_end_date)
             ldt_end_date = DateAdd(DateInterval.Month, 1, ldt_end_date)
             ldt_end_date = DateAdd(DateInterval.Day, -1, ldt_end_date)
@@ -92,7 +92,7 @@ Partial Public Class PTO_PTORequest
             ldt_current_date = DateAdd(DateInterval.Month, -1, Now).ToString
             ldt_start_date = DateAdd(DateInterval.Month, -1, Now).ToString
             'firstdayofthemonth
-            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
             ldt_start_date = DateAdd(DateInterval.Day, -1 * ll_number_days, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Month, 1, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Day, -1, ldt_end_date)
@@ -101,7 +101,7 @@ Partial Public Class PTO_PTORequest
             ldt_current_date = DateAdd(DateInterval.Month, -1, Now).ToString
             ldt_start_date = DateAdd(DateInterval.Month, -1, Now).ToString
             'firstdayofthemonth
-            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+            ll_number_days = Val(DatePart(DateInterval.Day, ldt_start_date, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
             ldt_start_date = DateAdd(DateInterval.Day, -1 * ll_number_days, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Month, 1, ldt_start_date)
             ldt_end_date = DateAdd(DateInterval.Day, -1, ldt_end_date)

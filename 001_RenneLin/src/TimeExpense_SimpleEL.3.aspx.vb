@@ -11,7 +11,7 @@ Partial Class TimeExpense_SimpleEL
     Private Function ff_AdjustDateBeyondSystemSettings(ByVal pELEntrydate As String) As Boolean
         Dim fsErrorMessage As String = ""
 
-        Dim fiDatePart As Integer = DateInterval.Day
+        Dim fiDatePart As DateInterval = DateInterval.Day
         Dim fdtmDate1 As DateTime = CDate(pELEntrydate)
 
         Dim fdtmDate11 As DateTime = Now

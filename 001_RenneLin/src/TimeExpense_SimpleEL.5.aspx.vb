@@ -88,7 +88,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim lDay As Integer
         ' Here the difference runs from the entry date to today, so past dates are positive: an
         ' entry dated 10 days ago gives 10. This is the opposite sign to fp_ValidatebeforeSave.
-        lDay = DateDiff(DateInterval.Day, CDate(lCustomID), Now.ToShortDateString())
+        lDay = DateDiff(DateInterval.Day, CDate(lCustomID), CDate(Now.ToShortDateString()))
 
         ' These limits apply only when giELAdjustDateBeyondSystemSettings is False. A limit of 0
         ' then rejects any past or future date; today always passes.

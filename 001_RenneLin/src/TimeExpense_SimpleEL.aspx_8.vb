@@ -141,7 +141,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim DtTE As DateTime = CType(pELDate, DateTime)    'We Parse the Date into Stardard
         Dim DtSchuduled As DateTime = Now()     'We get the current date of the System
         Dim intDiff As Integer
-        intDiff = DateDiff(DtCheck, DtTE, DtSchuduled.ToShortDateString(), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)    'We get the difference between the Date in the TE with the Current Date
+        intDiff = DateDiff(DtCheck, DtTE, CDate(DtSchuduled.ToShortDateString()), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)    'We get the difference between the Date in the TE with the Current Date
         Dim sMessage As String
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then       ' only if adjustment should not be made beyond system settings
             Dim oldExpensedays As Integer = CInt(Session("DATE_ENT_OLDER_EXP"))

@@ -276,10 +276,10 @@ Partial Public Class Reviewer
 
             Select Case ls_type
                 Case "Time"
-                    entType = eEntryType.Time
+                    entType = FileAttachmentEntryType.TimeEntry
                     ls_ID = _reviewTable.Rows(rowCt).Item("ID").ToString
                 Case "Expense"
-                    entType = eEntryType.Expense
+                    entType = FileAttachmentEntryType.ExpenseLog
                     ls_ID = _reviewTable.Rows(rowCt).Item("ID").ToString
             End Select
 
@@ -321,6 +321,63 @@ Partial Public Class Reviewer
     Protected Sub lnkFilterProj_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkFilterProj.Click
         Session("ReturnURL") = ""
         gp_OpenFilterWindow("Project", Page, "txtFrom")
+    End Sub
+
+    Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
+        fp_setListAttributes()
+        Dim lb_Groups As Boolean = (cmbViewBy.SelectedIndex = 3 Or cmbViewBy.SelectedIndex = 4 Or cmbViewBy.SelectedIndex = 6)
+        txtFrom.Visible = Not lb_Groups
+        txtTo.Visible = Not lb_Groups
+        cmbFrom.Visible = lb_Groups
+        cmbTo.Visible = lb_Groups
+    End Sub
+    Protected Sub cmbViewBy_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbViewBy.SelectedIndexChanged
+        txtFrom.Text = ""
+        txtTo.Text = ""
+        fp_SetCustumLabels()
+        fp_FillFromToCombos()
+        txtFrom.Focus()
+    End Sub
+    Protected Sub LnkBtnShowMoreCols_Click(ByVal sender As Object, ByVal e As EventArgs) Handles LnkBtnShowMoreCols.Click
+        fp_ShowMoreGridColumns()
+    End Sub
+    Private Sub fp_FillFromToCombos()
+        Dim ls_sql As String = ""
+        Select Case cmbViewBy.SelectedIndex
+            Case 3
+                ls_sql = "SELECT EGID, EGName FROM EmployeeGroup WHERE IsInActive = 0 AND IsVendorGroup = 0 ORDER BY EGID"
+            Case 4
+                ls_sql = "SELECT EGID, EGName FROM EmployeeGroup WHERE IsInActive = 0 AND IsVendorGroup = -1 ORDER BY EGID"
+            Case 6
+                ls_sql = "SELECT PGID, PGName FROM ProjectGroup WHERE IsInActive = 0 ORDER BY PGID"
+        End Select
+        cmbFrom.Items.Clear()
+        cmbTo.Items.Clear()
+        If ls_sql = "" Then Exit Sub
+        cmbFrom.Items.Add("")
+        cmbTo.Items.Add("")
+        For Each dr As DataRow In gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_sql).Rows
+            cmbFrom.Items.Add(dr(0) & " |. " & dr(1))
+            cmbTo.Items.Add(dr(0) & " |. " & dr(1))
+        Next
+    End Sub
+    Private Sub fp_setListAttributes()
+        Dim ls_List As String = "2&ReqObj=1"
+        Select Case cmbViewBy.SelectedIndex
+            Case 1 : ls_List = "1&ReqObj=0"
+            Case 2 : ls_List = "1&ReqObj=2"
+            Case 3 : ls_List = "6&ReqObj=0"
+            Case 4 : ls_List = "26&ReqObj=0"
+            Case 5 : ls_List = "1&ReqObj=1"
+            Case 6 : ls_List = "9&ReqObj=0"
+        End Select
+        imgListFrom.Attributes("onclick") = "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=" & ls_List & "&reqtextbxName=txtFrom&flts=" & chkFilters.Checked & "','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();"
+        imgListTo.Attributes("onclick") = "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=" & ls_List & "&reqtextbxName=txtTo&flts=" & chkFilters.Checked & "','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();"
+    End Sub
+    Private Sub fp_SetDateToToday(ByVal ddMM As DropDownList, ByVal ddDD As DropDownList, ByVal ddYY As DropDownList)
+        ddMM.SelectedValue = Today.Month
+        ddDD.SelectedValue = Today.Day
+        ddYY.SelectedValue = Today.Year
     End Sub
 
 End Class
