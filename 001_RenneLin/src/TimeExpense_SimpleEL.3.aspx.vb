@@ -23,7 +23,7 @@ Partial Class TimeExpense_SimpleEL
         Dim fiNumDaysGREATER_EXP As Integer
 
         'CHECK ONLY IF Gloabl Setting is NOT set to Adjust   if Gloabl Setting is set to Adjust then skip this validation
-        If Session("giTEAdjustDateBeyondSystemSettings") = False Then
+        If Session("giELAdjustDateBeyondSystemSettings") = False Then
             fiNumDaysOLDER_EXP = Session("DATE_ENT_OLDER_EXP")
             fiNumDaysGREATER_EXP = Session("DATE_ENT_GREATER_EXP")
 

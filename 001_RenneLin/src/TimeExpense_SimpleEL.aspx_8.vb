@@ -143,7 +143,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim intDiff As Integer
         intDiff = DateDiff(DtCheck, DtTE, CDate(DtSchuduled.ToShortDateString()), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)    'We get the difference between the Date in the TE with the Current Date
         Dim sMessage As String
-        If Session("giTEAdjustDateBeyondSystemSettings") = False Then       ' only if adjustment should not be made beyond system settings
+        If Session("giELAdjustDateBeyondSystemSettings") = False Then       ' only if adjustment should not be made beyond system settings
             Dim oldExpensedays As Integer = CInt(Session("DATE_ENT_OLDER_EXP"))
             Dim newionExpensedays As Integer = CInt(Session("DATE_ENT_GREATER_EXP"))
             Select Case intDiff     ' an expense entry can only be in the past or present cannot be in the future

@@ -461,7 +461,7 @@ Public Class SubmitForm
                  "FROM ExpenseLog "
 
         If Session("TEReviewer") = False Then
-            ls_SQL = ls_SQL + Session("EL_Where")
+            ls_SQL = ls_SQL + Session("ELST_Where")
         Else
             ls_SQL = ls_SQL + Session("ELRevSqlWhere")
         End If
@@ -1973,7 +1973,7 @@ Public Class SubmitForm
                         '=============================================================================================
                         Dim ls_SendMailResult As String = ""
                         If lsTo <> "" Then
-                            ls_SendMailResult = gf_SendEmail(lsTo, lsCC, lsFrom, lsMessage, lsSubject)
+                            ls_SendMailResult = gf_SendEmail(lsTo, lsCC, lsFrom, lsSubject, lsMessage)
                         End If
 
                     End If
