@@ -592,7 +592,7 @@ Public Class SubmitForm
                                 Dim l_strsubmitTo As String
                                 l_strsubmitTo = cmbEmp.SelectedValue.ToString.ToUpper.Trim
                                 If l_strsubmitTo <> "SUPERVISOR" Then
-                                    l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. ")))
+                                    l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. "))).Trim
                                 End If
                                 If IsDBNull(rowsTODO(0)("ApprovalStatus")) Then
                                     rowsTODO(0)("ApprovalStatus") = 1
@@ -789,7 +789,7 @@ Public Class SubmitForm
                                         Dim l_strsubmitTo As String
                                         l_strsubmitTo = cmbEmp.SelectedValue.ToString.ToUpper.Trim
                                         If l_strsubmitTo <> "SUPERVISOR" Then
-                                            l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. ")))
+                                            l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. "))).Trim
                                         End If
                                         If IsDBNull(rowsTODO(0)("ApprovalStatus")) Then
                                             rowsTODO(0)("ApprovalStatus") = 1
