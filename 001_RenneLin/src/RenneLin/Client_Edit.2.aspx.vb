@@ -97,7 +97,7 @@ Partial Public Class Client_Edit
             fp_ClientAccountsLoad()
             gp_SetDDmonthDDdayLocation(cmbMonth, cmbDay)
             Dim file_count As Integer
-            Dim Result As String = gf_GetLinkFilesCount(TrnType.Client, txtCliID.Text.Trim, file_count)
+            Dim Result As String = gf_GetLinkFilesCount(FileAttachmentEntryType.Client, txtCliID.Text.Trim, file_count)
             cmdLinkFile.ToolTip = Result
             lnkAttachFiles.ToolTip = Result
 

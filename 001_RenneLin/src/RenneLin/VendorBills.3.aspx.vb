@@ -303,7 +303,7 @@ Partial Public Class frmVendorBills
 
             Me.ViewState("VBNumberDeletd") = txtBillNo.Text
 
-            gf_GetLinkFilesCount(iLinkMode.VENDOR_BILLS, Me.ViewState("VBNumberDeletd"), _linkCount)
+            gf_GetLinkFilesCount(FileAttachmentEntryType.VendorBill, Me.ViewState("VBNumberDeletd"), _linkCount)
 
             If _linkCount > 0 Then
                 JS.Confirm("There are one or more files linked." & "\" & "nThe links to the file(s) will be removed. ", "hid_f")

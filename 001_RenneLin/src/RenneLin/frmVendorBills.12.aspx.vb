@@ -168,7 +168,7 @@ Partial Public Class frmVendorBills
         ' The bill number is URL-encoded for the query string, then escaped again because it sits
         ' inside a single-quoted JavaScript literal.
         lsScript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(lsID))
-        lsScript = lsScript & "&Type=" & Utils.FileAttachmentType.VendorBill & "'"
+        lsScript = lsScript & "&Type=" & FileAttachmentEntryType.VendorBill & "'"
         ' Attachments are keyed by bill number, so no window opens until the bill has one.
         If lsID = "" Then
 

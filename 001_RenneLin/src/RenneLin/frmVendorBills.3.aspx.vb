@@ -52,7 +52,7 @@ Partial Public Class frmVendorBills
             gp_SetDDmonthDDdayLocation(ddDuemonth, ddDueDay)
             fp_SetControlAttributes()
 
-            gp_MessageAlert(MsgSuccess_Failure.Msg_LoadedPage, Page, False)
+            gp_MessageAlert(7, Page, False)
 
         End If
         chkdServiceOrExp.Attributes.Add("onclick", "javascript:return false;")
