@@ -7,6 +7,7 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI
 Imports System.Web.UI.HtmlControls
 Imports ControlHoursChecker
+Imports FirstDayOfWeek = Microsoft.VisualBasic.FirstDayOfWeek
 
 Partial Class Billing_MemorizedInvoicesMain
     Inherits System.Web.UI.Page

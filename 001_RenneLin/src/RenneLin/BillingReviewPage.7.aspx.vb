@@ -116,7 +116,7 @@ Partial Public Class BillingReviewPage
                 iIfElapsed = DateInterval.Day
                 iIfFirstDayOfYear = 0
                 ' Moving back DayOfYear - 1 days lands on 1 January of the current year.
-                vDateFrom = DateAdd(iIfElapsed, iIfFirstDayOfYear - Today.DayOfYear + 1, Today)
+                vDateFrom = DateAdd(CType(iIfElapsed, DateInterval), iIfFirstDayOfYear - Today.DayOfYear + 1, Today)
                 vDateTo = Now.ToShortDateString
             Case "LAST 2 MONTHS"
                 vDateFrom = DateAdd(DateInterval.Month, -1, Now).ToString

@@ -1220,7 +1220,7 @@ Partial Public Class BillingReviewPage
                     If Abs(dsData.Tables("PTran").Rows(intIdx).Item("AmtOwed")) < 0.01 Then fs_AmtOwed(iAllowCount) = "0" Else fs_AmtOwed(iAllowCount) = CDec(dsData.Tables("PTran").Rows(intIdx).Item("AmtOwed"))
                 Else
                     fs_AmtOwed(iAllowCount) = CDec(fs_AmtBilled(iAllowCount)) - CDec(fs_AmtPaid(iAllowCount))
-                    If Abs(fs_AmtOwed(iAllowCount)) < 0.01 Then fs_AmtOwed(iAllowCount) = "0"
+                    If Abs(CDec(fs_AmtOwed(iAllowCount))) < 0.01 Then fs_AmtOwed(iAllowCount) = "0"
                 End If
 
                 If Not IsDBNull(dsData.Tables("PTran").Rows(intIdx).Item("ServiceAmtBilledtoDate")) Then      '***document
@@ -1567,51 +1567,51 @@ Partial Public Class BillingReviewPage
 
                 fp_calculateRetainage(iAllowCount)
 
-                If Abs(fs_ExtraAmount(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraAmount(iAllowCount))) < 0.01 Then
                     fs_ExtraAmount(iAllowCount) = "0"
 
                 End If
-                If Abs(fs_ExtraAmountBilledToDate(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraAmountBilledToDate(iAllowCount))) < 0.01 Then
                     fs_ExtraAmountBilledToDate(iAllowCount) = "0"
 
                 End If
 
-                If Abs(fs_ServiceAmt(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ServiceAmt(iAllowCount))) < 0.01 Then
                     fs_ServiceAmt(iAllowCount) = "0"
                 End If
-                If Abs(fs_ExpAmt(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExpAmt(iAllowCount))) < 0.01 Then
                     fs_ExpAmt(iAllowCount) = "0"
                 End If
-                If Abs(fs_ServiceTaxAmt(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ServiceTaxAmt(iAllowCount))) < 0.01 Then
                     fs_ServiceTaxAmt(iAllowCount) = "0"
                 End If
-                If Abs(fs_ExpTaxAmt(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExpTaxAmt(iAllowCount))) < 0.01 Then
                     fs_ExpTaxAmt(iAllowCount) = "0"
                 End If
 
                 fs_InvDate(iAllowCount) = Format(Now, "Short Date")
-                If Abs(fs_ExtraTaxAmount(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraTaxAmount(iAllowCount))) < 0.01 Then
                     fs_ExtraTaxAmount(iAllowCount) = "0"
                 End If
 
 
-                If Abs(fs_ExtraExpAmount(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraExpAmount(iAllowCount))) < 0.01 Then
                     fs_ExtraExpAmount(iAllowCount) = "0"
                 End If
 
-                If Abs(fs_ExtraExpTaxAmount(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraExpTaxAmount(iAllowCount))) < 0.01 Then
                     fs_ExtraExpTaxAmount(iAllowCount) = "0"
                 End If
 
-                If Abs(fs_ExtraTaxAmtBilledToDate(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraTaxAmtBilledToDate(iAllowCount))) < 0.01 Then
                     fs_ExtraTaxAmtBilledToDate(iAllowCount) = "0"
                 End If
 
-                If Abs(fs_ExtraExpAmountBilledToDate(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraExpAmountBilledToDate(iAllowCount))) < 0.01 Then
                     fs_ExtraExpAmountBilledToDate(iAllowCount) = "0"
                 End If
 
-                If Abs(fs_ExtraExpTaxAmtBilledToDate(iAllowCount)) < 0.01 Then
+                If Abs(CDec(fs_ExtraExpTaxAmtBilledToDate(iAllowCount))) < 0.01 Then
                     fs_ExtraExpTaxAmtBilledToDate(iAllowCount) = "0"
                 End If
 

@@ -266,7 +266,7 @@ Partial Public Class InvReview
         Dim sPath As String = strTransID
         Dim _windOpen As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?" & _
          "ID=" & sPath
-        _windOpen = _windOpen & "&Type=" & CInt(Me_FileAttachType.InvoiceReview_Invoice) & "'"
+        _windOpen = _windOpen & "&Type=" & CInt(FileAttachmentEntryType.Invoice) & "'"
         ' The attachment window only opens when a transaction ID was found.
         If sPath <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(InvReview), "MyWin", _windOpen & _

@@ -207,7 +207,7 @@ Partial Public Class ManualInvoice
             sSql = sSql & " From TransactionTable "
             sSql = sSql & " WHERE TransactionTable.TransactionInvNum <> '0' GROUP BY TransactionTable.ProjectID"
             sSql = sSql & " HAVING (((TransactionTable.ProjectID)= '" & txtProjectID.Text.Replace("'", "''") & "'));"
-            fd_fixedfeeTillDate = New Decimal(gf_ExecuteQueryScalar(sSql, CType(Session.Item("cnGlobal"), OleDb.OleDbConnection), "Decimal"))
+            fd_fixedfeeTillDate = CDec(gf_ExecuteQueryScalar(sSql, CType(Session.Item("cnGlobal"), OleDb.OleDbConnection), "Decimal"))
 
             fd_Maxfixedfee = CType(f_dsProject.Tables("projectvalues").Rows(0).Item("fixedfee"), Decimal)
             fb_isfixedfee = True
