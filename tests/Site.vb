@@ -107,7 +107,7 @@ Public Class Browser
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type").ToLower()
             If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked") Then Continue For
-            form(name) = WebUtility.HtmlDecode(Attr(m.Value, "value"))
+            form(name) = If(type = "checkbox" AndAlso Attr(m.Value, "value") = "", "on", WebUtility.HtmlDecode(Attr(m.Value, "value")))
         Next
         For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim sel = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
