@@ -31,7 +31,7 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.GetAsync(BaseUrl & "Default.aspx").Result.Dispose()
+                client.Get("Default.aspx")
                 Exit For
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
@@ -94,6 +94,7 @@ Public Class Browser
     Public Sub New(site As Site)
         Me.Site = site
         Http = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {.Timeout = TimeSpan.FromMinutes(3)}
+        Http.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0")
     End Sub
 
     Public Function [Get](path As String) As String

@@ -28,8 +28,8 @@ Public Class TimeEntryTests
         Dim b = Session.LoginAsSupervisor(Site)
         SyncLock Lists
             If Not Seeded Then
-                For Each sql In Lists.Split(";"c)
-                    Site.Query(sql)
+                For Each statement In Lists.Split(";"c)
+                    Site.Query(statement)
                 Next
                 Seeded = True
             End If
