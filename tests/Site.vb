@@ -65,7 +65,7 @@ Public Class Site
     Public Function Query(sql As String) As DataTable
         Dim ini = File.ReadAllText(Path.Combine(Root, "Setting/BQWEBIS2010.ini"))
         Dim db = Regex.Match(ini, "DBName=(.*)").Groups(1).Value.Trim().Replace("\", "/")
-        Using cn = New SqliteConnection("Data Source=" & db)
+        Using cn = New SqliteConnection("Data Source=" & db & ";Journal Mode=Wal")
             cn.Open()
             Dim t = New DataTable()
             Using cmd = New SqliteCommand(sql, cn)
@@ -123,7 +123,7 @@ Public Class Browser
         Next
         Dim action = WebUtility.HtmlDecode(Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
         Dim target = New Uri(New Uri(Url), action)
-        Return Take(Http.PostAsync(target, New FormUrlEncodedContent(form)).Result)
+        Return Take(Http.PostAsync(target, New StringContent(String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     ''' <summary>Clicks a button: posts the form with the button's name.</summary>

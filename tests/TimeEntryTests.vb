@@ -47,7 +47,8 @@ Public Class TimeEntryTests
 
     ' The value a text box of the page holds.
     Private Shared Function Box(b As Browser, name As String) As String
-        Return Text.RegularExpressions.Regex.Match(b.Html, "<input[^>]*name=""" & Text.RegularExpressions.Regex.Escape(name) & """[^>]*value=""([^""]*)""").Groups(1).Value
+        Dim tag = Text.RegularExpressions.Regex.Match(b.Html, "<input[^>]*name=""" & Text.RegularExpressions.Regex.Escape(name) & """[^>]*>").Value
+        Return Text.RegularExpressions.Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value
     End Function
 
     Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
@@ -131,7 +132,7 @@ Public Class TimeEntryTests
     <Fact>
     Public Sub SheetViewLinksFilesDeletesAndSubmitsTickedEntries()
         Dim b = OpenSheet("TE3")
-        Dim teid = Rows("EmployeeID='TE3'")(0)("TEID").ToString()
+        Dim teid = Rows("EmployeeID='TE3' AND ProjectID='TEP2'")(0)("TEID").ToString()
         b.Post(Fields("gridTE$ctl02$imgEdit.x", "1", "gridTE$ctl02$imgEdit.y", "1"))
         b.PostBack("lnkAttachFiles")
         Assert.Contains("FileAttach/FileAttach.aspx?ID=" & teid & "&Type=2", b.Html)
@@ -141,7 +142,7 @@ Public Class TimeEntryTests
         b.Get("TimeExpense/TC1_AJAX.aspx")
         b.PostBack("lnkRefresh", "", Fields("txtEmpProj", "TE3", "cmbPeriod", "Week", "ddMonth", "1", "ddDay", "12", "ddYear", "2026"))
         b.Post(Fields("gridTE$ctl02$chkSelected", "on", "gridTE$ctl02$imgDeleteButton.x", "1", "gridTE$ctl02$imgDeleteButton.y", "1"))
-        Assert.Equal(0, Rows("EmployeeID='TE3'").Count)
+        Assert.Equal(0, Rows("EmployeeID='TE3' AND ProjectID='TEP2'").Count)
     End Sub
 
     <Fact>
@@ -169,7 +170,7 @@ Public Class TimeEntryTests
         b.Click("cmdSave", Fields("ddProjID", "TEP1 |. TE Alpha", "ddActID", "TEA1 |. Design |. B |. 0.0", "txtTEHours", "2", "chkBillable", "on"))
         Assert.EndsWith("Mobile/mTimeViewer.aspx", b.Url)
         Assert.Contains("TEA1", b.Html)
-        b.PostBack(b.Html.Split({"__doPostBack(&#39;"}, StringSplitOptions.None).First(Function(s) s.Contains("lnkEdit")).Split("&"c)(0))
+        b.PostBack(b.Html.Split({"__doPostBack(&#39;"}, StringSplitOptions.None).Select(Function(s) s.Split("&"c)(0)).First(Function(s) s.EndsWith("lnkEdit")))
         b.Click("cmdSave", Fields("txtTEHours", "3"))
         Dim r = Rows("EmployeeID='TE3' AND ProjectID='TEP1'")
         Assert.Equal({"3", "-1", "100"}, Values(r(0), "aHours", "TEBill", "TEBillRate"))
