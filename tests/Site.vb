@@ -31,7 +31,7 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.GetAsync(BaseUrl & "Default.aspx").Result.Dispose()
+                client.Get("Default.aspx")
                 Exit For
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
@@ -94,6 +94,7 @@ Public Class Browser
     Public Sub New(site As Site)
         Me.Site = site
         Http = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {.Timeout = TimeSpan.FromMinutes(3)}
+        Http.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0")
     End Sub
 
     Public Function [Get](path As String) As String
@@ -107,7 +108,7 @@ Public Class Browser
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type").ToLower()
             If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked") Then Continue For
-            form(name) = WebUtility.HtmlDecode(Attr(m.Value, "value"))
+            form(name) = If(type = "checkbox" AndAlso Attr(m.Value, "value") = "", "on", WebUtility.HtmlDecode(Attr(m.Value, "value")))
         Next
         For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim sel = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
