@@ -17,6 +17,7 @@ Partial Public Class BillingReviewPage
             'The batch of time and expense entries this session locks for billing
             If Session("BR_SessionGUID") Is Nothing Then Session("BR_SessionGUID") = System.Guid.NewGuid()
             fp_GetBRSecurity(Session("gs_UserID").ToString)
+            ViewState("GSMinimumBillAmount") = gf_GetSettings(Session("cnGlobal"), "FRMBILLREV_MINAMT", "0", False, "")
             subInitiliazeForm()
             fp_GetLastUserInfo()
             fp_FillFromToAjaxText()
