@@ -227,15 +227,7 @@ Partial Public Class InvReview
 
         Dim d As TextBox
 
-        If rowID < 7 Then
-
-            ' DataGrid item IDs are offset by 3 and zero-padded to two digits. Row 0 maps to
-            ' "gridIR$ctl03$txtInvoiceNo" and row 7 to "gridIR$ctl10$txtInvoiceNo", so rows below
-            ' 7 need the extra "0". If no control matches, the value is skipped.
-            d = CType(FindControl("gridIR$ctl0" & (rowID + 3) & "$" & controlName), TextBox)
-        Else
-            d = CType(FindControl("gridIR$ctl" & (rowID + 3) & "$" & controlName), TextBox)
-        End If
+        d = CType(gridIR.Items(rowID).FindControl(controlName), TextBox)
 
         If Not d Is Nothing Then
             d.Text = value

@@ -493,11 +493,7 @@ Namespace RenneLin
         ''' </summary>
         Private Function ff_GetTemplateCellValue(ByVal rowID As Integer, ByVal controlName As String) As String
             Dim txtBox As TextBox
-            If rowID < 7 Then
-                txtBox = FindControl("gridIR$ctl0" & (rowID + 3) & "$" & controlName)
-            Else
-                txtBox = FindControl("gridIR$ctl" & (rowID + 3) & "$" & controlName)
-            End If
+            txtBox = gridIR.Items(rowID).FindControl(controlName)
 
 
             If Not txtBox Is Nothing Then
