@@ -1,7 +1,7 @@
 Imports System.Data.OleDb
 Imports System.Web.UI.WebControls
 
-Partial Class Billing_MemorizedInvoicesList
+Partial Public Class Billing_MemorizedInvoicesList
     Inherits System.Web.UI.Page
 
 #Region " Global Declarations "

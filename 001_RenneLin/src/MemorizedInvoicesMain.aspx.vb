@@ -523,7 +523,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 strSQLQuery2 = "2, "
                 strTempDate = gf_ConvertDateToString(ddEndDay.SelectedItem.Text, ddEndMonth.SelectedItem.Text, ddEndYear.SelectedItem.Text)
                 strSQLQuery1 = strSQLQuery1 + "RecurValue, "
-                strSQLQuery2 = strSQLQuery2 + CDate(strTempDate).ToOADate & ", "
+                strSQLQuery2 = strSQLQuery2 & CDate(strTempDate).ToOADate & ", "
             Else
                 If txtRepeat.Text = "" Then
                     Alert.Show("Please enter the number of times to generate the invoice.")
@@ -545,7 +545,7 @@ Partial Class Billing_MemorizedInvoicesMain
                     Case "WEEKLY"
                         dbRecurValue = DateDiff(DateInterval.Day, dtDate, dtDate.AddDays(7 * dbRecurValue), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                 End Select
-                strSQLQuery2 = strSQLQuery2 + dbRecurValue & ", "
+                strSQLQuery2 = strSQLQuery2 & dbRecurValue & ", "
             End If
             If optProcessedBy.Checked = True Then
                 strSQLQuery1 = strSQLQuery1 + "AlertType,"
@@ -598,7 +598,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 intTransactionOption = intTransactionOption + 6
             End If
             strSQLQuery1 = strSQLQuery1 + "TransactionOption, "
-            strSQLQuery2 = strSQLQuery2 + intTransactionOption & ", "
+            strSQLQuery2 = strSQLQuery2 & intTransactionOption & ", "
             strSQLQuery1 = strSQLQuery1 + "RecurringName, "
             strSQLQuery2 = strSQLQuery2 + "'" & fp_SqlText(txtName.Text.Trim) & "', "
             strSQLQuery1 = strSQLQuery1 + "Description, "
@@ -618,11 +618,11 @@ Partial Class Billing_MemorizedInvoicesMain
             strSQLQuery1 = strSQLQuery1 + "RecMemo, "
             strSQLQuery2 = strSQLQuery2 + "'" & fp_SqlText(txtMemo.Text.Trim) & "', "
             strSQLQuery1 = strSQLQuery1 + "isInActive, "
-            strSQLQuery2 = strSQLQuery2 + CInt(chkInactive.Checked) & ", "
+            strSQLQuery2 = strSQLQuery2 & CInt(chkInactive.Checked) & ", "
             strSQLQuery1 = strSQLQuery1 + "CreatedBy, "
             strSQLQuery2 = strSQLQuery2 + "'" & Session("gs_UserID") & "', "
             strSQLQuery1 = strSQLQuery1 + "UseMemoOnInvoice, "
-            strSQLQuery2 = strSQLQuery2 + CInt(chkUseMemo.Checked) & ", "
+            strSQLQuery2 = strSQLQuery2 & CInt(chkUseMemo.Checked) & ", "
             strSQLQuery1 = strSQLQuery1 + "BQTableID, "
             If Request.QueryString("CalledFrom") = "MI" Or Request.QueryString("CalledFrom") = "IR" Then
                 strSQLQuery2 = strSQLQuery2 + "0, "

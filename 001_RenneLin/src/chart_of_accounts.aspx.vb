@@ -2,7 +2,7 @@ Imports System.Data.OleDb
 Imports System.Web.UI.WebControls
 Imports ControlHoursChecker
 
-Partial Class ChartOfAccounts_ChartOfAccounts
+Partial Public Class ChartOfAccounts_ChartOfAccounts
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
