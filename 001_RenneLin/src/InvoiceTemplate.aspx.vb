@@ -44,6 +44,7 @@ Partial Class Billing_InvoiceTemplate
             Dim lasDirectories() As String = Directory.GetDirectories(fs_InvoiceDir)
 
             For Each lsDirectory In lasDirectories
+                lsDirectory = lsDirectory.Replace("/", "\")
                 Dim qChildNode As New TreeNode
                 qChildNode.SelectAction = TreeNodeSelectAction.SelectExpand
                 ' Keeps the text after the last backslash, so "...\Invoices\Standard" gives

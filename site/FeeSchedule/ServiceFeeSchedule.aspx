@@ -39,6 +39,7 @@
 </Columns>
 </asp:DataGrid>
 <asp:Label ID="lblWarning" runat="server" />
+<input type="hidden" id="Hidden1" /><select id="lstMatch" size="5" style="visibility:hidden"></select>
 <asp:Panel ID="PanelAdEditSFSdetail" runat="server">
 <asp:Label ID="LblEmp" runat="server" Text="Employee:" /> <asp:TextBox ID="txtEmp" runat="server" AutoPostBack="true" /> <asp:Image ID="imgListEmp" runat="server" /> <asp:Label ID="lblEGID" runat="server" Text="Employee Group:" /> <asp:DropDownList ID="cboNewEmpGID" runat="server" /><br />
 <asp:Label ID="lblActivity" runat="server" Text="Activity:" /> <asp:TextBox ID="txtActivity" runat="server" AutoPostBack="true" /> <asp:Image ID="ImgListActivity" runat="server" /> <asp:Label ID="lblAGID" runat="server" Text="Activity Group:" /> <asp:DropDownList ID="cboNewActivityGID" runat="server" /><br />
