@@ -1,0 +1,342 @@
+Imports System.Data
+Imports System.Net
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' Billing: billing review, invoice review, manual and memorized invoices, invoice templates, chart of accounts,
+''' fee schedules, driven from a login. Each billing-review test bills its own client: a review locks the period's
+''' entries to its session until it closes.
+''' </summary>
+<Collection("Site")>
+Public Class BillingTests
+    Private ReadOnly Site As Site
+    Private Shared Seeded As Boolean
+
+    ' March 2025 work of BLE1 (rate 100) for clients BLC1-BLC8; BLP2 has an entry not yet approved.
+    Private Const Lists As String =
+        "INSERT INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate) VALUES ('BLE1', 'Bill', 'Active', 100, 50);" &
+        "INSERT INTO Client (ClientID, ClientCompany, Status) SELECT 'BLC' || n, 'Client ' || n, 'Active' FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5 UNION SELECT 6 UNION SELECT 7 UNION SELECT 8);" &
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID) VALUES " &
+        "('BLP1','One','Active','Hourly',0,'BLC1','BLE1'), ('BLP2','Two','Active','Hourly',0,'BLC1','BLE1'), ('BLP3','Three','Active','Hourly',0,'BLC2','BLE1'), ('BLP4','Four','Active','Hourly',0,'BLC2','BLE1')," &
+        "('BLP5','Five','Active','Hourly',0,'BLC3','BLE1'), ('BLP6','Six','Active','Fixed',300,'BLC4','BLE1'), ('BLP7','Seven','Active','Hourly',0,'BLC5','BLE1'), ('BLP8','Eight','Active','Hourly',0,'BLC6','BLE1'), ('BLP9','Nine','Active','Hourly',0,'BLC7','BLE1');" &
+        "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) SELECT " &
+        "'{BBBBBBBB-0000-0000-0000-00000000000' || n || '}', 'BLE1', p, 'GEN:COMP', '2025-03-0' || n || ' 00:00:00', h, h, r, -1, a, 1, 'N', '2025-03-01 00:00:00' FROM (" &
+        "SELECT 1 n, 'BLP1' p, 2 h, 100 r, -1 a UNION SELECT 2, 'BLP2', 4, 120, -1 UNION SELECT 3, 'BLP2', 1, 100, 0 UNION SELECT 4, 'BLP3', 2, 100, -1 UNION SELECT 5, 'BLP4', 4, 120, -1 " &
+        "UNION SELECT 6, 'BLP5', 1, 100, -1 UNION SELECT 7, 'BLP6', 3, 100, -1 UNION SELECT 8, 'BLP7', 2, 100, -1 UNION SELECT 9, 'BLP9', 1.5, 100, -1);" &
+        "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELChgAmt, ELBillable, ELPosted, ELBilled, CreatedOn) VALUES " &
+        "('{BBBBBBBB-1111-0000-0000-000000000001}', 'BLE1', 'BLP3', 'BLX', '2025-03-04 00:00:00', 1, 40, 50, -1, -1, 'N', '2025-03-04 00:00:00');" &
+        "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC9', 'Client 9', 'Active');" &
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID) VALUES ('BLP10', 'Ten', 'Active', 'Hourly', 'BLC9', 'BLE1');" &
+        "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) VALUES " &
+        "('{BBBBBBBB-0000-0000-0000-000000000010}', 'BLE1', 'BLP10', 'GEN:COMP', '2025-03-10 00:00:00', 2, 2, 100, -1, -1, 1, 'N', '2025-03-10 00:00:00');" &
+        "INSERT INTO FeeSchedule (FSID, FSName, Status) VALUES ('BLFS', 'Billing rates', 'Active')"
+
+    Public Sub New(site As Site)
+        Me.Site = site
+    End Sub
+
+    Private Function Login() As Browser
+        Dim b = Session.LoginAsSupervisor(Site)
+        SyncLock Lists
+            If Not Seeded Then
+                For Each statement In Lists.Split(";"c)
+                    Site.Query(statement)
+                Next
+                Seeded = True
+            End If
+        End SyncLock
+        Return b
+    End Function
+
+    Private Function Q(sql As String) As DataRowCollection
+        Return Site.Query(sql).Rows
+    End Function
+
+    Private Shared Function F(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d = New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    Private Shared Function Box(b As Browser, name As String) As String
+        Dim tag = Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(name) & """[^>]*>").Value
+        Return WebUtility.HtmlDecode(Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ' Billing review of one client for March 2025.
+    Private Function Review(client As String) As Browser
+        Dim b = Login()
+        b.Get("Billing/BR.aspx")
+        b.PostBack("lnkRefresh", "", F("txtIDFrom", client, "txtIDTo", client, "cmbPeriod", "Custom", "txtDateFrom", "3/1/2025", "txtDateTo", "3/31/2025"))
+        Return b
+    End Function
+
+    ' A manual invoice of one line for a project; returns its number.
+    Private Function ManualInvoice(b As Browser, project As String, units As String, rate As String, tax As String) As String
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", F("txtProjectID", project))
+        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Work", row & "txtNewUnits", units, row & "txtNewRate", rate,
+                                              row & "txtNewAmount", CStr(CDec(units) * CDec(rate)), row & "txtNewTaxPerc", tax))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Return number
+    End Function
+
+    ' Invoice review listing one invoice, selected.
+    Private Function Invoice(b As Browser, number As String) As Browser
+        b.Get("Billing/InvReview.aspx")
+        b.PostBack("lnkRefresh", "", F("chkInv", "on", "lbInvNo", number))
+        b.PostBack("gridIR$ctl02$lnkSelect")
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub BillingReviewListsTheClientsApprovedWorkAndRecalculatesAnEditedRow()
+        Dim b = Review("BLC1")
+        Assert.Equal("200", Box(b, "gridBR$ctl02$txtAmtNextDue"))
+        Assert.Equal("480", Box(b, "gridBR$ctl03$txtAmtNextDue"))
+        Assert.DoesNotContain("gridBR$ctl04$", b.Html)
+        b.PostBack("gridBR$ctl03$txtDiscount", "", F("gridBR$ctl03$txtDiscount", "30"))
+        Assert.Equal("$450.00", Box(b, "gridBR$ctl03$txtAmtNextDue"))
+        Assert.Equal("L", Q("SELECT TEBillStatus FROM TimeEntry WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000002}'")(0)(0))
+        Assert.Equal("N", Q("SELECT TEBillStatus FROM TimeEntry WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000003}'")(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub BillingReviewProcessesTheTickedBillsIntoNumberedInvoices()
+        Dim b = Review("BLC2")
+        b.PostBack("lnkProcess", "", F("gridBR$ctl02$chkBill", "on", "gridBR$ctl03$chkBill", "on", "gridBR$ctl03$txtDiscount", "30"))
+        Dim r = Q("SELECT ProjectID, TransactionInvNum, TransactionInvBillAmt * 1, ServiceAmt * 1, ExpAmt * 1, TransactionInvDiscount * 1, IsDraft * 1, TransactionID FROM TransactionTable WHERE ClientID = 'BLC2' ORDER BY ProjectID")
+        Assert.Equal({"BLP3", "250", "200", "50", "0", "0"}, {r(0)(0), r(0)(2), r(0)(3), r(0)(4), r(0)(5), r(0)(6)}.Select(Function(v) v.ToString()))
+        Assert.Equal({"BLP4", "450", "480", "0", "30"}, {r(1)(0), r(1)(2), r(1)(3), r(1)(4), r(1)(5)}.Select(Function(v) v.ToString()))
+        Assert.Equal(CInt(r(0)(1)) + 1, CInt(r(1)(1)))
+        Assert.Equal("{" & r(1)(1) & "}", Q("SELECT ParamValue FROM BQSTable WHERE ParamName = 'GENERAL_LASTINVNUM'")(0)(0))
+        Assert.Equal({"P", r(0)(7).ToString()}, Q("SELECT ELBilled, TransactionID FROM ExpenseLog WHERE ProjectID = 'BLP3'")(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal({"P", "1"}, Q("SELECT TEBillStatus, LineNumber FROM TimeEntry WHERE ProjectID = 'BLP4'")(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.DoesNotContain("gridBR$ctl02$", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub BillingReviewDraftInvoiceKeepsItsNumberInBrackets()
+        Dim b = Review("BLC3")
+        b.PostBack("lnkProcessDraft", "", F("gridBR$ctl02$chkBill", "on"))
+        Dim r = Q("SELECT TransactionInvNum, IsDraft * 1, TransactionInvBillAmt * 1 FROM TransactionTable WHERE ProjectID = 'BLP5'")(0)
+        Assert.Matches("^<\d+>$", r(0).ToString())
+        Assert.Equal({"-1", "100"}, {r(1).ToString(), r(2).ToString()})
+    End Sub
+
+    <Fact>
+    Public Sub BillingReviewMarksAFullyBilledProjectCompletedWhenTheUserAgrees()
+        Dim b = Login()
+        Site.Query("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('FRMBILLREV_AUTO_COMPLETED', '-1')")
+        Try
+            b = Review("BLC4")
+            b.PostBack("lnkProcess", "", F("gridBR$ctl02$chkBill", "on"))
+            Assert.Contains("have been billed 100% of the Contract Amount", b.Html)
+            Assert.Equal("Active", Q("SELECT ProjectStatus FROM Project WHERE ProjectID = 'BLP6'")(0)(0))
+            b.Post(F("hid_f", "1"))
+            Assert.Equal("Completed", Q("SELECT ProjectStatus FROM Project WHERE ProjectID = 'BLP6'")(0)(0))
+        Finally
+            Site.Query("DELETE FROM BQSTable WHERE ParamName = 'FRMBILLREV_AUTO_COMPLETED'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BillingReviewCloseReleasesTheLockedEntries()
+        Dim b = Review("BLC5")
+        Assert.Equal("L", Q("SELECT TEBillStatus FROM TimeEntry WHERE ProjectID = 'BLP7'")(0)(0))
+        b.PostBack("lnkClose")
+        Assert.Contains("LogoutNavigator()", b.Html)
+        Assert.Equal({"N", ""}, Q("SELECT TEBillStatus, BRID FROM TimeEntry WHERE ProjectID = 'BLP7'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub BillingReviewPrintOpensTheReport()
+        Dim b = Review("BLC8")
+        b.PostBack("lnkPrint")
+        Assert.Contains("Report_View.aspx", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ManualInvoiceSavesItsLinesWithTaxAndDiscount()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP8"))
+        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Design", row & "txtNewUnits", "2", row & "txtNewRate", "100", row & "txtNewAmount", "200", row & "txtNewTaxPerc", "10"))
+        row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Prints", row & "txtNewUnits", "1", row & "txtNewRate", "50", row & "txtNewAmount", "50", row & "txtNewTaxPerc", "0", row & "chkNewIsExpense", "on"))
+        b.PostBack("calTotalAmt_Disc", "", F("mskDisc", "25"))
+        Assert.Equal("$245.00", Box(b, "lblBalDue"))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Assert.Contains("Invoice was Successfully Processed", b.Html)
+        Dim r = Q("SELECT TransactionInvBillAmt * 1, ServiceAmt * 1, ServiceTaxAmt * 1, ExpAmt * 1, TransactionInvDiscount * 1, TransactionManInv * 1 FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0)
+        Assert.Equal({"245", "200", "20", "50", "25", "-1"}, r.ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal({"Design", "Prints"}, Q("SELECT ManInvDetailDesc FROM ManInvDetail JOIN TransactionTable USING (TransactionID) WHERE TransactionInvNum = '" & number & "' ORDER BY ManInvLineNum").Cast(Of DataRow).Select(Function(d) d(0).ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub ManualInvoiceBillsTheApprovedTimeOfItsPeriod()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP9"))
+        b.PostBack("lnkRefreshTE", "", F("ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
+        Assert.Equal("$150.00", Box(b, "lblTotal"))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Assert.Equal({"P", number}, Q("SELECT TEBillStatus, TransactionInvNum FROM TimeEntry JOIN TransactionTable USING (TransactionID) WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000009}'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub ManualInvoiceWithoutProjectIsRefused()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("lnkProcess")
+        Assert.Contains("You must enter a Project", b.Html)
+        Assert.DoesNotContain("btnYes", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ManualInvoicePrintProcessesAndOpensTheInvoice()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP8"))
+        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Visit", row & "txtNewUnits", "1", row & "txtNewRate", "80", row & "txtNewAmount", "80", row & "txtNewTaxPerc", "0"))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkPrint")
+        Assert.Contains("Report_View.aspx", b.Html)
+        Assert.Equal({"80", "B"}, Q("SELECT TransactionInvBillAmt * 1, TransactionInvSendBillFlag FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceReviewListsApprovesAndRenumbersAnInvoice()
+        Dim b = Login()
+        Dim number = ManualInvoice(b, "BLP8", "3", "100", "0")
+        Invoice(b, number)
+        Assert.Contains("300.00", b.Html)
+        b.PostBack("lnkApprove", "", F("gridIR$ctl02$chkSelected", "on"))
+        Assert.Equal({"2", "SUPERVISOR"}, Q("SELECT ApprovalStatus, ApprovedBy FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+        b.PostBack("lnkUpdateInvNo", "", F("gridIR$ctl02$txtInvoiceNo", "BL-" & number))
+        Assert.Equal(1, Q("SELECT * FROM TransactionTable WHERE TransactionInvNum = 'BL-" & number & "'").Count)
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceReviewPostedInvoiceKeepsItsNumber()
+        Dim b = Login()
+        Dim number = ManualInvoice(b, "BLP8", "1", "70", "0")
+        Invoice(b, number).PostBack("lnkMarkPrinted")
+        Assert.Equal("B", Q("SELECT TransactionInvSendBillFlag FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0)(0))
+        Invoice(b, number).PostBack("lnkUpdateInvNo", "", F("gridIR$ctl02$txtInvoiceNo", "X" & number))
+        Assert.Contains("You can not change invoice number on a posted invoice", b.Html)
+        Assert.Equal(0, Q("SELECT * FROM TransactionTable WHERE TransactionInvNum = 'X" & number & "'").Count)
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceReviewReverseDeletesTheInvoiceAndReleasesItsTime()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP10"))
+        b.PostBack("lnkRefreshTE", "", F("ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Assert.Equal("P", Q("SELECT TEBillStatus FROM TimeEntry WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000010}'")(0)(0))
+        Invoice(b, number).PostBack("lnkReverse")
+        Assert.Equal(0, Q("SELECT * FROM TransactionTable WHERE TransactionInvNum = '" & number & "'").Count)
+        Assert.Equal({"N", ""}, Q("SELECT TEBillStatus, TransactionID FROM TimeEntry WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000010}'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceReviewPrintsSubmitsAndMemorizesTheSelectedInvoice()
+        Dim b = Login()
+        Dim number = ManualInvoice(b, "BLP8", "1", "60", "0")
+        Invoice(b, number).PostBack("lnkPrint")
+        Assert.Contains("Report_View.aspx", b.Html)
+        Invoice(b, number).PostBack("lnkMemorize")
+        Assert.Contains("MemorizedInvoicesMain.aspx?TransactionID=", b.Url)
+        Assert.Equal(number, Box(b, "txtInvoice"))
+        Invoice(b, number).PostBack("lnkSubmit", "", F("gridIR$ctl02$chkSelected", "on"))
+        Assert.Contains("SubmitForm.aspx?pIR=InvoiceReview", b.Url)
+    End Sub
+
+    <Fact>
+    Public Sub MemorizedInvoiceIsScheduledEditedAndProcessedWhenDue()
+        Dim b = Login()
+        Dim number = ManualInvoice(b, "BLP8", "2", "50", "0")
+        Dim id = Q("SELECT TransactionID FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0)(0).ToString().Trim("{"c, "}"c)
+        b.Get("Billing/MemorizedInvoicesMain.aspx?TransactionID=" & id & "&TransactionInvNum=" & number & "&TransactionInvBillAmt=100&CalledFrom=MI")
+        b.PostBack("lnkSave", "", F("txtName", "BL monthly " & number, "ddFrequency", "Monthly", "ddStartMonth", "3", "ddStartDay", "1", "ddStartYear", "2025", "txtProcessedByEmp", "SUPERVISOR"))
+        Assert.Equal({"Monthly", "2025-03-01", "1"}, Q("SELECT Frequency, date(StartDate), AlertType FROM RecurringSchedules WHERE RecurringName = 'BL monthly " & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+        b.Get("Billing/MemorizedInvoicesList.aspx")
+        Dim box = Regex.Match(b.Html, "name=""(gridMI\$ctl\d+\$)chkB""[^>]*>(?:(?!</tr>).)*BL monthly " & number, RegexOptions.Singleline).Groups(1).Value
+        b.PostBack("lnkProcess", "", F(box & "chkB", "on"))
+        Assert.Equal({"100", "2025-03-01"}, Q("SELECT TransactionInvBillAmt * 1, date(InvoiceDate) FROM TransactionTable WHERE ProjectID = 'BLP8' AND InvoiceDate = '2025-03-01 00:00:00'")(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.NotEqual("0", Q("SELECT ProcessCounter FROM RecurringSchedules WHERE RecurringName = 'BL monthly " & number & "'")(0)(0).ToString())
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceTemplatePickHandsTheFileToTheOpener()
+        Dim b = Login()
+        b.Get("Billing/InvoiceTemplate.aspx?pInvoiceFolder=Fixed%20Invoices&pInvoiceFile=Fixed%20Invoice.rpc&pTextBox=txtT")
+        Assert.Contains("Fixed Invoice(GST).rpc", b.Html)
+        b.PostBack("lnkOk")
+        Assert.Contains("getElementById('txtT').value = 'Fixed Invoices/Fixed Invoice.rpc'", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ChartOfAccountsAddsEditsAndDeletesAccounts()
+        Dim b = Login()
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        b.PostBack("lnkSave", "", F("txtaccno", "BL100", "txtaccname", ""))
+        Assert.Contains("Account Type, Account Number and Account Name are required fields", b.Html)
+        b.PostBack("lnkSave", "", F("txtaccno", "BL100", "txtaccname", "Bank", "DDAcctype", "0"))
+        b.PostBack("lnkSave", "", F("txtaccno", "BL110", "txtaccname", "Petty", "DDAcctype", "0", "DDSubAcctOf", "BL100"))
+        Assert.Equal("BL100", Q("SELECT ParentAccountID FROM AccountList WHERE AccountID = 'BL110'")(0)(0))
+        Dim node = Function(name As String) Regex.Match(b.Html, "&#39;TreeView1&#39;,&#39;(sel\|[0-9_]+)&#39;\)[^>]*>\s*" & name).Groups(1).Value
+        b.PostBack("TreeView1", node("BL100"))
+        b.PostBack("lnkUpdate", "", F("txtaccname", "Bank account"))
+        Assert.Equal("Bank account", Q("SELECT AccountName FROM AccountList WHERE AccountID = 'BL100'")(0)(0))
+        b.PostBack("TreeView1", node("BL100"))
+        b.PostBack("lnkDelete")
+        Assert.Contains("Cannot delete Account because Of Assocaited sub-accounts", b.Html)
+        b.PostBack("TreeView1", node("BL110"))
+        b.PostBack("lnkDelete")
+        Assert.Equal(0, Q("SELECT * FROM AccountList WHERE AccountID = 'BL110'").Count)
+    End Sub
+
+    <Fact>
+    Public Sub ServiceFeeScheduleAddsEditsAndDeletesARate()
+        Dim b = Login()
+        b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
+        b.PostBack("FSID", "", F("FSID", "BLFS"))
+        b.PostBack("lnkNew")
+        b.PostBack("txtEmp", "", F("txtEmp", "BLE1"))
+        b.PostBack("lnkSave", "", F("txtActivity", "GEN:COMP", "txtNewBillRate", "150", "txtNewBRMult", "", "txtNewCostRate", "60", "txtNewOTMul", "1.5", "txtNewMinHrs", "2", "txtNewMemo", "senior"))
+        Assert.Equal({"BLE1", "GEN:COMP", "150", "60", "1.5", "2", "senior"}, Q("SELECT EmployeeId, ActivityId, FSBillRate * 1, FSCostRate * 1, FSOTMulti, FSMinHours, FSMemo FROM FeeScheduleDetail WHERE FSID = 'BLFS'")(0).ItemArray.Select(Function(v) v.ToString()))
+        b.PostBack("SFSGrid$ctl01$lnkSelect")
+        b.PostBack("lnkUpdate", "", F("txtNewBillRate", "175", "txtNewBRMult", ""))
+        Assert.Equal("175", Q("SELECT FSBillRate * 1 FROM FeeScheduleDetail WHERE FSID = 'BLFS'")(0)(0).ToString())
+        b.PostBack("SFSGrid$ctl01$lnkSelect")
+        b.PostBack("lnkDelete")
+        Assert.Equal(0, Q("SELECT * FROM FeeScheduleDetail WHERE FSID = 'BLFS'").Count)
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseFeeScheduleIsAddedOnceWithAnId()
+        Dim b = Login()
+        b.Get("FeeSchedule/frmAddNewEFS.aspx")
+        b.PostBack("lnk_Nsave", "", F("txtNewScheduleID", "", "txtNewScheduleDesc", "No id"))
+        Assert.Equal(0, Q("SELECT * FROM FeeScheduleExp WHERE FSName = 'No id'").Count)
+        b.PostBack("lnk_Nsave", "", F("txtNewScheduleID", "BLEFS", "txtNewScheduleDesc", "Mileage"))
+        Assert.Contains("RefreshOpener()", b.Html)
+        Assert.Equal("Mileage", Q("SELECT FSName FROM FeeScheduleExp WHERE FSExpID = 'BLEFS'")(0)(0))
+    End Sub
+End Class
