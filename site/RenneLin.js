@@ -77,3 +77,8 @@ var stopWatch = {
         document.getElementById('txtTime').value = (ms / 3600000).toFixed(2);
     }
 };
+// billing
+function chkAmountOnChange(row, mode) {
+    var p = row + (mode == 'edit' ? '_txtEdit' : '_txtNew'), u = document.getElementById(p + 'Units').value, r = document.getElementById(p + 'Rate').value;
+    if (u != '' && r != '') document.getElementById(p + 'Amount').value = (parseFloat(u) * parseFloat(r)).toFixed(2);
+}
