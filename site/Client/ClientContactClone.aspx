@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ClientContactClone" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.ClientContactClone" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title id="title1" runat="server">Clone</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ClientGroup" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.ClientGroup" %>
 <!DOCTYPE html>
 <html>
 <head><title>Client Group</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,11 +1,11 @@
-<%@ Page Language="C#" Inherits="RenneLin.Client_Edit" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.Client_Edit" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title id="title1" runat="server">Client</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>
 <form id="Form1" runat="server">
 <input type="hidden" id="Hidden1" name="Hidden1" /><input type="hidden" id="Hidden2" name="Hidden2" />
-<asp:HiddenField ID="txtDecPlaces" runat="server" /><asp:HiddenField ID="hdnClientViewFocus" runat="server" />
+<asp:HiddenField ID="txtDecPlaces" runat="server" /><asp:HiddenField ID="hdnClientViewFocus" runat="server" Value="0" />
 <asp:HiddenField ID="txtBufferState" runat="server" /><asp:HiddenField ID="paneltoshow" runat="server" />
 <asp:Panel ID="pnlBottom" runat="server">
 <asp:ImageButton ID="cmdNew" runat="server" AlternateText="New" /> <asp:LinkButton ID="lnkNew" runat="server" Text="New" />

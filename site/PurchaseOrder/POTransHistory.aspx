@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.PurchaseOrder_POTransHistory" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.PurchaseOrder_POTransHistory" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>Purchase Order History</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.PurchaseOrder_RecieveItemsCreateVendorBill" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.PurchaseOrder_RecieveItemsCreateVendorBill" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>Receive Items</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.Vendor_Vendor" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.Vendor_Vendor" %>
 <!DOCTYPE html>
 <html>
 <head><title>Vendor</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.VendorClone" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.VendorClone" %>
 <!DOCTYPE html>
 <html>
 <head><title>Vendor Clone</title><script type="text/javascript" src="/RenneLin.js"></script></head>

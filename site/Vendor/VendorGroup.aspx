@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.VendorGroup" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.VendorGroup" %>
 <!DOCTYPE html>
 <html>
 <head><title>Vendor Group</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.frmVendorBills" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.frmVendorBills" %>
 <!DOCTYPE html>
 <html>
 <head><title>Vendor Bills</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -51,6 +51,10 @@ Partial Public Class Client_Edit
         gp_AddGlobalClientVar(Page)
 
         If Not Page.IsPostBack Then
+            gf_GetClientSecurity(Session("gs_UserID"), Me)
+            For i As Integer = 1 To 5
+                Session("Other" & i & "Type") = gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Client' and cFieldName='Other" & i & "'", Session("cnGlobal"))
+            Next
 
             fp_ImplementClientSecurity()
 
