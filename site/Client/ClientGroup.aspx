@@ -15,7 +15,7 @@
 <asp:Label ID="Label2" runat="server" Text="Client Company:" /> <asp:Label ID="lblCliName" runat="server" /><br />
 <asp:Label ID="Label4" runat="server" Text="Client Manager:" /> <asp:Label ID="lblCliManager" runat="server" /><br />
 <asp:Label ID="lblNoGroup" runat="server" Visible="false" />
-<asp:DataGrid ID="gridGroup" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+<asp:DataGrid ID="gridGroup" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PagerStyle-Mode="NumericPages" PagerStyle-Position="Top">
 <Columns>
 <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
 <asp:BoundColumn DataField="CGID" HeaderText="Group ID" SortExpression="CGID" />

@@ -14,7 +14,7 @@
 <asp:Image ID="imgList" runat="server" ImageUrl="../images/Buttons/List.gif" AlternateText="List" /> <asp:LinkButton ID="listlink" runat="server" Text="List" /><br />
 <asp:Label ID="lblEmpName" runat="server" Text="Vendor Name:" /> <asp:TextBox ID="txtEmpName" runat="server" /><br />
 <asp:Label ID="lblNoGroup" runat="server" Visible="false" />
-<asp:DataGrid ID="gridGroup" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+<asp:DataGrid ID="gridGroup" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PagerStyle-Mode="NumericPages" PagerStyle-Position="Top">
 <Columns>
 <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
 <asp:BoundColumn DataField="EGID" HeaderText="Group ID" SortExpression="EGID" />
