@@ -338,7 +338,7 @@ Partial Public Class VendorGroup
             Dim lsFalse As String() = Split(ls_SQLDelete, ",")
             Dim lirecCount As Integer
             lirecCount = lsFalse.Length
-            If lirecCount > 1 Then
+            If ls_SQLDelete <> "" Then
                 For li_GridCtr = 0 To lirecCount - 1
                     ls_SQLInsert = "DELETE FROM " & "EmployeeGroupDetail" & " WHERE (EmployeeID = ? AND EGID = ?);"
                     lo_Command = New OleDbCommand(ls_SQLInsert, Session("cnGlobal"))
@@ -349,7 +349,7 @@ Partial Public Class VendorGroup
                 Next
             End If
             lirecCount = lsTrue.Length
-            If lirecCount > 1 Then
+            If ls_SQLfalse <> "" Then
 
                 For li_GridCtr = 0 To lirecCount - 1
                     If ff_ChechDupe(ls_Group, lsTrue(li_GridCtr)) = False Then
