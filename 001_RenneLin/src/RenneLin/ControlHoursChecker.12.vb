@@ -16,15 +16,15 @@ Partial Public Module ControlHoursChecker
     End Function
 
     Public Function gf_ExecuteQueryScalar(ByVal pSQL As String, ByVal pcnGlobal As OleDbConnection, Optional ByVal pDataType As String = "String") As String
-        'First column of the first row as text: "" when none ("0" for the numeric types Double, Decimal), "-1" when the statement fails
+        'First column of the first row as text: "" when none ("0" for the numeric types Double, Decimal), "" when the statement fails
         Try
             Using cmd As New OleDbCommand(pSQL, pcnGlobal)
                 Dim oValue As Object = cmd.ExecuteScalar()
                 If oValue Is Nothing OrElse IsDBNull(oValue) Then Return If(pDataType.ToUpper = "STRING", "", "0")
-                Return CStr(oValue)
+                Return oValue.ToString()
             End Using
         Catch ex As Exception
-            Return "-1"
+            Return ""
         End Try
     End Function
 
