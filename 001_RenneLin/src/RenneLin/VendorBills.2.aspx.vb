@@ -85,7 +85,7 @@ Partial Public Class frmVendorBills
                 strCheckQuery = "SELECT * FROM ExpenseLog WHERE 1 = 2 ;"
             End If
 
-            Dim dsCheckCommand As New System.Data.OleDb.OleDbDataAdapter(strCheckQuery, CStr(Session("cnGlobal")))
+            Dim dsCheckCommand As New System.Data.OleDb.OleDbDataAdapter(strCheckQuery, CType(Session("cnGlobal"), OleDbConnection))
 
             Dim dataCheckTable As New DataTable
 
@@ -365,7 +365,7 @@ Partial Public Class frmVendorBills
                         Exit Sub
                     End If
                     '**Update Database
-                    Using lo_Connection As New OleDbConnection(CStr(Session("cnGlobal")))
+                    Using lo_Connection As New OleDbConnection(CType(Session("cnGlobal"), OleDbConnection).ConnectionString)
                         Using lo_Command As New OleDbCommand(strCheckQuery, lo_Connection)
                             ' The array keeps the Add order, which matches the placeholder order.
                             lo_Command.Parameters.AddRange(lo_UpdateParams.ToArray())
