@@ -19,7 +19,7 @@
 <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" /> <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </asp:Panel>
 <asp:Panel ID="Panel1" runat="server">
-<asp:LinkButton ID="LnkBtnViewVB" runat="server" Text="Create New Bill" /> <asp:Image ID="imgSubmitVB" runat="server" AlternateText="Status" Visible="false" /><br />
+<asp:LinkButton ID="LnkBtnViewVB" runat="server" Text="View Previous Bills" /> <asp:Image ID="imgSubmitVB" runat="server" AlternateText="Status" Visible="false" /><br />
 <asp:Label ID="lblVendorID" runat="server" Text="Vendor ID:" /> <asp:TextBox ID="txtVendorID" runat="server" AutoPostBack="true" />
 <asp:Image ID="imgListVendorID" runat="server" ImageUrl="../images/Buttons/List.gif" AlternateText="List" /> <asp:LinkButton ID="FilterEmpVen" runat="server" Text="Filters" />
 <asp:CheckBox ID="chkFilters" runat="server" Text="Filters" AutoPostBack="true" /><br />
@@ -32,7 +32,7 @@
 <asp:DropDownList ID="ddDuemonth" runat="server"><asp:ListItem>1</asp:ListItem><asp:ListItem>2</asp:ListItem><asp:ListItem>3</asp:ListItem><asp:ListItem>4</asp:ListItem><asp:ListItem>5</asp:ListItem><asp:ListItem>6</asp:ListItem><asp:ListItem>7</asp:ListItem><asp:ListItem>8</asp:ListItem><asp:ListItem>9</asp:ListItem><asp:ListItem>10</asp:ListItem><asp:ListItem>11</asp:ListItem><asp:ListItem>12</asp:ListItem><asp:ListItem>MM</asp:ListItem></asp:DropDownList><asp:DropDownList ID="ddDueDay" runat="server"><asp:ListItem>1</asp:ListItem><asp:ListItem>2</asp:ListItem><asp:ListItem>3</asp:ListItem><asp:ListItem>4</asp:ListItem><asp:ListItem>5</asp:ListItem><asp:ListItem>6</asp:ListItem><asp:ListItem>7</asp:ListItem><asp:ListItem>8</asp:ListItem><asp:ListItem>9</asp:ListItem><asp:ListItem>10</asp:ListItem><asp:ListItem>11</asp:ListItem><asp:ListItem>12</asp:ListItem><asp:ListItem>13</asp:ListItem><asp:ListItem>14</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>16</asp:ListItem><asp:ListItem>17</asp:ListItem><asp:ListItem>18</asp:ListItem><asp:ListItem>19</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>21</asp:ListItem><asp:ListItem>22</asp:ListItem><asp:ListItem>23</asp:ListItem><asp:ListItem>24</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>26</asp:ListItem><asp:ListItem>27</asp:ListItem><asp:ListItem>28</asp:ListItem><asp:ListItem>29</asp:ListItem><asp:ListItem>30</asp:ListItem><asp:ListItem>31</asp:ListItem><asp:ListItem>DD</asp:ListItem></asp:DropDownList><asp:DropDownList ID="ddDueYear" runat="server"><asp:ListItem>2000</asp:ListItem><asp:ListItem>2001</asp:ListItem><asp:ListItem>2002</asp:ListItem><asp:ListItem>2003</asp:ListItem><asp:ListItem>2004</asp:ListItem><asp:ListItem>2005</asp:ListItem><asp:ListItem>2006</asp:ListItem><asp:ListItem>2007</asp:ListItem><asp:ListItem>2008</asp:ListItem><asp:ListItem>2009</asp:ListItem><asp:ListItem>2010</asp:ListItem><asp:ListItem>2011</asp:ListItem><asp:ListItem>2012</asp:ListItem><asp:ListItem>2013</asp:ListItem><asp:ListItem>2014</asp:ListItem><asp:ListItem>2015</asp:ListItem><asp:ListItem>2016</asp:ListItem><asp:ListItem>2017</asp:ListItem><asp:ListItem>2018</asp:ListItem><asp:ListItem>2019</asp:ListItem><asp:ListItem>2020</asp:ListItem><asp:ListItem>2021</asp:ListItem><asp:ListItem>2022</asp:ListItem><asp:ListItem>2023</asp:ListItem><asp:ListItem>2024</asp:ListItem><asp:ListItem>2025</asp:ListItem><asp:ListItem>2026</asp:ListItem><asp:ListItem>2027</asp:ListItem><asp:ListItem>2028</asp:ListItem><asp:ListItem>2029</asp:ListItem><asp:ListItem>2030</asp:ListItem><asp:ListItem>YYYY</asp:ListItem></asp:DropDownList>
 <img id="Img1" runat="server" alt="Calendar" /><br />
 <asp:Label ID="lblReference" runat="server" Text="Reference:" /> <asp:TextBox ID="txtReference" runat="server" />
-<asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
+<asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtMemo" runat="server" />
 <asp:LinkButton ID="lnkAttachFiles" runat="server" Text="Attach Files" />
 </asp:Panel>
 <asp:Label ID="LblDetails" runat="server" Text="Details" /><hr id="hrDetails" runat="server" />
@@ -48,7 +48,7 @@
 <asp:Label ID="lblRate" runat="server" Text="Rate:" /> <asp:TextBox ID="txtrate" runat="server" />
 <asp:Label ID="lblAmount" runat="server" Text="Amount:" /> <asp:TextBox ID="txtAmount" runat="server" /><br />
 <asp:CheckBox ID="chkBillable" runat="server" Text="Billable" /> <asp:CheckBox ID="chkXtra" runat="server" Text="Extra" /><br />
-<asp:Label ID="Label1" runat="server" Text="Memo:" /> <asp:TextBox ID="txtNewMemo" runat="server" TextMode="MultiLine" />
+<asp:Label ID="Label1" runat="server" Text="Memo:" /> <asp:TextBox ID="txtNewMemo" runat="server" />
 <asp:Image ID="imgJournal" runat="server" AlternateText="Journal" /> <asp:LinkButton ID="lnklistProjJournal" runat="server" Text="Journal" />
 </asp:Panel>
 <asp:Panel ID="Panel2" runat="server">
@@ -56,7 +56,7 @@
 <Columns>
 <asp:TemplateColumn><ItemTemplate><asp:LinkButton runat="server" CommandName="Select" CommandArgument="SelectRow" Text="Select" /> <asp:LinkButton runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
 <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgSubmit" runat="server" AlternateText="Status" /></ItemTemplate></asp:TemplateColumn>
-<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="btnDel" runat="server" AlternateText="Delete line" Enabled="false" OnClick="btnDel_Click" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><HeaderTemplate><asp:ImageButton ID="btnAdd" runat="server" AlternateText="Add line" OnClick="btnAdd_Click" /></HeaderTemplate><ItemTemplate><asp:ImageButton ID="btnDel" runat="server" AlternateText="Delete line" Enabled="false" OnClick="btnDel_Click" /></ItemTemplate></asp:TemplateColumn>
 <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID" />
 <asp:BoundColumn DataField="ItemID" HeaderText="Item" />
 <asp:BoundColumn DataField="Description" HeaderText="Description" />
