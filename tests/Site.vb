@@ -31,7 +31,7 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.GetAsync(BaseUrl & "Default.aspx").Result.Dispose()
+                If client.Get("Default.aspx").Contains("502 Bad Gateway") Then Throw New Exception("not up")
                 Exit For
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
@@ -65,7 +65,7 @@ Public Class Site
     Public Function Query(sql As String) As DataTable
         Dim ini = File.ReadAllText(Path.Combine(Root, "Setting/BQWEBIS2010.ini"))
         Dim db = Regex.Match(ini, "DBName=(.*)").Groups(1).Value.Trim().Replace("\", "/")
-        Using cn = New SqliteConnection("Data Source=" & db)
+        Using cn = New SqliteConnection("Data Source=" & db & ";Journal Mode=Wal;")
             cn.Open()
             Dim t = New DataTable()
             Using cmd = New SqliteCommand(sql, cn)
@@ -107,7 +107,7 @@ Public Class Browser
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type").ToLower()
             If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked") Then Continue For
-            form(name) = WebUtility.HtmlDecode(Attr(m.Value, "value"))
+            form(name) = If(type = "checkbox" AndAlso Attr(m.Value, "value") = "", "on", WebUtility.HtmlDecode(Attr(m.Value, "value")))
         Next
         For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim sel = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
