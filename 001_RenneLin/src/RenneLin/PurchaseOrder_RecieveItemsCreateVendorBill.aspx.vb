@@ -740,7 +740,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
                 row("TETax3") = fp_getELMarkup("Tax3_Rate", "Activity", "ActivityID", CType(row("ActivityID"), String))
             End If
             row("TECostRate") = CType(gRow.FindControl("Rate"), Label).Text
-            row("TEBill") = fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Activity", CType(gRow.FindControl("ProjectID"), Label).Text)
+            row("TEBill") = CInt(fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Activity", CType(gRow.FindControl("ProjectID"), Label).Text))
             row("CreatedOn") = Now
             row("Other1") = fp_getELMarkup("Other1", "Activity", "ActivityID", CType(row("ActivityID"), String))
             row("Other2") = fp_getELMarkup("Other2", "Activity", "ActivityID", CType(row("ActivityID"), String))
@@ -792,7 +792,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
             row("ExpID") = CType(gRow.FindControl("ItemID"), Label).Text
             row("ELDescription") = CType(gRow.FindControl("Description"), Label).Text
             row("ELCost") = CType(gRow.FindControl("Rate"), Label).Text
-            row("ELBillable") = fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Expense", CType(gRow.FindControl("ProjectID"), Label).Text)
+            row("ELBillable") = CInt(fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Expense", CType(gRow.FindControl("ProjectID"), Label).Text))
             row("ELDate") = CType(ff_ReceiveDate(), Date)
             row("ELUnits") = CType(gRow.FindControl("TxtBxunitsRcvd"), TextBox).Text
             row("isSub") = -1
@@ -860,7 +860,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
                 If strValue = "-1" Then
                     row("ELXtra") = 0
                 Else
-                    row("ELXtra") = fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Expense", CType(gRow.FindControl("ProjectID"), Label).Text)
+                    row("ELXtra") = CInt(fp_getBillableStatus2(CType(gRow.FindControl("ItemID"), Label).Text, "Expense", CType(gRow.FindControl("ProjectID"), Label).Text))
                 End If
             Catch ex As Exception
 
