@@ -110,8 +110,8 @@ Public Class ClientsVendorsTests
 
     <Fact>
     Public Sub ClientContactIsCloned()
-        Site.Query("INSERT INTO ClientContact (CliConID, ClientID, CliConMain, CliConFName, CliConLName) VALUES ('T11CC', 'T11A', -1, 'Bob', 'Smith')")
         Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO ClientContact (CliConID, ClientID, CliConMain, CliConFName, CliConLName) VALUES ('T11CC', 'T11A', -1, 'Bob', 'Smith')")
         b.Get("Client/Client_Edit.aspx")
         b.Get("Client/ClientContactClone.aspx")
         ClickImage(b, "cmbSave", "txtcClientConID", "T11CC", "txtCloneID", "T11CC2")
@@ -120,8 +120,8 @@ Public Class ClientsVendorsTests
 
     <Fact>
     Public Sub ClientJoinsAGroup()
-        Site.Query("INSERT INTO ClientGroup (CGID, CGName, IsInActive, IncludesAll) VALUES ('T11G', 'East', 0, 0)")
         Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO ClientGroup (CGID, CGName, IsInActive, IncludesAll) VALUES ('T11G', 'East', 0, 0)")
         b.Get("Client/Client_Edit.aspx")
         ClickImage(b, "cmdSave", "txtCliID", "T11D", "txtCliCo", "Dune")
         b.Get("Client/ClientGroup.aspx")
@@ -132,9 +132,9 @@ Public Class ClientsVendorsTests
 
     <Fact>
     Public Sub VendorsAreFoundSortedAndDeleted()
+        Dim b = Session.LoginAsSupervisor(Site)
         Vendor("T11V1", "Adams") : Vendor("T11V2", "Brown") : Vendor("T11V3", "Clark")
         Site.Query("INSERT INTO Project (ProjectID, EmployeeID) VALUES ('T11MGR', 'T11V3')")
-        Dim b = Session.LoginAsSupervisor(Site)
         b.Get("Vendor/Vendor.aspx")
         ClickImage(b, "cmdFind", "txtFind", "T11V2")
         Assert.Contains(">T11V2<", b.Html)
@@ -153,9 +153,9 @@ Public Class ClientsVendorsTests
 
     <Fact>
     Public Sub VendorJoinsAGroupAndIsCloned()
+        Dim b = Session.LoginAsSupervisor(Site)
         Vendor("T11W", "Walt")
         Site.Query("INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IsInActive, IncludesAll) VALUES ('T11VG', 'Haulers', -1, 0, 0)")
-        Dim b = Session.LoginAsSupervisor(Site)
         b.Get("Vendor/Vendor.aspx")
         ClickImage(b, "cmdFind", "txtFind", "T11W")
         b.PostBack(RowLink(b, "gridEmp", "T11W", "Select"))
@@ -172,8 +172,8 @@ Public Class ClientsVendorsTests
 
     <Fact>
     Public Sub VendorBillIsSavedWithItsLinesAndItsLinesDeleted()
-        LinesData() : Vendor("T11B1", "Bill vendor")
         Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B1", "Bill vendor")
         Dim bill = NewBill(b, "T11B1", {"T11DES", "2", "S"}, {"T11MIL", "120", "E"})
         Assert.Contains("Total Amount: $140.00", b.Html)
         Dim id = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & bill & "' AND VendorID='T11B1')"
@@ -190,8 +190,8 @@ Public Class ClientsVendorsTests
 
     <Fact>
     Public Sub VendorBillNeedsAProjectAndItemForALine()
-        Vendor("T11B2", "Lineless")
         Dim b = Session.LoginAsSupervisor(Site)
+        Vendor("T11B2", "Lineless")
         b.Get("VendorBills/frmVendorBills.aspx")
         b.PostBack("txtVendorID", "", Fields("txtVendorID", "T11B2"))
         ClickImage(b, "cmdSave", "txtReference", "R1")
@@ -207,9 +207,20 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
-    Public Sub ItemsAreReceivedBilledAndShownInTheHistory()
-        Vendor("T11R", "Receiver") : PurchaseOrder("T11PO1", "T11R", 1)
+    Public Sub ReceivingCanCreateTheVendorBill()
         Dim b = Session.LoginAsSupervisor(Site)
+        Vendor("T11R2", "Receiver two") : PurchaseOrder("T11PO2", "T11R2", 2)
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=T11PO2")
+        b.PostBack(RowLink(b, "GridPODetail", "T11DES", "Receive"))
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;(GridPODetail\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)"">Update").Groups(1).Value, "",
+                   Fields(Regex.Match(b.Html, "name=""(GridPODetail\$ctl\d+\$TxtBxunitsRcvd)""").Groups(1).Value, "4", "ChkBxCreateVndrBill", "on"))
+        Assert.Equal("1", Value("SELECT COUNT(*) FROM TimeEntry t JOIN VendorBill v ON v.VendorBillID = t.VendorBillID JOIN PurchaseOrderReceived r ON r.VendorBillID = v.VendorBillID WHERE v.VendorID = 'T11R2' AND t.TEHours = 4 AND r.UnitsReceived = 4 AND t.TEBill = -1"))
+    End Sub
+
+    <Fact>
+    Public Sub ItemsAreReceivedBilledAndShownInTheHistory()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Vendor("T11R", "Receiver") : PurchaseOrder("T11PO1", "T11R", 1)
         b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=T11PO1")
         Assert.Contains("value=""T11R""", b.Html)
         b.PostBack("CheckBox1", "", Fields("CheckBox1", "on"))
