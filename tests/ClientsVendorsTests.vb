@@ -238,4 +238,14 @@ Public Class ClientsVendorsTests
         Assert.Equal(2, Regex.Matches(b.Html, ">Billed</td>").Count)
         Assert.Equal(2, Regex.Matches(b.Html, ">Received</td>").Count)
     End Sub
+
+    <Fact>
+    Public Sub PagesPrintTheirReports()
+        Dim b = Session.LoginAsSupervisor(Site)
+        For Each page In {"Vendor/Vendor.aspx", "Client/Client_Edit.aspx", "VendorBills/frmVendorBills.aspx", "PurchaseOrder/POTransHistory.aspx"}
+            b.Get(page)
+            ClickImage(b, "cmdPrint")
+            Assert.Contains("WebiReports/Report_View.aspx", b.Html)
+        Next
+    End Sub
 End Class
