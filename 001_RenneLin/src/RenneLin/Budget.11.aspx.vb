@@ -313,7 +313,7 @@ Partial Public Class Budget
         If ddBudgetId.SelectedIndex <> -1 Then
             Dim sBudID As String = ddBudgetId.SelectedItem.Text
             Dim sSciptStart As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & JsQueryValue(sBudID)
-            sSciptStart += "&Type=" & clsWSFileAttach.enmFileAttach.Budget & "'"
+            sSciptStart += "&Type=" & FileAttachmentEntryType.Budget & "'"
             If sBudID <> "" Then
                 ' The "MyWin" key registers the block once per request under this page type.
                 ClientScript.RegisterClientScriptBlock(GetType(Budget), "MyWin", sSciptStart & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")

@@ -1,6 +1,6 @@
 Imports System.Data.OleDb
 Imports RenneLin.ControlHoursChecker
-Namespace RenneLin
+Namespace Global
 Partial Class ChangeID
     Inherits System.Web.UI.Page
 
