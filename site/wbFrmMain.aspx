@@ -52,7 +52,7 @@
 <a id="tab_projectcontrol" runat="server">Project Control</a>
 <a id="tab_employeecontrol" runat="server">Employee Control</a>
 <a id="tab_projectjournal" runat="server">Project Journal</a>
-<a id="tab_allocate" runat="server">Allocate</a>
+<a id="tab_allocate" runat="server" href="javascript:pageLoadfromTabs('Project/ProjectControl2.aspx','ts_management','Allocate','tab_allocate')">Allocate</a>
 <a id="tab_assign" runat="server" href="javascript:pageLoadfromTabs('Project/assign.aspx','ts_management','Assign','tab_assign')">Assign</a>
 <a id="tab_chartofaccount" runat="server">Chart of Accounts</a>
 <a id="tab_vendorbill" runat="server">Vendor Bills</a>
@@ -67,7 +67,7 @@
 <a id="tab_customlabel" runat="server" href="javascript:pageLoadfromTabs('CustomLabel.aspx','ts_setting','Custom Labels','tab_customlabel')">Custom Labels</a>
 <a id="tab_logviewer" runat="server" href="javascript:pageLoadfromTabs('Logviewer.aspx','ts_setting','Log Viewer','tab_logviewer')">Log Viewer</a>
 <a id="tab_password" runat="server" href="javascript:pageLoadfromTabs('changePwd.aspx','ts_setting','Password','tab_password')">Password</a>
-<a id="tab_changeidfeature" runat="server">Change ID</a>
+<a id="tab_changeidfeature" runat="server" href="javascript:pageLoadfromTabs('ChangeID.aspx','ts_setting','Change ID','tab_changeidfeature')">Change ID</a>
 <a id="tab_reassignemployee" runat="server">Reassign Employee</a>
 </div>
 <asp:LinkButton ID="lnkMessages" runat="server" />

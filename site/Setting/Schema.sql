@@ -75,3 +75,12 @@ INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IncludesAll) VALUES ('AL
 INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IncludesAll) VALUES ('ALL V', 'All Vendors', -1, -1);
 INSERT INTO ExpenseGroup (XGID, XGName, IncludesAll) VALUES ('ALL', 'All Expenses', -1);
 INSERT INTO ProjectGroup (PGID, PGName, IncludesAll) VALUES ('ALL', 'All Projects', -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000001}', 1, 'Client', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000002}', 2, 'Invoice', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000003}', 3, 'Payment', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000004}', 4, 'General', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000005}', 5, 'Manual Invoice', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000006}', 6, 'Purchase Order', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000007}', 7, 'Time Entry', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000008}', 8, 'Expense Log', 0, -1);
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000009}', 9, 'Vendor Bill', 0, -1);
