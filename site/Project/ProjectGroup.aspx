@@ -15,7 +15,7 @@
 <asp:Label ID="lblProjectName" runat="server" /> <asp:Label ID="lblProjName" runat="server" /><br />
 <asp:Label ID="lblProjManager" runat="server" /> <asp:Label ID="lblProjMan" runat="server" /><br />
 <asp:Label ID="lblNoGroup" runat="server" Visible="false" />
-<asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+<asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="100">
 <Columns>
 <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
 <asp:BoundColumn DataField="PGID" HeaderText="Group ID" SortExpression="PGID" />

@@ -341,12 +341,12 @@ Partial Public Class Budget
     Private Sub fp_SetTemplateCellValue(ByVal gridname As String, ByVal rowID As Integer, ByVal controlName As String, ByVal value As Double)
         'Keep in mind that gridService.Items(0).Cells(3) = gridService$ctl0$ctl3,  gridService.Items(1).Cells(3) = gridService$ctl03
         Dim cb As TextBox
-        ' Item control IDs are zero-padded to two digits and offset by 3. Row 0 maps to ctl03, row
-        ' 6 to ctl09, and row 7 to ctl10. If the lookup finds nothing, the cell is left unchanged.
-        If (rowID < 7) Then
-            cb = Me.FindControl(gridname & "$ctl0" & (rowID + 3) & "$" & controlName)
+        ' Item control IDs are zero-padded to two digits and offset by 2 (Mono's paged DataGrid gives its table no ID). Row 0 maps to ctl02, row
+        ' 7 to ctl09, and row 8 to ctl10. If the lookup finds nothing, the cell is left unchanged.
+        If (rowID < 8) Then
+            cb = Me.FindControl(gridname & "$ctl0" & (rowID + 2) & "$" & controlName)
         Else
-            cb = Me.FindControl(gridname & "$ctl" & (rowID + 3) & "$" & controlName)
+            cb = Me.FindControl(gridname & "$ctl" & (rowID + 2) & "$" & controlName)
         End If
 
         If cb Is Nothing = False Then
