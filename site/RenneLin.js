@@ -77,3 +77,9 @@ var stopWatch = {
         document.getElementById('txtTime').value = (ms / 3600000).toFixed(2);
     }
 };
+// masters3
+function formValidation() {
+    if (document.getElementById('txtEmployee').value && document.getElementById('txtProject').value) return true;
+    alert('Please enter the employee and the project.'); return false;
+}
+function ShowEstimateScreenOnSave() { document.getElementById('HiddenShowEstimate').value = confirm('Open the new estimate?') ? 1 : 0; }
