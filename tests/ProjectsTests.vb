@@ -1,0 +1,367 @@
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' The project pages (list, clone, groups, journal and its categories, allocation of hours), the budget pages (budget,
+''' conversion to an estimate, new estimate) and Change ID, driven as a user from a login; rows are read back from the
+''' site's database. Grid rows are found by their text, so other areas' rows on the same site do not matter.
+''' </summary>
+<Collection("Site")>
+Public Class ProjectsTests
+    Private ReadOnly Site As Site
+    Private Shared Seeded As Boolean
+
+    ' PJL1-3 for the list (PJL3 has time, so it can't be deleted), PJG1 groups, PJJ1-3 the journal, PJN1-3 allocations,
+    ' PJK1 is renamed; budgets PJB1-5 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
+    Private Const Data As String =
+        "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PJC1', 'Acme', 'Active');" &
+        "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('PJE1', 'Eve', 'Active', 0, 100, 40);" &
+        "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('PJE2', 'Ed', 'Active', 0, 80, 30);" &
+        "INSERT INTO Activity (ActivityID, ActivityCode, ActivityDescription, IsInActive) SELECT 'PJA' || n || ':', 'PJA' || n, 'Work ' || n, 0 FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4);" &
+        "INSERT INTO Expense (ExpID, ExpCode, ExpDescription, ExpCost, ExpMarkup, IsInActive) VALUES ('PJX1:', 'PJX1', 'Travel', 50, 10, 0);" &
+        "INSERT INTO Project (ProjectID, ProjectCode, ProjectName, ClientID, EmployeeID, ProjectStatus, ProjectIsPhase) " &
+        "SELECT id || ':', id, name, 'PJC1', 'PJE1', 'Active', 0 FROM (SELECT 'PJL1' id, 'Alpha list' name UNION SELECT 'PJL2', 'Beta list' UNION SELECT 'PJL3', 'Gamma list' " &
+        "UNION SELECT 'PJG1', 'Grouped' UNION SELECT 'PJJ1', 'Journal one' UNION SELECT 'PJJ2', 'Journal two' UNION SELECT 'PJJ3', 'Journal three' " &
+        "UNION SELECT 'PJN1', 'Allocated one' UNION SELECT 'PJN2', 'Allocated two' UNION SELECT 'PJN3', 'Allocated three' UNION SELECT 'PJK1', 'Renamed');" &
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, BudgetID) VALUES ('PJBP:', 'Budgeted', 'Active', 'PJB4');" &
+        "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEHours) VALUES ('{7E000000-0000-4000-8000-00000000A001}', 'PJE1', 'PJL3:', 'PJA1:', 2);" &
+        "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEHours) VALUES ('{7E000000-0000-4000-8000-00000000A002}', 'PJE1', 'PJK1:', 'PJA3:', 3);" &
+        "INSERT INTO ProjectGroup (PGID, PGName, IsInActive) VALUES ('PJPG1', 'Key', 0);" &
+        "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) SELECT 'PJB' || n, 'Budget ' || n, 'Active', 0, 0, 'PJE1' FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5);" &
+        "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) VALUES ('PJEST1', 'Base estimate', 'Active', -1, 0, 'PJE2');" &
+        "INSERT INTO BudgetActivity (BAID, BudgetID, EmployeeID, EGID, ActivityID, AGID, BADescription, BAHours, BARate, BACostRate, LastUpdated) " &
+        "SELECT '{7E000000-0000-4000-8000-0000000B000' || n || '}', b, 'PJE1', '', a, '', 'Work', h, 100, 40, '2026-01-05' FROM (SELECT 1 n, 'PJB2' b, 'PJA1:' a, 10 h " &
+        "UNION SELECT 2, 'PJB3', 'PJA1:', 10 UNION SELECT 3, 'PJB3', 'PJA2:', 3 UNION SELECT 4, 'PJB4', 'PJA1:', 1 UNION SELECT 5, 'PJB5', 'PJA1:', 10 UNION SELECT 6, 'PJEST1', 'PJA2:', 4);" &
+        "INSERT INTO BudgetExpense (BEID, BudgetID, EmployeeID, EGID, ExpID, XGID, BEDescription, BEUnits, BEAmt, BEMarkup, LastUpdated) VALUES ('{7E000000-0000-4000-8000-0000000C0001}', 'PJB5', 'PJE1', '', 'PJX1:', '', 'Travel', 2, 50, 10, '2026-01-05');" &
+        "INSERT INTO ProjectJournal (JournalID, ProjectID, JDate, EmployeeID, Notes, Status, jType, LinkID) SELECT '{7E000000-0000-4000-8000-0000000D000' || n || '}', p, '2026-01-10', 'PJE1', t, -1, j, '' " &
+        "FROM (SELECT 1 n, 'PJJ2:' p, 'Draft plan' t, 4 j UNION SELECT 2, 'PJJ3:', 'Old note', 4 UNION SELECT 3, 'PJK1:', 'Renamed note', 4 UNION SELECT 4, 'PJJ1:', 'Used category', 32);" &
+        "INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) SELECT '{7E000000-0000-4000-8000-0000000E00' || j || '}', j, d, 0, 0 FROM (SELECT 30 j, 'PJ Meeting' d UNION SELECT 31, 'PJ Call' UNION SELECT 32, 'PJ Used');" &
+        "INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, Units, IsExpense, IsEmployeeGroup, IsItemGroup) " &
+        "SELECT '{7E000000-0000-4000-8000-0000000F000' || n || '}', 'PJE1', p, 'PJA1:', 8, 0, 0, 0 FROM (SELECT 2 n, 'PJN2:' p UNION SELECT 3, 'PJN3:')"
+
+    Public Sub New(site As Site)
+        Me.Site = site
+    End Sub
+
+    Private Function Login() As Browser
+        Dim b = Session.LoginAsSupervisor(Site)
+        SyncLock Data
+            If Not Seeded Then
+                For Each statement In Data.Split(";"c)
+                    Site.Query(statement)
+                Next
+                Seeded = True
+            End If
+        End SyncLock
+        Return b
+    End Function
+
+    Private Function Scalar(sql As String) As String
+        Dim t = Site.Query(sql)
+        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0).ToString())
+    End Function
+
+    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d = New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    ' The name prefix (grid$ctlNN$) of the grid row that shows the text.
+    Private Shared Function Row(b As Browser, text As String) As String
+        Dim tr = Regex.Matches(b.Html, "<tr.*?</tr>", RegexOptions.Singleline).Cast(Of Match)().First(Function(m) m.Value.Contains(">" & text & "<") OrElse m.Value.Contains("value=""" & text & """")).Value
+        Return Regex.Match(tr, "\w+\$ctl\d+\$").Value
+    End Function
+
+    Private Shared Function ClickImage(b As Browser, name As String, Optional fields As Dictionary(Of String, String) = Nothing) As String
+        Dim all = If(fields, New Dictionary(Of String, String))
+        all(name & ".x") = "1"
+        all(name & ".y") = "1"
+        Return b.Post(all)
+    End Function
+
+    Private Shared Function Box(b As Browser, name As String) As String
+        Dim tag = Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(name) & """[^>]*>").Value
+        Return Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value
+    End Function
+
+    Private Function OpenProjects() As Browser
+        Dim b = Login()
+        b.Get("Project/Project.aspx")
+        b.Post(Fields("__EVENTTARGET", "ddRows", "ddRows", "50"))
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub ProjectListFindsProjectsByTheSortColumn()
+        Dim b = Login()
+        b.Get("Project/Project.aspx")
+        ClickImage(b, "cmdFind", Fields("txtFind", "PJL2"))
+        Assert.Contains(">PJL2:<", b.Html)
+        Assert.DoesNotContain(">PJL1:<", b.Html)
+        ClickImage(b, "cmdFind", Fields("txtFind", "no such project"))
+        Assert.Contains("Your search did not return any data", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectListSortsByTheClickedColumnBothWays()
+        Dim b = OpenProjects()
+        Dim header = Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Project Name<").Groups(1).Value
+        b.PostBack(header)
+        Assert.True(b.Html.IndexOf(">Alpha list<") < b.Html.IndexOf(">Gamma list<"))
+        b.PostBack(header)
+        Assert.True(b.Html.IndexOf(">Gamma list<") < b.Html.IndexOf(">Alpha list<"))
+        Assert.Equal("ProjectName DESC", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName LIKE '%SUPERVISOR_PROJ_GRID_SORTFLD'"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectListShowsTheNextPage()
+        Dim b = Login()
+        b.Get("Project/Project.aspx")
+        Dim firstPage = Regex.Matches(b.Html, ">Select</a></td><td>([^<]*)<").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">2<").Groups(1).Value)
+        Dim secondPage = Regex.Matches(b.Html, ">Select</a></td><td>([^<]*)<").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+        Assert.Equal(10, firstPage.Count)
+        Assert.Equal(Math.Min(CInt(Scalar("SELECT COUNT(*) FROM Project")) - 10, 10), secondPage.Count)
+        Assert.Empty(firstPage.Intersect(secondPage))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectListDeletesAnUnusedProjectButNotOneWithTime()
+        Dim b = OpenProjects()
+        ClickImage(b, Row(b, "PJL2:") & "imgDeleteButton")
+        Assert.Null(Scalar("SELECT ProjectID FROM Project WHERE ProjectID='PJL2:'"))
+        ClickImage(b, Row(b, "PJL3:") & "imgDeleteButton")
+        Assert.Contains("Status: Cannot Delete, because possible time entries", b.Html)
+        Assert.Equal("PJL3:", Scalar("SELECT ProjectID FROM Project WHERE ProjectID='PJL3:'"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectCloneCopiesTheSelectedProjectUnderANewCodeAndPhase()
+        Dim b = OpenProjects()
+        b.PostBack(Row(b, "PJL1:") & "ctl00")
+        b.Get("Project/ProjectClone.aspx")
+        Assert.Equal("PJL1:", Box(b, "txtProjClone"))
+        b.PostBack("lnkSave", "", Fields("txtCloneCode", ""))
+        Assert.Contains("Project code cannot be left blank.", b.Html)
+        b.PostBack("lnkSave", "", Fields("txtCloneCode", "PJCL", "txtClonePhase", "1", "txtCloneDescrpt", "Alpha copy"))
+        Dim r = Site.Query("SELECT ProjectCode, ProjectPhase, ProjectName, ClientID, EmployeeID, ProjectStatus FROM Project WHERE ProjectID='PJCL:1'").Rows(0)
+        Assert.Equal({"PJCL", "1", "Alpha copy", "PJC1", "PJE1", "Active"}, r.ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal("ALL", Scalar("SELECT PGID FROM ProjectGroupDetail WHERE ProjectID='PJCL:1'"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectGroupSavesTheTickedGroups()
+        Dim b = Login()
+        b.Get("Project/Project.aspx")
+        b.Get("Project/ProjectGroup.aspx")
+        b.PostBack("txtProjGrp", "", Fields("txtProjGrp", "PJG1:"))
+        Assert.Contains(">Grouped<", b.Html)
+        b.PostBack("lnkSave", "", Fields("txtProjGrp", "PJG1:", Row(b, "PJPG1") & "chkSel", "on"))
+        Assert.Equal("PJPG1", Scalar("SELECT PGID FROM ProjectGroupDetail WHERE ProjectID='PJG1:'"))
+    End Sub
+
+    Private Function OpenJournal(project As String) As Browser
+        Dim b = Login()
+        b.Get("Project/ProjectJournal.aspx?jProjectID=" & project & "&ViewBy=4")
+        b.Post(Fields("__EVENTTARGET", "ddPeriod", "ddPeriod", "All"))
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub JournalAddsANoteToTheProjectAndRequiresItsText()
+        Dim b = OpenJournal("PJJ1:")
+        b.PostBack("lnkNew")
+        Assert.Equal("PJJ1:", Box(b, "txtProjID"))
+        b.PostBack("lnkNewJournalSave", "", Fields("txtNewJournalNote", ""))
+        Assert.Contains("Journal Note is required field", b.Html)
+        b.PostBack("lnkNewJournalSave", "", Fields("txtNewJournalNote", "Kick-off held"))
+        Dim r = Site.Query("SELECT EmployeeID, Status * 1, jType, date(JDate) = date('now', 'localtime') FROM ProjectJournal WHERE ProjectID='PJJ1:' AND Notes='Kick-off held'").Rows(0)
+        Assert.Equal({"SUPERVISOR", "-1", "4", "1"}, r.ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub JournalSavesTheEditedNoteOfTheSelectedRow()
+        Dim b = OpenJournal("PJJ2:")
+        b.PostBack(Row(b, "Draft plan") & "ctl00")
+        b.PostBack("lnkSave", "", Fields("txtJournalNotes", "Final plan"))
+        Assert.Equal("Final plan", Scalar("SELECT Notes FROM ProjectJournal WHERE ProjectID='PJJ2:'"))
+        Assert.Contains(">Final plan<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub JournalDeletesTheSelectedNote()
+        Dim b = OpenJournal("PJJ3:")
+        b.PostBack(Row(b, "Old note") & "ctl00")
+        b.PostBack("lnkDelete")
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID='PJJ3:'"))
+    End Sub
+
+    <Fact>
+    Public Sub JournalCategoryIsAddedWithTheNextTypeAndNeedsADescription()
+        Dim b = Login()
+        b.Get("Project/ProjectJournalCategory.aspx")
+        b.PostBack("lnkNew")
+        Dim footer = Regex.Match(b.Html, "\w+\$ctl\d+\$(?=lnkInsert)").Value
+        b.PostBack(footer & "lnkInsert", "", Fields(footer & "txtNewDescription", ""))
+        Assert.Contains("Please enter Description.", b.Html)
+        Dim nextType = CInt(Scalar("SELECT MAX(JType) FROM ProjectJournaltype")) + 1
+        b.PostBack(footer & "lnkInsert", "", Fields(footer & "txtNewDescription", "PJ Site visit"))
+        Assert.Equal({nextType.ToString(), "0", "0"}, Site.Query("SELECT JType, isInActive * 1, IsSystemType * 1 FROM ProjectJournaltype WHERE Description='PJ Site visit'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub JournalCategoryIsRenamedAndMadeInactive()
+        Dim b = Login()
+        b.Get("Project/ProjectJournalCategory.aspx")
+        Dim line = Row(b, "PJ Meeting")
+        b.PostBack(line & "ctl00")
+        b.PostBack(line & "ctl00", "", Fields(line & "txtEditDescription", "PJ Meetings", line & "chkInActive", "on"))
+        Assert.Equal({"PJ Meetings", "-1"}, Site.Query("SELECT Description, isInActive * 1 FROM ProjectJournaltype WHERE JType=30").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub JournalCategoryInUseIsKeptAndAnUnusedOneDeleted()
+        Dim b = Login()
+        b.Get("Project/ProjectJournalCategory.aspx")
+        ClickImage(b, Row(b, "PJ Used") & "imgDeleteButton")
+        Assert.Contains("Categories used in Journal cannot be deleted", b.Html)
+        ClickImage(b, Row(b, "PJ Call") & "imgDeleteButton")
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ProjectJournaltype WHERE JType IN (31, 32)"))
+        Assert.Equal("32", Scalar("SELECT JType FROM ProjectJournaltype WHERE JType IN (31, 32)"))
+    End Sub
+
+    Private Function OpenBudget(budget As String) As Browser
+        Dim b = Login()
+        b.Get("Budget/Budget.aspx")
+        b.Post(Fields("__EVENTTARGET", "ddBudgetId", "ddBudgetId", budget))
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub BudgetAddsAServiceLineAtTheEmployeesRatesAndNeedsAnEmployee()
+        Dim b = OpenBudget("PJB1")
+        b.PostBack("lnkAddNewAct")
+        b.PostBack("lnkSave")
+        Assert.Contains("You must enter a value for either EmployeeID or Employee GroupID", b.Html)
+        b.PostBack("lnkAddNewAct")
+        b.PostBack("txtEmp", "", Fields("txtEmp", "PJE2"))
+        b.PostBack("txtact", "", Fields("txtact", "PJA1:"))
+        Assert.Equal({"80", "30", "Work 1"}, {Box(b, "txtRate"), Box(b, "TxtCostRate"), Box(b, "txtDesc")})
+        b.PostBack("lnkSave", "", Fields("txtHrs", "5"))
+        Assert.Equal({"PJE2", "PJA1:", "Work 1", "5", "80", "30"}, Site.Query("SELECT EmployeeID, ActivityID, BADescription, BAHours, BARate, BACostRate FROM BudgetActivity WHERE BudgetID='PJB1'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal("$400.00", Box(b, "txtLabTotal"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetUpdateSavesTheHeaderAndTheSelectedLine()
+        Dim b = OpenBudget("PJB2")
+        b.PostBack(Row(b, "PJA1:") & "lnkSelectSrvc")
+        Assert.Equal("10", Box(b, "txtHrs"))
+        b.PostBack("lnkUpdate", "", Fields("txtHrs", "12", "txtBudgetDesc", "Budget two v2", "txtMiscAmt", "25"))
+        Assert.Equal("12", Scalar("SELECT BAHours FROM BudgetActivity WHERE BudgetID='PJB2'"))
+        Assert.Equal({"Budget two v2", "25"}, Site.Query("SELECT BudgetGroupDesc, BudgetMiscAmt FROM Budget WHERE BudgetID='PJB2'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal("$1,225.00", Box(b, "txtTotal"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetDeletesTheClickedLine()
+        Dim b = OpenBudget("PJB3")
+        ClickImage(b, Row(b, "PJA2:") & "imgDeleteButtonSrvc")
+        Assert.Equal("PJA1:", Scalar("SELECT group_concat(ActivityID) FROM BudgetActivity WHERE BudgetID='PJB3'"))
+        Assert.Equal("$1,000.00", Box(b, "txtLabTotal"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetDeleteRemovesItsLinesAndProjectLinks()
+        Dim b = OpenBudget("PJB4")
+        ClickImage(b, "cmdDeleteBudget")
+        Assert.Equal("0", Scalar("SELECT (SELECT COUNT(*) FROM Budget WHERE BudgetID='PJB4') + (SELECT COUNT(*) FROM BudgetActivity WHERE BudgetID='PJB4')"))
+        Assert.Equal("", Scalar("SELECT BudgetID FROM Project WHERE ProjectID='PJBP:'"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetConvertsToAnEstimateWithTheMarkups()
+        Dim b = Login()
+        b.Get("Budget/ConvertBudgettoEstimate.aspx?Budgetid=PJB5")
+        b.PostBack("lnkEstimateOk", "", Fields("txtEstimateID", ""))
+        Assert.Contains("you must enter an Estimate ID first.", b.Html)
+        b.PostBack("lnkEstimateOk", "", Fields("txtEstimateID", "PJEST5", "txtEstimateDesc", "From budget 5", "txtMarkupSer", "10", "txtMarkupExp", "5"))
+        Assert.Equal({"From budget 5", "-1", "Active", "PJE1"}, Site.Query("SELECT BudgetGroupDesc, IsEstimate * 1, Status, EmployeeID FROM Budget WHERE BudgetID='PJEST5'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal({"", "PJA1:", "11"}, Site.Query("SELECT EmployeeID, ActivityID, BAHours FROM BudgetActivity WHERE BudgetID='PJEST5'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal("15", Scalar("SELECT BEMarkup FROM BudgetExpense WHERE BudgetID='PJEST5'"))
+    End Sub
+
+    <Fact>
+    Public Sub NewEstimateCopiesTheLinesOfItsBaseAndRefusesATakenID()
+        Dim b = Login()
+        b.Get("Estimate/NewEstimate.aspx")
+        b.PostBack("lnkNewOk", "", Fields("txtID", "PJEST6", "txtDesc", "Second", "chkBasedOn", "on", "ddBasedOn", "PJEST1"))
+        Assert.Equal({"Second", "-1", "Active", "PJE2"}, Site.Query("SELECT BudgetGroupDesc, IsEstimate * 1, Status, EmployeeID FROM Budget WHERE BudgetID='PJEST6'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal({"PJA2:", "4"}, Site.Query("SELECT ActivityID, BAHours FROM BudgetActivity WHERE BudgetID='PJEST6'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+        b.Get("Estimate/NewEstimate.aspx")
+        b.PostBack("lnkNewOk", "", Fields("txtID", "PJEST6"))
+        Assert.Contains("You have entered a duplicate Estimate ID.", b.Html)
+    End Sub
+
+    Private Function OpenAllocation(project As String) As Browser
+        Dim b = Login()
+        b.Get("Project/ProjectControl2.aspx")
+        b.PostBack("txtProject", "", Fields("txtProject", project))
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub AllocationSavesControlHoursOfAnEmployeeOnAProject()
+        Dim b = OpenAllocation("PJN1:")
+        b.PostBack("lnkSave", "", Fields("txtEmployee", "PJE1", "txtActivity", "PJA1:", "txtControlHours", "12", "ddStartMonth", "1", "ddStartDay", "5", "ddStartYear", "2026"))
+        Assert.Contains("Record saved successfully.", b.Html)
+        Assert.Equal({"PJE1", "PJA1:", "12", "0", "2026-01-05"}, Site.Query("SELECT EmployeeID, ID, Units, IsExpense * 1, date(StartDate) FROM EmployeeProjectData WHERE ProjectID='PJN1:'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub AllocationUpdatesTheSelectedLine()
+        Dim b = OpenAllocation("PJN2:")
+        b.PostBack(Row(b, "PJN2:") & "ctl00")
+        Assert.Equal("8", Box(b, "txtControlHours"))
+        b.PostBack("lnkUpdate", "", Fields("txtControlHours", "9"))
+        Assert.Equal("9", Scalar("SELECT Units FROM EmployeeProjectData WHERE ProjectID='PJN2:'"))
+    End Sub
+
+    <Fact>
+    Public Sub AllocationDeletesTheSelectedLine()
+        Dim b = OpenAllocation("PJN3:")
+        b.PostBack(Row(b, "PJN3:") & "ctl00")
+        b.PostBack("lnkDelete")
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM EmployeeProjectData WHERE ProjectID='PJN3:'"))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeIDRenamesAProjectAcrossTablesOnlyWhenNoOtherUserIsLoggedIn()
+        Dim b = Login()
+        Site.Query("DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
+        Site.Query("INSERT INTO BQUsers (UserID, EmployeeID) VALUES ('{7E000000-0000-4000-8000-000000000B01}', 'PJE2')")
+        b.Get("ChangeID.aspx")
+        b.PostBack("SelectIDtoChange$5", "", Fields("SelectIDtoChange", "Project"))
+        Dim rename = Fields("txtOldID", "PJK1:", "txtNewID", "PJK9:")
+        b.PostBack("lnkSave", "", rename)
+        Assert.Contains("Make sure all the Rennelin users are logged off", b.Html)
+        Site.Query("DELETE FROM BQUsers WHERE EmployeeID='PJE2'")
+        b.PostBack("lnkSave", "", rename)
+        Assert.Equal({"0", "1", "1", "1"}, Site.Query("SELECT (SELECT COUNT(*) FROM Project WHERE ProjectID='PJK1:'), (SELECT COUNT(*) FROM Project WHERE ProjectID='PJK9:'), " &
+            "(SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID='PJK9:'), (SELECT COUNT(*) FROM ChangeIDHistory WHERE OriginalID='PJK1:' AND NewID='PJK9:')").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeIDMergesAnActivityIntoAnother()
+        Dim b = Login()
+        Site.Query("DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
+        b.Get("ChangeID.aspx")
+        b.PostBack("SelectIDtoChange$1", "", Fields("SelectIDtoChange", "Activity"))
+        b.PostBack("chkMerge", "", Fields("chkMerge", "on"))
+        b.PostBack("lnkSave", "", Fields("chkMerge", "on", "txtOldID", "PJA3:", "CmbMergeID", "PJA4:"))
+        Assert.Equal("PJA4:", Scalar("SELECT ActivityID FROM TimeEntry WHERE TEID='{7E000000-0000-4000-8000-00000000A002}'"))
+        Assert.Null(Scalar("SELECT ActivityID FROM Activity WHERE ActivityID='PJA3:'"))
+    End Sub
+End Class
