@@ -77,6 +77,12 @@ var stopWatch = {
         document.getElementById('txtTime').value = (ms / 3600000).toFixed(2);
     }
 };
+// masters3
+function formValidation() {
+    if (document.getElementById('txtEmployee').value && document.getElementById('txtProject').value) return true;
+    alert('Please enter the employee and the project.'); return false;
+}
+function ShowEstimateScreenOnSave() { document.getElementById('HiddenShowEstimate').value = confirm('Open the new estimate?') ? 1 : 0; }
 // billing
 function chkAmountOnChange(row, mode) {
     var p = row + (mode == 'edit' ? '_txtEdit' : '_txtNew'), u = document.getElementById(p + 'Units').value, r = document.getElementById(p + 'Rate').value;
