@@ -19,7 +19,7 @@ Namespace System.Data.OleDb
         Private Shared ReadOnly TextFunctions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {"MID", "CSTR", "FORMAT"}
 
         Public Shared Sub RegisterFunctions()
-            For Each functionType As Type In {GetType(JetIsNull), GetType(JetSwitch), GetType(JetFormat), GetType(JetCStr), GetType(JetMid)}
+            For Each functionType As Type In {GetType(JetIsNull), GetType(JetSwitch), GetType(JetFormat), GetType(JetCStr), GetType(JetMid), GetType(JetNoCase)}
                 SqliteFunction.RegisterFunction(functionType)
             Next
         End Sub
@@ -39,6 +39,13 @@ Namespace System.Data.OleDb
         Public Shared Function FromStorage(ByVal value As Object) As Object
             If TypeOf value Is String AndAlso IsoPattern.IsMatch(CStr(value)) Then Return Date.ParseExact(CStr(value), IsoFormat, CultureInfo.InvariantCulture)
             Return value
+        End Function
+
+        ' A text value of an expression column (no declared type): stored GUIDs come back as Guid, dates as DateTime.
+        Public Shared Function FromExpression(ByVal value As String) As Object
+            Dim guidValue As Guid
+            If value.StartsWith("{") AndAlso Guid.TryParseExact(value, "B", guidValue) Then Return guidValue
+            Return FromStorage(value)
         End Function
 
         Private Shared Function Literal(ByVal content As String) As String
@@ -329,6 +336,24 @@ Namespace System.Data.OleDb
                 Return Strings.Mid(CStr(args(0)), CInt(args(1)))
             End Function
         End Class
+
+        ' NOCASE as Jet compares text: case-insensitive, trailing spaces ignored (replaces SQLite's NOCASE on
+        ' each connection; same order otherwise, as it folds ASCII to lower case like SQLite's).
+        <SqliteFunction(Name:="NOCASE", FuncType:=FunctionType.Collation)>
+        Private Class JetNoCase
+            Inherits SqliteFunction
+            Public Overrides Function Compare(ByVal param1 As String, ByVal param2 As String) As Integer
+                Return String.CompareOrdinal(AsciiLower(param1.TrimEnd(" "c)), AsciiLower(param2.TrimEnd(" "c)))
+            End Function
+        End Class
+
+        Private Shared Function AsciiLower(ByVal value As String) As String
+            Dim chars() As Char = value.ToCharArray()
+            For i As Integer = 0 To chars.Length - 1
+                If chars(i) >= "A"c AndAlso chars(i) <= "Z"c Then chars(i) = ChrW(AscW(chars(i)) + 32)
+            Next
+            Return New String(chars)
+        End Function
 
     End Class
 

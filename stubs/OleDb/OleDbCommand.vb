@@ -276,8 +276,8 @@ Namespace System.Data.OleDb
 
     End Class
 
-    ' Values as Jet gives them: a date expression (no declared column type) comes back as DateTime, and
-    ' its field type (read ahead from the first row, for DataAdapter.Fill) is DateTime.
+    ' Values as Jet gives them: a date or GUID expression (no declared column type) comes back as DateTime or
+    ' Guid, and its field type (read ahead from the first row, for DataAdapter.Fill) is so too.
     Public Class OleDbDataReader
         Inherits DbDataReader
 
@@ -291,7 +291,7 @@ Namespace System.Data.OleDb
 
         Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
             Dim value As Object = _inner.GetValue(ordinal)
-            If TypeOf value Is String AndAlso _inner.GetDataTypeName(ordinal) = "" Then Return JetSql.FromStorage(CStr(value))
+            If TypeOf value Is String AndAlso _inner.GetDataTypeName(ordinal) = "" Then Return JetSql.FromExpression(CStr(value))
             Return value
         End Function
 

@@ -10,10 +10,12 @@
 '             True/False in SQL and Boolean parameters are written as -1/0.
 '   GUIDs   : TEXT '{XXXXXXXX-XXXX-XXXX-XXXX-XXXXXXXXXXXX}' (upper case, braces) in columns declared
 '             GUID COLLATE NOCASE; read back as System.Guid (as Jet gives them, so .ToString is the
-'             lower-case form without braces that the code wraps in {guid {...}}). {guid {..}}, {..},
-'             '{..}', bare-GUID string literals and GUID-looking parameters are written in this form.
+'             lower-case form without braces that the code wraps in {guid {...}}); so is an expression's
+'             brace-GUID text. {guid {..}}, {..}, '{..}', bare-GUID string literals and GUID-looking
+'             parameters are written in this form.
 '   Numbers : CURRENCY (Decimal), DOUBLE (Double), INT (Int32), SMALLINT (Int16).
-'   Text    : TEXT / VARCHAR(n) / MEMO, all COLLATE NOCASE (Jet compares text case-insensitively);
+'   Text    : TEXT / VARCHAR(n) / MEMO, all COLLATE NOCASE (Jet compares text case-insensitively and
+'             ignores trailing spaces: the connection's NOCASE is replaced by such a collation, JetSql.vb);
 '             VARCHAR(n) gives the MaxLength that FillSchema reports.
 '   Tables that an adapter updates through OleDbCommandBuilder need a PRIMARY KEY.
 Imports System.Data.Common
