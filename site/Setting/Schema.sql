@@ -75,3 +75,4 @@ INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IncludesAll) VALUES ('AL
 INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IncludesAll) VALUES ('ALL V', 'All Vendors', -1, -1);
 INSERT INTO ExpenseGroup (XGID, XGName, IncludesAll) VALUES ('ALL', 'All Expenses', -1);
 INSERT INTO ProjectGroup (PGID, PGName, IncludesAll) VALUES ('ALL', 'All Projects', -1);
+INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'SUPERVISOR', '1021243DCC50EB709BA8A8|0');
