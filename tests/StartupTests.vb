@@ -1,0 +1,229 @@
+Imports System.Text.RegularExpressions
+Imports Mono.Data.Sqlite
+
+<Collection("Site")>
+Public Class StartupTests
+    Private ReadOnly Site As Site
+
+    Public Sub New(site As Site)
+        Me.Site = site
+    End Sub
+
+    Private Shared Function Ini(site As Site, key As String) As String
+        Return Regex.Match(File.ReadAllText(Path.Combine(site.Root, "Setting/BQWEBIS2010.ini")), "(?m)^" & key & "=(.*?)\r?$").Groups(1).Value
+    End Function
+
+    Private Function Count(sql As String) As Long
+        Return CLng(Site.Query(sql).Rows(0)(0))
+    End Function
+
+    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim d = New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>A browser on the login page of the configured site, not logged in.</summary>
+    Private Function LoginPage() As Browser
+        Session.LoginAsSupervisor(Site)
+        Dim b = Site.NewClient()
+        b.Get("Default.aspx")
+        Return b
+    End Function
+
+    Private Function StartupOptions() As Browser
+        Dim b = LoginPage()
+        b.Get("Admin/frmStartupOptions.aspx?ReturnURL=" & Site.BaseUrl & "default.aspx&ReturnPath=" & Site.Root)
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub UnconfiguredSiteGoesToStartupOptionsWhichStartTheEvaluationAndOpenTheSample()
+        Using fresh As New Site()
+            Dim b = fresh.NewClient()
+            b.Get("Default.aspx")
+            Assert.Contains("Admin/frmStartupOptions.aspx", b.Url)
+            Assert.Equal("Exists", Ini(fresh, "BQAPPMODE"))
+            Assert.NotEqual("", Ini(fresh, "DataMode"))
+            b.Click("cmdOK", Fields("radCompanyFileOptions", "2"))
+            Assert.Contains("Sample Company", b.Html)
+            Assert.EndsWith("Sample_Datafile2010.mdb", Ini(fresh, "DBName"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NewDatabaseGetsItsCompanyImportsAndIniKeys()
+        Session.LoginAsSupervisor(Site)
+        Assert.Equal(Session.CompanyName, Site.Query("SELECT CoName FROM Company").Rows(0)(0))
+        Assert.Equal(4L, Count("SELECT COUNT(*) FROM Activity WHERE ActivityID IN ('GEN:SICK','GEN:VAC','GEN:HOL','GEN:COMP')"))
+        Assert.Equal(4L, Count("SELECT COUNT(*) FROM ActivityGroupDetail WHERE AGID='ALL'"))
+        Assert.True(Count("SELECT COUNT(*) FROM AccountTypeList") > 0 And Count("SELECT COUNT(*) FROM CurrencyMultiplier") > 0)
+        Assert.Equal("JET", Ini(Site, "DataProvider"))
+        Assert.Equal(Session.DataFolder(Site) & "Company.mdb", Ini(Site, "DBName"))
+        Assert.Equal(Session.DataFolder(Site) & "FileAttachment/", Ini(Site, "FileAttachmentPath"))
+    End Sub
+
+    <Fact>
+    Public Sub SupervisorLogsInToTheMainWindowInEvaluationWithHomeInItsFrame()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Assert.Contains("evaluation copy", b.Html)
+        Assert.Contains("pageLoad('Home.aspx')", b.Html)
+        Assert.Equal(1L, Count("SELECT COUNT(*) FROM BQUsers WHERE EmployeeID='SUPERVISOR'"))
+    End Sub
+
+    <Fact>
+    Public Sub LoginWithAnEmptyIdShowsItsMessage()
+        Dim b = LoginPage()
+        b.Click("cmdOK", Fields("txtID", " "))
+        Assert.Contains("Please enter a valid User ID.", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub LoginWithAWrongPasswordIsRefused()
+        Dim b = LoginPage()
+        b.Click("cmdOK", Fields("txtID", "SUPERVISOR", "txtPW", "wrong"))
+        Assert.Contains("Access Denied: Not a Valid User ID or Password.", b.Html)
+        Assert.DoesNotContain("wbFrmMain", b.Url)
+    End Sub
+
+    <Fact>
+    Public Sub ShowTrueWritesTheDiagnosticsAndEnds()
+        Session.LoginAsSupervisor(Site)
+        Dim b = Site.NewClient()
+        b.Get("Default.aspx?Show=TRUE")
+        Assert.Contains("LogonUserIdentity VARIABLE", b.Html)
+        Assert.DoesNotContain("txtID", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub OpenAnExistingDataFileChecksItsVersion()
+        Dim b = StartupOptions()
+        Dim old = Session.DataFolder(Site) & "Old.mdb"
+        Using cn As New SqliteConnection("Data Source=" & old)
+            cn.Open()
+            Call New SqliteCommand("CREATE TABLE Miscellaneous (VersionNum TEXT); INSERT INTO Miscellaneous VALUES ('10.00');", cn).ExecuteNonQuery()
+        End Using
+        b.Click("cmdOK", Fields("radCompanyFileOptions", "0"))
+        b.Click("cmdOK", Fields("txtDatabaseName", old))
+        Assert.Contains("needs to be updated", b.Html)
+        b.Click("cmdOK", Fields("txtDatabaseName", Session.DataFolder(Site) & "Company.mdb"))
+        Assert.EndsWith("/default.aspx", b.Url)
+        Assert.Contains(Session.CompanyName, b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub SqlServerChoiceSaysItIsNotAvailable()
+        Dim b = StartupOptions()
+        b.Click("cmdOK", Fields("DataProvider", "radSQL"))
+        Assert.Contains("DataProviderType=SQL", b.Url)
+        b.Click("cmdOK", Fields("txtCompanyName", "X", "txtSQLServerName", "server", "txtDatabaseName", "db", "txtSQLUserID", "sa", "txtSQLPassword", "pw"))
+        Assert.Contains("SQL Server is not available here", b.Html)
+        Assert.Equal("JET", Ini(Site, "DataProvider"))
+    End Sub
+
+    <Fact>
+    Public Sub FolderPickerListsTheServerFoldersAndHandsBackTheChosenOne()
+        Dim b = Site.NewClient()
+        b.Get("Admin/folderlist.aspx?frm=frmNewDatabase&txtBox=txtLogPath&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
+        b.PostBack("tv", Regex.Match(b.Html, "(sel\|[0-9_]+)&#39;\)"" style=""text-decoration:none;"">/tmp<").Groups(1).Value)
+        Assert.Contains("updateWin('\\\\tmp','txtLogPath')", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub MobileLoginRefusesSupervisor()
+        Session.LoginAsSupervisor(Site)
+        Dim b = Site.NewClient()
+        b.Get("Mobile/Default.aspx")
+        b.Click("bn_login", Fields("Txt_Userid", "supervisor", "Txt_Passcode", Session.Password))
+        Assert.Contains("Supervisor is not allowed to login.", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub MobileLoginGoesOnToTheNavigatorAndLogoutEndsIt()
+        Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName) VALUES ('MOBILE', 'Mo', 'Bile')")
+        Dim b = Site.NewClient()
+        b.Get("Mobile/Default.aspx")
+        b.Click("bn_login", Fields("Txt_Userid", "MOBILE", "Txt_Passcode", "MOBILE"))
+        Assert.EndsWith("Mobile/mNavigator.aspx", b.Url)
+        Assert.Equal(1L, Count("SELECT COUNT(*) FROM BQUsers WHERE EmployeeID='MOBILE'"))
+        b.Get("Mobile/Default.aspx?Action=Logout")
+        Assert.EndsWith("Mobile/Default.aspx", b.Url)
+        Assert.Equal(0L, Count("SELECT COUNT(*) FROM BQUsers WHERE EmployeeID='MOBILE'"))
+        Site.Query("DELETE FROM Employee WHERE EmployeeID='MOBILE'")
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowLoadsNamedPagesAndLinksUnreadMessages()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("wbFrmMain.aspx?pageName=simpletimecard")
+        Assert.Contains("pageLoad('TimeExpense/SimpleTE.aspx'", b.Html)
+        Site.Query("INSERT INTO MessageTable (MessageID, MessageTo, MessageFrom, Message, MessageReaded) VALUES ('{6D0E7A4E-0000-4000-8000-000000000001}', 'SUPERVISOR', 'X', 'Hello', 0)")
+        b.Get("wbFrmMain.aspx")
+        Assert.Contains("You have 1 new Messages", b.Html)
+        b.PostBack("lnkMessages")
+        Assert.Contains("pageLoad('Message/MessageList.aspx'", b.Html)
+        Site.Query("DELETE FROM MessageTable WHERE MessageID='{6D0E7A4E-0000-4000-8000-000000000001}'")
+    End Sub
+
+    <Fact>
+    Public Sub LogoutRemovesTheUsersRowAndEndsTheSession()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.PostBack("lnkLogOut")
+        Assert.EndsWith("/Default.aspx", b.Url)
+        Assert.Equal(0L, Count("SELECT COUNT(*) FROM BQUsers WHERE EmployeeID='SUPERVISOR'"))
+        b.Get("wbFrmMain.aspx")
+        Assert.EndsWith("/Default.aspx", b.Url)
+    End Sub
+
+    <Fact>
+    Public Sub HomeShowsTheSummaryAndItsApprovalTreeOpensTheSheetView()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName) VALUES ('HOME1', 'Ann', 'Lee')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ProjectName, TEHours, TEDate, ApprovalStatus) VALUES ('{6D0E7A4E-0000-4000-8000-000000000002}', 'HOME1', 'P1', 'Project One', 2, datetime('now'), 1)")
+        b.Get("Home.aspx")
+        Assert.Contains("Time Summary", b.Html)
+        Assert.Contains("Project One (2)", b.Html)
+        b.PostBack("TN1", "sel|0_0")
+        Assert.Contains("parent.location.href='wbFrmMain.aspx?pageName=sheetview'", b.Html)
+        Site.Query("DELETE FROM TimeEntry WHERE EmployeeID='HOME1'; DELETE FROM Employee WHERE EmployeeID='HOME1'")
+    End Sub
+
+    <Fact>
+    Public Sub LicenceKeyIsRefusedAndNothingIsSaved()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.PostBack("lnkLicense")
+        Assert.EndsWith("/frmlicense.aspx", b.Url)
+        b.PostBack("lnkSave", "", Fields("txtLicKey", "1234-5678", "txtRegKey", "ABCD"))
+        Assert.Contains("Invalid License Key", b.Html)
+        Assert.Equal(0L, Count("SELECT COUNT(*) FROM BQLicense"))
+        b.PostBack("lnkClose")
+        Assert.EndsWith("/wbFrmMain.aspx", b.Url)
+    End Sub
+
+    <Fact>
+    Public Sub ChangedPasswordIsTakenByTheNextLogin()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("changePwd.aspx")
+        b.PostBack("lnkSave", "", Fields("txtPW", Session.Password, "txtNewPwd", "secret", "txtConfirmPwd", "secret"))
+        Assert.Contains("Password changed successfully.", b.Html)
+        Dim again = Site.NewClient()
+        again.Get("Default.aspx")
+        again.Click("cmdOK", Fields("txtID", "SUPERVISOR", "txtPW", Session.Password))
+        Assert.Contains("Access Denied", again.Html)
+        again.Click("cmdOK", Fields("txtID", "SUPERVISOR", "txtPW", "secret"))
+        Assert.EndsWith("/wbFrmMain.aspx", again.Url)
+        again.Get("changePwd.aspx")
+        again.PostBack("lnkSave", "", Fields("txtPW", "secret", "txtNewPwd", Session.Password, "txtConfirmPwd", Session.Password))
+    End Sub
+
+    <Fact>
+    Public Sub ChangePasswordRefusesAWrongOldPassword()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("changePwd.aspx")
+        b.PostBack("lnkSave", "", Fields("txtPW", "wrong", "txtNewPwd", "x", "txtConfirmPwd", "x"))
+        Assert.Contains("You have entered invalid password.", b.Html)
+    End Sub
+End Class
