@@ -31,7 +31,7 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.GetAsync(BaseUrl & "Default.aspx").Result.Dispose()
+                client.Get("Default.aspx")
                 Exit For
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
@@ -65,7 +65,7 @@ Public Class Site
     Public Function Query(sql As String) As DataTable
         Dim ini = File.ReadAllText(Path.Combine(Root, "Setting/BQWEBIS2010.ini"))
         Dim db = Regex.Match(ini, "DBName=(.*)").Groups(1).Value.Trim().Replace("\", "/")
-        Using cn = New SqliteConnection("Data Source=" & db)
+        Using cn = New SqliteConnection("Data Source=" & db & ";Journal Mode=Wal")
             cn.Open()
             Dim t = New DataTable()
             Using cmd = New SqliteCommand(sql, cn)
@@ -94,6 +94,7 @@ Public Class Browser
     Public Sub New(site As Site)
         Me.Site = site
         Http = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {.Timeout = TimeSpan.FromMinutes(3)}
+        Http.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0")
     End Sub
 
     Public Function [Get](path As String) As String
@@ -107,7 +108,7 @@ Public Class Browser
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type").ToLower()
             If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked") Then Continue For
-            form(name) = WebUtility.HtmlDecode(Attr(m.Value, "value"))
+            form(name) = If(type = "checkbox" AndAlso Attr(m.Value, "value") = "", "on", WebUtility.HtmlDecode(Attr(m.Value, "value")))
         Next
         For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim sel = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
@@ -122,7 +123,7 @@ Public Class Browser
         Next
         Dim action = WebUtility.HtmlDecode(Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
         Dim target = New Uri(New Uri(Url), action)
-        Return Take(Http.PostAsync(target, New FormUrlEncodedContent(form)).Result)
+        Return Take(Http.PostAsync(target, New StringContent(String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     ''' <summary>Clicks a button: posts the form with the button's name.</summary>

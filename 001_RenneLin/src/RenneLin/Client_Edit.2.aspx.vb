@@ -51,6 +51,10 @@ Partial Public Class Client_Edit
         gp_AddGlobalClientVar(Page)
 
         If Not Page.IsPostBack Then
+            gf_GetClientSecurity(Session("gs_UserID"), Me)
+            For i As Integer = 1 To 5
+                Session("Other" & i & "Type") = gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Client' and cFieldName='Other" & i & "'", Session("cnGlobal"))
+            Next
 
             fp_ImplementClientSecurity()
 
@@ -97,7 +101,7 @@ Partial Public Class Client_Edit
             fp_ClientAccountsLoad()
             gp_SetDDmonthDDdayLocation(cmbMonth, cmbDay)
             Dim file_count As Integer
-            Dim Result As String = gf_GetLinkFilesCount(TrnType.Client, txtCliID.Text.Trim, file_count)
+            Dim Result As String = gf_GetLinkFilesCount(FileAttachmentEntryType.Client, txtCliID.Text.Trim, file_count)
             cmdLinkFile.ToolTip = Result
             lnkAttachFiles.ToolTip = Result
 
