@@ -31,8 +31,9 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.Get("Default.aspx")
-                Exit For
+                ' a static file: Default.aspx would run the program's first-run page before the test does
+                If client.Get("RenneLin.js").Contains("function") Then Exit For
+                Threading.Thread.Sleep(500)
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
             End Try

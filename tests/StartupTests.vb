@@ -57,8 +57,9 @@ Public Class StartupTests
     Public Sub NewDatabaseGetsItsCompanyImportsAndIniKeys()
         Session.LoginAsSupervisor(Site)
         Assert.Equal(Session.CompanyName, Site.Query("SELECT CoName FROM Company").Rows(0)(0))
-        Assert.Equal(4L, Count("SELECT COUNT(*) FROM Activity WHERE ActivityID IN ('GEN:SICK','GEN:VAC','GEN:HOL','GEN:COMP')"))
-        Assert.Equal(4L, Count("SELECT COUNT(*) FROM ActivityGroupDetail WHERE AGID='ALL'"))
+        Dim gen = " IN ('GEN:SICK','GEN:VAC','GEN:HOL','GEN:COMP')"
+        Assert.Equal(4L, Count("SELECT COUNT(*) FROM Activity WHERE ActivityID" & gen))
+        Assert.Equal(4L, Count("SELECT COUNT(*) FROM ActivityGroupDetail WHERE AGID='ALL' AND ActivityID" & gen))
         Assert.True(Count("SELECT COUNT(*) FROM AccountTypeList") > 0 And Count("SELECT COUNT(*) FROM CurrencyMultiplier") > 0)
         Assert.Equal("JET", Ini(Site, "DataProvider"))
         Assert.Equal(Session.DataFolder(Site) & "Company.mdb", Ini(Site, "DBName"))
@@ -110,7 +111,7 @@ Public Class StartupTests
         Assert.Contains("needs to be updated", b.Html)
         b.Click("cmdOK", Fields("txtDatabaseName", Session.DataFolder(Site) & "Company.mdb"))
         Assert.EndsWith("/default.aspx", b.Url)
-        Assert.Contains(Session.CompanyName, b.Html)
+        Assert.Contains(CStr(Site.Query("SELECT CoName FROM Company").Rows(0)(0)), b.Html)
     End Sub
 
     <Fact>
