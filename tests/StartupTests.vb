@@ -117,6 +117,7 @@ Public Class StartupTests
     <Fact>
     Public Sub SqlServerChoiceSaysItIsNotAvailable()
         Dim b = StartupOptions()
+        Assert.Contains("window.location=&#39;../wbFrmMain.aspx&#39;", b.Html)
         b.Click("cmdOK", Fields("DataProvider", "radSQL"))
         Assert.Contains("DataProviderType=SQL", b.Url)
         b.Click("cmdOK", Fields("txtCompanyName", "X", "txtSQLServerName", "server", "txtDatabaseName", "db", "txtSQLUserID", "sa", "txtSQLPassword", "pw"))
@@ -190,6 +191,31 @@ Public Class StartupTests
         b.PostBack("TN1", "sel|0_0")
         Assert.Contains("parent.location.href='wbFrmMain.aspx?pageName=sheetview'", b.Html)
         Site.Query("DELETE FROM TimeEntry WHERE EmployeeID='HOME1'; DELETE FROM Employee WHERE EmployeeID='HOME1'")
+    End Sub
+
+    <Fact>
+    Public Sub HomeOpensDueMemorizedInvoicesOncePerSession()
+        Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('MEMO1', 'Memo', 'Active'); " &
+                   "INSERT INTO TransactionTable (TransactionID, ProjectID) VALUES ('{6D0E7A4E-0000-4000-8000-000000000003}', 'MEMO1'); " &
+                   "INSERT INTO RecurringSchedules (TransactionID, ProcessCounter, isInActive, EmployeeID, StartDate, RecurOption, RecurValue) VALUES ('{6D0E7A4E-0000-4000-8000-000000000003}', 0, 0, 'SUPERVISOR', datetime('now', '-7 days'), 1, 0)")
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("Home.aspx")
+        Assert.Contains("window.open('Billing/MemorizedInvoicesList.aspx'", b.Html)
+        b.Get("Home.aspx")
+        Assert.DoesNotContain("MemorizedInvoicesList.aspx", b.Html)
+        Site.Query("DELETE FROM RecurringSchedules WHERE EmployeeID='SUPERVISOR'; DELETE FROM TransactionTable WHERE ProjectID='MEMO1'; DELETE FROM Project WHERE ProjectID='MEMO1'")
+    End Sub
+
+    <Fact>
+    Public Sub SessionEndRemovesTheUsersRow()
+        ' Mono never times a session out (its cache stops its expiry timer); a page that abandons the session
+        ' ends it with its values, as a timeout would, and so runs Global.asax's Session_End
+        Dim b = Session.LoginAsSupervisor(Site)
+        File.WriteAllText(Path.Combine(Site.Root, "EndSession.aspx"), "<%@ Page Language=""C#"" %><% Session.Abandon(); %>")
+        Assert.Equal(1L, Count("SELECT COUNT(*) FROM BQUsers WHERE EmployeeID='SUPERVISOR'"))
+        b.Get("EndSession.aspx")
+        Assert.Equal(0L, Count("SELECT COUNT(*) FROM BQUsers WHERE EmployeeID='SUPERVISOR'"))
     End Sub
 
     <Fact>
