@@ -24,3 +24,4 @@ function chkBlankInvMsg(msg) {
     h.value = document.getElementById('txtMsgOnInvoice').value != '' ? '' : confirm(msg) ? 'True' : 'False';
 }
 function gf_DisplayUpdateAddMessage(msg) { alert(msg.replace(/<br>/gi, '\n')); }
+function btn_onmouseover(img, src) { img.src = src; }

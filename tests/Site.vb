@@ -101,13 +101,13 @@ Public Class Browser
     End Function
 
     ''' <summary>Posts the current page's form back with its hidden fields and inputs, changed by the given fields.</summary>
-    Public Function Post(fields As Dictionary(Of String, String)) As String
+    Public Function Post(fields As Dictionary(Of String, String), Optional file As Tuple(Of String, String, Byte()) = Nothing) As String
         Dim form = New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input[^>]*>", RegexOptions.IgnoreCase)
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type").ToLower()
             If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked") Then Continue For
-            form(name) = WebUtility.HtmlDecode(Attr(m.Value, "value"))
+            form(name) = If(type = "checkbox" AndAlso Attr(m.Value, "value") = "", "on", WebUtility.HtmlDecode(Attr(m.Value, "value")))
         Next
         For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim sel = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
@@ -122,7 +122,13 @@ Public Class Browser
         Next
         Dim action = WebUtility.HtmlDecode(Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
         Dim target = New Uri(New Uri(Url), action)
-        Return Take(Http.PostAsync(target, New FormUrlEncodedContent(form)).Result)
+        If file Is Nothing Then Return Take(Http.PostAsync(target, New FormUrlEncodedContent(form)).Result)
+        Dim content = New MultipartFormDataContent()
+        For Each f In form
+            content.Add(New StringContent(f.Value), f.Key)
+        Next
+        content.Add(New ByteArrayContent(file.Item3), file.Item1, file.Item2)
+        Return Take(Http.PostAsync(target, content).Result)
     End Function
 
     ''' <summary>Clicks a button: posts the form with the button's name.</summary>
