@@ -31,7 +31,7 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.GetAsync(BaseUrl & "Default.aspx").Result.Dispose()
+                client.Get("Default.aspx")
                 Exit For
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
