@@ -1,3 +1,12 @@
+// startup
+function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); w.focus(); }
+function updateWin(path, box) { window.opener.document.getElementById(box).value = path; }
+function pageLoad(link, tab, title, btn) {
+    if (link) document.getElementById('f1').src = link;
+    document.getElementById('Hidden1').value = "pageLoad('" + link + "','" + tab + "','" + title + "','" + btn + "');";
+}
+function pageLoadfromTabs(link, tab, title, btn) { if (link) pageLoad(link, tab, title, btn); }
+function LogoutNavigator(popup) { if (popup) window.close(); else location.href = '/Home.aspx'; }
 // settings
 function showManagementExpPages(link, url) { document.getElementById('objiframe').src = '../' + url; }
 function showAccExplorerPages(link, url) { document.getElementById('objiframe').src = url; }
@@ -25,3 +34,47 @@ function chkBlankInvMsg(msg) {
 }
 function gf_DisplayUpdateAddMessage(msg) { alert(msg.replace(/<br>/gi, '\n')); }
 function btn_onmouseover(img, src) { img.src = src; }
+// masters2
+function chkEmptyTxt(id) { if (document.getElementById(id).value.replace(/\s/g, '') != '') return true; alert('Please enter the ID to clone from.'); return false; }
+function showPanel(show, ids) { for (var i = 0; i < ids.length; i++) document.getElementById(ids[i]).style.display = ids[i] == show ? 'block' : 'none'; return false; }
+function showGeneralPanel(g, a, d) { return showPanel(g, [g, a, d]); }
+function showOtherPanel(g, a, d) { return showPanel(d, [g, a, d]); }
+function showAccountPanel(g, a, d) { return showPanel(a, [g, a, d]); }
+function anyChecked(grid) { var c = document.getElementsByTagName('input'); for (var i = 0; i < c.length; i++) if (c[i].type == 'checkbox' && c[i].name.indexOf(grid + '$') == 0 && c[i].checked) return true; return false; }
+function chkUnbilledTE() { document.getElementById('HiddenFieldUnbilledTE').value = anyChecked('grdFrmTE') ? 'True' : 'False'; return true; }
+function chkUnbilledRI() { document.getElementById('HiddenFieldUnReceivedPOs').value = anyChecked('gridPORecv') ? 'True' : 'False'; return true; }
+// timeexpense
+function DisableSave() { return true; }
+function ChangeDate2(day, month, year, step) {
+    var d = document.getElementById(day), m = document.getElementById(month), y = document.getElementById(year);
+    var t = step == 'today' ? new Date() : new Date(y.value, m.value - 1, +d.value + (step == 'next' ? 1 : -1));
+    d.value = t.getDate(); m.value = t.getMonth() + 1; y.value = t.getFullYear();
+}
+function gfConfirm(chk) {
+    if (!confirm('Are you sure you want to delete this record?')) return false;
+    document.getElementById(chk).checked = true; return true;
+}
+function selectAllChk(header, name, grid, col) {
+    var boxes = document.getElementById(grid).getElementsByTagName('input'), on = document.getElementById(header).checked;
+    for (var i = 0; i < boxes.length; i++) if (boxes[i].id.indexOf(name) >= 0) boxes[i].checked = on;
+}
+var stopWatch = {
+    since: null, ms: 0, tick: null,
+    start: function () {
+        if (this.since) return false;
+        this.since = new Date();
+        var s = document.getElementById('txtStartTime'), h = this.since.getHours();
+        if (!s.value) s.value = (h % 12 || 12) + ':' + ('0' + this.since.getMinutes()).slice(-2) + ':' + ('0' + this.since.getSeconds()).slice(-2) + (h < 12 ? ' AM' : ' PM');
+        this.tick = setInterval(function () { stopWatch.show(); }, 1000);
+        return false;
+    },
+    stop: function () {
+        if (this.since) { this.ms += new Date() - this.since; this.since = null; clearInterval(this.tick); this.show(); }
+        return false;
+    },
+    show: function () {
+        var ms = this.ms + (this.since ? new Date() - this.since : 0), s = Math.floor(ms / 1000);
+        document.getElementById('time').value = [Math.floor(s / 3600), Math.floor(s / 60) % 60, s % 60].map(function (n) { return ('0' + n).slice(-2); }).join(':');
+        document.getElementById('txtTime').value = (ms / 3600000).toFixed(2);
+    }
+};

@@ -65,7 +65,7 @@ Public Class Site
     Public Function Query(sql As String) As DataTable
         Dim ini = File.ReadAllText(Path.Combine(Root, "Setting/BQWEBIS2010.ini"))
         Dim db = Regex.Match(ini, "DBName=(.*)").Groups(1).Value.Trim().Replace("\", "/")
-        Using cn = New SqliteConnection("Data Source=" & db)
+        Using cn = New SqliteConnection("Data Source=" & db & ";Journal Mode=Wal")
             cn.Open()
             Dim t = New DataTable()
             Using cmd = New SqliteCommand(sql, cn)
@@ -94,6 +94,7 @@ Public Class Browser
     Public Sub New(site As Site)
         Me.Site = site
         Http = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {.Timeout = TimeSpan.FromMinutes(3)}
+        Http.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0")
     End Sub
 
     Public Function [Get](path As String) As String
@@ -122,7 +123,7 @@ Public Class Browser
         Next
         Dim action = WebUtility.HtmlDecode(Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
         Dim target = New Uri(New Uri(Url), action)
-        If file Is Nothing Then Return Take(Http.PostAsync(target, New FormUrlEncodedContent(form)).Result)
+        If file Is Nothing Then Return Take(Http.PostAsync(target, New StringContent(String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
         Dim content = New MultipartFormDataContent()
         For Each f In form
             content.Add(New StringContent(f.Value), f.Key)

@@ -461,7 +461,7 @@ Public Class SubmitForm
                  "FROM ExpenseLog "
 
         If Session("TEReviewer") = False Then
-            ls_SQL = ls_SQL + Session("EL_Where")
+            ls_SQL = ls_SQL + Session("ELST_Where")
         Else
             ls_SQL = ls_SQL + Session("ELRevSqlWhere")
         End If
@@ -592,7 +592,7 @@ Public Class SubmitForm
                                 Dim l_strsubmitTo As String
                                 l_strsubmitTo = cmbEmp.SelectedValue.ToString.ToUpper.Trim
                                 If l_strsubmitTo <> "SUPERVISOR" Then
-                                    l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. ")))
+                                    l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. "))).Trim
                                 End If
                                 If IsDBNull(rowsTODO(0)("ApprovalStatus")) Then
                                     rowsTODO(0)("ApprovalStatus") = 1
@@ -789,7 +789,7 @@ Public Class SubmitForm
                                         Dim l_strsubmitTo As String
                                         l_strsubmitTo = cmbEmp.SelectedValue.ToString.ToUpper.Trim
                                         If l_strsubmitTo <> "SUPERVISOR" Then
-                                            l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. ")))
+                                            l_strsubmitTo = l_strsubmitTo.Substring(0, (l_strsubmitTo.IndexOf("|. "))).Trim
                                         End If
                                         If IsDBNull(rowsTODO(0)("ApprovalStatus")) Then
                                             rowsTODO(0)("ApprovalStatus") = 1
@@ -1973,7 +1973,7 @@ Public Class SubmitForm
                         '=============================================================================================
                         Dim ls_SendMailResult As String = ""
                         If lsTo <> "" Then
-                            ls_SendMailResult = gf_SendEmail(lsTo, lsCC, lsFrom, lsMessage, lsSubject)
+                            ls_SendMailResult = gf_SendEmail(lsTo, lsCC, lsFrom, lsSubject, lsMessage)
                         End If
 
                     End If
