@@ -215,6 +215,13 @@ Namespace System.Data.OleDb
                             SetOut(k, "0")
                         Case "DISTINCTROW"
                             SetOut(k, "DISTINCT")
+                        Case "DELETE"
+                            ' DELETE T.col FROM T (Jet names fields there) -> DELETE FROM T.
+                            Dim j As Integer = k + 1
+                            While j < count AndAlso Word(j) <> "FROM"
+                                SetOut(j, "")
+                                j += 1
+                            End While
                         Case "ISNULL"
                             If Text(k + 1) = "(" Then SetOut(k, "jet_isnull")
                         Case "NOW"

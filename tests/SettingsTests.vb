@@ -1,0 +1,482 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text.RegularExpressions
+
+''' <summary>Settings and administration pages (issue 6), driven through the served pages as SUPERVISOR.</summary>
+<Collection("Site")>
+Public Class SettingsTests
+    Private ReadOnly Site As Site
+
+    Public Sub New(site As Site)
+        Me.Site = site
+    End Sub
+
+    Private Function Login() As Browser
+        Return Session.LoginAsSupervisor(Site)
+    End Function
+
+    Private Shared Function F(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d = New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>Clicks an image button as a browser does (name.x, name.y).</summary>
+    Private Shared Function Img(b As Browser, name As String, Optional fields As Dictionary(Of String, String) = Nothing) As String
+        Dim all = If(fields, New Dictionary(Of String, String))
+        all(name & ".x") = "1"
+        all(name & ".y") = "1"
+        Return b.Post(all)
+    End Function
+
+    Private Function Scalar(sql As String) As String
+        Dim t = Site.Query(sql)
+        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0).ToString())
+    End Function
+
+    Private Shared Function Value(b As Browser, name As String) As String
+        Dim tag = Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(name) & """[^>]*>").Value
+        Return WebUtility.HtmlDecode(Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ''' <summary>The generated name of a control of the grid row that shows the given text.</summary>
+    Private Shared Function RowControl(b As Browser, rowText As String, control As String) As String
+        Return Regex.Match(b.Html, ">" & Regex.Escape(rowText) & "<.*?(\w+\$ctl\d+\$" & control & ")", RegexOptions.Singleline).Groups(1).Value
+    End Function
+
+    Private Shared Function Named(b As Browser, pattern As String) As String
+        Return Regex.Match(b.Html, "(\w+\$ctl\d+\$" & pattern & ")").Groups(1).Value
+    End Function
+
+    ' ---- GlobalSettings.aspx
+
+    <Fact>
+    Public Sub GlobalSettings_ShowsTheStoredSettings()
+        Dim b = Login()
+        Site.Query("DELETE FROM BQSTable WHERE ParamName = 'FRMREPORTS_AGING'")
+        Site.Query("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('FRMREPORTS_AGING', '45')")
+        b.Get("GlobalSettings.aspx")
+        Assert.Equal("45", Value(b, "txtAgingPeriod"))
+        Assert.Matches("<option selected=""selected"" value=""GEN:VAC"">", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub GlobalSettings_SavesTheNumberingAndTheEncryptedSmtpPassword()
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Img(b, "cmdSave", F("itxtLastPrintInvoice", "INV-{2000}", "txtOutGoingMailServer", "mail.example.com", "txtPassword", "secret"))
+        Assert.Equal("INV-{2000}", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'GENERAL_LASTINVNUM'"))
+        Assert.Equal("mail.example.com", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'SMTPOUTGOINGMAILSERVER'"))
+        Dim stored = Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'SMTPPASSWORD'")
+        Assert.False(String.IsNullOrEmpty(stored) OrElse stored = "secret")
+    End Sub
+
+    <Fact>
+    Public Sub GlobalSettings_SavesTheCultureIntoWebConfig()
+        Dim config = Path.Combine(Site.Root, "web.config"), original = File.ReadAllText(config)
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Img(b, "cmdSave", F("ddCulture", "en-GB"))
+        Dim saved = File.ReadAllText(config)
+        File.WriteAllText(config, original)
+        Assert.Contains("culture=""en-GB""", saved)
+    End Sub
+
+    <Fact>
+    Public Sub GlobalSettings_RefusesAnInvoiceNumberWithoutBraces()
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Img(b, "cmdSave", F("itxtLastPrintInvoice", "INV-3000", "itxtMaxRecords", "77"))
+        Assert.Contains("Please enclose the numerical part in curly brackets.", b.Html)
+        Assert.NotEqual("77", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'MAX_RECORDS'"))
+    End Sub
+
+    <Fact>
+    Public Sub GlobalSettings_AutoApprovePostsTheUnpostedEntries()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName) VALUES ('AAP', 'Auto approve')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, TEPosted) VALUES ('{A0000000-0000-0000-0000-000000000001}', 'SUPERVISOR', 'AAP', '2020-01-02', 2, 0)")
+        Site.Query("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ELDate, ELUnits, ELPosted) VALUES ('{A0000000-0000-0000-0000-000000000002}', 'SUPERVISOR', 'AAP', '2020-01-02', 1, 0)")
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Img(b, "cmdApplyAutoApproveTE", F("chkTEAuto", "on"))
+        Img(b, "cmdApplyAutoApproveEL", F("chkAppExpLog", "on"))
+        Assert.Contains("Update was successful!", b.Html)
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM TimeEntry WHERE ProjectID = 'AAP' AND TEPosted = -1"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ExpenseLog WHERE ProjectID = 'AAP' AND ELPosted = -1"))
+        Assert.Equal("-1|-1", Scalar("SELECT AutoApproveTE || '|' || AutoApproveEL FROM Project WHERE ProjectID = 'AAP'"))
+    End Sub
+
+    <Fact>
+    Public Sub GlobalSettings_TestSmtpSendsToTheMailServerOfTheSettings()
+        Dim sink = New TcpListener(IPAddress.Loopback, 0)
+        sink.Start()
+        Dim received = ""
+        Dim server = New Threading.Thread(Sub()
+                                              Try
+                                                  received = ServeOneMail(sink)
+                                              Catch
+                                              End Try
+                                          End Sub)
+        server.Start()
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Img(b, "cmdSave", F("txtOutGoingMailServer", "127.0.0.1", "txtPortNo", CType(sink.LocalEndpoint, IPEndPoint).Port.ToString(), "txtOutGoingEmailAdd", "admin@example.com", "ddDeliveryMethod", "Network", "ddAuthenticate", "Anonymous"))
+        Img(b, "cmdTestSMTP")
+        server.Join(30000)
+        sink.Stop()
+        Assert.Contains("Testing successful, Settings OK", b.Html)
+        Assert.Contains("Subject: Web Suite Test Message", received)
+    End Sub
+
+    ''' <summary>A minimal SMTP server that takes one message and returns what it was sent.</summary>
+    Private Shared Function ServeOneMail(listener As TcpListener) As String
+        Using client = listener.AcceptTcpClient(), stream = client.GetStream(), reader = New StreamReader(stream), writer = New StreamWriter(stream)
+            writer.AutoFlush = True
+            writer.Write("220 sink" & vbCrLf)
+            Dim text = "", line = reader.ReadLine()
+            Do While line IsNot Nothing
+                text &= line & vbLf
+                If line.StartsWith("DATA") Then
+                    writer.Write("354 go" & vbCrLf)
+                    Do
+                        line = reader.ReadLine()
+                        text &= line & vbLf
+                    Loop Until line = "."
+                    writer.Write("250 ok" & vbCrLf)
+                ElseIf line.StartsWith("QUIT") Then
+                    writer.Write("221 bye" & vbCrLf)
+                    Exit Do
+                Else
+                    writer.Write("250 ok" & vbCrLf)
+                End If
+                line = reader.ReadLine()
+            Loop
+            Return text
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub GlobalSettings_CloseReturnsToTheNavigator()
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Img(b, "cmdClose")
+        Assert.Contains("LogoutNavigator(false);", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub GlobalSettings_FolderPickerOpensOnTheInvoiceTemplates()
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Dim url = WebUtility.HtmlDecode(Regex.Match(b.Html, "id=""cmdBrowseFixed"" onClick=""[^""]*window.open\(&#39;([^&]*(?:&amp;[^&]*)*)&#39;").Groups(1).Value)
+        Assert.StartsWith("folderlist.aspx?frm=GlobalSettings&txtBox=txtDIFixed&RootFolder=Invoices", url)
+        b.Get(url)
+        Assert.Matches("<a[^>]*>[^<]*Invoices</a>", b.Html)
+    End Sub
+
+    ' ---- CustomLabel.aspx
+
+    Private Shared Sub SaveLabel(b As Browser, table As String, field As String, caption As String, Optional status As String = "0")
+        b.PostBack("lnkUpdate", fields:=F("lblTableName", table, "lblFieldName", field, "txtcaption", caption, "cmbDataType", "String", "txtMask", "", "hidoprstatus", status))
+    End Sub
+
+    <Fact>
+    Public Sub CustomLabel_UpdatesACaption()
+        Dim b = Login()
+        b.Get("CustomLabel.aspx")
+        SaveLabel(b, "Estimate", "Caption", "Quote")
+        Assert.Contains("Data Updated Successfully", b.Html)
+        Assert.Equal("Quote", Scalar("SELECT cFieldCaption FROM CustomLabel WHERE cTableName = 'Estimate' AND cFieldName = 'Caption'"))
+        Assert.Matches("Quote\|\|[^>]*><img src=""Check.gif""", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub CustomLabel_GlobalFieldGoesToEveryTableItBelongsTo()
+        Dim b = Login()
+        b.Get("CustomLabel.aspx")
+        SaveLabel(b, "Client", "Zip Label", "Postcode", "1")
+        Assert.Equal("6", Scalar("SELECT COUNT(*) FROM CustomLabel WHERE cFieldName = 'Zip Label' AND cFieldCaption = 'Postcode'"))
+    End Sub
+
+    <Fact>
+    Public Sub CustomLabel_ResetsByFieldByTableAndAll()
+        Dim b = Login()
+        b.Get("CustomLabel.aspx")
+        SaveLabel(b, "Budget", "Caption", "Plan")
+        SaveLabel(b, "Budget", "Custom1", "Phase")
+        SaveLabel(b, "Purchase Order", "Caption", "Order")
+        b.PostBack("lnkDelete", fields:=F("lblTableName", "Budget", "lblFieldName", "Custom1", "hidoprstatus", "0"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM CustomLabel WHERE cTableName = 'Budget'"))
+        b.PostBack("lnkDelete", fields:=F("lblTableName", "Budget", "lblFieldName", "", "hidoprstatus", "3"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM CustomLabel WHERE cTableName = 'Budget'"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM CustomLabel WHERE cTableName = 'Purchase Order'"))
+        b.PostBack("lnkDelete", fields:=F("lblTableName", "Custom Label", "lblFieldName", "", "hidoprstatus", "2"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM CustomLabel"))
+        Assert.Contains("Data Deleted Successfully", b.Html)
+    End Sub
+
+    ' ---- Terms.aspx
+
+    Private Sub AddTermRow(name As String, days As Integer)
+        Site.Query("INSERT INTO TermsTable (TermID, Name, GraceDays) VALUES ('{" & Guid.NewGuid().ToString().ToUpper() & "}', '" & name & "', " & days & ")")
+    End Sub
+
+    <Fact>
+    Public Sub Terms_AddsATerm()
+        Dim b = Login()
+        b.Get("Terms.aspx")
+        b.PostBack(Named(b, "lnkInsert"), fields:=F(Named(b, "txtNewName"), "Net 10", Named(b, "txtNewDays"), "10"))
+        Assert.Equal("10", Scalar("SELECT GraceDays FROM TermsTable WHERE Name = 'Net 10'"))
+        Assert.Contains(">Net 10<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Terms_EditsTheChosenTerm()
+        AddTermRow("Edit A", 5)
+        AddTermRow("Edit B", 6)
+        Dim b = Login()
+        b.Get("Terms.aspx")
+        Dim row = RowControl(b, "Edit A", "ctl00").Replace("$ctl00", "")
+        b.PostBack(row & "$ctl00")
+        b.PostBack(row & "$ctl00", fields:=F(row & "$txtEditName", "Edit A2", row & "$txtEditDays", "7"))
+        Assert.Equal("7", Scalar("SELECT GraceDays FROM TermsTable WHERE Name = 'Edit A2'"))
+        Assert.Equal("6", Scalar("SELECT GraceDays FROM TermsTable WHERE Name = 'Edit B'"))
+    End Sub
+
+    <Fact>
+    Public Sub Terms_DeletesATerm()
+        AddTermRow("Delete Me", 3)
+        Dim b = Login()
+        b.Get("Terms.aspx")
+        Img(b, RowControl(b, "Delete Me", "imgDeleteButton"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Delete Me'"))
+    End Sub
+
+    <Fact>
+    Public Sub Terms_FindsByName()
+        AddTermRow("Find Me", 1)
+        AddTermRow("Other Z", 2)
+        Dim b = Login()
+        b.Get("Terms.aspx")
+        Img(b, "cmdFind", F("txtFind", "Find"))
+        Assert.Contains(">Find Me<", b.Html)
+        Assert.DoesNotContain(">Other Z<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Terms_RefusesGraceDaysBeyondAYear()
+        Dim b = Login()
+        b.Get("Terms.aspx")
+        b.PostBack(Named(b, "lnkInsert"), fields:=F(Named(b, "txtNewName"), "Too Long", Named(b, "txtNewDays"), "400"))
+        Assert.Contains("Value should  be between 0 to 365", b.Html)
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Too Long'"))
+    End Sub
+
+    <Fact>
+    Public Sub Terms_PrintOpensTheReport()
+        Dim b = Login()
+        b.Get("Terms.aspx")
+        Img(b, "cmdPrint")
+        Assert.Contains("WebiReports/Report_View.aspx", b.Html)
+    End Sub
+
+    ' ---- WebUserMaint.aspx
+
+    <Fact>
+    Public Sub WebUsers_GrantsAndRemovesWebAccess()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, IsSub) VALUES ('WU1', 'Web', 'One', 0)")
+        Dim b = Login()
+        b.Get("WebUserMaint.aspx")
+        b.PostBack("ddRows", fields:=F("ddRows", "50"))
+        Dim box = Regex.Match(b.Html, "name=""([^""]+ichkWebUsers)""[^>]*/></td><td>WU1<").Groups(1).Value
+        Img(b, "ibtnSave", F(box, "on"))
+        Assert.Equal("WS2010E", Scalar("SELECT Misc1 FROM WebUsers WHERE EmployeeID = 'WU1'"))
+        b.Get("WebUserMaint.aspx")
+        b.PostBack("ddRows", fields:=F("ddRows", "50"))
+        Assert.Matches("name=""" & Regex.Escape(box) & """ checked=""checked""[^>]*/></td><td>WU1<", b.Html)
+        Img(b, "ibtnSave", F(box, ""))
+        Assert.Null(Scalar("SELECT Misc1 FROM WebUsers WHERE EmployeeID = 'WU1'"))
+    End Sub
+
+    <Fact>
+    Public Sub WebUsers_FiltersAndSorts()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, IsSub) VALUES ('WF1', 'Staff', 0)")
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, IsSub) VALUES ('WF2', 'Contractor', -1)")
+        Dim b = Login()
+        b.Get("WebUserMaint.aspx")
+        Dim shows = Regex.Matches(Regex.Match(b.Html, "name=""ddShowList"".*?</select>", RegexOptions.Singleline).Value, "value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
+        b.PostBack("ddShowList", fields:=F("ddShowList", shows(2)))
+        Assert.Contains("<td>WF2</td>", b.Html)
+        Assert.DoesNotContain("<td>WF1</td>", b.Html)
+        b.PostBack("ddShowList", fields:=F("ddShowList", shows(1)))
+        Assert.Contains("<td>WF1</td>", b.Html)
+        Assert.DoesNotContain("<td>WF2</td>", b.Html)
+        For i = 1 To 3
+            b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">Last Name<").Groups(1).Value)
+        Next
+        Dim names = Regex.Matches(b.Html, "</td><td>[^<]*</td><td>([^<&]+)</td><td>[^<]*</td>\s*</tr>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
+        Assert.Equal(names.OrderByDescending(Function(n) n, StringComparer.OrdinalIgnoreCase).ToList(), names)
+    End Sub
+
+    ' ---- NamedSecuritySettingsPage.aspx
+
+    <Fact>
+    Public Sub NamedSecurity_DeletesATemplateAndResetsItsUsers()
+        Site.Query("INSERT INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (0, 'Night Shift', '|1|1|')")
+        Site.Query("INSERT INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (7, 'Night Shift', '1|0|')")
+        Site.Query("INSERT INTO Employee (EmployeeID, IsSub, EmpNSS) VALUES ('NS1', 0, 'Night Shift')")
+        Dim b = Login()
+        b.Get("NamedSecuritySettingsPage.aspx")
+        Img(b, "btnDel", F("cmdTemplate", "Night Shift"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'Night Shift'"))
+        Assert.Equal("Default", Scalar("SELECT EmpNSS FROM Employee WHERE EmployeeID = 'NS1'"))
+    End Sub
+
+    <Fact>
+    Public Sub NamedSecurity_KeepsTheStandardTemplates()
+        Site.Query("INSERT OR IGNORE INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (7, 'Full Access', '1|1|')")
+        Dim b = Login()
+        b.Get("NamedSecuritySettingsPage.aspx")
+        Img(b, "btnDel", F("cmdTemplate", "Full Access"))
+        Assert.Contains("Cannot delete the standard Security Template", b.Html)
+        Assert.NotEqual("0", Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'Full Access'"))
+    End Sub
+
+    ' ---- Logviewer.aspx
+
+    ''' <summary>Turns event logging on through the start-up options that the settings page links to, then logs in again.</summary>
+    Private Function LoginWithEventLog() As Browser
+        Dim b = Login()
+        b.Get("GlobalSettings.aspx")
+        Dim url = WebUtility.HtmlDecode(Regex.Match(b.Html, "id=""lnkSetLogFileLocation"" href=""javascript:OpenCustomizedPage\(&#39;([^&]*(?:&amp;[^&]*)*)&#39;").Groups(1).Value)
+        b.Get(url.Substring(Site.BaseUrl.Length))
+        b.Click("cmdOK", F("chkLogPath", "on"))
+        b = Login()
+        b.Get("GlobalSettings.aspx")
+        Img(b, "cmdSave")
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub Logviewer_ShowsAndFiltersTheLoggedEvents()
+        Dim b = LoginWithEventLog()
+        b.Get("Logviewer.aspx")
+        Assert.Contains("<td>Logged In</td>", b.Html)
+        Assert.Contains("<td>Global Settings</td>", b.Html)
+        b.PostBack("cmbViewBy", fields:=F("cmbViewBy", "3"))
+        b.PostBack("cmbAction", fields:=F("cmbAction", "Modify"))
+        Assert.Contains("<td>Global Settings</td>", b.Html)
+        Assert.DoesNotContain("Logged In", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Logviewer_DeletesAnEntry()
+        Dim b = LoginWithEventLog()
+        b.Get("Logviewer.aspx")
+        Dim stamp = Regex.Match(b.Html, "Status""[^>]*/></td><td>([^<]*)</td>").Groups(1).Value
+        Img(b, Named(b, "imgDelete"))
+        Dim log = File.ReadAllText(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single())
+        Assert.DoesNotContain(stamp & "~", log)
+        Assert.DoesNotContain("<td>" & stamp & "</td>", b.Html)
+    End Sub
+
+    ' ---- frmComp.aspx, frmCompanyLogo.aspx
+
+    <Fact>
+    Public Sub Company_SavesTheCompanyRecord()
+        Dim b = Login()
+        b.Get("frmComp.aspx")
+        Img(b, "cmdSave", F("txtCity", "Springfield", "txtMST", "5", "ddClosingMonth", "1", "ddClosingDay", "31", "ddClosingYear", "2020"))
+        Assert.Equal("Springfield|5", Scalar("SELECT CoCity || '|' || MainServiceTax FROM Company"))
+        Assert.Equal("2020-01-31", Scalar("SELECT date(ClosingDate) FROM Company"))
+    End Sub
+
+    <Fact>
+    Public Sub Company_NameChangeWaitsForConfirmation()
+        Dim b = Login()
+        b.Get("frmComp.aspx")
+        Dim before = Value(b, "txtCompName")
+        Img(b, "cmdSave", F("txtCompName", "Renamed Company"))
+        Assert.Contains("id=""PanelAlert""", b.Html)
+        Assert.Equal(before, Scalar("SELECT CoName FROM Company"))
+        b.Click("cmdPnlOk")
+        Assert.Equal("Renamed Company", Scalar("SELECT CoName FROM Company"))
+    End Sub
+
+    <Fact>
+    Public Sub Company_AppliesTheInvoiceMessage()
+        Site.Query("INSERT INTO Client (ClientID, MessageOnInvoice) VALUES ('MC1', 'own message')")
+        Site.Query("INSERT INTO Client (ClientID) VALUES ('MC2')")
+        Dim b = Login()
+        b.Get("frmComp.aspx")
+        Img(b, "btnImgApply", F("txtMsgOnInvoice", "Thank you"))
+        b.Click("btnYes")
+        Assert.Equal("own message|Thank you", Scalar("SELECT group_concat(MessageOnInvoice, '|') FROM (SELECT MessageOnInvoice FROM Client WHERE ClientID IN ('MC1', 'MC2') ORDER BY ClientID)"))
+        Img(b, "btnImgApply", F("txtMsgOnInvoice", "For all", "HiddenField1", "True"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM Client WHERE MessageOnInvoice <> 'For all'"))
+    End Sub
+
+    <Fact>
+    Public Sub Company_AddsShowsAndRemovesTheLogo()
+        Dim jpeg = File.ReadAllBytes(Path.Combine(Site.Root, "images/Navigator/PO_75x75.jpg"))
+        Dim jfif = Text.Encoding.ASCII.GetString(jpeg).IndexOf("JFIF") + 7
+        jpeg(jfif) = 1 : jpeg(jfif + 1) = 0 : jpeg(jfif + 2) = 96 : jpeg(jfif + 3) = 0 : jpeg(jfif + 4) = 96
+        Dim b = Login()
+        b.Get("frmComp.aspx")
+        Img(b, "cmdAdd")
+        b.Post(F("cmdAddLogo", "Add"), Tuple.Create("myFile", "logo.jpg", jpeg))
+        Assert.Contains("<img id=""LogoPic"" src=""frmCompanyLogo.aspx""", b.Html)
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM Company WHERE CompanyLogo IS NOT NULL"))
+        b.Get("frmCompanyLogo.aspx")
+        Assert.Contains("JFIF", b.Html)
+        b.Get("frmComp.aspx")
+        Img(b, "cmdRemove")
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM Company WHERE CompanyLogo IS NOT NULL"))
+    End Sub
+
+    ' ---- Navigator shells, workspace summary, help search
+
+    <Fact>
+    Public Sub Navigators_OpenTheirTabPages()
+        Dim b = Login()
+        b.Get("ManagementNavExp/ManagementNavExp.aspx?tabname=pnlTabBudget")
+        Assert.Contains("showManagementExpPages('lnkBudget','Budget/Budget.aspx');", b.Html)
+        b.Get("AccExplorer.aspx?tabname=pnlVB")
+        Assert.Contains("showAccExplorerPages('lnkVB','VendorBills/frmVendorBills.aspx');", b.Html)
+        b.Get("AccNavigator.aspx")
+        Assert.Contains("OpenTabbedPage(&#39;AccExplorer.aspx&#39;,&#39;PurchaseOrder&#39;,&#39;pnlPO&#39;)", b.Html)
+        b.Get("Billing/Billing.aspx?tabname=pnlTabPayment")
+        Assert.Contains("showBillingPages('lnkPayment','../Payments/Payment.aspx');", b.Html)
+        b.Get("TimeExpense/TimeExpense.aspx?tabname=pnlTerms")
+        Assert.Contains("showListExplorerPages('lnkTerms','Terms.aspx');", b.Html)
+        b.Get("TimeExpense/TimeandExpense.aspx?tabname=pnlTabEL")
+        Assert.Contains("showTEPages('lnkEL','EL1.aspx');", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub TimeAndExpense_TimerLinkOpensTheTimer()
+        Dim b = Login()
+        b.Get("TimeExpense/TimeandExpense.aspx")
+        b.PostBack("lnkTimer")
+        Assert.Contains("window.open('WbfrmTimer.aspx'", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Workspace_SummarisesAnEmployeesBilledAndUnbilledWork()
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, aHours, TEBillStatus) VALUES ('{B0000000-0000-0000-0000-000000000001}', 'WS1', date('now'), 3, 'N')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, aHours, TEBillStatus) VALUES ('{B0000000-0000-0000-0000-000000000002}', 'WS1', date('now'), 1.5, 'P')")
+        Site.Query("INSERT INTO ExpenseLog (ELID, EmployeeID, ELDate, ELUnits, ELCost, ELBilled) VALUES ('{B0000000-0000-0000-0000-000000000003}', 'WS1', date('now'), 2, 12.5, 'N')")
+        Dim b = Login()
+        b.Get("WS_Workspace.aspx?path=WS1")
+        Assert.Contains("<td>Month</td><td align='center'>1.50</td><td align='center'>3.00</td>", b.Html)
+        Assert.Contains("<td>Month</td><td align='center'>$0.00</td><td align='center'>$25.00</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub HelpSearch_Opens()
+        Dim b = Login()
+        b.Get("HelpSearch.aspx")
+        Assert.Contains("<form method=""post"" action=""HelpSearch.aspx"" id=""form1"">", b.Html)
+    End Sub
+End Class
