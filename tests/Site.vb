@@ -103,7 +103,7 @@ Public Class Browser
     End Function
 
     ''' <summary>Posts the current page's form back with its hidden fields and inputs, changed by the given fields.</summary>
-    Public Function Post(fields As Dictionary(Of String, String)) As String
+    Public Function Post(fields As Dictionary(Of String, String), Optional file As Tuple(Of String, String, Byte()) = Nothing) As String
         Dim form = New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input[^>]*>", RegexOptions.IgnoreCase)
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type").ToLower()
@@ -124,7 +124,13 @@ Public Class Browser
         Next
         Dim action = WebUtility.HtmlDecode(Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
         Dim target = New Uri(New Uri(Url), action)
-        Return Take(Http.PostAsync(target, New StringContent(String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        If file Is Nothing Then Return Take(Http.PostAsync(target, New StringContent(String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        Dim content = New MultipartFormDataContent()
+        For Each f In form
+            content.Add(New StringContent(f.Value), f.Key)
+        Next
+        content.Add(New ByteArrayContent(file.Item3), file.Item1, file.Item2)
+        Return Take(Http.PostAsync(target, content).Result)
     End Function
 
     ''' <summary>Clicks a button: posts the form with the button's name.</summary>
