@@ -133,8 +133,8 @@ Partial Public Class MoreReports
                     ' This is the text after the last backslash, so "...\Reports\Sales" gives
                     ' "Sales". Value keeps only this name, and the populate handler rebuilds the
                     ' path from it.
-                    SubGrp.Text = subDir.Substring(subDir.LastIndexOf("\") + 1, subDir.Length - (subDir.LastIndexOf("\") + 1))
-                    SubGrp.Value = subDir.Substring(subDir.LastIndexOf("\") + 1, subDir.Length - (subDir.LastIndexOf("\") + 1))
+                    SubGrp.Text = subDir.Substring(subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1, subDir.Length - (subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1))
+                    SubGrp.Value = subDir.Substring(subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1, subDir.Length - (subDir.LastIndexOf(Path.DirectorySeparatorChar) + 1))
 
                     SubGrp.Expanded = False
                     SubGrp.PopulateOnDemand = True
@@ -162,7 +162,7 @@ Partial Public Class MoreReports
             End If
             lblReportName.Text = NodePath
             Session("LastSelectedReport") = NodePath
-            fp_GetFilterListNET_v11()
+            fp_GetFilterListNET()
             fp_ResetAll()
         End If
     End Sub
