@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.PurchaseOrder_RecieveItemsCreateVendorBill" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="RenneLin.PurchaseOrder_RecieveItemsCreateVendorBill" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>Receive Items</title><script type="text/javascript" src="/RenneLin.js"></script></head>
@@ -20,7 +20,7 @@
 <asp:Label ID="lblVendorID" runat="server" Text="Vendor ID:" /> <asp:TextBox ID="TxtAjxVendor" runat="server" />
 <asp:Label ID="LblEmp" runat="server" Text="Ship To:" /> <asp:DropDownList ID="cmbShipTo" runat="server" DataTextField="ShipTo" />
 <asp:Label ID="lblShipTo" runat="server" /> <asp:TextBox ID="txtShipToAjx" runat="server" /><br />
-<asp:Label ID="lblMemo" runat="server" Text="Ship To Address:" /> <asp:TextBox ID="txtShipAddress" runat="server" TextMode="MultiLine" />
+<asp:Label ID="lblMemo" runat="server" Text="Ship To Address:" /> <asp:TextBox ID="txtShipAddress" runat="server" />
 <asp:Label ID="lblShipTo0" runat="server" Text="Approved By:" /> <asp:TextBox ID="txtApprovedBy" runat="server" /><br />
 <asp:Label ID="Label1" runat="server" Text="Date Received:" />
 <asp:DropDownList ID="cmbMonth" runat="server"><asp:ListItem>1</asp:ListItem><asp:ListItem>2</asp:ListItem><asp:ListItem>3</asp:ListItem><asp:ListItem>4</asp:ListItem><asp:ListItem>5</asp:ListItem><asp:ListItem>6</asp:ListItem><asp:ListItem>7</asp:ListItem><asp:ListItem>8</asp:ListItem><asp:ListItem>9</asp:ListItem><asp:ListItem>10</asp:ListItem><asp:ListItem>11</asp:ListItem><asp:ListItem>12</asp:ListItem></asp:DropDownList><asp:DropDownList ID="cmbDay" runat="server"><asp:ListItem>1</asp:ListItem><asp:ListItem>2</asp:ListItem><asp:ListItem>3</asp:ListItem><asp:ListItem>4</asp:ListItem><asp:ListItem>5</asp:ListItem><asp:ListItem>6</asp:ListItem><asp:ListItem>7</asp:ListItem><asp:ListItem>8</asp:ListItem><asp:ListItem>9</asp:ListItem><asp:ListItem>10</asp:ListItem><asp:ListItem>11</asp:ListItem><asp:ListItem>12</asp:ListItem><asp:ListItem>13</asp:ListItem><asp:ListItem>14</asp:ListItem><asp:ListItem>15</asp:ListItem><asp:ListItem>16</asp:ListItem><asp:ListItem>17</asp:ListItem><asp:ListItem>18</asp:ListItem><asp:ListItem>19</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>21</asp:ListItem><asp:ListItem>22</asp:ListItem><asp:ListItem>23</asp:ListItem><asp:ListItem>24</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>26</asp:ListItem><asp:ListItem>27</asp:ListItem><asp:ListItem>28</asp:ListItem><asp:ListItem>29</asp:ListItem><asp:ListItem>30</asp:ListItem><asp:ListItem>31</asp:ListItem></asp:DropDownList><asp:DropDownList ID="cmbYear" runat="server"><asp:ListItem>2000</asp:ListItem><asp:ListItem>2001</asp:ListItem><asp:ListItem>2002</asp:ListItem><asp:ListItem>2003</asp:ListItem><asp:ListItem>2004</asp:ListItem><asp:ListItem>2005</asp:ListItem><asp:ListItem>2006</asp:ListItem><asp:ListItem>2007</asp:ListItem><asp:ListItem>2008</asp:ListItem><asp:ListItem>2009</asp:ListItem><asp:ListItem>2010</asp:ListItem><asp:ListItem>2011</asp:ListItem><asp:ListItem>2012</asp:ListItem><asp:ListItem>2013</asp:ListItem><asp:ListItem>2014</asp:ListItem><asp:ListItem>2015</asp:ListItem><asp:ListItem>2016</asp:ListItem><asp:ListItem>2017</asp:ListItem><asp:ListItem>2018</asp:ListItem><asp:ListItem>2019</asp:ListItem><asp:ListItem>2020</asp:ListItem><asp:ListItem>2021</asp:ListItem><asp:ListItem>2022</asp:ListItem><asp:ListItem>2023</asp:ListItem><asp:ListItem>2024</asp:ListItem><asp:ListItem>2025</asp:ListItem><asp:ListItem>2026</asp:ListItem><asp:ListItem>2027</asp:ListItem><asp:ListItem>2028</asp:ListItem><asp:ListItem>2029</asp:ListItem><asp:ListItem>2030</asp:ListItem></asp:DropDownList><br />
@@ -44,7 +44,7 @@
 </asp:DataGrid>
 <asp:Label ID="lblAmount" runat="server" />
 <asp:Panel ID="pnlMemo" runat="server">
-<asp:TextBox ID="TxtBxID_Hidden" runat="server" /> <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /> <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="OK" />
+<asp:TextBox ID="TxtBxID_Hidden" runat="server" /> <asp:TextBox ID="txtMemo" runat="server" /> <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="OK" />
 </asp:Panel>
 </form>
 </body>
