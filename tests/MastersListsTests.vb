@@ -88,9 +88,9 @@ Public Class MastersListsTests
     ' The first cells of the rows of a grid as the page shows them.
     Private Shared Function Column(b As Browser, grid As String, index As Integer) As String()
         Dim table = Regex.Match(b.Html, "id=""" & grid & """.*?</table>", RegexOptions.Singleline).Value
-        Return Regex.Matches(table, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().
+        Return Regex.Matches(table, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().Skip(1).
             Select(Function(r) Regex.Matches(r.Groups(1).Value, "<td[^>]*>(.*?)</td>", RegexOptions.Singleline)).
-            Where(Function(c) c.Count > index).Select(Function(c) Regex.Replace(c(index).Groups(1).Value, "<[^>]+>", "").Trim()).Skip(1).ToArray()
+            Where(Function(c) c.Count > index).Select(Function(c) Regex.Replace(c(index).Groups(1).Value, "<[^>]+>", "").Trim()).ToArray()
     End Function
 
     Private Shared Function Alert(b As Browser) As String
@@ -314,5 +314,27 @@ Public Class MastersListsTests
         b.PostBack("cmdSearch", "", Fields("ddl_values", "TEDescription", "ckb_1", "on", "txt_keyword1", "plan"))
         Assert.EndsWith("Wbfrm_result.aspx", b.Url)
         Assert.Equal({"MLA"}, Column(b, "gridResults", 1).Where(Function(c) c <> "").ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ColumnChooserSavesTheColumnsTheUserLeavesTicked()
+        Dim b = Login()
+        b.Get("TimeExpense/Reviewer.aspx")
+        b.PostBack("LnkBtnShowMoreCols")
+        b.Get("ColumnChooser.aspx")
+        b.PostBack("lnkReturn", "", Fields(RowInput(b, "Markup", "chkShowHide"), Nothing))
+        Dim setting = Value("SELECT ParamValue FROM BQSTable WHERE ParamName LIKE '%SUPERVISOR_CCREVIEWER'").Split("|"c)
+        Dim names = setting(1).Split(","c)
+        Assert.Equal("False", setting(0).Split(","c)(Array.IndexOf(names, "Markup") - 1))
+    End Sub
+
+    <Fact>
+    Public Sub EmployeeControlScreensSaveNothingWithoutAChosenEmployee()
+        Dim b = Login()
+        Dim before = Value("SELECT group_concat(Settings) FROM SecurityTable")
+        b.Get("Project/frmSkipEmployeeControlFor.aspx")
+        Assert.Contains("chkActivityScreen", b.Html)
+        b.PostBack("lnkSave", "", Fields("chkActivityScreen", "on"))
+        Assert.Equal(before, Value("SELECT group_concat(Settings) FROM SecurityTable"))
     End Sub
 End Class
