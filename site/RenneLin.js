@@ -132,3 +132,5 @@ function StoreState(id) {
     h.value = ids.join('*');
 }
 function RefreshOpener() { document.forms[0].submit(); }
+// masters1
+function PrintMe() { window.print(); }
