@@ -27,7 +27,7 @@ Public Class MastersListsTests
         "INSERT INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('MLEG', 'ML staff', 0, 0);" &
         "INSERT INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('MLGG', 'ML grouping', 0, 0);" &
         "INSERT INTO EmployeeGroupDetail (EGDetailID, EmployeeID, EGID) VALUES ('{7E100000-0000-0000-0000-000000000001}', 'MLB', 'MLGG');" &
-        "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEDescription) VALUES ('{7E100000-0000-0000-0000-000000000002}', 'MLA', 'MLP', 'MLU:', '2026-01-12 00:00:00', 3, 3, 'Floor plans')"
+        "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEDescription) VALUES ('{7E100000-0000-0000-0000-000000000002}', 'MLA', 'MLP', 'MLU:', '2025-06-03 00:00:00', 3, 3, 'Floor plans')"
 
     Public Sub New(site As Site)
         Me.Site = site
