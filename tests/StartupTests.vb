@@ -13,8 +13,8 @@ Public Class StartupTests
         Return Regex.Match(File.ReadAllText(Path.Combine(site.Root, "Setting/BQWEBIS2010.ini")), "(?m)^" & key & "=(.*?)\r?$").Groups(1).Value
     End Function
 
-    Private Function Count(sql As String) As Long
-        Return CLng(Site.Query(sql).Rows(0)(0))
+    Private Function Count(sql As String, Optional other As Site = Nothing) As Long
+        Return CLng(If(other, Site).Query(sql).Rows(0)(0))
     End Function
 
     Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
@@ -40,30 +40,32 @@ Public Class StartupTests
     End Function
 
     <Fact>
-    Public Sub UnconfiguredSiteGoesToStartupOptionsWhichStartTheEvaluationAndOpenTheSample()
+    Public Sub FirstRunGoesThroughStartupOptionsToANewDataFileWithItsCompanyImportsAndIniKeys()
         Using fresh As New Site()
-            Dim b = fresh.NewClient()
-            b.Get("Default.aspx")
-            Assert.Contains("Admin/frmStartupOptions.aspx", b.Url)
+            Session.LoginAsSupervisor(fresh)
             Assert.Equal("Exists", Ini(fresh, "BQAPPMODE"))
             Assert.NotEqual("", Ini(fresh, "DataMode"))
-            b.Click("cmdOK", Fields("radCompanyFileOptions", "2"))
-            Assert.Contains("Sample Company", b.Html)
-            Assert.EndsWith("Sample_Datafile2010.mdb", Ini(fresh, "DBName"))
+            Assert.Equal(Session.CompanyName, fresh.Query("SELECT CoName FROM Company").Rows(0)(0))
+            Dim gen = " IN ('GEN:SICK','GEN:VAC','GEN:HOL','GEN:COMP')"
+            Assert.Equal(4L, Count("SELECT COUNT(*) FROM Activity WHERE ActivityID" & gen, fresh))
+            Assert.Equal(4L, Count("SELECT COUNT(*) FROM ActivityGroupDetail WHERE AGID='ALL' AND ActivityID" & gen, fresh))
+            Assert.True(Count("SELECT COUNT(*) FROM AccountTypeList", fresh) > 0 And Count("SELECT COUNT(*) FROM CurrencyMultiplier", fresh) > 0)
+            Assert.Equal("JET", Ini(fresh, "DataProvider"))
+            Assert.Equal(Session.DataFolder(fresh) & "Company.mdb", Ini(fresh, "DBName"))
+            Assert.Equal(Session.DataFolder(fresh) & "FileAttachment/", Ini(fresh, "FileAttachmentPath"))
         End Using
     End Sub
 
     <Fact>
-    Public Sub NewDatabaseGetsItsCompanyImportsAndIniKeys()
-        Session.LoginAsSupervisor(Site)
-        Assert.Equal(Session.CompanyName, Site.Query("SELECT CoName FROM Company").Rows(0)(0))
-        Dim gen = " IN ('GEN:SICK','GEN:VAC','GEN:HOL','GEN:COMP')"
-        Assert.Equal(4L, Count("SELECT COUNT(*) FROM Activity WHERE ActivityID" & gen))
-        Assert.Equal(4L, Count("SELECT COUNT(*) FROM ActivityGroupDetail WHERE AGID='ALL' AND ActivityID" & gen))
-        Assert.True(Count("SELECT COUNT(*) FROM AccountTypeList") > 0 And Count("SELECT COUNT(*) FROM CurrencyMultiplier") > 0)
-        Assert.Equal("JET", Ini(Site, "DataProvider"))
-        Assert.Equal(Session.DataFolder(Site) & "Company.mdb", Ini(Site, "DBName"))
-        Assert.Equal(Session.DataFolder(Site) & "FileAttachment/", Ini(Site, "FileAttachmentPath"))
+    Public Sub UnconfiguredSiteGoesToStartupOptionsWhichOpenTheSample()
+        Using fresh As New Site()
+            Dim b = fresh.NewClient()
+            b.Get("Default.aspx")
+            Assert.Contains("Admin/frmStartupOptions.aspx", b.Url)
+            b.Click("cmdOK", Fields("radCompanyFileOptions", "2"))
+            Assert.Contains("Sample Company", b.Html)
+            Assert.EndsWith("Sample_Datafile2010.mdb", Ini(fresh, "DBName"))
+        End Using
     End Sub
 
     <Fact>
