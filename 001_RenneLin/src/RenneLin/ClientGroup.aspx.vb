@@ -276,7 +276,7 @@ Public Class ClientGroup
                             ' tighter than &, k = 3 gives "0" & 5 = "05", so the lookup is
                             ' gridGroup$ctl05$chkSel. The same scheme is repeated in
                             ' fp_RefreshGrid, fp_DisplaySelectedGroupValues and fp_SaveGroup.
-                            If lintCount < 7 Then
+                            If lintCount < 8 Then
                                 strID = "0" & lintCount + 2
                                 chksel = CType(FindControl("gridGroup$ctl" & strID & "$chkSel"), CheckBox)
                             Else
@@ -366,7 +366,7 @@ Public Class ClientGroup
 
                         Dim chksel As CheckBox
 
-                        If k < 7 Then
+                        If k < 8 Then
                             llistID = "0" & k + 2
                             chksel = CType(FindControl("gridGroup$ctl" & llistID & "$chkSel"), CheckBox)
                         Else
@@ -387,7 +387,7 @@ Public Class ClientGroup
 
                     Dim chksel As CheckBox
 
-                    If k < 7 Then
+                    If k < 8 Then
                         llistID = "0" & k + 2
                         chksel = CType(FindControl("gridGroup$ctl" & llistID & "$chkSel"), CheckBox)
                     Else
@@ -445,7 +445,7 @@ Public Class ClientGroup
                     lblCliManager.Text = oledr_dr("EmployeeID")
                 End If
                 For k = 0 To i
-                    If k < 7 Then
+                    If k < 8 Then
                         llistID = "0" & k + 2
                         chksel = CType(FindControl("gridGroup$ctl" & llistID & "$chkSel"), CheckBox)
                     Else
@@ -492,7 +492,7 @@ Public Class ClientGroup
         Dim uniqueID As System.Guid
         Try
             For k = 0 To (GridRowCount - 1)
-                If k < 7 Then
+                If k < 8 Then
                     lstr_ListID = "0" & k + 2
                     chksel = CType(FindControl("gridGroup$ctl" & lstr_ListID & "$chkSel"), CheckBox)
                 Else

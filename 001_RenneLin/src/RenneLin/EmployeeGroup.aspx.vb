@@ -259,7 +259,7 @@ Partial Class EmployeeGroup
 
 
                 For k = 0 To numrows
-                    If k < 7 Then
+                    If k < 8 Then
                         sRowNum = 0 & k + 2
                     Else
                         sRowNum = k + 2
@@ -311,7 +311,7 @@ Partial Class EmployeeGroup
             If (rs.HasRows) Then
                 While rs.Read
                     For k = 0 To numrows
-                        If k < 7 Then
+                        If k < 8 Then
                             sRowNum = 0 & k + 2
                         Else
                             sRowNum = k + 2
@@ -329,7 +329,7 @@ Partial Class EmployeeGroup
 
             Else
                 For k = 0 To numrows
-                    If k < 7 Then
+                    If k < 8 Then
                         sRowNum = 0 & k + 2
                     Else
                         sRowNum = k + 2
@@ -375,7 +375,7 @@ Partial Class EmployeeGroup
         Try
             'GetChecked, Non-Checked
             For i = 0 To RowsCount - 1
-                If i < 7 Then
+                If i < 8 Then
                     sRowNum = 0 & i + 2
                 Else
                     sRowNum = i + 2
@@ -481,7 +481,7 @@ Partial Class EmployeeGroup
             Dim i As Int16 = e.Item.ItemIndex
             Dim chk As System.Web.UI.WebControls.CheckBox
 
-            If i < 7 Then
+            If i < 8 Then
                 sId = 0 & (i + 2)
                 chk = Me.FindControl("gridGroup$ctl" & sId & "$chkSel")
             Else

@@ -180,7 +180,7 @@ Partial Class ExpenseGroup
                     If lsText <> "" Then
                         If lsGroup.IndexOf(lsText) >= 0 Then
                             ' item is found
-                            If ix < 7 Then
+                            If ix < 8 Then
                                 lsIndex = CStr(0) & CStr(ix + 2)
                                 ' Maps grid row ix to the checkbox's client id, with the header
                                 ' taking the ids before the first data row. For example row 0
@@ -265,7 +265,7 @@ Partial Class ExpenseGroup
                         txtExpDesc.Text = ""
                     End If
                     For ix = 0 To arg_grid
-                        If ix < 7 Then
+                        If ix < 8 Then
                             lsIndex = CStr(0) & CStr(ix + 2)
                             CB = CType(FindControl("gridGroup$ctl" & lsIndex & "$chkSel"), CheckBox)
                         Else
@@ -318,7 +318,7 @@ Partial Class ExpenseGroup
                 While l_dr.Read
                     For ix = 0 To arg_grid
                         Dim CB As CheckBox
-                        If ix < 7 Then
+                        If ix < 8 Then
                             lsIndex = CStr(0) & CStr(ix + 2)
                             CB = CType(FindControl("gridGroup$ctl" & lsIndex & "$chkSel"), CheckBox)
                         Else
@@ -338,7 +338,7 @@ Partial Class ExpenseGroup
                 ' If no rows are found Then Just uncheck all boxes
                 For ix = 0 To arg_grid
                     Dim CB As CheckBox
-                    If ix < 7 Then
+                    If ix < 8 Then
                         lsIndex = CStr(0) & CStr(ix + 2)
                         CB = CType(FindControl("gridGroup$ctl" & lsIndex & "$chkSel"), CheckBox)
                     Else
@@ -378,7 +378,7 @@ Partial Class ExpenseGroup
             ' Collect the selected and unselected groups of the Expense Code
             For ix = 0 To icount - 1
                 ' Find the CheckBox
-                If ix < 7 Then
+                If ix < 8 Then
                     ' Same row-to-id mapping as in fp_LoadGroups.
                     lsIndex = CStr(0) & CStr(ix + 2)
                     CB = CType(FindControl("gridGroup$ctl" & lsIndex & "$chkSel"), CheckBox)
@@ -503,7 +503,7 @@ Partial Class ExpenseGroup
             Dim lsIndex As String = String.Empty
             Dim gridID As Int16 = e.Item.ItemIndex
             Dim Checkbox As CheckBox
-            If gridID < 7 Then
+            If gridID < 8 Then
                 lsIndex = CStr(0) & CStr(gridID + 2)
                 Checkbox = CType(FindControl("gridGroup$ctl" & lsIndex & "$chkSel"), CheckBox)
             Else

@@ -415,7 +415,7 @@ Partial Public Class VendorGroup
             Dim ls_PageNumber As String = String.Empty
             Dim li_GridCtr As Int16 = e.Item.ItemIndex
             Dim lo_CheckBox As CheckBox
-            If li_GridCtr < 7 Then
+            If li_GridCtr < 8 Then
                 ls_PageNumber = 0 & li_GridCtr + 2
                 lo_CheckBox = FindControl("gridGroup$ctl" & ls_PageNumber & "$chkSel")
             Else
