@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.wbFrmLogin" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.wbFrmLogin" %>
 <!DOCTYPE html>
 <html>
 <head><title>Login</title><script type="text/javascript" src="/RenneLin.js"></script></head>

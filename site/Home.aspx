@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="Home" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="Home" %>
 <!DOCTYPE html>
 <html>
 <head><title>Home</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ReportsNavigator" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.ReportsNavigator" %>
 <html>
 <head><title>Reports</title></head>
 <body>

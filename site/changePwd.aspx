@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="changePwd" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="changePwd" %>
 <!DOCTYPE html>
 <html>
 <head><title>Change Password</title><script type="text/javascript" src="/RenneLin.js"></script></head>

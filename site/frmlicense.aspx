@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="frmLicense" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="frmLicense" %>
 <!DOCTYPE html>
 <html>
 <head><title>License</title><script type="text/javascript" src="/RenneLin.js"></script></head>

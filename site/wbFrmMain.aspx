@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.wbFrmMain" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.wbFrmMain" %>
 <!DOCTYPE html>
 <html>
 <head><title>Web Suite</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="FolderList" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="FolderList" %>
 <!DOCTYPE html>
 <html>
 <head><title>Select Folder</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="frmNewdatabase" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="frmNewdatabase" %>
 <!DOCTYPE html>
 <html>
 <head><title>Company File</title><script type="text/javascript" src="/RenneLin.js"></script></head>

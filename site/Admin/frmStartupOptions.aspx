@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="frmStartupOptions" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="frmStartupOptions" %>
 <!DOCTYPE html>
 <html>
 <head><title>Start-up Options</title><script type="text/javascript" src="/RenneLin.js"></script></head>

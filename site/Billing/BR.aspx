@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.BillingReviewPage" ClientIDMode="AutoID" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.BillingReviewPage" ClientIDMode="AutoID" %>
 <!DOCTYPE html>
 <html>
 <head><title>Billing Review</title><script type="text/javascript" src="/RenneLin.js"></script></head>

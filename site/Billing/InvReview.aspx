@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.InvReview" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.InvReview" %>
 <!DOCTYPE html>
 <html>
 <head><title>Invoice Review</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="Billing_InvoiceTemplate" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="Billing_InvoiceTemplate" %>
 <!DOCTYPE html>
 <html>
 <head><title>Invoice Template</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ManualInvoice" ClientIDMode="AutoID" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.ManualInvoice" ClientIDMode="AutoID" %>
 <!DOCTYPE html>
 <html>
 <head><title>Manual Invoice</title><script type="text/javascript" src="/RenneLin.js"></script></head>

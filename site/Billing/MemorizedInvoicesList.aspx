@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="Billing_MemorizedInvoicesList" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="Billing_MemorizedInvoicesList" %>
 <!DOCTYPE html>
 <html>
 <head><title>Memorized Invoices Due</title><script type="text/javascript" src="/RenneLin.js"></script></head>

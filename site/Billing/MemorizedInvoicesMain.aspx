@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="Billing_MemorizedInvoicesMain" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="Billing_MemorizedInvoicesMain" %>
 <!DOCTYPE html>
 <html>
 <head><title>Memorized Invoices</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="ChartOfAccounts_ChartOfAccounts" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="ChartOfAccounts_ChartOfAccounts" %>
 <!DOCTYPE html>
 <html>
 <head><title>Chart of Accounts</title><script type="text/javascript" src="/RenneLin.js"></script></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.ServiceFeeSchedule" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.ServiceFeeSchedule" %>
 <!DOCTYPE html>
 <html>
 <head><title>Service Fee Schedule</title><script type="text/javascript" src="/RenneLin.js"></script></head>

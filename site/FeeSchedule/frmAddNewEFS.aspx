@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenneLin.AddNewEFS" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="RenneLin.AddNewEFS" %>
 <!DOCTYPE html>
 <html>
 <head><title>New Expense Fee Schedule</title><script type="text/javascript" src="/RenneLin.js"></script></head>

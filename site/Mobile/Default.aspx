@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="Mobile_Default" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="Mobile_Default" %>
 <!DOCTYPE html>
 <html>
 <head><title>Mobile Login</title></head>

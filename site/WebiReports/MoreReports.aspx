@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="MoreReports" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="MoreReports" %>
 <html>
 <head><title>Reports</title></head>
 <body>

@@ -1,1 +1,1 @@
-<%@ Page Language="C#" Inherits="Report_View" %>
+<%@ Page AutoEventWireup="false" Language="C#" Inherits="Report_View" %>
