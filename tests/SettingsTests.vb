@@ -2,8 +2,9 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text.RegularExpressions
 
-''' <summary>Settings and administration pages (issue 6), driven through the served pages as SUPERVISOR.</summary>
-<Collection("Site")>
+''' <summary>Settings and administration pages (issue 6), driven through the served pages as SUPERVISOR, on a site of
+''' their own: their jobs change settings, post entries and relabel for the whole data file.</summary>
+<Collection("Settings")>
 Public Class SettingsTests
     Private ReadOnly Site As Site
 
@@ -479,4 +480,9 @@ Public Class SettingsTests
         b.Get("HelpSearch.aspx")
         Assert.Contains("<form method=""post"" action=""HelpSearch.aspx"" id=""form1"">", b.Html)
     End Sub
+End Class
+
+<CollectionDefinition("Settings")>
+Public Class SettingsCollection
+    Implements ICollectionFixture(Of Site)
 End Class

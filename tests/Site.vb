@@ -31,7 +31,7 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.Get("Default.aspx")
+                If client.Get("RenneLin.js").Contains("502 Bad Gateway") Then Throw New Exception("mono is not serving yet")
                 Exit For
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
