@@ -78,3 +78,57 @@ var stopWatch = {
         document.getElementById('txtTime').value = (ms / 3600000).toFixed(2);
     }
 };
+// masters3
+function formValidation() {
+    if (document.getElementById('txtEmployee').value && document.getElementById('txtProject').value) return true;
+    alert('Please enter the employee and the project.'); return false;
+}
+function ShowEstimateScreenOnSave() { document.getElementById('HiddenShowEstimate').value = confirm('Open the new estimate?') ? 1 : 0; }
+// billing
+function chkAmountOnChange(row, mode) {
+    var p = row + (mode == 'edit' ? '_txtEdit' : '_txtNew'), u = document.getElementById(p + 'Units').value, r = document.getElementById(p + 'Rate').value;
+    if (u != '' && r != '') document.getElementById(p + 'Amount').value = (parseFloat(u) * parseFloat(r)).toFixed(2);
+}
+// expense
+var currentRow = '', currentDay = -1, currentEntryID = '';
+function SimpleELOnFocus(el) {
+    var m = /^(.*_)[HA](\d)$/.exec(el.id), g = function (n) { return document.getElementById(currentRow + n + currentDay); };
+    if (!m) return;
+    currentRow = m[1]; currentDay = m[2]; currentEntryID = g('ELID').value;
+    var o = g('hdnELMoreOptions').value.split('|'), ids = ['chkReimb', 'chkPaid', 'chkELXtra', 'chkApproved', 'chkBillable'];
+    for (var i = 0; i < ids.length; i++) document.getElementById(ids[i]).checked = o[i] == (i == 3 ? '2' : '-1');
+    document.getElementById('txtMemo').value = g('ELMemo').value;
+    document.getElementById('cmdAttachFiles').style.visibility = document.getElementById('lnkAttachFiles').style.visibility = currentEntryID ? 'visible' : 'hidden';
+}
+function txtMemoOnChangeEL(el) { if (currentDay >= 0) document.getElementById(currentRow + 'ELMemo' + currentDay).value = el.value; }
+function chkMoreOptionsOnChangeEL(el) {
+    if (currentDay < 0) return;
+    var h = document.getElementById(currentRow + 'hdnELMoreOptions' + currentDay), o = h.value.split('|');
+    var f = function (id) { return document.getElementById(id).checked ? '-1' : '0'; };
+    var approval = document.getElementById('chkApproved').checked ? '2' : (o[3] == '2' || !o[3] ? '0' : o[3]);
+    h.value = [f('chkReimb'), f('chkPaid'), f('chkELXtra'), approval, f('chkBillable'), o[5] || 'N'].join('|');
+}
+function openFileAttachment(type) { if (currentEntryID) window.open('../FileAttach/FileAttach.aspx?ID=' + currentEntryID + '&Type=' + type, 'FileAttach', 'status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1,width=630'); }
+function ShowHideUnitCost(mode) { document.getElementById('txtShowAmount').value = mode == 'amount' ? -1 : 0; return true; }
+function SimpleTEOnFocus22(link, allow) {
+    var row = link.id.replace(/LnkMemo$/, '');
+    document.getElementById('txtMemo').value = link.title;
+    document.getElementById('txtMemo').readOnly = !allow;
+    document.getElementById('TxtBxID_Hidden').value = document.getElementById(row + 'TeEl_ID').value;
+    document.getElementById('LblHidden_Type').value = document.getElementById(row + 'LBLType').innerHTML;
+    return false;
+}
+function PTOvalidate() {
+    var h = document.getElementById('txtTOPHours').value;
+    if (h == '' || isNaN(h)) { alert('Please enter the value in Hours field.'); return false; }
+    return true;
+}
+function PTORejectMessageConfirm() { document.getElementById('HiddenMessage').value = confirm('Would you like to give reason for rejection?') ? 1 : 0; return true; }
+function CheckBeforeSend() { document.body.style.cursor = 'wait'; }
+function CheckAfterSend(w) { w.close(); }
+function StoreState(id) {
+    var h = document.getElementById('DynamicCheckBoxState'), ids = h.value ? h.value.split('*') : [];
+    if (document.getElementById(id).checked) ids = ids.filter(function (x) { return x != id; }); else ids.push(id);
+    h.value = ids.join('*');
+}
+function RefreshOpener() { document.forms[0].submit(); }
