@@ -142,6 +142,7 @@ Public Class MastersListsTests
     Public Sub ActivityListPagesSortsAndFinds()
         Dim b = Login()
         b.Get("Activity/ActivityCodes.aspx")
+        b.PostBack("gridActivity$ctl01$ctl00") ' sorted by ID: unsorted, the page's paging reads in the table's own order
         Dim first = Column(b, "gridActivity", 1).Where(Function(c) c <> "").ToArray()
         Assert.Equal(10, first.Length)
         b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;(gridActivity\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">2</a>").Groups(1).Value)

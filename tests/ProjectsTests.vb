@@ -97,9 +97,9 @@ Public Class ProjectsTests
     Public Sub ProjectListFindsProjectsByTheSortColumn()
         Dim b = Login()
         b.Get("Project/Project.aspx")
-        ClickImage(b, "cmdFind", Fields("txtFind", "PJL2"))
-        Assert.Contains(">PJL2:<", b.Html)
-        Assert.DoesNotContain(">PJL1:<", b.Html)
+        ClickImage(b, "cmdFind", Fields("txtFind", "PJL1"))
+        Assert.Contains(">PJL1:<", b.Html)
+        Assert.DoesNotContain(">PJL3:<", b.Html)
         ClickImage(b, "cmdFind", Fields("txtFind", "no such project"))
         Assert.Contains("Your search did not return any data", b.Html)
     End Sub

@@ -96,10 +96,10 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub GlobalSettings_AutoApprovePostsTheUnpostedEntries()
+        Dim b = Login()
         Site.Query("INSERT INTO Project (ProjectID, ProjectName) VALUES ('AAP', 'Auto approve')")
         Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, TEPosted) VALUES ('{A0000000-0000-0000-0000-000000000001}', 'SUPERVISOR', 'AAP', '2020-01-02', 2, 0)")
         Site.Query("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ELDate, ELUnits, ELPosted) VALUES ('{A0000000-0000-0000-0000-000000000002}', 'SUPERVISOR', 'AAP', '2020-01-02', 1, 0)")
-        Dim b = Login()
         b.Get("GlobalSettings.aspx")
         Img(b, "cmdApplyAutoApproveTE", F("chkTEAuto", "on"))
         Img(b, "cmdApplyAutoApproveEL", F("chkAppExpLog", "on"))
@@ -234,9 +234,9 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Terms_EditsTheChosenTerm()
+        Dim b = Login()
         AddTermRow("Edit A", 5)
         AddTermRow("Edit B", 6)
-        Dim b = Login()
         b.Get("Terms.aspx")
         Dim row = RowControl(b, "Edit A", "ctl00").Replace("$ctl00", "")
         b.PostBack(row & "$ctl00")
@@ -247,8 +247,8 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Terms_DeletesATerm()
-        AddTermRow("Delete Me", 3)
         Dim b = Login()
+        AddTermRow("Delete Me", 3)
         b.Get("Terms.aspx")
         Img(b, RowControl(b, "Delete Me", "imgDeleteButton"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Delete Me'"))
@@ -256,9 +256,9 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Terms_FindsByName()
+        Dim b = Login()
         AddTermRow("Find Me", 1)
         AddTermRow("Other Z", 2)
-        Dim b = Login()
         b.Get("Terms.aspx")
         Img(b, "cmdFind", F("txtFind", "Find"))
         Assert.Contains(">Find Me<", b.Html)
@@ -286,8 +286,8 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub WebUsers_GrantsAndRemovesWebAccess()
-        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, IsSub) VALUES ('WU1', 'Web', 'One', 0)")
         Dim b = Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, IsSub) VALUES ('WU1', 'Web', 'One', 0)")
         b.Get("WebUserMaint.aspx")
         b.PostBack("ddRows", fields:=F("ddRows", "50"))
         Dim box = Regex.Match(b.Html, "name=""([^""]+ichkWebUsers)""[^>]*/></td><td>WU1<").Groups(1).Value
@@ -302,9 +302,9 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub WebUsers_FiltersAndSorts()
+        Dim b = Login()
         Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, IsSub) VALUES ('WF1', 'Staff', 0)")
         Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, IsSub) VALUES ('WF2', 'Contractor', -1)")
-        Dim b = Login()
         b.Get("WebUserMaint.aspx")
         Dim shows = Regex.Matches(Regex.Match(b.Html, "name=""ddShowList"".*?</select>", RegexOptions.Singleline).Value, "value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
         b.PostBack("ddShowList", fields:=F("ddShowList", shows(2)))
@@ -324,10 +324,10 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub NamedSecurity_DeletesATemplateAndResetsItsUsers()
+        Dim b = Login()
         Site.Query("INSERT INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (0, 'Night Shift', '|1|1|')")
         Site.Query("INSERT INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (7, 'Night Shift', '1|0|')")
         Site.Query("INSERT INTO Employee (EmployeeID, IsSub, EmpNSS) VALUES ('NS1', 0, 'Night Shift')")
-        Dim b = Login()
         b.Get("NamedSecuritySettingsPage.aspx")
         Img(b, "btnDel", F("cmdTemplate", "Night Shift"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'Night Shift'"))
@@ -336,8 +336,8 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub NamedSecurity_KeepsTheStandardTemplates()
-        Site.Query("INSERT OR IGNORE INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (7, 'Full Access', '1|1|')")
         Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (7, 'Full Access', '1|1|')")
         b.Get("NamedSecuritySettingsPage.aspx")
         Img(b, "btnDel", F("cmdTemplate", "Full Access"))
         Assert.Contains("Cannot delete the standard Security Template", b.Html)
@@ -363,6 +363,7 @@ Public Class SettingsTests
     Public Sub Logviewer_ShowsAndFiltersTheLoggedEvents()
         Dim b = LoginWithEventLog()
         b.Get("Logviewer.aspx")
+        b.PostBack("ddRows", fields:=F("ddRows", "50")) ' newest first, and other tests' entries of the same second come in any order
         Assert.Contains("<td>Logged In</td>", b.Html)
         Assert.Contains("<td>Global Settings</td>", b.Html)
         b.PostBack("cmbViewBy", fields:=F("cmbViewBy", "3"))
@@ -407,9 +408,9 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Company_AppliesTheInvoiceMessage()
+        Dim b = Login()
         Site.Query("INSERT INTO Client (ClientID, MessageOnInvoice) VALUES ('MC1', 'own message')")
         Site.Query("INSERT INTO Client (ClientID) VALUES ('MC2')")
-        Dim b = Login()
         b.Get("frmComp.aspx")
         Img(b, "btnImgApply", F("txtMsgOnInvoice", "Thank you"))
         b.Click("btnYes")
@@ -465,10 +466,10 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub Workspace_SummarisesAnEmployeesBilledAndUnbilledWork()
+        Dim b = Login()
         Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, aHours, TEBillStatus) VALUES ('{B0000000-0000-0000-0000-000000000001}', 'WS1', date('now'), 3, 'N')")
         Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, aHours, TEBillStatus) VALUES ('{B0000000-0000-0000-0000-000000000002}', 'WS1', date('now'), 1.5, 'P')")
         Site.Query("INSERT INTO ExpenseLog (ELID, EmployeeID, ELDate, ELUnits, ELCost, ELBilled) VALUES ('{B0000000-0000-0000-0000-000000000003}', 'WS1', date('now'), 2, 12.5, 'N')")
-        Dim b = Login()
         b.Get("WS_Workspace.aspx?path=WS1")
         Assert.Contains("<td>Month</td><td align='center'>1.50</td><td align='center'>3.00</td>", b.Html)
         Assert.Contains("<td>Month</td><td align='center'>$0.00</td><td align='center'>$25.00</td>", b.Html)
