@@ -31,7 +31,7 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.GetAsync(BaseUrl & "Default.aspx").Result.Dispose()
+                client.Get("Default.aspx")
                 Exit For
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
@@ -65,7 +65,7 @@ Public Class Site
     Public Function Query(sql As String) As DataTable
         Dim ini = File.ReadAllText(Path.Combine(Root, "Setting/BQWEBIS2010.ini"))
         Dim db = Regex.Match(ini, "DBName=(.*)").Groups(1).Value.Trim().Replace("\", "/")
-        Using cn = New SqliteConnection("Data Source=" & db)
+        Using cn = New SqliteConnection("Data Source=" & db & ";Journal Mode=Wal")
             cn.Open()
             Dim t = New DataTable()
             Using cmd = New SqliteCommand(sql, cn)
@@ -78,7 +78,7 @@ Public Class Site
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Process.Start("pkill", "-f " & Root).WaitForExit()
-            Server.Kill()
+            Process.Start("pkill", "-f rennelin-" & New Uri(BaseUrl).Port & "/nginx").WaitForExit()
         Catch
         End Try
     End Sub
@@ -94,6 +94,7 @@ Public Class Browser
     Public Sub New(site As Site)
         Me.Site = site
         Http = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {.Timeout = TimeSpan.FromMinutes(3)}
+        Http.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0")
     End Sub
 
     Public Function [Get](path As String) As String
@@ -122,7 +123,8 @@ Public Class Browser
         Next
         Dim action = WebUtility.HtmlDecode(Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
         Dim target = New Uri(New Uri(Url), action)
-        Return Take(Http.PostAsync(target, New FormUrlEncodedContent(form)).Result)
+        Dim body = String.Join("&", form.Select(Function(p) WebUtility.UrlEncode(p.Key) & "=" & WebUtility.UrlEncode(p.Value)))
+        Return Take(Http.PostAsync(target, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     ''' <summary>Clicks a button: posts the form with the button's name.</summary>

@@ -1,0 +1,242 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Reflection
+Imports System.Text
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' Issue 8's jobs through the served pages: the expense log and its mobile pages, the reviewer, submitting,
+''' time off, attachments, messages and e-mail. Master rows and mail settings, whose pages belong to other
+''' issues, are written straight into the data file.
+''' </summary>
+<Collection("Site")>
+Public Class ExpenseTests
+    Implements IClassFixture(Of MailSink)
+
+    Private ReadOnly Site As Site
+    Private ReadOnly Mail As MailSink
+
+    Public Sub New(site As Site, mail As MailSink)
+        Me.Site = site
+        Me.Mail = mail
+    End Sub
+
+    Private Function Login(emp As String) As Browser
+        Dim b = Session.LoginAsSupervisor(Site)
+        For Each statement In {
+            "INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, Status, IsSub, SubmitTo, EmpEmail) VALUES ('" & emp & "', '" & emp & "', 'Active', 0, '0', '" & emp.ToLower() & "@example.com')",
+            "INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, Status, IsSub, SubmitTo, EmpEmail) VALUES ('BOSS', 'Boss', 'Active', 0, '0', 'boss@example.com')",
+            "INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('P1', 'Bridge', 'Active', 'BOSS')",
+            "INSERT OR IGNORE INTO Expense (ExpID, ExpDescription, ExpCost, ExpBillable, ExpMarkup, Tax1_Rate) VALUES ('MEAL', 'Meals', 25, -1, 10, 5)",
+            "INSERT OR IGNORE INTO Expense (ExpID, ExpDescription, ExpCost, ExpBillable) VALUES ('MILES', 'Mileage', 0, 0)",
+            "INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('SMTPPORTNO', '" & Mail.Port & "'), ('SMTPDELIVERYMETHOD', '1'), ('SMTPOUTGOINGEMAILADD', 'office@example.com'), ('SMTPUSESSL', '0'), ('BOSS_NOTIFY_VIA_EMAIL', '-1')"}
+            Site.Query(statement)
+        Next
+        Return b
+    End Function
+
+    Private Shared Function F(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>A cell of the expense grid's row n (0 = first).</summary>
+    Private Shared Function G(n As Integer, field As String) As String
+        Return "gridELSimple$ctl0" & (n + 2) & "$" & field
+    End Function
+
+    ''' <summary>Opens the expense log on emp's week and saves MEAL units on its first two days.</summary>
+    Private Sub SaveWeek(b As Browser, emp As String, first As String, second As String)
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.PostBack("txtEmpProj", "", F("txtEmpProj", emp))
+        b.PostBack("lnkSave", "", F(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), first, G(0, "H1"), second))
+    End Sub
+
+    Private Function Rows(sql As String) As String()
+        Return Site.Query(sql).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ExpenseLogSavesUpdatesAndDeletesAWeeksEntries()
+        Dim b = Login("EL1")
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.PostBack("txtEmpProj", "", F("txtEmpProj", "EL1"))
+        b.PostBack("lnkSave", "", F(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2", G(0, "H1"), "1",
+                                    G(1, "txtProjectID"), "P1", G(1, "txtExpID"), "MILES", G(1, "H2"), "3"))
+        Assert.Contains("associated costs equal to zero", b.Html)
+        Dim entries = "SELECT ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt, ELBillable, ELTax1, ApprovalStatus FROM ExpenseLog WHERE EmployeeID = 'EL1' ORDER BY ELDate"
+        Assert.Equal({"MEAL|2|25|10|55|True|5|0", "MEAL|1|25|10|27.5|True|5|0"}, Rows(entries))
+        b.PostBack("lnkRefresh")
+        b.PostBack("lnkSave", "", F(G(0, "H0"), "4", G(0, "H1"), "", G(0, "ELMemo0"), "Client lunch", G(0, "hdnELMoreOptions0"), "-1|0|-1|0|-1|N"))
+        Assert.Equal({"MEAL|4|25|10|110|True|5|0"}, Rows(entries))
+        Assert.Equal({"Client lunch|True"}, Rows("SELECT ELMemo, Reimbursable FROM ExpenseLog WHERE EmployeeID = 'EL1'"))
+    End Sub
+
+    <Fact>
+    Public Sub MobilePagesAddListAndEditTheUsersEntries()
+        Login("EL2")
+        Dim m = Site.NewClient()
+        m.Get("Mobile/Default.aspx")
+        m.Click("bn_login", F("Txt_Userid", "EL2", "Txt_Passcode", "el2"))
+        m.Get("Mobile/mAddEditEL.aspx")
+        m.Click("cmdSave", F("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "3", "txtCost", "20", "txtMU", "5", "txtELDescription", "Taxi"))
+        Assert.Contains("mExpViewer.aspx", m.Url)
+        Assert.Contains("Taxi", m.Html)
+        Assert.Equal({"P1|MEAL|3|20|5|63"}, Rows("SELECT ProjectID, ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt FROM ExpenseLog WHERE EmployeeID = 'EL2'"))
+        m.PostBack("gridEL$ctl02$ctl00")
+        m.Click("cmdSave", F("txtUnits", "5"))
+        Assert.Equal({"5|105"}, Rows("SELECT ELUnits, ELChgAmt FROM ExpenseLog WHERE EmployeeID = 'EL2'"))
+    End Sub
+
+    <Fact>
+    Public Sub ReviewerApprovesTheTickedRowsAndOpensTheColumnChooser()
+        Dim b = Login("EL3")
+        SaveWeek(b, "EL3", "1", "2")
+        b.Get("TimeExpense/Reviewer.aspx")
+        b.PostBack("lnkRefresh", "", F("txtFrom", "EL3", "txtTo", "EL3", "ddFromYear", (Today.Year - 1).ToString(), "ddToYear", (Today.Year + 1).ToString()))
+        Assert.Contains("EL3", b.Html)
+        b.PostBack("lnkApprove", "", F("grdReviewer$ctl02$chkApproved", "on"))
+        Assert.Equal({"1|0|False|", "2|2|True|SUPERVISOR"}, Rows("SELECT ELUnits, ApprovalStatus, ELPosted, ApprovedBy FROM ExpenseLog WHERE EmployeeID = 'EL3' ORDER BY ELDate"))
+        b.PostBack("LnkBtnShowMoreCols")
+        Assert.Contains("ColumnChooser.aspx", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub SubmitSendsTheWeeksEntriesToTheApproverAndMailsHim()
+        Dim b = Login("EL4")
+        SaveWeek(b, "EL4", "1", "2")
+        b.PostBack("lnkSubmit")
+        Assert.Contains("SubmitForm.aspx", b.Url)
+        b.PostBack("lnkOK", "", F("Submit", "rbSubmitTo", "cmbEmp", Regex.Match(b.Html, "value=""(BOSS [^""]*)""").Groups(1).Value))
+        Assert.Equal({"1|BOSS", "1|BOSS"}, Rows("SELECT ApprovalStatus, ApprovedBy FROM ExpenseLog WHERE EmployeeID = 'EL4'"))
+        Assert.Contains("Subject: SUPERVISOR has submitted expense for your approval", Mail.WaitFor("boss@example.com"))
+    End Sub
+
+    <Fact>
+    Public Sub TimeOffIsRequestedMailedAndReviewed()
+        Dim b = Login("EL5")
+        b.Get("PTO/PTORequest.aspx")
+        b.PostBack("lnkSend", "", F("txtEmpTo", "BOSS"))
+        Assert.Contains("Please select the requested employee ID.", b.Html)
+        b.PostBack("txtEmpFrom", "", F("txtEmpFrom", "EL5"))
+        b.PostBack("lnkSend", "", F("txtEmpTo", "BOSS", "txtAreaPTORequest", "Family trip"))
+        Assert.Equal({"BOSS|1|Family trip"}, Rows("SELECT ApprovedBy, ApprovalStatus, RequestMemo FROM PTORequests WHERE EmployeeID = 'EL5'"))
+        Assert.Equal({"BOSS|6"}, Rows("SELECT MessageTo, MessageAction FROM MessageTable WHERE MessageFrom = 'EL5'"))
+        b.Click("btnYesConfirm")
+        b.Get("PTO/" & WebUtility.HtmlDecode(Regex.Match(b.Html, "window.open\('(PTOEmail.aspx[^']*)'").Groups(1).Value))
+        b.PostBack("lnkSend")
+        Assert.Contains("Subject: Approver:- BOSS has a Personal Time off request waiting for approval", Mail.WaitFor("boss@example.com"))
+        b.Get("PTO/PTOReview.aspx")
+        b.PostBack("lnkApprove", "", F("gridPTOReview$ctl02$chkSelect", "on"))
+        Assert.Equal({"2|SUPERVISOR"}, Rows("SELECT ApprovalStatus, ApprovedBy FROM PTORequests WHERE EmployeeID = 'EL5'"))
+        b.PostBack("lnkUnapprove", "", F("gridPTOReview$ctl02$chkSelect", "on"))
+        b.PostBack("lnkReject", "", F("gridPTOReview$ctl02$chkSelect", "on", "HiddenMessage", "0"))
+        Assert.Equal({"4"}, Rows("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'EL5'"))
+    End Sub
+
+    <Fact>
+    Public Sub AFileIsAttachedToAnEntryOpenedAndDeleted()
+        Dim b = Login("EL6")
+        SaveWeek(b, "EL6", "1", "")
+        Dim id = Site.Query("SELECT ELID FROM ExpenseLog WHERE EmployeeID = 'EL6'").Rows(0)(0).ToString().Trim("{"c, "}"c)
+        Upload(b, "FileAttach/UploadFile.aspx?ID=" & id & "&Type=1", "receipt.txt", "paid in cash")
+        Assert.Equal({"True"}, Rows("SELECT HasLinkedFiles FROM ExpenseLog WHERE EmployeeID = 'EL6'"))
+        b.Get("FileAttach/FileAttach.aspx?ID=" & id & "&Type=1")
+        Dim page = b.Html
+        Assert.Equal("paid in cash", b.Get("FileAttach/" & Regex.Match(page, "href=""(FileAttach.aspx\?FID=[^""]*)""").Groups(1).Value))
+        b.Get("FileAttach/FileAttach.aspx?ID=" & id & "&Type=1")
+        b.PostBack("gridFileAttach", "Delete$0")
+        Assert.Equal({"False|0"}, Rows("SELECT HasLinkedFiles, (SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = ELID) FROM ExpenseLog WHERE EmployeeID = 'EL6'"))
+    End Sub
+
+    <Fact>
+    Public Sub AMessageIsSentReadAndAnswered()
+        Dim b = Login("EL7")
+        b.Get("Message/MessageCompose.aspx")
+        Dim recipient = F("gridEmployee$ctl01$chkSelect", "on")
+        b.PostBack("lnkSend", "", recipient)
+        Assert.Contains("Cannot send a blank message", b.Html)
+        recipient("txtMessage") = "Lunch at noon"
+        b.PostBack("lnkSend", "", recipient)
+        Dim id = Site.Query("SELECT MessageID FROM MessageTable WHERE Message = 'Lunch at noon'").Rows(0)(0).ToString().Trim("{"c, "}"c)
+        b.Get("Message/MessageView.aspx?MessageID=" & id)
+        Assert.Contains("Lunch at noon", b.Html)
+        Assert.Equal({"SUPERVISOR|True"}, Rows("SELECT MessageTo, MessageReaded FROM MessageTable WHERE Message = 'Lunch at noon'"))
+        b.Html = b.Html.Replace("action=""MessageView.aspx", "action=""MessageCompose.aspx?ComposeType=REPLY&amp;")
+        b.PostBack("lnkReply")
+        Assert.Matches("(?s)<textarea[^>]*txtMessage[^>]*>.*Re:.*Lunch at noon", b.Html)
+        Assert.Matches("gridEmployee\$ctl01\$chkSelect"" checked", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub AReportIsMailedWithTheUsersAttachment()
+        Dim b = Login("EL8")
+        b.Get("ExpenseCode.aspx")
+        b.PostBack("lnkPrint")
+        Upload(b, "FileAttach/UploadFile.aspx?ID=&Type=EMAIL", "notes.txt", "see the list")
+        Dim path = Regex.Unescape(Regex.Match(b.Html, "AttachmentTempName'\)\.value='([^']*)'").Groups(1).Value)
+        b.Get("WebiReports/frmGlobalEmail.aspx?EasyName=Expense%20Codes&FullFileName=Lists%5CExpense%20Codes.rpt&EmailType=0&FileName=ExpenseCodes")
+        b.Post(F("AttachmentTempName", path))
+        b.PostBack("lnkSend", "", F("txtTo", "carol@example.com", "txtMessage", "The codes."))
+        Dim sent = Mail.WaitFor("carol@example.com")
+        Assert.Contains("Subject: Expense Codes", sent)
+        Assert.Contains("filename=ExpenseCodes.pdf", sent)
+        Assert.Contains("filename=notes.txt", sent)
+    End Sub
+
+    ''' <summary>Posts a file to an upload page as its form does (multipart).</summary>
+    Private Sub Upload(b As Browser, path As String, name As String, content As String)
+        b.Get(path)
+        Dim form As New MultipartFormDataContent()
+        For Each m As Match In Regex.Matches(b.Html, "<input type=""hidden"" name=""([^""]*)""[^>]*value=""([^""]*)""")
+            form.Add(New StringContent(m.Groups(2).Value), m.Groups(1).Value)
+        Next
+        form.Add(New StringContent("Attach"), "cmdAttach")
+        form.Add(New ByteArrayContent(Encoding.ASCII.GetBytes(content)), "myFile", name)
+        Dim http = CType(GetType(Browser).GetField("Http", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(b), HttpClient)
+        b.Html = http.PostAsync(b.Url, form).Result.Content.ReadAsStringAsync().Result
+    End Sub
+End Class
+
+''' <summary>A local mail sink (Python's DebuggingServer) on a free port; the tests read what it printed.</summary>
+Public Class MailSink
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer
+    Private ReadOnly Server As Process
+    Private ReadOnly Output As New StringBuilder
+
+    Public Sub New()
+        Dim listener = New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Server = Process.Start(New ProcessStartInfo("python3", "-u -m smtpd -n -c DebuggingServer 127.0.0.1:" & Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        AddHandler Server.OutputDataReceived, Sub(s, e)
+                                                  SyncLock Output
+                                                      Output.AppendLine(e.Data)
+                                                  End SyncLock
+                                              End Sub
+        Server.BeginOutputReadLine()
+    End Sub
+
+    ''' <summary>The last message to the address, waiting up to 10 seconds for it.</summary>
+    Public Function WaitFor(address As String) As String
+        For i = 1 To 100
+            SyncLock Output
+                Dim text = Output.ToString()
+                Dim at = text.LastIndexOf("To: " & address)
+                If at >= 0 AndAlso text.IndexOf("END MESSAGE", at) > 0 Then Return text.Substring(text.LastIndexOf("MESSAGE FOLLOWS", at))
+            End SyncLock
+            Threading.Thread.Sleep(100)
+        Next
+        Return ""
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Server.Kill()
+    End Sub
+End Class
