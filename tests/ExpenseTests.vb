@@ -92,7 +92,7 @@ Public Class ExpenseTests
     End Sub
 
     <Fact>
-    Public Sub ReviewerApprovesTheTickedRowsAndOpensTheColumnChooser()
+    Public Sub ReviewerApprovesTheTickedRowsShowsMoreColumnsAndGroups()
         Dim b = Login("EL3")
         SaveWeek(b, "EL3", "1", "2")
         b.Get("TimeExpense/Reviewer.aspx")
@@ -102,6 +102,9 @@ Public Class ExpenseTests
         Assert.Equal({"1|0|False|", "2|2|True|SUPERVISOR"}, Rows("SELECT ELUnits, ApprovalStatus, ELPosted, ApprovedBy FROM ExpenseLog WHERE EmployeeID = 'EL3' ORDER BY ELDate"))
         b.PostBack("LnkBtnShowMoreCols")
         Assert.Contains("ColumnChooser.aspx", b.Html)
+        b.PostBack("cmbViewBy", "", F("cmbViewBy", "Employee Groups"))
+        Assert.Matches("<select name=""cmbFrom""[^>]*>\s*<option[^>]*></option>\s*<option value=""ALL \|\. All Employees""", b.Html)
+        Assert.DoesNotContain("name=""txtFrom""", b.Html)
     End Sub
 
     <Fact>
