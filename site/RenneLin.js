@@ -33,6 +33,7 @@ function chkBlankInvMsg(msg) {
     h.value = document.getElementById('txtMsgOnInvoice').value != '' ? '' : confirm(msg) ? 'True' : 'False';
 }
 function gf_DisplayUpdateAddMessage(msg) { alert(msg.replace(/<br>/gi, '\n')); }
+function btn_onmouseover(img, src) { img.src = src; }
 // masters2
 function chkEmptyTxt(id) { if (document.getElementById(id).value.replace(/\s/g, '') != '') return true; alert('Please enter the ID to clone from.'); return false; }
 function showPanel(show, ids) { for (var i = 0; i < ids.length; i++) document.getElementById(ids[i]).style.display = ids[i] == show ? 'block' : 'none'; return false; }
@@ -42,6 +43,52 @@ function showAccountPanel(g, a, d) { return showPanel(a, [g, a, d]); }
 function anyChecked(grid) { var c = document.getElementsByTagName('input'); for (var i = 0; i < c.length; i++) if (c[i].type == 'checkbox' && c[i].name.indexOf(grid + '$') == 0 && c[i].checked) return true; return false; }
 function chkUnbilledTE() { document.getElementById('HiddenFieldUnbilledTE').value = anyChecked('grdFrmTE') ? 'True' : 'False'; return true; }
 function chkUnbilledRI() { document.getElementById('HiddenFieldUnReceivedPOs').value = anyChecked('gridPORecv') ? 'True' : 'False'; return true; }
+// timeexpense
+function DisableSave() { return true; }
+function ChangeDate2(day, month, year, step) {
+    var d = document.getElementById(day), m = document.getElementById(month), y = document.getElementById(year);
+    var t = step == 'today' ? new Date() : new Date(y.value, m.value - 1, +d.value + (step == 'next' ? 1 : -1));
+    d.value = t.getDate(); m.value = t.getMonth() + 1; y.value = t.getFullYear();
+}
+function gfConfirm(chk) {
+    if (!confirm('Are you sure you want to delete this record?')) return false;
+    document.getElementById(chk).checked = true; return true;
+}
+function selectAllChk(header, name, grid, col) {
+    var boxes = document.getElementById(grid).getElementsByTagName('input'), on = document.getElementById(header).checked;
+    for (var i = 0; i < boxes.length; i++) if (boxes[i].id.indexOf(name) >= 0) boxes[i].checked = on;
+}
+var stopWatch = {
+    since: null, ms: 0, tick: null,
+    start: function () {
+        if (this.since) return false;
+        this.since = new Date();
+        var s = document.getElementById('txtStartTime'), h = this.since.getHours();
+        if (!s.value) s.value = (h % 12 || 12) + ':' + ('0' + this.since.getMinutes()).slice(-2) + ':' + ('0' + this.since.getSeconds()).slice(-2) + (h < 12 ? ' AM' : ' PM');
+        this.tick = setInterval(function () { stopWatch.show(); }, 1000);
+        return false;
+    },
+    stop: function () {
+        if (this.since) { this.ms += new Date() - this.since; this.since = null; clearInterval(this.tick); this.show(); }
+        return false;
+    },
+    show: function () {
+        var ms = this.ms + (this.since ? new Date() - this.since : 0), s = Math.floor(ms / 1000);
+        document.getElementById('time').value = [Math.floor(s / 3600), Math.floor(s / 60) % 60, s % 60].map(function (n) { return ('0' + n).slice(-2); }).join(':');
+        document.getElementById('txtTime').value = (ms / 3600000).toFixed(2);
+    }
+};
+// masters3
+function formValidation() {
+    if (document.getElementById('txtEmployee').value && document.getElementById('txtProject').value) return true;
+    alert('Please enter the employee and the project.'); return false;
+}
+function ShowEstimateScreenOnSave() { document.getElementById('HiddenShowEstimate').value = confirm('Open the new estimate?') ? 1 : 0; }
+// billing
+function chkAmountOnChange(row, mode) {
+    var p = row + (mode == 'edit' ? '_txtEdit' : '_txtNew'), u = document.getElementById(p + 'Units').value, r = document.getElementById(p + 'Rate').value;
+    if (u != '' && r != '') document.getElementById(p + 'Amount').value = (parseFloat(u) * parseFloat(r)).toFixed(2);
+}
 // expense
 var currentRow = '', currentDay = -1, currentEntryID = '';
 function SimpleELOnFocus(el) {
@@ -85,3 +132,5 @@ function StoreState(id) {
     h.value = ids.join('*');
 }
 function RefreshOpener() { document.forms[0].submit(); }
+// masters1
+function PrintMe() { window.print(); }

@@ -1,6 +1,4 @@
 Imports System.Net
-Imports System.Net.Http
-Imports System.Reflection
 Imports System.Text
 Imports System.Text.RegularExpressions
 
@@ -190,17 +188,10 @@ Public Class ExpenseTests
         Assert.Contains("filename=notes.txt", sent)
     End Sub
 
-    ''' <summary>Posts a file to an upload page as its form does (multipart).</summary>
+    ''' <summary>Posts a file to an upload page as its form does.</summary>
     Private Sub Upload(b As Browser, path As String, name As String, content As String)
         b.Get(path)
-        Dim form As New MultipartFormDataContent()
-        For Each m As Match In Regex.Matches(b.Html, "<input type=""hidden"" name=""([^""]*)""[^>]*value=""([^""]*)""")
-            form.Add(New StringContent(m.Groups(2).Value), m.Groups(1).Value)
-        Next
-        form.Add(New StringContent("Attach"), "cmdAttach")
-        form.Add(New ByteArrayContent(Encoding.ASCII.GetBytes(content)), "myFile", name)
-        Dim http = CType(GetType(Browser).GetField("Http", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(b), HttpClient)
-        b.Html = http.PostAsync(b.Url, form).Result.Content.ReadAsStringAsync().Result
+        b.Post(F("cmdAttach", "Attach"), Tuple.Create("myFile", name, Encoding.ASCII.GetBytes(content)))
     End Sub
 End Class
 

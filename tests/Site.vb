@@ -31,8 +31,9 @@ Public Class Site
         Dim client = NewClient()
         For i = 1 To 120
             Try
-                client.Get("Default.aspx")
-                Exit For
+                ' a static file: Default.aspx would run the program's first-run page before the test does
+                If client.Get("RenneLin.js").Contains("function") Then Exit For
+                Threading.Thread.Sleep(500)
             Catch ex As Exception
                 Threading.Thread.Sleep(500)
             End Try
@@ -79,6 +80,7 @@ Public Class Site
         Try
             Process.Start("pkill", "-f " & Root).WaitForExit()
             Process.Start("pkill", "-f rennelin-" & New Uri(BaseUrl).Port & "/nginx").WaitForExit()
+            Server.Kill()
         Catch
         End Try
     End Sub
@@ -102,13 +104,13 @@ Public Class Browser
     End Function
 
     ''' <summary>Posts the current page's form back with its hidden fields and inputs, changed by the given fields.</summary>
-    Public Function Post(fields As Dictionary(Of String, String)) As String
+    Public Function Post(fields As Dictionary(Of String, String), Optional file As Tuple(Of String, String, Byte()) = Nothing) As String
         Dim form = New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input[^>]*>", RegexOptions.IgnoreCase)
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type").ToLower()
             If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Not m.Value.Contains("checked") Then Continue For
-            form(name) = WebUtility.HtmlDecode(Attr(m.Value, "value"))
+            form(name) = If(type = "checkbox" AndAlso Attr(m.Value, "value") = "", "on", WebUtility.HtmlDecode(Attr(m.Value, "value")))
         Next
         For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim sel = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
@@ -123,8 +125,13 @@ Public Class Browser
         Next
         Dim action = WebUtility.HtmlDecode(Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action"))
         Dim target = New Uri(New Uri(Url), action)
-        Dim body = String.Join("&", form.Select(Function(p) WebUtility.UrlEncode(p.Key) & "=" & WebUtility.UrlEncode(p.Value)))
-        Return Take(Http.PostAsync(target, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        If file Is Nothing Then Return Take(Http.PostAsync(target, New StringContent(String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value))), Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        Dim content = New MultipartFormDataContent()
+        For Each f In form
+            content.Add(New StringContent(f.Value), f.Key)
+        Next
+        content.Add(New ByteArrayContent(file.Item3), file.Item1, file.Item2)
+        Return Take(Http.PostAsync(target, content).Result)
     End Function
 
     ''' <summary>Clicks a button: posts the form with the button's name.</summary>
