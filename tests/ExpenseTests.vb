@@ -65,12 +65,12 @@ Public Class ExpenseTests
         b.PostBack("lnkSave", "", F(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2", G(0, "H1"), "1",
                                     G(1, "txtProjectID"), "P1", G(1, "txtExpID"), "MILES", G(1, "H2"), "3"))
         Assert.Contains("associated costs equal to zero", b.Html)
-        Dim entries = "SELECT ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt, ELBillable, ELTax1, ApprovalStatus FROM ExpenseLog WHERE EmployeeID = 'EL1' ORDER BY ELDate"
-        Assert.Equal({"MEAL|2|25|10|55|True|5|0", "MEAL|1|25|10|27.5|True|5|0"}, Rows(entries))
+        Dim entries = "SELECT ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt, CAST(ELBillable AS INT), ELTax1, ApprovalStatus FROM ExpenseLog WHERE EmployeeID = 'EL1' ORDER BY ELDate"
+        Assert.Equal({"MEAL|2|25|10|55|-1|5|0", "MEAL|1|25|10|27.5|-1|5|0"}, Rows(entries))
         b.PostBack("lnkRefresh")
         b.PostBack("lnkSave", "", F(G(0, "H0"), "4", G(0, "H1"), "", G(0, "ELMemo0"), "Client lunch", G(0, "hdnELMoreOptions0"), "-1|0|-1|0|-1|N"))
-        Assert.Equal({"MEAL|4|25|10|110|True|5|0"}, Rows(entries))
-        Assert.Equal({"Client lunch|True"}, Rows("SELECT ELMemo, Reimbursable FROM ExpenseLog WHERE EmployeeID = 'EL1'"))
+        Assert.Equal({"MEAL|4|25|10|110|-1|5|0"}, Rows(entries))
+        Assert.Equal({"Client lunch|-1"}, Rows("SELECT ELMemo, CAST(Reimbursable AS INT) FROM ExpenseLog WHERE EmployeeID = 'EL1'"))
     End Sub
 
     <Fact>
@@ -97,7 +97,7 @@ Public Class ExpenseTests
         b.PostBack("lnkRefresh", "", F("txtFrom", "EL3", "txtTo", "EL3", "ddFromYear", (Today.Year - 1).ToString(), "ddToYear", (Today.Year + 1).ToString()))
         Assert.Contains("EL3", b.Html)
         b.PostBack("lnkApprove", "", F("grdReviewer$ctl02$chkApproved", "on"))
-        Assert.Equal({"1|0|False|", "2|2|True|SUPERVISOR"}, Rows("SELECT ELUnits, ApprovalStatus, ELPosted, ApprovedBy FROM ExpenseLog WHERE EmployeeID = 'EL3' ORDER BY ELDate"))
+        Assert.Equal({"1|0|0|", "2|2|-1|SUPERVISOR"}, Rows("SELECT ELUnits, ApprovalStatus, CAST(ELPosted AS INT), ApprovedBy FROM ExpenseLog WHERE EmployeeID = 'EL3' ORDER BY ELDate"))
         b.PostBack("LnkBtnShowMoreCols")
         Assert.Contains("ColumnChooser.aspx", b.Html)
         b.PostBack("cmbViewBy", "", F("cmbViewBy", "Employee Groups"))
@@ -144,13 +144,13 @@ Public Class ExpenseTests
         SaveWeek(b, "EL6", "1", "")
         Dim id = Site.Query("SELECT ELID FROM ExpenseLog WHERE EmployeeID = 'EL6'").Rows(0)(0).ToString().Trim("{"c, "}"c)
         Upload(b, "FileAttach/UploadFile.aspx?ID=" & id & "&Type=1", "receipt.txt", "paid in cash")
-        Assert.Equal({"True"}, Rows("SELECT HasLinkedFiles FROM ExpenseLog WHERE EmployeeID = 'EL6'"))
+        Assert.Equal({"-1"}, Rows("SELECT CAST(HasLinkedFiles AS INT) FROM ExpenseLog WHERE EmployeeID = 'EL6'"))
         b.Get("FileAttach/FileAttach.aspx?ID=" & id & "&Type=1")
         Dim page = b.Html
         Assert.Equal("paid in cash", b.Get("FileAttach/" & Regex.Match(page, "href=""(FileAttach.aspx\?FID=[^""]*)""").Groups(1).Value))
         b.Get("FileAttach/FileAttach.aspx?ID=" & id & "&Type=1")
         b.PostBack("gridFileAttach", "Delete$0")
-        Assert.Equal({"False|0"}, Rows("SELECT HasLinkedFiles, (SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = ELID) FROM ExpenseLog WHERE EmployeeID = 'EL6'"))
+        Assert.Equal({"0|0"}, Rows("SELECT CAST(HasLinkedFiles AS INT), (SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = ELID) FROM ExpenseLog WHERE EmployeeID = 'EL6'"))
     End Sub
 
     <Fact>
@@ -165,7 +165,7 @@ Public Class ExpenseTests
         Dim id = Site.Query("SELECT MessageID FROM MessageTable WHERE Message = 'Lunch at noon'").Rows(0)(0).ToString().Trim("{"c, "}"c)
         b.Get("Message/MessageView.aspx?MessageID=" & id)
         Assert.Contains("Lunch at noon", b.Html)
-        Assert.Equal({"SUPERVISOR|True"}, Rows("SELECT MessageTo, MessageReaded FROM MessageTable WHERE Message = 'Lunch at noon'"))
+        Assert.Equal({"SUPERVISOR|-1"}, Rows("SELECT MessageTo, CAST(MessageReaded AS INT) FROM MessageTable WHERE Message = 'Lunch at noon'"))
         b.Html = b.Html.Replace("action=""MessageView.aspx", "action=""MessageCompose.aspx?ComposeType=REPLY&amp;")
         b.PostBack("lnkReply")
         Assert.Matches("(?s)<textarea[^>]*txtMessage[^>]*>.*Re:.*Lunch at noon", b.Html)
