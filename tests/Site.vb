@@ -26,6 +26,7 @@ Public Class Site
         Dim info = New ProcessStartInfo("bash", """" & Path.Combine(repo, "start.sh") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         info.EnvironmentVariables("WEB_ROOT") = Root
         info.EnvironmentVariables("PORT") = port.ToString()
+        info.EnvironmentVariables("MONO_MANAGED_WATCHER") = "disabled" ' a test site watches no files: each watcher takes inotify instances, of which a user has 128
         Server = Process.Start(info)
         Server.StandardOutput.ReadLine()
         Dim client = NewClient()
