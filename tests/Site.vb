@@ -26,6 +26,7 @@ Public Class Site
         Dim info = New ProcessStartInfo("bash", """" & Path.Combine(repo, "start.sh") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         info.EnvironmentVariables("WEB_ROOT") = Root
         info.EnvironmentVariables("PORT") = port.ToString()
+        info.EnvironmentVariables("MONO_MANAGED_WATCHER") = "disabled" ' a test site watches no files: each watcher takes inotify instances, of which a user has 128
         Server = Process.Start(info)
         Server.StandardOutput.ReadLine()
         Dim client = NewClient()
@@ -79,6 +80,7 @@ Public Class Site
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Process.Start("pkill", "-f " & Root).WaitForExit()
+            Process.Start("pkill", "-f rennelin-" & New Uri(BaseUrl).Port & "/nginx").WaitForExit()
             Server.Kill()
         Catch
         End Try
