@@ -217,13 +217,16 @@ Public Class MailSink
         Server.BeginOutputReadLine()
     End Sub
 
-    ''' <summary>The last message to the address, waiting up to 10 seconds for it.</summary>
+    ''' <summary>The last message to the address, waiting up to 10 seconds for it; a message is taken once.</summary>
     Public Function WaitFor(address As String) As String
         For i = 1 To 100
             SyncLock Output
                 Dim text = Output.ToString()
                 Dim at = text.LastIndexOf("To: " & address)
-                If at >= 0 AndAlso text.IndexOf("END MESSAGE", at) > 0 Then Return text.Substring(text.LastIndexOf("MESSAGE FOLLOWS", at))
+                If at >= 0 AndAlso text.IndexOf("END MESSAGE", at) > 0 Then
+                    Output.Remove(0, text.IndexOf("END MESSAGE", at))
+                    Return text.Substring(text.LastIndexOf("MESSAGE FOLLOWS", at))
+                End If
             End SyncLock
             Threading.Thread.Sleep(100)
         Next
