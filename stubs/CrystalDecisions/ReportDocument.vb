@@ -1,13 +1,12 @@
 ' Stand-in for the Crystal Reports renderer: CrystalDecisions.CrystalReports.Engine. A report file here is
 ' plain text, one report field a line as Table.Field (or {Table.Field}, or a table name alone). The report
-' keeps what the code feeds it (data source, parameters, selection formula) and exports that data as plain
-' tables: PDF as a text PDF, Excel and Word as an HTML table.
+' keeps what the code feeds it (report file, parameters, selection formula) and exports it as a plain
+' document: PDF as a text PDF, Excel and Word as HTML.
 Namespace CrystalDecisions.CrystalReports.Engine
 
     Public Class ReportDocument
 
         Private fs_FileName As String = ""
-        Private ReadOnly fo_Data As New List(Of DataTable)
         Private ReadOnly fo_Parameters As New Dictionary(Of String, Object)
 
         Public ReadOnly Property Database As New Database
@@ -41,35 +40,17 @@ Namespace CrystalDecisions.CrystalReports.Engine
             End Get
         End Property
 
-        Public Sub SetDataSource(ByVal dataSet As DataSet)
-            For Each lo_Table As DataTable In dataSet.Tables
-                fo_Data.Add(lo_Table)
-            Next
-        End Sub
-
-        Public Sub SetDataSource(ByVal dataTable As DataTable)
-            fo_Data.Add(dataTable)
-        End Sub
-
         Public Sub SetParameterValue(ByVal name As String, ByVal val As Object)
             fo_Parameters(name) = val
         End Sub
 
-        ''' <summary>The stand-in reads no database itself: its data is what SetDataSource gave it.</summary>
+        ''' <summary>The stand-in reads no database.</summary>
         Public Sub VerifyDatabase()
         End Sub
 
         Public Sub Export(ByVal options As [Shared].ExportOptions)
-            ExportToDisk(options.ExportFormatType, CType(options.ExportDestinationOptions, [Shared].DiskFileDestinationOptions).DiskFileName)
+            File.WriteAllBytes(CType(options.ExportDestinationOptions, [Shared].DiskFileDestinationOptions).DiskFileName.Replace("\", "/"), fb_Export(options.ExportFormatType))
         End Sub
-
-        Public Sub ExportToDisk(ByVal formatType As [Shared].ExportFormatType, ByVal fileName As String)
-            File.WriteAllBytes(fileName.Replace("\", "/"), fb_Export(formatType))
-        End Sub
-
-        Public Function ExportToStream(ByVal formatType As [Shared].ExportFormatType) As Stream
-            Return New MemoryStream(fb_Export(formatType))
-        End Function
 
         Public Sub ExportToHttpResponse(ByVal formatType As [Shared].ExportFormatType, ByVal response As System.Web.HttpResponse, ByVal asAttachment As Boolean, ByVal attachmentName As String)
             response.ClearContent()
@@ -80,7 +61,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
         End Sub
 
         Public Sub Close()
-            fo_Data.Clear()
             fo_Parameters.Clear()
         End Sub
 
@@ -106,27 +86,12 @@ Namespace CrystalDecisions.CrystalReports.Engine
             Return lo_Lines
         End Function
 
-        Friend Function fs_HtmlBody() As String
+        Private Function fs_HtmlBody() As String
             Dim lo_Html As New StringBuilder
             Dim lo_Head As List(Of String) = fo_HeadLines()
             lo_Html.Append("<h3>" & System.Net.WebUtility.HtmlEncode(lo_Head(0)) & "</h3>")
             For li_Line As Integer = 1 To lo_Head.Count - 1
                 lo_Html.Append("<p>" & System.Net.WebUtility.HtmlEncode(lo_Head(li_Line)) & "</p>")
-            Next
-            For Each lo_Table As DataTable In fo_Data
-                lo_Html.Append("<table border=""1""><tr>")
-                For Each lo_Column As DataColumn In lo_Table.Columns
-                    lo_Html.Append("<th>" & System.Net.WebUtility.HtmlEncode(lo_Column.ColumnName) & "</th>")
-                Next
-                lo_Html.Append("</tr>")
-                For Each lo_Row As DataRow In lo_Table.Rows
-                    lo_Html.Append("<tr>")
-                    For Each lo_Value As Object In lo_Row.ItemArray
-                        lo_Html.Append("<td>" & System.Net.WebUtility.HtmlEncode(Convert.ToString(lo_Value)) & "</td>")
-                    Next
-                    lo_Html.Append("</tr>")
-                Next
-                lo_Html.Append("</table>")
             Next
             Return lo_Html.ToString
         End Function
@@ -137,17 +102,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
             End If
 
             Dim lo_Lines As List(Of String) = fo_HeadLines()
-            For Each lo_Table As DataTable In fo_Data
-                lo_Lines.Add("")
-                Dim lo_Cells As New List(Of String)
-                For Each lo_Column As DataColumn In lo_Table.Columns
-                    lo_Cells.Add(lo_Column.ColumnName)
-                Next
-                lo_Lines.Add(String.Join(" | ", lo_Cells))
-                For Each lo_Row As DataRow In lo_Table.Rows
-                    lo_Lines.Add(String.Join(" | ", Array.ConvertAll(lo_Row.ItemArray, Function(v) Convert.ToString(v))))
-                Next
-            Next
 
             ' One page of 60 lines each in Courier; every character is one byte (Latin-1), so string
             ' lengths are byte offsets.
