@@ -10,7 +10,6 @@ Imports System.Text.RegularExpressions
 <Collection("Site")>
 Public Class BillingTests
     Private ReadOnly Site As Site
-    Private Shared Seeded As Boolean
 
     ' March 2025 work of BLE1 (rate 100) for clients BLC1-BLC8; BLP2 has an entry not yet approved.
     Private Const Lists As String =
@@ -36,28 +35,11 @@ Public Class BillingTests
     End Sub
 
     Private Function Login() As Browser
-        Dim b = Session.LoginAsSupervisor(Site)
-        SyncLock Lists
-            If Not Seeded Then
-                For Each statement In Lists.Split(";"c)
-                    Site.Query(statement)
-                Next
-                Seeded = True
-            End If
-        End SyncLock
-        Return b
+        Return Session.LoginAndSeed(Site, Lists)
     End Function
 
     Private Function Q(sql As String) As DataRowCollection
         Return Site.Query(sql).Rows
-    End Function
-
-    Private Shared Function F(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d = New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
     End Function
 
     Private Shared Function Box(b As Browser, name As String) As String
@@ -69,16 +51,16 @@ Public Class BillingTests
     Private Function Review(client As String) As Browser
         Dim b = Login()
         b.Get("Billing/BR.aspx")
-        b.PostBack("lnkRefresh", "", F("txtIDFrom", client, "txtIDTo", client, "cmbPeriod", "Custom", "txtDateFrom", "3/1/2025", "txtDateTo", "3/31/2025"))
+        b.PostBack("lnkRefresh", "", Fields("txtIDFrom", client, "txtIDTo", client, "cmbPeriod", "Custom", "txtDateFrom", "3/1/2025", "txtDateTo", "3/31/2025"))
         Return b
     End Function
 
     ' A manual invoice of one line for a project; returns its number.
     Private Function ManualInvoice(b As Browser, project As String, units As String, rate As String, tax As String) As String
         b.Get("Billing/ManualInvoice.aspx")
-        b.PostBack("txtProjectID", "", F("txtProjectID", project))
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", project))
         Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Work", row & "txtNewUnits", units, row & "txtNewRate", rate,
+        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Work", row & "txtNewUnits", units, row & "txtNewRate", rate,
                                               row & "txtNewAmount", CStr(CDec(units) * CDec(rate)), row & "txtNewTaxPerc", tax))
         Dim number = Box(b, "txtInv")
         b.PostBack("lnkProcess")
@@ -89,7 +71,7 @@ Public Class BillingTests
     ' Invoice review listing one invoice, selected.
     Private Function Invoice(b As Browser, number As String) As Browser
         b.Get("Billing/InvReview.aspx")
-        b.PostBack("lnkRefresh", "", F("chkInv", "on", "lbInvNo", number))
+        b.PostBack("lnkRefresh", "", Fields("chkInv", "on", "lbInvNo", number))
         b.PostBack("gridIR$ctl02$lnkSelect")
         Return b
     End Function
@@ -100,7 +82,7 @@ Public Class BillingTests
         Assert.Equal("200", Box(b, "gridBR$ctl02$txtAmtNextDue"))
         Assert.Equal("480", Box(b, "gridBR$ctl03$txtAmtNextDue"))
         Assert.DoesNotContain("gridBR$ctl04$", b.Html)
-        b.PostBack("gridBR$ctl03$txtDiscount", "", F("gridBR$ctl03$txtDiscount", "30"))
+        b.PostBack("gridBR$ctl03$txtDiscount", "", Fields("gridBR$ctl03$txtDiscount", "30"))
         Assert.Equal("$450.00", Box(b, "gridBR$ctl03$txtAmtNextDue"))
         Assert.Equal("L", Q("SELECT TEBillStatus FROM TimeEntry WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000002}'")(0)(0))
         Assert.Equal("N", Q("SELECT TEBillStatus FROM TimeEntry WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000003}'")(0)(0))
@@ -109,7 +91,7 @@ Public Class BillingTests
     <Fact>
     Public Sub BillingReviewProcessesTheTickedBillsIntoNumberedInvoices()
         Dim b = Review("BLC2")
-        b.PostBack("lnkProcess", "", F("gridBR$ctl02$chkBill", "on", "gridBR$ctl03$chkBill", "on", "gridBR$ctl03$txtDiscount", "30"))
+        b.PostBack("lnkProcess", "", Fields("gridBR$ctl02$chkBill", "on", "gridBR$ctl03$chkBill", "on", "gridBR$ctl03$txtDiscount", "30"))
         Dim r = Q("SELECT ProjectID, TransactionInvNum, TransactionInvBillAmt * 1, ServiceAmt * 1, ExpAmt * 1, TransactionInvDiscount * 1, IsDraft * 1, TransactionID FROM TransactionTable WHERE ClientID = 'BLC2' ORDER BY ProjectID")
         Assert.Equal({"BLP3", "250", "200", "50", "0", "0"}, {r(0)(0), r(0)(2), r(0)(3), r(0)(4), r(0)(5), r(0)(6)}.Select(Function(v) v.ToString()))
         Assert.Equal({"BLP4", "450", "480", "0", "30"}, {r(1)(0), r(1)(2), r(1)(3), r(1)(4), r(1)(5)}.Select(Function(v) v.ToString()))
@@ -123,7 +105,7 @@ Public Class BillingTests
     <Fact>
     Public Sub BillingReviewDraftInvoiceKeepsItsNumberInBrackets()
         Dim b = Review("BLC3")
-        b.PostBack("lnkProcessDraft", "", F("gridBR$ctl02$chkBill", "on"))
+        b.PostBack("lnkProcessDraft", "", Fields("gridBR$ctl02$chkBill", "on"))
         Dim r = Q("SELECT TransactionInvNum, IsDraft * 1, TransactionInvBillAmt * 1 FROM TransactionTable WHERE ProjectID = 'BLP5'")(0)
         Assert.Matches("^<\d+>$", r(0).ToString())
         Assert.Equal({"-1", "100"}, {r(1).ToString(), r(2).ToString()})
@@ -135,10 +117,10 @@ Public Class BillingTests
         Site.Query("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('FRMBILLREV_AUTO_COMPLETED', '-1')")
         Try
             b = Review("BLC4")
-            b.PostBack("lnkProcess", "", F("gridBR$ctl02$chkBill", "on"))
+            b.PostBack("lnkProcess", "", Fields("gridBR$ctl02$chkBill", "on"))
             Assert.Contains("have been billed 100% of the Contract Amount", b.Html)
             Assert.Equal("Active", Q("SELECT ProjectStatus FROM Project WHERE ProjectID = 'BLP6'")(0)(0))
-            b.Post(F("hid_f", "1"))
+            b.Post(Fields("hid_f", "1"))
             Assert.Equal("Completed", Q("SELECT ProjectStatus FROM Project WHERE ProjectID = 'BLP6'")(0)(0))
         Finally
             Site.Query("DELETE FROM BQSTable WHERE ParamName = 'FRMBILLREV_AUTO_COMPLETED'")
@@ -165,12 +147,12 @@ Public Class BillingTests
     Public Sub ManualInvoiceSavesItsLinesWithTaxAndDiscount()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
-        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP8"))
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
         Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Design", row & "txtNewUnits", "2", row & "txtNewRate", "100", row & "txtNewAmount", "200", row & "txtNewTaxPerc", "10"))
+        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Design", row & "txtNewUnits", "2", row & "txtNewRate", "100", row & "txtNewAmount", "200", row & "txtNewTaxPerc", "10"))
         row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Prints", row & "txtNewUnits", "1", row & "txtNewRate", "50", row & "txtNewAmount", "50", row & "txtNewTaxPerc", "0", row & "chkNewIsExpense", "on"))
-        b.PostBack("calTotalAmt_Disc", "", F("mskDisc", "25"))
+        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Prints", row & "txtNewUnits", "1", row & "txtNewRate", "50", row & "txtNewAmount", "50", row & "txtNewTaxPerc", "0", row & "chkNewIsExpense", "on"))
+        b.PostBack("calTotalAmt_Disc", "", Fields("mskDisc", "25"))
         Assert.Equal("$245.00", Box(b, "lblBalDue"))
         Dim number = Box(b, "txtInv")
         b.PostBack("lnkProcess")
@@ -185,8 +167,8 @@ Public Class BillingTests
     Public Sub ManualInvoiceBillsTheApprovedTimeOfItsPeriod()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
-        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP9"))
-        b.PostBack("lnkRefreshTE", "", F("ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP9"))
+        b.PostBack("lnkRefreshTE", "", Fields("ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
         Assert.Equal("$150.00", Box(b, "lblTotal"))
         Dim number = Box(b, "txtInv")
         b.PostBack("lnkProcess")
@@ -207,9 +189,9 @@ Public Class BillingTests
     Public Sub ManualInvoicePrintProcessesAndOpensTheInvoice()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
-        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP8"))
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
         Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", F(row & "txtNewDescription", "Visit", row & "txtNewUnits", "1", row & "txtNewRate", "80", row & "txtNewAmount", "80", row & "txtNewTaxPerc", "0"))
+        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Visit", row & "txtNewUnits", "1", row & "txtNewRate", "80", row & "txtNewAmount", "80", row & "txtNewTaxPerc", "0"))
         Dim number = Box(b, "txtInv")
         b.PostBack("lnkPrint")
         Assert.Contains("Report_View.aspx", b.Html)
@@ -222,9 +204,9 @@ Public Class BillingTests
         Dim number = ManualInvoice(b, "BLP8", "3", "100", "0")
         Invoice(b, number)
         Assert.Contains("300.00", b.Html)
-        b.PostBack("lnkApprove", "", F("gridIR$ctl02$chkSelected", "on"))
+        b.PostBack("lnkApprove", "", Fields("gridIR$ctl02$chkSelected", "on"))
         Assert.Equal({"2", "SUPERVISOR"}, Q("SELECT ApprovalStatus, ApprovedBy FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
-        b.PostBack("lnkUpdateInvNo", "", F("gridIR$ctl02$txtInvoiceNo", "BL-" & number))
+        b.PostBack("lnkUpdateInvNo", "", Fields("gridIR$ctl02$txtInvoiceNo", "BL-" & number))
         Assert.Equal(1, Q("SELECT * FROM TransactionTable WHERE TransactionInvNum = 'BL-" & number & "'").Count)
     End Sub
 
@@ -234,7 +216,7 @@ Public Class BillingTests
         Dim number = ManualInvoice(b, "BLP8", "1", "70", "0")
         Invoice(b, number).PostBack("lnkMarkPrinted")
         Assert.Equal("B", Q("SELECT TransactionInvSendBillFlag FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0)(0))
-        Invoice(b, number).PostBack("lnkUpdateInvNo", "", F("gridIR$ctl02$txtInvoiceNo", "X" & number))
+        Invoice(b, number).PostBack("lnkUpdateInvNo", "", Fields("gridIR$ctl02$txtInvoiceNo", "X" & number))
         Assert.Contains("You can not change invoice number on a posted invoice", b.Html)
         Assert.Equal(0, Q("SELECT * FROM TransactionTable WHERE TransactionInvNum = 'X" & number & "'").Count)
     End Sub
@@ -243,8 +225,8 @@ Public Class BillingTests
     Public Sub InvoiceReviewReverseDeletesTheInvoiceAndReleasesItsTime()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
-        b.PostBack("txtProjectID", "", F("txtProjectID", "BLP10"))
-        b.PostBack("lnkRefreshTE", "", F("ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP10"))
+        b.PostBack("lnkRefreshTE", "", Fields("ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
         Dim number = Box(b, "txtInv")
         b.PostBack("lnkProcess")
         b.Click("btnYes")
@@ -263,7 +245,7 @@ Public Class BillingTests
         Invoice(b, number).PostBack("lnkMemorize")
         Assert.Contains("MemorizedInvoicesMain.aspx?TransactionID=", b.Url)
         Assert.Equal(number, Box(b, "txtInvoice"))
-        Invoice(b, number).PostBack("lnkSubmit", "", F("gridIR$ctl02$chkSelected", "on"))
+        Invoice(b, number).PostBack("lnkSubmit", "", Fields("gridIR$ctl02$chkSelected", "on"))
         Assert.Contains("SubmitForm.aspx?pIR=InvoiceReview", b.Url)
     End Sub
 
@@ -273,11 +255,11 @@ Public Class BillingTests
         Dim number = ManualInvoice(b, "BLP8", "2", "50", "0")
         Dim id = Q("SELECT TransactionID FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0)(0).ToString().Trim("{"c, "}"c)
         b.Get("Billing/MemorizedInvoicesMain.aspx?TransactionID=" & id & "&TransactionInvNum=" & number & "&TransactionInvBillAmt=100&CalledFrom=MI")
-        b.PostBack("lnkSave", "", F("txtName", "BL monthly " & number, "ddFrequency", "Monthly", "ddStartMonth", "3", "ddStartDay", "1", "ddStartYear", "2025", "txtProcessedByEmp", "SUPERVISOR"))
+        b.PostBack("lnkSave", "", Fields("txtName", "BL monthly " & number, "ddFrequency", "Monthly", "ddStartMonth", "3", "ddStartDay", "1", "ddStartYear", "2025", "txtProcessedByEmp", "SUPERVISOR"))
         Assert.Equal({"Monthly", "2025-03-01", "1"}, Q("SELECT Frequency, date(StartDate), AlertType FROM RecurringSchedules WHERE RecurringName = 'BL monthly " & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
         b.Get("Billing/MemorizedInvoicesList.aspx")
         Dim box = Regex.Match(b.Html, "name=""(gridMI\$ctl\d+\$)chkB""[^>]*>(?:(?!</tr>).)*BL monthly " & number, RegexOptions.Singleline).Groups(1).Value
-        b.PostBack("lnkProcess", "", F(box & "chkB", "on"))
+        b.PostBack("lnkProcess", "", Fields(box & "chkB", "on"))
         Assert.Equal({"100", "2025-03-01"}, Q("SELECT TransactionInvBillAmt * 1, date(InvoiceDate) FROM TransactionTable WHERE ProjectID = 'BLP8' AND InvoiceDate = '2025-03-01 00:00:00'")(0).ItemArray.Select(Function(v) v.ToString()))
         Assert.NotEqual("0", Q("SELECT ProcessCounter FROM RecurringSchedules WHERE RecurringName = 'BL monthly " & number & "'")(0)(0).ToString())
     End Sub
@@ -295,14 +277,14 @@ Public Class BillingTests
     Public Sub ChartOfAccountsAddsEditsAndDeletesAccounts()
         Dim b = Login()
         b.Get("ChartofAccounts/ChartofAccounts.aspx")
-        b.PostBack("lnkSave", "", F("txtaccno", "BL100", "txtaccname", ""))
+        b.PostBack("lnkSave", "", Fields("txtaccno", "BL100", "txtaccname", ""))
         Assert.Contains("Account Type, Account Number and Account Name are required fields", b.Html)
-        b.PostBack("lnkSave", "", F("txtaccno", "BL100", "txtaccname", "Bank", "DDAcctype", "0"))
-        b.PostBack("lnkSave", "", F("txtaccno", "BL110", "txtaccname", "Petty", "DDAcctype", "0", "DDSubAcctOf", "BL100"))
+        b.PostBack("lnkSave", "", Fields("txtaccno", "BL100", "txtaccname", "Bank", "DDAcctype", "0"))
+        b.PostBack("lnkSave", "", Fields("txtaccno", "BL110", "txtaccname", "Petty", "DDAcctype", "0", "DDSubAcctOf", "BL100"))
         Assert.Equal("BL100", Q("SELECT ParentAccountID FROM AccountList WHERE AccountID = 'BL110'")(0)(0))
         Dim node = Function(name As String) Regex.Match(b.Html, "&#39;TreeView1&#39;,&#39;(sel\|[0-9_]+)&#39;\)[^>]*>\s*" & name).Groups(1).Value
         b.PostBack("TreeView1", node("BL100"))
-        b.PostBack("lnkUpdate", "", F("txtaccname", "Bank account"))
+        b.PostBack("lnkUpdate", "", Fields("txtaccname", "Bank account"))
         Assert.Equal("Bank account", Q("SELECT AccountName FROM AccountList WHERE AccountID = 'BL100'")(0)(0))
         b.PostBack("TreeView1", node("BL100"))
         b.PostBack("lnkDelete")
@@ -316,13 +298,13 @@ Public Class BillingTests
     Public Sub ServiceFeeScheduleAddsEditsAndDeletesARate()
         Dim b = Login()
         b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
-        b.PostBack("FSID", "", F("FSID", "BLFS"))
+        b.PostBack("FSID", "", Fields("FSID", "BLFS"))
         b.PostBack("lnkNew")
-        b.PostBack("txtEmp", "", F("txtEmp", "BLE1"))
-        b.PostBack("lnkSave", "", F("txtActivity", "GEN:COMP", "txtNewBillRate", "150", "txtNewBRMult", "", "txtNewCostRate", "60", "txtNewOTMul", "1.5", "txtNewMinHrs", "2", "txtNewMemo", "senior"))
+        b.PostBack("txtEmp", "", Fields("txtEmp", "BLE1"))
+        b.PostBack("lnkSave", "", Fields("txtActivity", "GEN:COMP", "txtNewBillRate", "150", "txtNewBRMult", "", "txtNewCostRate", "60", "txtNewOTMul", "1.5", "txtNewMinHrs", "2", "txtNewMemo", "senior"))
         Assert.Equal({"BLE1", "GEN:COMP", "150", "60", "1.5", "2", "senior"}, Q("SELECT EmployeeId, ActivityId, FSBillRate * 1, FSCostRate * 1, FSOTMulti, FSMinHours, FSMemo FROM FeeScheduleDetail WHERE FSID = 'BLFS'")(0).ItemArray.Select(Function(v) v.ToString()))
         b.PostBack("SFSGrid$ctl01$lnkSelect")
-        b.PostBack("lnkUpdate", "", F("txtNewBillRate", "175", "txtNewBRMult", ""))
+        b.PostBack("lnkUpdate", "", Fields("txtNewBillRate", "175", "txtNewBRMult", ""))
         Assert.Equal("175", Q("SELECT FSBillRate * 1 FROM FeeScheduleDetail WHERE FSID = 'BLFS'")(0)(0).ToString())
         b.PostBack("SFSGrid$ctl01$lnkSelect")
         b.PostBack("lnkDelete")
@@ -333,9 +315,9 @@ Public Class BillingTests
     Public Sub ExpenseFeeScheduleIsAddedOnceWithAnId()
         Dim b = Login()
         b.Get("FeeSchedule/frmAddNewEFS.aspx")
-        b.PostBack("lnk_Nsave", "", F("txtNewScheduleID", "", "txtNewScheduleDesc", "No id"))
+        b.PostBack("lnk_Nsave", "", Fields("txtNewScheduleID", "", "txtNewScheduleDesc", "No id"))
         Assert.Equal(0, Q("SELECT * FROM FeeScheduleExp WHERE FSName = 'No id'").Count)
-        b.PostBack("lnk_Nsave", "", F("txtNewScheduleID", "BLEFS", "txtNewScheduleDesc", "Mileage"))
+        b.PostBack("lnk_Nsave", "", Fields("txtNewScheduleID", "BLEFS", "txtNewScheduleDesc", "Mileage"))
         Assert.Contains("RefreshOpener()", b.Html)
         Assert.Equal("Mileage", Q("SELECT FSName FROM FeeScheduleExp WHERE FSExpID = 'BLEFS'")(0)(0))
     End Sub

@@ -9,14 +9,6 @@ Public Class ClientsVendorsTests
         Me.Site = site
     End Sub
 
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>Clicks an image button (posted as name.x / name.y).</summary>
     Private Shared Function ClickImage(b As Browser, name As String, ParamArray pairs() As String) As String
         Dim d = Fields(pairs)

@@ -33,14 +33,6 @@ Public Class ExpenseTests
         Return b
     End Function
 
-    Private Shared Function F(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>A cell of the expense grid's row n (0 = first).</summary>
     Private Shared Function G(n As Integer, field As String) As String
         Return "gridELSimple$ctl0" & (n + 2) & "$" & field
@@ -49,8 +41,8 @@ Public Class ExpenseTests
     ''' <summary>Opens the expense log on emp's week and saves MEAL units on its first two days.</summary>
     Private Sub SaveWeek(b As Browser, emp As String, first As String, second As String)
         b.Get("TimeExpense/SimpleEL.aspx")
-        b.PostBack("txtEmpProj", "", F("txtEmpProj", emp))
-        b.PostBack("lnkSave", "", F(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), first, G(0, "H1"), second))
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", emp))
+        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), first, G(0, "H1"), second))
     End Sub
 
     Private Function Rows(sql As String) As String()
@@ -61,14 +53,14 @@ Public Class ExpenseTests
     Public Sub ExpenseLogSavesUpdatesAndDeletesAWeeksEntries()
         Dim b = Login("EL1")
         b.Get("TimeExpense/SimpleEL.aspx")
-        b.PostBack("txtEmpProj", "", F("txtEmpProj", "EL1"))
-        b.PostBack("lnkSave", "", F(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2", G(0, "H1"), "1",
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL1"))
+        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2", G(0, "H1"), "1",
                                     G(1, "txtProjectID"), "P1", G(1, "txtExpID"), "MILES", G(1, "H2"), "3"))
         Assert.Contains("associated costs equal to zero", b.Html)
         Dim entries = "SELECT ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt, CAST(ELBillable AS INT), ELTax1, ApprovalStatus FROM ExpenseLog WHERE EmployeeID = 'EL1' ORDER BY ELDate"
         Assert.Equal({"MEAL|2|25|10|55|-1|5|0", "MEAL|1|25|10|27.5|-1|5|0"}, Rows(entries))
         b.PostBack("lnkRefresh")
-        b.PostBack("lnkSave", "", F(G(0, "H0"), "4", G(0, "H1"), "", G(0, "ELMemo0"), "Client lunch", G(0, "hdnELMoreOptions0"), "-1|0|-1|0|-1|N"))
+        b.PostBack("lnkSave", "", Fields(G(0, "H0"), "4", G(0, "H1"), "", G(0, "ELMemo0"), "Client lunch", G(0, "hdnELMoreOptions0"), "-1|0|-1|0|-1|N"))
         Assert.Equal({"MEAL|4|25|10|110|-1|5|0"}, Rows(entries))
         Assert.Equal({"Client lunch|-1"}, Rows("SELECT ELMemo, CAST(Reimbursable AS INT) FROM ExpenseLog WHERE EmployeeID = 'EL1'"))
     End Sub
@@ -78,14 +70,14 @@ Public Class ExpenseTests
         Login("EL2")
         Dim m = Site.NewClient()
         m.Get("Mobile/Default.aspx")
-        m.Click("bn_login", F("Txt_Userid", "EL2", "Txt_Passcode", "el2"))
+        m.Click("bn_login", Fields("Txt_Userid", "EL2", "Txt_Passcode", "el2"))
         m.Get("Mobile/mAddEditEL.aspx")
-        m.Click("cmdSave", F("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "3", "txtCost", "20", "txtMU", "5", "txtELDescription", "Taxi"))
+        m.Click("cmdSave", Fields("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "3", "txtCost", "20", "txtMU", "5", "txtELDescription", "Taxi"))
         Assert.Contains("mExpViewer.aspx", m.Url)
         Assert.Contains("Taxi", m.Html)
         Assert.Equal({"P1|MEAL|3|20|5|63"}, Rows("SELECT ProjectID, ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt FROM ExpenseLog WHERE EmployeeID = 'EL2'"))
         m.PostBack("gridEL$ctl02$ctl00")
-        m.Click("cmdSave", F("txtUnits", "5"))
+        m.Click("cmdSave", Fields("txtUnits", "5"))
         Assert.Equal({"5|105"}, Rows("SELECT ELUnits, ELChgAmt FROM ExpenseLog WHERE EmployeeID = 'EL2'"))
     End Sub
 
@@ -94,13 +86,13 @@ Public Class ExpenseTests
         Dim b = Login("EL3")
         SaveWeek(b, "EL3", "1", "2")
         b.Get("TimeExpense/Reviewer.aspx")
-        b.PostBack("lnkRefresh", "", F("txtFrom", "EL3", "txtTo", "EL3", "ddFromYear", (Today.Year - 1).ToString(), "ddToYear", (Today.Year + 1).ToString()))
+        b.PostBack("lnkRefresh", "", Fields("txtFrom", "EL3", "txtTo", "EL3", "ddFromYear", (Today.Year - 1).ToString(), "ddToYear", (Today.Year + 1).ToString()))
         Assert.Contains("EL3", b.Html)
-        b.PostBack("lnkApprove", "", F("grdReviewer$ctl02$chkApproved", "on"))
+        b.PostBack("lnkApprove", "", Fields("grdReviewer$ctl02$chkApproved", "on"))
         Assert.Equal({"1|0|0|", "2|2|-1|SUPERVISOR"}, Rows("SELECT ELUnits, ApprovalStatus, CAST(ELPosted AS INT), ApprovedBy FROM ExpenseLog WHERE EmployeeID = 'EL3' ORDER BY ELDate"))
         b.PostBack("LnkBtnShowMoreCols")
         Assert.Contains("ColumnChooser.aspx", b.Html)
-        b.PostBack("cmbViewBy", "", F("cmbViewBy", "Employee Groups"))
+        b.PostBack("cmbViewBy", "", Fields("cmbViewBy", "Employee Groups"))
         Assert.Matches("<select name=""cmbFrom""[^>]*>\s*<option[^>]*></option>\s*<option value=""ALL \|\. All Employees""", b.Html)
         Assert.DoesNotContain("name=""txtFrom""", b.Html)
     End Sub
@@ -111,7 +103,7 @@ Public Class ExpenseTests
         SaveWeek(b, "EL4", "1", "2")
         b.PostBack("lnkSubmit")
         Assert.Contains("SubmitForm.aspx", b.Url)
-        b.PostBack("lnkOK", "", F("Submit", "rbSubmitTo", "cmbEmp", Regex.Match(b.Html, "value=""(BOSS [^""]*)""").Groups(1).Value))
+        b.PostBack("lnkOK", "", Fields("Submit", "rbSubmitTo", "cmbEmp", Regex.Match(b.Html, "value=""(BOSS [^""]*)""").Groups(1).Value))
         Assert.Equal({"1|BOSS", "1|BOSS"}, Rows("SELECT ApprovalStatus, ApprovedBy FROM ExpenseLog WHERE EmployeeID = 'EL4'"))
         Assert.Contains("Subject: SUPERVISOR has submitted expense for your approval", Mail.WaitFor("boss@example.com"))
     End Sub
@@ -120,10 +112,10 @@ Public Class ExpenseTests
     Public Sub TimeOffIsRequestedMailedAndReviewed()
         Dim b = Login("EL5")
         b.Get("PTO/PTORequest.aspx")
-        b.PostBack("lnkSend", "", F("txtEmpTo", "BOSS"))
+        b.PostBack("lnkSend", "", Fields("txtEmpTo", "BOSS"))
         Assert.Contains("Please select the requested employee ID.", b.Html)
-        b.PostBack("txtEmpFrom", "", F("txtEmpFrom", "EL5"))
-        b.PostBack("lnkSend", "", F("txtEmpTo", "BOSS", "txtAreaPTORequest", "Family trip"))
+        b.PostBack("txtEmpFrom", "", Fields("txtEmpFrom", "EL5"))
+        b.PostBack("lnkSend", "", Fields("txtEmpTo", "BOSS", "txtAreaPTORequest", "Family trip"))
         Assert.Equal({"BOSS|1|Family trip"}, Rows("SELECT ApprovedBy, ApprovalStatus, RequestMemo FROM PTORequests WHERE EmployeeID = 'EL5'"))
         Assert.Equal({"BOSS|6"}, Rows("SELECT MessageTo, MessageAction FROM MessageTable WHERE MessageFrom = 'EL5'"))
         b.Click("btnYesConfirm")
@@ -131,10 +123,10 @@ Public Class ExpenseTests
         b.PostBack("lnkSend")
         Assert.Contains("Subject: Approver:- BOSS has a Personal Time off request waiting for approval", Mail.WaitFor("boss@example.com"))
         b.Get("PTO/PTOReview.aspx")
-        b.PostBack("lnkApprove", "", F("gridPTOReview$ctl02$chkSelect", "on"))
+        b.PostBack("lnkApprove", "", Fields("gridPTOReview$ctl02$chkSelect", "on"))
         Assert.Equal({"2|SUPERVISOR"}, Rows("SELECT ApprovalStatus, ApprovedBy FROM PTORequests WHERE EmployeeID = 'EL5'"))
-        b.PostBack("lnkUnapprove", "", F("gridPTOReview$ctl02$chkSelect", "on"))
-        b.PostBack("lnkReject", "", F("gridPTOReview$ctl02$chkSelect", "on", "HiddenMessage", "0"))
+        b.PostBack("lnkUnapprove", "", Fields("gridPTOReview$ctl02$chkSelect", "on"))
+        b.PostBack("lnkReject", "", Fields("gridPTOReview$ctl02$chkSelect", "on", "HiddenMessage", "0"))
         Assert.Equal({"4"}, Rows("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'EL5'"))
     End Sub
 
@@ -157,7 +149,7 @@ Public Class ExpenseTests
     Public Sub AMessageIsSentReadAndAnswered()
         Dim b = Login("EL7")
         b.Get("Message/MessageCompose.aspx")
-        Dim recipient = F("gridEmployee$ctl01$chkSelect", "on")
+        Dim recipient = Fields("gridEmployee$ctl01$chkSelect", "on")
         b.PostBack("lnkSend", "", recipient)
         Assert.Contains("Cannot send a blank message", b.Html)
         recipient("txtMessage") = "Lunch at noon"
@@ -180,8 +172,8 @@ Public Class ExpenseTests
         Upload(b, "FileAttach/UploadFile.aspx?ID=&Type=EMAIL", "notes.txt", "see the list")
         Dim path = Regex.Unescape(Regex.Match(b.Html, "AttachmentTempName'\)\.value='([^']*)'").Groups(1).Value)
         b.Get("WebiReports/frmGlobalEmail.aspx?EasyName=Expense%20Codes&FullFileName=Lists%5CExpense%20Codes.rpt&EmailType=0&FileName=ExpenseCodes")
-        b.Post(F("AttachmentTempName", path))
-        b.PostBack("lnkSend", "", F("txtTo", "carol@example.com", "txtMessage", "The codes."))
+        b.Post(Fields("AttachmentTempName", path))
+        b.PostBack("lnkSend", "", Fields("txtTo", "carol@example.com", "txtMessage", "The codes."))
         Dim sent = Mail.WaitFor("carol@example.com")
         Assert.Contains("Subject: Expense Codes", sent)
         Assert.Contains("filename=ExpenseCodes.pdf", sent)
@@ -191,7 +183,7 @@ Public Class ExpenseTests
     ''' <summary>Posts a file to an upload page as its form does.</summary>
     Private Sub Upload(b As Browser, path As String, name As String, content As String)
         b.Get(path)
-        b.Post(F("cmdAttach", "Attach"), Tuple.Create("myFile", name, Encoding.ASCII.GetBytes(content)))
+        b.Post(Fields("cmdAttach", "Attach"), Tuple.Create("myFile", name, Encoding.ASCII.GetBytes(content)))
     End Sub
 End Class
 

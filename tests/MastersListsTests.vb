@@ -7,7 +7,6 @@ Imports System.Text.RegularExpressions
 <Collection("Site")>
 Public Class MastersListsTests
     Private ReadOnly Site As Site
-    Private Shared Seeded As Boolean
 
     ' The lists the jobs work on: ML activities and expenses, two employees (MLA manages project MLP), one group of each.
     Private Const Lists As String =
@@ -34,29 +33,12 @@ Public Class MastersListsTests
     End Sub
 
     Private Function Login() As Browser
-        Dim b = Session.LoginAsSupervisor(Site)
-        SyncLock Lists
-            If Not Seeded Then
-                For Each statement In Lists.Split(";"c)
-                    Site.Query(statement)
-                Next
-                Seeded = True
-            End If
-        End SyncLock
-        Return b
+        Return Session.LoginAndSeed(Site, Lists)
     End Function
 
     Private Function Value(sql As String) As String
         Dim t = Site.Query(sql)
         Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0).ToString())
-    End Function
-
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d = New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
     End Function
 
     ' Clicks an image button (the browser posts where on the image the click was).

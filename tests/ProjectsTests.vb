@@ -8,7 +8,6 @@ Imports System.Text.RegularExpressions
 <Collection("Site")>
 Public Class ProjectsTests
     Private ReadOnly Site As Site
-    Private Shared Seeded As Boolean
 
     ' PJL1-3 for the list (PJL3 has time, so it can't be deleted), PJG1 groups, PJJ1-3 the journal, PJN1-3 allocations,
     ' PJK1 is renamed; budgets PJB1-5 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
@@ -43,29 +42,12 @@ Public Class ProjectsTests
     End Sub
 
     Private Function Login() As Browser
-        Dim b = Session.LoginAsSupervisor(Site)
-        SyncLock Data
-            If Not Seeded Then
-                For Each statement In Data.Split(";"c)
-                    Site.Query(statement)
-                Next
-                Seeded = True
-            End If
-        End SyncLock
-        Return b
+        Return Session.LoginAndSeed(Site, Data)
     End Function
 
     Private Function Scalar(sql As String) As String
         Dim t = Site.Query(sql)
         Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0).ToString())
-    End Function
-
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d = New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
     End Function
 
     ' The name prefix (grid$ctlNN$) of the grid row that shows the text.

@@ -25,27 +25,19 @@ Public Class ReportsTests
         Return b
     End Function
 
-    Private Shared Function Form(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim d = New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>Range filters on a date and a Yes/No field, picked items of another: the new data file's GEN activities.</summary>
     <Fact>
     Public Sub MoreReportsPreviewsThePickedReportWithTheFiltersSet()
         Dim b = OpenReport("Activities", "Activity.ActivityID", "Activity.ActivityBillable", "TimeEntry.TEDate")
-        b.PostBack("cmbDate1", "", Form("cmbField1", "{TimeEntry.TEDate}", "cmbDate1", "Last Year"))
-        b.PostBack("cmbField3", "", Form("cmbField3", "{Activity.ActivityBillable} "))
-        b.PostBack("cmbField4", "", Form("cmbField4", "{Activity.ActivityID}", "cmbFrom3", "-1", "cmbTo3", "0"))
-        b.PostBack("OptDiscrete2", "", Form("Mode2", "OptDiscrete2"))
-        b.Post(Form("btnSelectItems2.x", "1", "btnSelectItems2.y", "1"))
+        b.PostBack("cmbDate1", "", Fields("cmbField1", "{TimeEntry.TEDate}", "cmbDate1", "Last Year"))
+        b.PostBack("cmbField3", "", Fields("cmbField3", "{Activity.ActivityBillable} "))
+        b.PostBack("cmbField4", "", Fields("cmbField4", "{Activity.ActivityID}", "cmbFrom3", "-1", "cmbTo3", "0"))
+        b.PostBack("OptDiscrete2", "", Fields("Mode2", "OptDiscrete2"))
+        b.Post(Fields("btnSelectItems2.x", "1", "btnSelectItems2.y", "1"))
         Dim boxes = Regex.Matches(b.Html, "name=""(gridSI\$\w+\$chkSel)""")
-        b.Post(Form("btnSelectItems2.x", "1", "btnSelectItems2.y", "1", boxes(0).Groups(1).Value, "on", boxes(2).Groups(1).Value, "on"))
+        b.Post(Fields("btnSelectItems2.x", "1", "btnSelectItems2.y", "1", boxes(0).Groups(1).Value, "on", boxes(2).Groups(1).Value, "on"))
         Assert.Contains("2 Items Selected", b.Html)
-        b.Post(Form("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", ""))
+        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", ""))
 
         Dim report = ReportView(b)
         Dim y = Today.Year - 1
@@ -57,8 +49,8 @@ Public Class ReportsTests
     <Fact>
     Public Sub MoreReportsGroupFilterPassesTheGroupsMembers()
         Dim b = OpenReport("Activity Groups", "Activity.ActivityID")
-        b.PostBack("cmbField7", "", Form("cmbField7", "{ActivityGroup.AGID}^Activity ID"))
-        b.Post(Form("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "TxtFrom5", "ALL", "TxtTo5", "ALL"))
+        b.PostBack("cmbField7", "", Fields("cmbField7", "{ActivityGroup.AGID}^Activity ID"))
+        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "TxtFrom5", "ALL", "TxtTo5", "ALL"))
 
         Dim report = ReportView(b)
         Assert.Contains("Selection: ({Activity.ActivityID} IN {?PARAM7})", report)

@@ -7,6 +7,7 @@ Public Class Session
     Public Const CompanyName As String = "Test Company"
     Public Const Password As String = "supervisor"
     Private Shared ReadOnly Started As New HashSet(Of String)
+    Private Shared ReadOnly Seeded As New HashSet(Of String)
 
     ''' <summary>The folder the first run types for the data file, attachments and logs.</summary>
     Public Shared Function DataFolder(site As Site) As String
@@ -23,6 +24,28 @@ Public Class Session
         b.Click("cmdOK", New Dictionary(Of String, String) From {{"txtID", "SUPERVISOR"}, {"txtPW", Password}})
         If Not b.Url.Contains("wbFrmMain.aspx") Then Throw New Exception("Login failed at " & b.Url & ": " & b.Html)
         Return b
+    End Function
+
+    ''' <summary>Logs in as SUPERVISOR and runs the ;-separated statements on the site, once per site.</summary>
+    Public Shared Function LoginAndSeed(site As Site, sql As String) As Browser
+        Dim b = LoginAsSupervisor(site)
+        SyncLock Seeded
+            If Seeded.Add(site.Root & sql) Then
+                For Each statement In sql.Split(";"c)
+                    site.Query(statement)
+                Next
+            End If
+        End SyncLock
+        Return b
+    End Function
+
+    ''' <summary>Form fields from name, value pairs.</summary>
+    Public Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d = New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
     End Function
 
     Private Shared Sub FirstRun(b As Browser, site As Site)

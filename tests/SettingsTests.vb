@@ -16,14 +16,6 @@ Public Class SettingsTests
         Return Session.LoginAsSupervisor(Site)
     End Function
 
-    Private Shared Function F(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d = New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>Clicks an image button as a browser does (name.x, name.y).</summary>
     Private Shared Function Img(b As Browser, name As String, Optional fields As Dictionary(Of String, String) = Nothing) As String
         Dim all = If(fields, New Dictionary(Of String, String))
@@ -67,7 +59,7 @@ Public Class SettingsTests
     Public Sub GlobalSettings_SavesTheNumberingAndTheEncryptedSmtpPassword()
         Dim b = Login()
         b.Get("GlobalSettings.aspx")
-        Img(b, "cmdSave", F("itxtLastPrintInvoice", "INV-{2000}", "txtOutGoingMailServer", "mail.example.com", "txtPassword", "secret"))
+        Img(b, "cmdSave", Fields("itxtLastPrintInvoice", "INV-{2000}", "txtOutGoingMailServer", "mail.example.com", "txtPassword", "secret"))
         Assert.Equal("INV-{2000}", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'GENERAL_LASTINVNUM'"))
         Assert.Equal("mail.example.com", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'SMTPOUTGOINGMAILSERVER'"))
         Dim stored = Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'SMTPPASSWORD'")
@@ -79,7 +71,7 @@ Public Class SettingsTests
         Dim config = Path.Combine(Site.Root, "web.config"), original = File.ReadAllText(config)
         Dim b = Login()
         b.Get("GlobalSettings.aspx")
-        Img(b, "cmdSave", F("ddCulture", "en-GB"))
+        Img(b, "cmdSave", Fields("ddCulture", "en-GB"))
         Dim saved = File.ReadAllText(config)
         File.WriteAllText(config, original)
         Assert.Contains("culture=""en-GB""", saved)
@@ -89,7 +81,7 @@ Public Class SettingsTests
     Public Sub GlobalSettings_RefusesAnInvoiceNumberWithoutBraces()
         Dim b = Login()
         b.Get("GlobalSettings.aspx")
-        Img(b, "cmdSave", F("itxtLastPrintInvoice", "INV-3000", "itxtMaxRecords", "77"))
+        Img(b, "cmdSave", Fields("itxtLastPrintInvoice", "INV-3000", "itxtMaxRecords", "77"))
         Assert.Contains("Please enclose the numerical part in curly brackets.", b.Html)
         Assert.NotEqual("77", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName = 'MAX_RECORDS'"))
     End Sub
@@ -101,8 +93,8 @@ Public Class SettingsTests
         Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, TEPosted) VALUES ('{A0000000-0000-0000-0000-000000000001}', 'SUPERVISOR', 'AAP', '2020-01-02', 2, 0)")
         Site.Query("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ELDate, ELUnits, ELPosted) VALUES ('{A0000000-0000-0000-0000-000000000002}', 'SUPERVISOR', 'AAP', '2020-01-02', 1, 0)")
         b.Get("GlobalSettings.aspx")
-        Img(b, "cmdApplyAutoApproveTE", F("chkTEAuto", "on"))
-        Img(b, "cmdApplyAutoApproveEL", F("chkAppExpLog", "on"))
+        Img(b, "cmdApplyAutoApproveTE", Fields("chkTEAuto", "on"))
+        Img(b, "cmdApplyAutoApproveEL", Fields("chkAppExpLog", "on"))
         Assert.Contains("Update was successful!", b.Html)
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM TimeEntry WHERE ProjectID = 'AAP' AND TEPosted = -1"))
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ExpenseLog WHERE ProjectID = 'AAP' AND ELPosted = -1"))
@@ -123,7 +115,7 @@ Public Class SettingsTests
         server.Start()
         Dim b = Login()
         b.Get("GlobalSettings.aspx")
-        Img(b, "cmdSave", F("txtOutGoingMailServer", "127.0.0.1", "txtPortNo", CType(sink.LocalEndpoint, IPEndPoint).Port.ToString(), "txtOutGoingEmailAdd", "admin@example.com", "ddDeliveryMethod", "Network", "ddAuthenticate", "Anonymous"))
+        Img(b, "cmdSave", Fields("txtOutGoingMailServer", "127.0.0.1", "txtPortNo", CType(sink.LocalEndpoint, IPEndPoint).Port.ToString(), "txtOutGoingEmailAdd", "admin@example.com", "ddDeliveryMethod", "Network", "ddAuthenticate", "Anonymous"))
         Img(b, "cmdTestSMTP")
         server.Join(30000)
         sink.Stop()
@@ -179,7 +171,7 @@ Public Class SettingsTests
     ' ---- CustomLabel.aspx
 
     Private Shared Sub SaveLabel(b As Browser, table As String, field As String, caption As String, Optional status As String = "0")
-        b.PostBack("lnkUpdate", fields:=F("lblTableName", table, "lblFieldName", field, "txtcaption", caption, "cmbDataType", "String", "txtMask", "", "hidoprstatus", status))
+        b.PostBack("lnkUpdate", fields:=Fields("lblTableName", table, "lblFieldName", field, "txtcaption", caption, "cmbDataType", "String", "txtMask", "", "hidoprstatus", status))
     End Sub
 
     <Fact>
@@ -207,12 +199,12 @@ Public Class SettingsTests
         SaveLabel(b, "Budget", "Caption", "Plan")
         SaveLabel(b, "Budget", "Custom1", "Phase")
         SaveLabel(b, "Purchase Order", "Caption", "Order")
-        b.PostBack("lnkDelete", fields:=F("lblTableName", "Budget", "lblFieldName", "Custom1", "hidoprstatus", "0"))
+        b.PostBack("lnkDelete", fields:=Fields("lblTableName", "Budget", "lblFieldName", "Custom1", "hidoprstatus", "0"))
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM CustomLabel WHERE cTableName = 'Budget'"))
-        b.PostBack("lnkDelete", fields:=F("lblTableName", "Budget", "lblFieldName", "", "hidoprstatus", "3"))
+        b.PostBack("lnkDelete", fields:=Fields("lblTableName", "Budget", "lblFieldName", "", "hidoprstatus", "3"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM CustomLabel WHERE cTableName = 'Budget'"))
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM CustomLabel WHERE cTableName = 'Purchase Order'"))
-        b.PostBack("lnkDelete", fields:=F("lblTableName", "Custom Label", "lblFieldName", "", "hidoprstatus", "2"))
+        b.PostBack("lnkDelete", fields:=Fields("lblTableName", "Custom Label", "lblFieldName", "", "hidoprstatus", "2"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM CustomLabel"))
         Assert.Contains("Data Deleted Successfully", b.Html)
     End Sub
@@ -227,7 +219,7 @@ Public Class SettingsTests
     Public Sub Terms_AddsATerm()
         Dim b = Login()
         b.Get("Terms.aspx")
-        b.PostBack(Named(b, "lnkInsert"), fields:=F(Named(b, "txtNewName"), "Net 10", Named(b, "txtNewDays"), "10"))
+        b.PostBack(Named(b, "lnkInsert"), fields:=Fields(Named(b, "txtNewName"), "Net 10", Named(b, "txtNewDays"), "10"))
         Assert.Equal("10", Scalar("SELECT GraceDays FROM TermsTable WHERE Name = 'Net 10'"))
         Assert.Contains(">Net 10<", b.Html)
     End Sub
@@ -240,7 +232,7 @@ Public Class SettingsTests
         b.Get("Terms.aspx")
         Dim row = RowControl(b, "Edit A", "ctl00").Replace("$ctl00", "")
         b.PostBack(row & "$ctl00")
-        b.PostBack(row & "$ctl00", fields:=F(row & "$txtEditName", "Edit A2", row & "$txtEditDays", "7"))
+        b.PostBack(row & "$ctl00", fields:=Fields(row & "$txtEditName", "Edit A2", row & "$txtEditDays", "7"))
         Assert.Equal("7", Scalar("SELECT GraceDays FROM TermsTable WHERE Name = 'Edit A2'"))
         Assert.Equal("6", Scalar("SELECT GraceDays FROM TermsTable WHERE Name = 'Edit B'"))
     End Sub
@@ -260,7 +252,7 @@ Public Class SettingsTests
         AddTermRow("Find Me", 1)
         AddTermRow("Other Z", 2)
         b.Get("Terms.aspx")
-        Img(b, "cmdFind", F("txtFind", "Find"))
+        Img(b, "cmdFind", Fields("txtFind", "Find"))
         Assert.Contains(">Find Me<", b.Html)
         Assert.DoesNotContain(">Other Z<", b.Html)
     End Sub
@@ -269,7 +261,7 @@ Public Class SettingsTests
     Public Sub Terms_RefusesGraceDaysBeyondAYear()
         Dim b = Login()
         b.Get("Terms.aspx")
-        b.PostBack(Named(b, "lnkInsert"), fields:=F(Named(b, "txtNewName"), "Too Long", Named(b, "txtNewDays"), "400"))
+        b.PostBack(Named(b, "lnkInsert"), fields:=Fields(Named(b, "txtNewName"), "Too Long", Named(b, "txtNewDays"), "400"))
         Assert.Contains("Value should  be between 0 to 365", b.Html)
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM TermsTable WHERE Name = 'Too Long'"))
     End Sub
@@ -289,14 +281,14 @@ Public Class SettingsTests
         Dim b = Login()
         Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, IsSub) VALUES ('WU1', 'Web', 'One', 0)")
         b.Get("WebUserMaint.aspx")
-        b.PostBack("ddRows", fields:=F("ddRows", "50"))
+        b.PostBack("ddRows", fields:=Fields("ddRows", "50"))
         Dim box = Regex.Match(b.Html, "name=""([^""]+ichkWebUsers)""[^>]*/></td><td>WU1<").Groups(1).Value
-        Img(b, "ibtnSave", F(box, "on"))
+        Img(b, "ibtnSave", Fields(box, "on"))
         Assert.Equal("WS2010E", Scalar("SELECT Misc1 FROM WebUsers WHERE EmployeeID = 'WU1'"))
         b.Get("WebUserMaint.aspx")
-        b.PostBack("ddRows", fields:=F("ddRows", "50"))
+        b.PostBack("ddRows", fields:=Fields("ddRows", "50"))
         Assert.Matches("name=""" & Regex.Escape(box) & """ checked=""checked""[^>]*/></td><td>WU1<", b.Html)
-        Img(b, "ibtnSave", F(box, ""))
+        Img(b, "ibtnSave", Fields(box, ""))
         Assert.Null(Scalar("SELECT Misc1 FROM WebUsers WHERE EmployeeID = 'WU1'"))
     End Sub
 
@@ -307,10 +299,10 @@ Public Class SettingsTests
         Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, IsSub) VALUES ('WF2', 'Contractor', -1)")
         b.Get("WebUserMaint.aspx")
         Dim shows = Regex.Matches(Regex.Match(b.Html, "name=""ddShowList"".*?</select>", RegexOptions.Singleline).Value, "value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
-        b.PostBack("ddShowList", fields:=F("ddShowList", shows(2)))
+        b.PostBack("ddShowList", fields:=Fields("ddShowList", shows(2)))
         Assert.Contains("<td>WF2</td>", b.Html)
         Assert.DoesNotContain("<td>WF1</td>", b.Html)
-        b.PostBack("ddShowList", fields:=F("ddShowList", shows(1)))
+        b.PostBack("ddShowList", fields:=Fields("ddShowList", shows(1)))
         Assert.Contains("<td>WF1</td>", b.Html)
         Assert.DoesNotContain("<td>WF2</td>", b.Html)
         For i = 1 To 3
@@ -329,7 +321,7 @@ Public Class SettingsTests
         Site.Query("INSERT INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (7, 'Night Shift', '1|0|')")
         Site.Query("INSERT INTO Employee (EmployeeID, IsSub, EmpNSS) VALUES ('NS1', 0, 'Night Shift')")
         b.Get("NamedSecuritySettingsPage.aspx")
-        Img(b, "btnDel", F("cmdTemplate", "Night Shift"))
+        Img(b, "btnDel", Fields("cmdTemplate", "Night Shift"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'Night Shift'"))
         Assert.Equal("Default", Scalar("SELECT EmpNSS FROM Employee WHERE EmployeeID = 'NS1'"))
     End Sub
@@ -339,7 +331,7 @@ Public Class SettingsTests
         Dim b = Login()
         Site.Query("INSERT OR IGNORE INTO EmpSecurityTemplate (ModuleID, SettingName, Settings) VALUES (7, 'Full Access', '1|1|')")
         b.Get("NamedSecuritySettingsPage.aspx")
-        Img(b, "btnDel", F("cmdTemplate", "Full Access"))
+        Img(b, "btnDel", Fields("cmdTemplate", "Full Access"))
         Assert.Contains("Cannot delete the standard Security Template", b.Html)
         Assert.NotEqual("0", Scalar("SELECT COUNT(*) FROM EmpSecurityTemplate WHERE SettingName = 'Full Access'"))
     End Sub
@@ -352,7 +344,7 @@ Public Class SettingsTests
         b.Get("GlobalSettings.aspx")
         Dim url = WebUtility.HtmlDecode(Regex.Match(b.Html, "id=""lnkSetLogFileLocation"" href=""javascript:OpenCustomizedPage\(&#39;([^&]*(?:&amp;[^&]*)*)&#39;").Groups(1).Value)
         b.Get(url.Substring(Site.BaseUrl.Length))
-        b.Click("cmdOK", F("chkLogPath", "on"))
+        b.Click("cmdOK", Fields("chkLogPath", "on"))
         b = Login()
         b.Get("GlobalSettings.aspx")
         Img(b, "cmdSave")
@@ -363,11 +355,11 @@ Public Class SettingsTests
     Public Sub Logviewer_ShowsAndFiltersTheLoggedEvents()
         Dim b = LoginWithEventLog()
         b.Get("Logviewer.aspx")
-        b.PostBack("ddRows", fields:=F("ddRows", "50")) ' newest first, and other tests' entries of the same second come in any order
+        b.PostBack("ddRows", fields:=Fields("ddRows", "50")) ' newest first, and other tests' entries of the same second come in any order
         Assert.Contains("<td>Logged In</td>", b.Html)
         Assert.Contains("<td>Global Settings</td>", b.Html)
-        b.PostBack("cmbViewBy", fields:=F("cmbViewBy", "3"))
-        b.PostBack("cmbAction", fields:=F("cmbAction", "Modify"))
+        b.PostBack("cmbViewBy", fields:=Fields("cmbViewBy", "3"))
+        b.PostBack("cmbAction", fields:=Fields("cmbAction", "Modify"))
         Assert.Contains("<td>Global Settings</td>", b.Html)
         Assert.DoesNotContain("Logged In", b.Html)
     End Sub
@@ -389,7 +381,7 @@ Public Class SettingsTests
     Public Sub Company_SavesTheCompanyRecord()
         Dim b = Login()
         b.Get("frmComp.aspx")
-        Img(b, "cmdSave", F("txtCity", "Springfield", "txtMST", "5", "ddClosingMonth", "1", "ddClosingDay", "31", "ddClosingYear", "2020"))
+        Img(b, "cmdSave", Fields("txtCity", "Springfield", "txtMST", "5", "ddClosingMonth", "1", "ddClosingDay", "31", "ddClosingYear", "2020"))
         Assert.Equal("Springfield|5", Scalar("SELECT CoCity || '|' || MainServiceTax FROM Company"))
         Assert.Equal("2020-01-31", Scalar("SELECT date(ClosingDate) FROM Company"))
     End Sub
@@ -399,7 +391,7 @@ Public Class SettingsTests
         Dim b = Login()
         b.Get("frmComp.aspx")
         Dim before = Value(b, "txtCompName")
-        Img(b, "cmdSave", F("txtCompName", "Renamed Company"))
+        Img(b, "cmdSave", Fields("txtCompName", "Renamed Company"))
         Assert.Contains("id=""PanelAlert""", b.Html)
         Assert.Equal(before, Scalar("SELECT CoName FROM Company"))
         b.Click("cmdPnlOk")
@@ -412,10 +404,10 @@ Public Class SettingsTests
         Site.Query("INSERT INTO Client (ClientID, MessageOnInvoice) VALUES ('MC1', 'own message')")
         Site.Query("INSERT INTO Client (ClientID) VALUES ('MC2')")
         b.Get("frmComp.aspx")
-        Img(b, "btnImgApply", F("txtMsgOnInvoice", "Thank you"))
+        Img(b, "btnImgApply", Fields("txtMsgOnInvoice", "Thank you"))
         b.Click("btnYes")
         Assert.Equal("own message|Thank you", Scalar("SELECT group_concat(MessageOnInvoice, '|') FROM (SELECT MessageOnInvoice FROM Client WHERE ClientID IN ('MC1', 'MC2') ORDER BY ClientID)"))
-        Img(b, "btnImgApply", F("txtMsgOnInvoice", "For all", "HiddenField1", "True"))
+        Img(b, "btnImgApply", Fields("txtMsgOnInvoice", "For all", "HiddenField1", "True"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM Client WHERE MessageOnInvoice <> 'For all'"))
     End Sub
 
@@ -427,7 +419,7 @@ Public Class SettingsTests
         Dim b = Login()
         b.Get("frmComp.aspx")
         Img(b, "cmdAdd")
-        b.Post(F("cmdAddLogo", "Add"), Tuple.Create("myFile", "logo.jpg", jpeg))
+        b.Post(Fields("cmdAddLogo", "Add"), Tuple.Create("myFile", "logo.jpg", jpeg))
         Assert.Contains("<img id=""LogoPic"" src=""frmCompanyLogo.aspx""", b.Html)
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM Company WHERE CompanyLogo IS NOT NULL"))
         b.Get("frmCompanyLogo.aspx")

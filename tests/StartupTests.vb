@@ -17,14 +17,6 @@ Public Class StartupTests
         Return CLng(If(other, Site).Query(sql).Rows(0)(0))
     End Function
 
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim d = New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>A browser on the login page of the configured site, not logged in.</summary>
     Private Function LoginPage() As Browser
         Session.LoginAsSupervisor(Site)

@@ -5,7 +5,6 @@
 <Collection("Site")>
 Public Class TimeEntryTests
     Private ReadOnly Site As Site
-    Private Shared Seeded As Boolean
 
     ' The lists the entries are made on (the list pages belong to other areas): TE1-TE5 work 8-hour standard days at
     ' 100/50 (overtime 150/75), TEP1 bills by fee schedule TEFS (TE1 on TEA1 at 120/60, overtime x1.5), TEP2 by the
@@ -25,16 +24,7 @@ Public Class TimeEntryTests
     End Sub
 
     Private Function Login() As Browser
-        Dim b = Session.LoginAsSupervisor(Site)
-        SyncLock Lists
-            If Not Seeded Then
-                For Each statement In Lists.Split(";"c)
-                    Site.Query(statement)
-                Next
-                Seeded = True
-            End If
-        End SyncLock
-        Return b
+        Return Session.LoginAndSeed(Site, Lists)
     End Function
 
     Private Function Rows(where As String) As DataRowCollection
@@ -49,14 +39,6 @@ Public Class TimeEntryTests
     Private Shared Function Box(b As Browser, name As String) As String
         Dim tag = Text.RegularExpressions.Regex.Match(b.Html, "<input[^>]*name=""" & Text.RegularExpressions.Regex.Escape(name) & """[^>]*>").Value
         Return Text.RegularExpressions.Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value
-    End Function
-
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d = New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
     End Function
 
     Private Const Row1 As String = "gridTESimple$ctl02$", Row2 As String = "gridTESimple$ctl03$"
