@@ -82,6 +82,8 @@ Public Class Site
             Process.Start("pkill", "-f " & Root).WaitForExit()
             Process.Start("pkill", "-f rennelin-" & New Uri(BaseUrl).Port & "/nginx").WaitForExit()
             Server.Kill()
+            Directory.Delete(Root, True)
+            If Directory.Exists(Root & "-data") Then Directory.Delete(Root & "-data", True)
         Catch
         End Try
     End Sub
