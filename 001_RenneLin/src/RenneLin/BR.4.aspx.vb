@@ -1,5 +1,3 @@
-Imports System.Data.OleDb
-Imports System.Web.UI.WebControls
 
 Namespace RenneLin
 Partial Public Class BillingReviewPage

@@ -1,7 +1,3 @@
-Imports System.Data.OleDb
-Imports System.IO
-Imports System.Web
-Imports System.Web.SessionState
 
 Namespace RenneLin
 Partial Public Module ControlHoursChecker

@@ -1,9 +1,6 @@
 Imports System.Globalization
-Imports System.IO
 Imports System.Security.AccessControl
 Imports System.Security.Principal
-Imports System.Web
-Imports System.Web.UI.WebControls
 
 Namespace RenneLin
 Partial Public Module ControlHoursChecker

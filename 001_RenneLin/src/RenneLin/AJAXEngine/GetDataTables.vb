@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 Imports System.Text.RegularExpressions
 Imports RenneLin.BQENUMS
 

@@ -1,5 +1,3 @@
-Imports System.Data.OleDb
-Imports System.Web
 
 Namespace RenneLin.BQExpenseLog
 

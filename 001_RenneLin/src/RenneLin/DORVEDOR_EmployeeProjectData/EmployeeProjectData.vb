@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 Imports RenneLin.BQENUMS
 
 Namespace RenneLin.DORVEDOR_EmployeeProjectData
