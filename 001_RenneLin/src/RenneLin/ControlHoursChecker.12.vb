@@ -3,12 +3,18 @@ Namespace RenneLin
 Partial Public Module ControlHoursChecker
 
 #Region "Data Access"
-    Private Function lf_Command(ByVal pcnGlobal As OleDbConnection, ByVal pSQL As String, ByVal ParamArray pValues() As Object) As OleDbCommand
+    Friend Function lf_Command(ByVal pcnGlobal As OleDbConnection, ByVal pSQL As String, ByVal ParamArray pValues() As Object) As OleDbCommand
         Dim cmd As New OleDbCommand(pSQL, pcnGlobal)
         For Each oValue As Object In pValues
             cmd.Parameters.AddWithValue("?", oValue)
         Next
         Return cmd
+    End Function
+
+    Friend Function lf_Number(ByVal pValue As Object) As Double
+        'Null, Nothing and blank are 0
+        If pValue Is Nothing OrElse IsDBNull(pValue) OrElse pValue & "" = "" Then Return 0
+        Return CDbl(pValue)
     End Function
 
     Public Function gf_ExecuteQueryScalar(ByVal pSQL As String, ByVal pcnGlobal As OleDbConnection, Optional ByVal pDataType As String = "String") As String

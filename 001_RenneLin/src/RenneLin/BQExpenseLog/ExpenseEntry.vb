@@ -61,7 +61,7 @@ Namespace RenneLin.BQExpenseLog
         ''' </summary>
         Public Property Markup() As Double
             Get
-                Return Number(_Markup)
+                Return lf_Number(_Markup)
             End Get
             Set(ByVal value As Double)
                 _Markup = value
@@ -130,17 +130,17 @@ Namespace RenneLin.BQExpenseLog
             ELPosted = IIf(ApprovalStatus = 2, -1, 0)
             ApprovedBy = IIf(ELPosted <> 0, UCase(ApprovedBy), "")
             If Description = "" Then Description = expense("ExpDescription") & ""
-            If _Markup Is Nothing Then _Markup = Number(expense("ExpMarkup"))
-            If Tax1 = 0 Then Tax1 = Number(expense("Tax1_Rate"))
-            If Tax2 = 0 Then Tax2 = Number(expense("Tax2_Rate"))
-            If Tax3 = 0 Then Tax3 = Number(expense("Tax3_Rate"))
+            If _Markup Is Nothing Then _Markup = lf_Number(expense("ExpMarkup"))
+            If Tax1 = 0 Then Tax1 = lf_Number(expense("Tax1_Rate"))
+            If Tax2 = 0 Then Tax2 = lf_Number(expense("Tax2_Rate"))
+            If Tax3 = 0 Then Tax3 = lf_Number(expense("Tax3_Rate"))
             If Flag(project("NoTax")) <> 0 Then Tax1 = 0 : Tax2 = 0 : Tax3 = 0
             If IsBlocked() Then Return False
 
             Dim newELID As Guid = Guid.NewGuid
             Dim values As New List(Of Object)(RecordValues())
             values.AddRange(New Object() {newELID, "N", IIf(IsSub <> 0, IsSub, Flag(FirstValue(_EmployeeTable, "IsSub"))), System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())})
-            NewCommand("INSERT INTO ExpenseLog (" & RecordColumns & ", ELID, ELBilled, isSub, CreatedOn) VALUES (" & _
+            lf_Command(_Connection, "INSERT INTO ExpenseLog (" & RecordColumns & ", ELID, ELBilled, isSub, CreatedOn) VALUES (" & _
                        String.Join(",", Enumerable.Repeat("?", values.Count).ToArray()) & ")", values.ToArray()).ExecuteNonQuery()
             ELID = newELID.ToString
             InsertedGUIDArray = ELID
@@ -155,7 +155,7 @@ Namespace RenneLin.BQExpenseLog
             If IsBlocked() Then Return False
             Dim values As New List(Of Object)(RecordValues())
             values.Add(New Guid(ELID))
-            NewCommand("UPDATE ExpenseLog SET " & RecordColumns.Replace(",", "=?,") & "=? WHERE ELID=?", values.ToArray()).ExecuteNonQuery()
+            lf_Command(_Connection, "UPDATE ExpenseLog SET " & RecordColumns.Replace(",", "=?,") & "=? WHERE ELID=?", values.ToArray()).ExecuteNonQuery()
             ReturnMessage = "Data updated successfully."
             Return True
         End Function
@@ -168,7 +168,7 @@ Namespace RenneLin.BQExpenseLog
             Dim id As Guid
             Dim dt As New DataTable
             If Guid.TryParse(IIf(pELID = "", ELID, pELID), id) Then
-                Dim adapter As New OleDbDataAdapter(NewCommand("SELECT * FROM ExpenseLog WHERE ELID=?", id))
+                Dim adapter As New OleDbDataAdapter(lf_Command(_Connection, "SELECT * FROM ExpenseLog WHERE ELID=?", id))
                 adapter.Fill(dt)
             End If
             If dt.Rows.Count = 0 Then
@@ -181,15 +181,15 @@ Namespace RenneLin.BQExpenseLog
             ExpenseID = row("ExpID") & ""
             Description = row("ELDescription") & ""
             ELDate = row("ELDate")
-            Units = Number(row("ELUnits"))
-            ELCost = Number(row("ELCost"))
-            _Markup = Number(row("ELMarkup"))
+            Units = lf_Number(row("ELUnits"))
+            ELCost = lf_Number(row("ELCost"))
+            _Markup = lf_Number(row("ELMarkup"))
             Billable = Flag(row("ELBillable"))
             ELPosted = Flag(row("ELPosted"))
             Memo = row("ELMemo") & ""
-            Tax1 = Number(row("ELTax1"))
-            Tax2 = Number(row("ELTax2"))
-            Tax3 = Number(row("ELTax3"))
+            Tax1 = lf_Number(row("ELTax1"))
+            Tax2 = lf_Number(row("ELTax2"))
+            Tax3 = lf_Number(row("ELTax3"))
             Reimbursable = Flag(row("Reimbursable"))
             ELPaid = Flag(row("ELPaid"))
             ELXtra = Flag(row("ELXtra"))
@@ -200,7 +200,7 @@ Namespace RenneLin.BQExpenseLog
             ShowMemoOnInvoice = IsDBNull(row("ShowMemoOnInvoice")) OrElse Flag(row("ShowMemoOnInvoice")) <> 0
             ShowMemoOnJournal = Flag(row("ShowMemoOnJournal")) <> 0
             ApprovedBy = row("ApprovedBy") & ""
-            ApprovalStatus = CInt(Number(row("ApprovalStatus")))
+            ApprovalStatus = CInt(lf_Number(row("ApprovalStatus")))
             _OriginalAmount = IIf(ELXtra = 0, Units * ELCost, 0)
             Return True
         End Function
@@ -208,7 +208,7 @@ Namespace RenneLin.BQExpenseLog
         Public Sub DeleteExpenseEntry(ByVal pELID As String)
             If pELID = "" Then pELID = ELID
             If Not GetExpenseEntryDetails(pELID) Then Exit Sub
-            NewCommand("DELETE FROM ExpenseLog WHERE ELID=?", New Guid(pELID)).ExecuteNonQuery()
+            lf_Command(_Connection, "DELETE FROM ExpenseLog WHERE ELID=?", New Guid(pELID)).ExecuteNonQuery()
             WriteToEventLogFile(HttpContext.Current.Session("gs_UserID").ToString, "Expense Log", "Delete", ProjectID)
             ReturnMessage = "Data deleted successfully."
         End Sub
@@ -226,11 +226,11 @@ Namespace RenneLin.BQExpenseLog
                 ReturnMessage = "By recording this expense you have exceeded the assigned " & control & " units by " & (logged + Units - control) & " units. Please contact your supervisor."
                 Return True
             End If
-            If Number(project("ProjectConAmt")) <> 0 AndAlso Flag(project("StopatLimit")) <> 0 Then
+            If lf_Number(project("ProjectConAmt")) <> 0 AndAlso Flag(project("StopatLimit")) <> 0 Then
                 Dim spent As Double, full As Double
                 gp_ContractAmountSpent(ProjectID, EvaluateTEBillableOnly, Flag(project("ExpPartofContract")) <> 0, spent, full)
                 If ELXtra = 0 AndAlso (Not EvaluateTEBillableOnly OrElse Billable <> 0) Then spent = spent + Units * ELCost - _OriginalAmount
-                If Number(project("ProjectConAmt")) < spent Then
+                If lf_Number(project("ProjectConAmt")) < spent Then
                     ReturnMessage = "Settings for this project prevent entries when over-budget."
                     Return True
                 End If
@@ -247,13 +247,6 @@ Namespace RenneLin.BQExpenseLog
                                  TextOrNull(ApprovedBy), ApprovalStatus, System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())}
         End Function
 
-        Private Function NewCommand(ByVal sql As String, ByVal ParamArray values() As Object) As OleDbCommand
-            Dim command As New OleDbCommand(sql, _Connection)
-            For Each value As Object In values
-                command.Parameters.AddWithValue("@p" & command.Parameters.Count, value)
-            Next
-            Return command
-        End Function
 
         Private Shared Function OptionValue(ByVal value As String) As Integer
             If value = "" Or value = "undefined" Then Return 0
@@ -275,10 +268,6 @@ Namespace RenneLin.BQExpenseLog
             Return IIf(CBool(value), -1, 0)
         End Function
 
-        Private Shared Function Number(ByVal value As Object) As Double
-            If value Is Nothing OrElse IsDBNull(value) OrElse value & "" = "" Then Return 0
-            Return CDbl(value)
-        End Function
 
     End Class
 

@@ -45,14 +45,14 @@ Namespace RenneLin.DORVEDOR_EmployeeProjectData
                 values.Add(CDate(TEELDate).Date)
                 values.Add(CDate(TEELDate).Date)
             End If
-            Dim result As Object = NewCommand(sql, values.ToArray()).ExecuteScalar()
+            Dim result As Object = lf_Command(_Connection, sql, values.ToArray()).ExecuteScalar()
             If IsDBNull(result) Then Return Nothing
             Return result
         End Function
 
         Public Function InsertRecord() As Boolean
             Try
-                NewCommand("INSERT INTO EmployeeProjectData (EmployeeID, ProjectID, ID, Units, IsExpense, IsEmployeeGroup, IsItemGroup, StartDate, EndDate, LineID) VALUES (?,?,?,?,?,?,?,?,?,?)", _
+                lf_Command(_Connection, "INSERT INTO EmployeeProjectData (EmployeeID, ProjectID, ID, Units, IsExpense, IsEmployeeGroup, IsItemGroup, StartDate, EndDate, LineID) VALUES (?,?,?,?,?,?,?,?,?,?)", _
                            RecordValues(Guid.NewGuid)).ExecuteNonQuery()
                 ConfirmationMessage = "Record saved successfully."
                 Return True
@@ -64,7 +64,7 @@ Namespace RenneLin.DORVEDOR_EmployeeProjectData
 
         Public Function UpdateRecord() As Boolean
             Try
-                NewCommand("UPDATE EmployeeProjectData SET EmployeeID=?, ProjectID=?, ID=?, Units=?, IsExpense=?, IsEmployeeGroup=?, IsItemGroup=?, StartDate=?, EndDate=? WHERE LineID=?", _
+                lf_Command(_Connection, "UPDATE EmployeeProjectData SET EmployeeID=?, ProjectID=?, ID=?, Units=?, IsExpense=?, IsEmployeeGroup=?, IsItemGroup=?, StartDate=?, EndDate=? WHERE LineID=?", _
                            RecordValues(New Guid(LineID))).ExecuteNonQuery()
                 ConfirmationMessage = "Record updated successfully."
                 Return True
@@ -76,7 +76,7 @@ Namespace RenneLin.DORVEDOR_EmployeeProjectData
 
         Public Function DeleteRecord() As Boolean
             Try
-                NewCommand("DELETE FROM EmployeeProjectData WHERE LineID=?", New Guid(LineID)).ExecuteNonQuery()
+                lf_Command(_Connection, "DELETE FROM EmployeeProjectData WHERE LineID=?", New Guid(LineID)).ExecuteNonQuery()
                 ConfirmationMessage = "Record deleted successfully."
                 Return True
             Catch ex As Exception
@@ -95,7 +95,7 @@ Namespace RenneLin.DORVEDOR_EmployeeProjectData
             If ProjectID <> "" Then sql &= " AND ProjectID=?" : values.Add(ProjectID)
             If EmployeeID <> "" Then sql &= " AND EmployeeID=?" : values.Add(EmployeeID)
             Dim dt As New DataTable
-            Dim adapter As New OleDbDataAdapter(NewCommand(sql, values.ToArray()))
+            Dim adapter As New OleDbDataAdapter(lf_Command(_Connection, sql, values.ToArray()))
             adapter.Fill(dt)
             Return dt
         End Function
@@ -114,13 +114,6 @@ Namespace RenneLin.DORVEDOR_EmployeeProjectData
             Return CDate(value)
         End Function
 
-        Private Function NewCommand(ByVal sql As String, ByVal ParamArray values() As Object) As OleDbCommand
-            Dim command As New OleDbCommand(sql, _Connection)
-            For Each value As Object In values
-                command.Parameters.AddWithValue("@p" & command.Parameters.Count, value)
-            Next
-            Return command
-        End Function
 
     End Class
 

@@ -49,8 +49,8 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             Dim employee As DataRow = EmployeeDataTable.Rows(0)
             Dim employeeID As String = employee("EmployeeID") & ""
             Dim autoOT As String = UCase(employee("AutoOTCheck") & "")
-            Dim dayStandard As Double = Number(employee("StandardDayHours"))
-            Dim weekStandard As Double = Number(employee("StandardHours"))
+            Dim dayStandard As Double = lf_Number(employee("StandardDayHours"))
+            Dim weekStandard As Double = lf_Number(employee("StandardHours"))
             Dim firstDay As Integer = CInt(Val(session("FirstDayOfWeek") & ""))
             If firstDay < 1 Then firstDay = 1
             Dim entryDate As Date = TimeEntryDate.Date
@@ -58,11 +58,11 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             Dim regular As Double = hours
 
             If autoOT = "TRUE" OrElse Val(autoOT) <> 0 Then
-                If dayStandard > 0 Then regular = Math.Min(regular, Math.Max(0, dayStandard - Number(SumOfHours("TEDate = ?", employeeID, entryDate))))
-                If weekStandard > 0 Then regular = Math.Min(regular, Math.Max(0, weekStandard - Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
+                If dayStandard > 0 Then regular = Math.Min(regular, Math.Max(0, dayStandard - lf_Number(SumOfHours("TEDate = ?", employeeID, entryDate))))
+                If weekStandard > 0 Then regular = Math.Min(regular, Math.Max(0, weekStandard - lf_Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
                 If regular < hours Then IsOTEntry = -1
             ElseIf weekStandard > 0 Then
-                regular = Math.Min(regular, Math.Max(0, weekStandard - Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
+                regular = Math.Min(regular, Math.Max(0, weekStandard - lf_Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
                 If regular < hours Then IsCompTimeEntry = -1
             End If
 
@@ -71,17 +71,9 @@ Namespace RenneLin.DORVEDOR_TimeEntry
         End Sub
 
         Private Function SumOfHours(ByVal condition As String, ByVal ParamArray values() As Object) As Object
-            Dim command As New OleDbCommand("SELECT SUM(aHours) FROM TimeEntry WHERE EmployeeID = ? AND " & condition, _Connection)
-            For Each value As Object In values
-                command.Parameters.AddWithValue("@p" & command.Parameters.Count, value)
-            Next
-            Return command.ExecuteScalar()
+            Return lf_Command(_Connection, "SELECT SUM(aHours) FROM TimeEntry WHERE EmployeeID = ? AND " & condition, values).ExecuteScalar()
         End Function
 
-        Private Shared Function Number(ByVal value As Object) As Double
-            If value Is Nothing OrElse IsDBNull(value) OrElse value & "" = "" Then Return 0
-            Return CDbl(value)
-        End Function
 
     End Class
 

@@ -44,29 +44,26 @@ Namespace RenneLin.DORVEDOR_TimeEntry
 
             If employeeID <> "" Then
                 Dim employee As DataRow = EmployeeTable.Rows(0)
-                BillRate = Number(employee("EmpBillRate"))
-                CostRate = Number(employee("EmpCostRate"))
-                If overTime AndAlso Number(employee("EmpOTBillRate")) <> 0 Then BillRate = Number(employee("EmpOTBillRate"))
-                If overTime AndAlso Number(employee("EmpOTCostRate")) <> 0 Then CostRate = Number(employee("EmpOTCostRate"))
+                BillRate = lf_Number(employee("EmpBillRate"))
+                CostRate = lf_Number(employee("EmpCostRate"))
+                If overTime AndAlso lf_Number(employee("EmpOTBillRate")) <> 0 Then BillRate = lf_Number(employee("EmpOTBillRate"))
+                If overTime AndAlso lf_Number(employee("EmpOTCostRate")) <> 0 Then CostRate = lf_Number(employee("EmpOTCostRate"))
             End If
 
             Dim fsid As String = gf_GetCorrectFSID(FirstValue(ProjectTable, "ProjectID"))
             If fsid = "" Then Exit Sub
-            Dim command As New OleDbCommand("SELECT fsd.FSBillRate, fsd.FSCostRate, fsd.FSOTMulti, fsd.FSMinHours, fsd.FSMemo " & _
+            Dim command As OleDbCommand = lf_Command(_Connection, "SELECT fsd.FSBillRate, fsd.FSCostRate, fsd.FSOTMulti, fsd.FSMinHours, fsd.FSMemo " & _
                 "FROM (FeeScheduleDetail AS fsd LEFT JOIN ActivityGroupDetail ON fsd.AGID = ActivityGroupDetail.AGID) " & _
                 "LEFT JOIN EmployeeGroupDetail ON fsd.EGID = EmployeeGroupDetail.EGID " & _
                 "WHERE fsd.FSID = ? AND (fsd.ActivityID = ? OR ActivityGroupDetail.ActivityID = ?) " & _
-                "AND (fsd.EmployeeID = ? OR EmployeeGroupDetail.EmployeeID = ?)", _Connection)
-            For Each value As String In New String() {fsid, activityID, activityID, employeeID, employeeID}
-                command.Parameters.AddWithValue("@p" & command.Parameters.Count, value)
-            Next
+                "AND (fsd.EmployeeID = ? OR EmployeeGroupDetail.EmployeeID = ?)", fsid, activityID, activityID, employeeID, employeeID)
             Dim reader As OleDbDataReader = command.ExecuteReader()
             If reader.Read() Then
                 If Not IsDBNull(reader("FSBillRate")) Then
-                    BillRate = Number(reader("FSBillRate"))
-                    If overTime AndAlso Number(reader("FSOTMulti")) <> 0 Then BillRate = BillRate * Number(reader("FSOTMulti"))
+                    BillRate = lf_Number(reader("FSBillRate"))
+                    If overTime AndAlso lf_Number(reader("FSOTMulti")) <> 0 Then BillRate = BillRate * lf_Number(reader("FSOTMulti"))
                 End If
-                If Not IsDBNull(reader("FSCostRate")) Then CostRate = Number(reader("FSCostRate"))
+                If Not IsDBNull(reader("FSCostRate")) Then CostRate = lf_Number(reader("FSCostRate"))
                 FeeSchedMinHrs = reader("FSMinHours") & ""
                 Memo = reader("FSMemo") & ""
             End If
@@ -77,10 +74,8 @@ Namespace RenneLin.DORVEDOR_TimeEntry
         ''' The fee schedule of the project when it is not InActive, else "".
         ''' </summary>
         Public Function gf_GetCorrectFSID(ByVal ProjectID As String) As String
-            Dim command As New OleDbCommand("SELECT Project.FSID FROM Project INNER JOIN FeeSchedule ON Project.FSID = FeeSchedule.FSID " & _
-                "WHERE Project.ProjectID = ? AND (FeeSchedule.Status <> 'InActive' OR FeeSchedule.Status IS NULL)", _Connection)
-            command.Parameters.AddWithValue("@ProjectID", ProjectID & "")
-            Return command.ExecuteScalar() & ""
+            Return lf_Command(_Connection, "SELECT Project.FSID FROM Project INNER JOIN FeeSchedule ON Project.FSID = FeeSchedule.FSID " & _
+                "WHERE Project.ProjectID = ? AND (FeeSchedule.Status <> 'InActive' OR FeeSchedule.Status IS NULL)", ProjectID & "").ExecuteScalar() & ""
         End Function
 
         Private Shared Function FirstValue(ByVal table As DataTable, ByVal column As String) As String
@@ -88,10 +83,6 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             Return table.Rows(0)(column) & ""
         End Function
 
-        Private Shared Function Number(ByVal value As Object) As Double
-            If value Is Nothing OrElse IsDBNull(value) OrElse value & "" = "" Then Return 0
-            Return CDbl(value)
-        End Function
 
     End Class
 
