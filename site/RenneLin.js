@@ -134,3 +134,162 @@ function StoreState(id) {
 function RefreshOpener() { document.forms[0].submit(); }
 // masters1
 function PrintMe() { window.print(); }
+// Key filters, checks, totals and the time card's fields
+function keyIn(e, re) { var c = e.which || e.keyCode; return c < 32 || re.test(String.fromCharCode(c)); }
+function NumericOnly(e) { return keyIn(e, /[0-9.,-]/); }
+function AlphaNumericOnly(e) { return keyIn(e, /[\w\s.,*?-]/); }
+function myAlphaNumericOnly(e) { return AlphaNumericOnly(e); }
+function AlphaNumericMemoOnly(e) { return keyIn(e, /[\w\s.,;:!?'"()\/&%$@+*=#-]/); }
+function checkPhoneFax(e) { return keyIn(e, /[0-9 ()+.-]/); }
+function NumericPhoneOnly(e) { return keyIn(e, /[0-9 ()\-.:]/); }
+function AphabetsOnly(e) { return keyIn(e, /[A-Za-z ()\-.:]/); }
+function AlphaNumericPhoneOnly(e) { return keyIn(e, /[A-Za-z0-9 ()\-.:]/); }
+function MinTimeFormat(e) { return keyIn(e, /[0-9:.]/); }
+function dFilter(e, el, mask, key) {
+    var s = el.value.replace(/[^A-Za-z0-9]/g, ''), out = '', j = 0;
+    for (var i = 0; s && i < mask.length && j < s.length; i++) out += /[9?&]/.test(mask.charAt(i)) ? s.charAt(j++) : mask.charAt(i);
+    if (s) el.value = out;
+    return true;
+}
+function btn_onmouseout(img, src) { img.src = src; }
+function showSecurityAlert(name) { alert('You do not have permission to use ' + name + '.\nPlease contact your System Administrator.'); }
+function CleanString(el) { el.value = el.value.replace(/^\s+|\s+$/g, ''); }
+function Focused(el) { el.select(); }
+function checklength(el, n) { if (el.value.length > n) el.value = el.value.substr(0, n); }
+function textLimit(el, n) { if (el.value.length > n) el.value = el.value.substr(0, n); }
+function IsNumeric2(el) { if (!isNaN(el.value.replace(',', '.'))) return true; alert('Please enter a numeric value.'); el.value = ''; return false; }
+function IsValidNo(el) { if (/^\d*$/.test(el.value)) return true; alert('Please enter a whole number.'); el.value = ''; return false; }
+function CheckNumeric(el) { return IsNumeric2(el); }
+function validateNumbers(el) { return IsNumeric2(el); }
+function markupValid(el) { return IsNumeric2(el); }
+function validate(id) { return IsNumeric2(document.getElementById(id)); }
+function CheckDecimalChar(id) { return IsNumeric2(document.getElementById(id)); }
+function CheckOverFlow(el) { return IsNumeric2(el); }
+function OnReceivedUnits_Changed(el) { if (IsNumeric2(el) && el.value == '') el.value = 0; }
+function textPercentComplete(el) { if (IsNumeric2(el) && +el.value > 100) { alert('Percent complete cannot be more than 100.'); el.value = 100; } }
+function RatesEdited(id) {
+    var t = document.getElementById(id), d = document.getElementById('txtDecPlaces');
+    if (IsNumeric2(t) && t.value != '') t.value = parseFloat(t.value.replace(',', '.')).toFixed(d && d.value ? d.value : 2);
+}
+function validateDates2(day, month, year) {
+    var d = document.getElementById(day), n = new Date(document.getElementById(year).value, document.getElementById(month).value, 0).getDate();
+    if (+d.value > n) d.value = n;
+}
+function calDate() { validateDates2('ddDay', 'ddMonth', 'ddYear'); }
+function validateEmail(el, open) {
+    var v = el.value.replace(/\s/g, '');
+    if (v == '') return;
+    if (!/^([^@,;]+@[^@,;]+\.[^@,;]+[,;]?)+$/.test(v)) alert('Please enter a valid e-mail address.');
+    else if (open) location.href = 'mailto:' + v;
+}
+function ValidateUrl(el, open) {
+    var v = el.value.replace(/\s/g, '');
+    if (v == '') return;
+    if (!/^[^.]+\.[^.]+/.test(v)) alert('Please enter a valid web address.');
+    else if (open) window.open(/^\w+:\/\//.test(v) ? v : 'http://' + v);
+}
+function chkHrs() {
+    if (document.getElementById('ichkShowAHrs').checked || document.getElementById('ichkShowBHrs').checked) return true;
+    alert('At least one of the hour types must be shown.'); return false;
+}
+function leaveVal(id) {
+    var ids = ['ddVacationTime', 'ddSickTime', 'ddHolidayTime', 'ddCompTime'], v = document.getElementById(id).value;
+    for (var i = 0; i < ids.length; i++) if (ids[i] != id && document.getElementById(ids[i]).value == v) { alert('This activity is already used for another kind of leave.'); return false; }
+    return true;
+}
+function VacVal() { return leaveVal('ddVacationTime'); }
+function SickVal() { return leaveVal('ddSickTime'); }
+function HoliVal() { return leaveVal('ddHolidayTime'); }
+function CompVal() { return leaveVal('ddCompTime'); }
+function SetDefaltValue(v) { if (v.replace(/[0:.\s]/g, '') == '') document.getElementById('txtMinTIncVal').value = '0:15'; }
+function FillMask() { var m = document.getElementById('cmbMask'); document.getElementById('txtMask').value = m.selectedIndex > 0 ? m.value : ''; }
+function MaskItems(e) { if ((e.target || e.srcElement).id == 'cmbMask') FillMask(); return true; }
+function GetTreeVwNodeId(e) { return true; }
+function blankToZero(ids) { for (var i = 0; i < ids.length; i++) { var t = document.getElementById(ids[i]); if (t && t.value == '') t.value = 0; } }
+function amount() { blankToZero(['txtHrs', 'txtRate', 'TxtCostRate']); }
+function totalcost() { blankToZero(['txtUnit', 'txtCost', 'txtMU', 'txtTax1', 'txtTax2', 'txtTax3']); }
+function calcAmount() {
+    var u = parseFloat(document.getElementById('txtUnits').value), r = parseFloat(document.getElementById('txtrate').value);
+    if (!isNaN(u) && !isNaN(r)) document.getElementById('txtAmount').value = (u * r).toFixed(2);
+}
+function UnchkXtraForNonBillablItms(service) { if (!document.getElementById('chkBillable').checked) document.getElementById('chkXtra').checked = false; }
+function Disable(n, id) { document.getElementById(id).disabled = window.event.target.value != ''; }
+function Change(el, id) { document.getElementById(id).selectedIndex = 0; }
+function checkStatus(id) { document.getElementById(id).value = 'True'; }
+function getValue() { document.getElementById('txtCloneID').value = document.getElementById('txtCloneCode').value + ':' + document.getElementById('txtClonePhase').value; }
+function getValue2() { getValue(); }
+function CheckMe() { for (var i = 1; i <= 5; i++) document.getElementById('ckb_' + i).checked = document.getElementById('txt_keyword' + i).value != ''; }
+function CheckMe_ddl() { document.getElementById('chk_optall_1').checked = true; }
+function FindRow() {
+    var s = document.getElementById('txtFind').value.toLowerCase(), rows = document.getElementById('gridAvailableItems').rows;
+    for (var i = 1; i < rows.length; i++) rows[i].style.backgroundColor = '';
+    for (i = 1; s && i < rows.length; i++) if (rows[i].innerText.toLowerCase().indexOf(s) >= 0) { rows[i].style.backgroundColor = 'yellow'; rows[i].scrollIntoView(); return; }
+}
+function EnableRB() { document.getElementById('cmbEmp').disabled = !document.getElementById('rbSubmitTo').checked; }
+function chkWebUser(id) {
+    var c = document.getElementById(id), a = document.getElementById('itxtNoOfAssignedUsers'), v = document.getElementById('itxtNoOfAvailableLicense');
+    if (c.checked && +v.value <= 0) { c.checked = false; alert('No web user licence is available.'); return; }
+    a.value = +a.value + (c.checked ? 1 : -1); v.value = +v.value - (c.checked ? 1 : -1);
+}
+function insertTimeStamp(id, pattern) { var t = document.getElementById(id); t.value += (t.value ? '\n' : '') + new Date().toLocaleString() + ' '; t.focus(); }
+var invNoWas = '';
+function txtBoxFocused(id) { invNoWas = document.getElementById(id).value; }
+function txtIsValidInvNo(id) { var t = document.getElementById(id); if (t.value.replace(/\s/g, '') == '') { alert('Please enter an invoice number.'); t.value = invNoWas; } }
+function ShowToolTip(id, e) { var t = document.getElementById(id); t.title = t.value; }
+function HideToolTip() { }
+var topDayHours = 0;
+function getTOPHours(id) {
+    var t = document.getElementById(id), g = function (s) { return new Date(document.getElementById('ddTimeOffYear' + s).value, document.getElementById('ddTimeOffMonth' + s).value - 1, document.getElementById('ddTimeOffDay' + s).value); };
+    var days = Math.round((g('To') - g('From')) / 864e5) + 1;
+    if (!topDayHours) topDayHours = +t.value || 8;
+    if (days > 0) t.value = days * topDayHours;
+}
+function onClickBhrs() { document.getElementById('txtBhrs').style.visibility = document.getElementById('chkBhrs').checked ? 'visible' : 'hidden'; }
+function calculatetime() {
+    var t = function (id) { var m = /(\d+):(\d+)\s*(AM|PM)/.exec(document.getElementById(id).value); return (m[1] % 12 + (m[3] == 'PM' ? 12 : 0)) * 60 + +m[2]; };
+    var h = ((t('ddStopTime') - t('ddStartTime') + 1440) % 1440 / 60).toFixed(2), a = document.getElementById('txtaHours'), b = document.getElementById('txtTEHours');
+    if (a) a.value = h;
+    if (b) b.value = h;
+}
+function ChangeAHrs() { var b = document.getElementById('txtTEHours'); if (b && b.value == '') b.value = document.getElementById('txtaHours').value; }
+function ChangeBHrs() { var a = document.getElementById('txtaHours'); if (a && a.value == '') a.value = document.getElementById('txtTEHours').value; }
+function keyGridPressed(grid, id, e) {
+    var m = /^(.*_ctl)(\d+)(_.*)$/.exec(id), k = e.keyCode;
+    if (!m || (k != 38 && k != 40)) return;
+    var n = +m[2] + (k == 40 ? 1 : -1), c = document.getElementById(m[1] + (n < 10 ? '0' : '') + n + m[3]);
+    if (c) c.focus();
+}
+function rowTotal(el, col) {
+    var row = el.id.replace(/[HA]\d$/, ''), r = el.parentNode.parentNode, s = 0;
+    for (var i = 0; i < 7; i++) s += parseFloat(document.getElementById(row + col + i).value) || 0;
+    r.cells[r.cells.length - 1].innerHTML = s.toFixed(2);
+}
+function SimpleTEOnFocus(el) {
+    var m = /^(.*_)H(\d)$/.exec(el.id), g = function (n) { return document.getElementById(currentRow + n + currentDay); };
+    if (!m) return;
+    currentRow = m[1]; currentDay = m[2];
+    var o = g('hdnSTCMoreOptions').value.split(','), ids = ['chkBillable', 'chkOT', 'chkXtra'];
+    for (var i = 0; i < ids.length; i++) document.getElementById(ids[i]).checked = o[i] == '-1';
+    document.getElementById('txtMemo').value = g('TEMemo').value;
+}
+function SimpleTEOnBlur(el) { rowTotal(el, 'H'); }
+function SimpleTEHrsOnKeyUp(el, e) { rowTotal(el, 'H'); }
+function SimpleELOnBlur(el) { rowTotal(el, document.getElementById('optUnits').checked ? 'H' : 'A'); }
+function SimpleELUnitsOnKeyUp(el, e) { SimpleELOnBlur(el); }
+function BQOnBlur(el) { if (el.value != el.defaultValue) document.getElementById('txtBufferState').value = 1; }
+function txtMemoOnChange(el) { if (currentDay >= 0) document.getElementById(currentRow + 'TEMemo' + currentDay).value = el.value; }
+function txtMemoOnFocus(el) { el.readOnly = currentDay < 0; }
+function txtMemoOnBlur(el) { if (currentDay >= 0) document.getElementById('txtBufferState').value = 1; }
+function chkOnClickSTCMoreOptions() {
+    if (currentDay < 0) return;
+    var f = function (id) { return document.getElementById(id).checked ? '-1' : '0'; };
+    document.getElementById(currentRow + 'hdnSTCMoreOptions' + currentDay).value = [f('chkBillable'), f('chkOT'), f('chkXtra')].join(',');
+}
+function CalcColumnTotals(grid, max) {
+    for (var d = 0; d < 7; d++) {
+        var s = 0, boxes = document.getElementById(grid).getElementsByTagName('input');
+        for (var i = 0; i < boxes.length; i++) if (new RegExp('_H' + d + '$').test(boxes[i].id)) s += parseFloat(boxes[i].value) || 0;
+        if (s > max) return confirm('The hours of one day come to ' + s + ', more than ' + max + '. Save anyway?');
+    }
+    return true;
+}

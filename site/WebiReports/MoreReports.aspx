@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Language="C#" Inherits="MoreReports" %>
 <html>
-<head><title>Reports</title></head>
+<head><title>Reports</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>
 <form id="form1" runat="server">
 <asp:HiddenField ID="postback" runat="server" Value="0" /><asp:HiddenField ID="morefilters" runat="server" Value="0" /><asp:HiddenField ID="groupfilters" runat="server" /><asp:HiddenField ID="customquery" runat="server" /><asp:HiddenField ID="VScrollPos" runat="server" /><asp:HiddenField ID="HScrollPos" runat="server" />
