@@ -136,7 +136,7 @@ function RefreshOpener() { document.forms[0].submit(); }
 function PrintMe() { window.print(); }
 // Key filters, checks, totals and the time card's fields
 function keyIn(e, re) { var c = e.which || e.keyCode; return c < 32 || re.test(String.fromCharCode(c)); }
-function NumericOnly(e) { return keyIn(e, /[0-9.,-]/); }
+function NumericOnly(e) { return keyIn(e, /[0-9.-]/); }
 function AlphaNumericOnly(e) { return keyIn(e, /[\w\s.,*?-]/); }
 function myAlphaNumericOnly(e) { return AlphaNumericOnly(e); }
 function AlphaNumericMemoOnly(e) { return keyIn(e, /[\w\s.,;:!?'"()\/&%$@+*=#-]/); }
@@ -157,7 +157,7 @@ function CleanString(el) { el.value = el.value.replace(/^\s+|\s+$/g, ''); }
 function Focused(el) { el.select(); }
 function checklength(el, n) { if (el.value.length > n) el.value = el.value.substr(0, n); }
 function textLimit(el, n) { if (el.value.length > n) el.value = el.value.substr(0, n); }
-function IsNumeric2(el) { if (!isNaN(el.value.replace(',', '.'))) return true; alert('Please enter a numeric value.'); el.value = ''; return false; }
+function IsNumeric2(el) { if (!isNaN(el.value)) return true; alert('Please enter a numeric value.'); el.value = ''; return false; }
 function IsValidNo(el) { if (/^\d*$/.test(el.value)) return true; alert('Please enter a whole number.'); el.value = ''; return false; }
 function CheckNumeric(el) { return IsNumeric2(el); }
 function validateNumbers(el) { return IsNumeric2(el); }
@@ -169,7 +169,7 @@ function OnReceivedUnits_Changed(el) { if (IsNumeric2(el) && el.value == '') el.
 function textPercentComplete(el) { if (IsNumeric2(el) && +el.value > 100) { alert('Percent complete cannot be more than 100.'); el.value = 100; } }
 function RatesEdited(id) {
     var t = document.getElementById(id), d = document.getElementById('txtDecPlaces');
-    if (IsNumeric2(t) && t.value != '') t.value = parseFloat(t.value.replace(',', '.')).toFixed(d && d.value ? d.value : 2);
+    if (IsNumeric2(t) && t.value != '') t.value = parseFloat(t.value).toFixed(d && d.value ? d.value : 2);
 }
 function validateDates2(day, month, year) {
     var d = document.getElementById(day), n = new Date(document.getElementById(year).value, document.getElementById(month).value, 0).getDate();
