@@ -121,7 +121,7 @@ Public Class Browser
             If sel.Success Then form(m.Groups(1).Value) = WebUtility.HtmlDecode(sel.Groups(1).Value & sel.Groups(2).Value)
         Next
         For Each m As Match In Regex.Matches(Html, "<textarea[^>]*name=""([^""]+)""[^>]*>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+            form(m.Groups(1).Value) = Regex.Replace(WebUtility.HtmlDecode(m.Groups(2).Value), "^\r?\n", "") ' a browser drops the line break after <textarea>
         Next
         For Each f In fields
             form(f.Key) = f.Value
