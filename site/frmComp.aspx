@@ -30,7 +30,7 @@
   <asp:Label ID="lblCustom3" runat="server" Text="Custom 3:" /><asp:TextBox ID="txtCust3" runat="server" />
   <asp:Label ID="lblCustom4" runat="server" Text="Custom 4:" /><asp:TextBox ID="txtCust4" runat="server" />
   <asp:Label ID="lblCustom5" runat="server" Text="Custom 5:" /><asp:TextBox ID="txtcust5" runat="server" />
-  <asp:Label ID="Label13" runat="server" Text="Message on Invoice:" /><asp:TextBox ID="txtMsgOnInvoice" runat="server" />
+  <asp:Label ID="Label13" runat="server" Text="Message on Invoice:" /><asp:TextBox ID="txtMsgOnInvoice" runat="server" TextMode="MultiLine" />
   <asp:ImageButton ID="btnImgApply" runat="server" AlternateText="Apply to Clients and Projects" />
   <asp:Panel ID="pnlLogo" runat="server"><asp:Label ID="Label19" runat="server" /><asp:Label ID="lblLogo" runat="server" Text="Logo:" /><asp:Label ID="Label1" runat="server" /><asp:Image ID="LogoPic" runat="server" /></asp:Panel>
   <asp:Label ID="Label2" runat="server" Text="Main Service Tax:" /><asp:TextBox ID="txtMST" runat="server" /><asp:Label ID="Label4" runat="server" Text="%" />

@@ -61,7 +61,7 @@
 <asp:Label ID="Label9" runat="server" Text="E-mail:" /> <asp:TextBox ID="txtCliEmail" runat="server" /><br />
 <asp:Label ID="lblClientOther1" runat="server" Text="Custom 1:" /> <asp:TextBox ID="txtOther1" runat="server" />
 <asp:Label ID="lblClientOther2" runat="server" Text="Custom 2:" /> <asp:TextBox ID="txtOther2" runat="server" /><br />
-<asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtCliMemo" runat="server" />
+<asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtCliMemo" runat="server" TextMode="MultiLine" />
 </asp:Panel>
 <asp:Panel ID="ClientAccounts" runat="server">
 <asp:Label ID="LabelCostth" runat="server" Text="Cost" /> <asp:Label ID="Label63" runat="server" Text="Billable" /> <asp:Label ID="Label64" runat="server" Text="Billed" /><br />
@@ -111,7 +111,7 @@
 <asp:Label ID="lblClientOther4" runat="server" Text="Custom 4:" /> <asp:TextBox ID="txtOther4" runat="server" />
 <asp:Label ID="lblClientOther5" runat="server" Text="Custom 5:" /> <asp:TextBox ID="txtOther5" runat="server" /><br />
 <asp:Label ID="Label45" runat="server" Text="Invoices" />
-<asp:Label ID="Label57" runat="server" Text="Message on invoice:" /> <asp:TextBox ID="txtMsgOnInvoice" runat="server" />
+<asp:Label ID="Label57" runat="server" Text="Message on invoice:" /> <asp:TextBox ID="txtMsgOnInvoice" runat="server" TextMode="MultiLine" />
 <asp:CheckBox ID="chkEmailInvoice" runat="server" Text="E-mail invoice" /> <asp:CheckBox ID="chkJointInvoice" runat="server" Text="Joint invoice" />
 </asp:Panel>
 </form>

@@ -18,8 +18,8 @@
 <asp:Label ID="lblVendorID" runat="server" Text="Vendor ID:" /> <asp:TextBox ID="TxtVendor" runat="server" />
 <asp:Label ID="Label1" runat="server" Text="Date:" /> <asp:TextBox ID="txtReciveDate" runat="server" />
 <asp:Label ID="LblApprovalStatus" runat="server" Text="Status:" /> <asp:Image ID="imgApprovalStatus" runat="server" AlternateText="Approval status" Visible="false" /><br />
-<asp:Label ID="lblAddress" runat="server" Text="Vendor Address:" /> <asp:TextBox ID="txtVendorAddress" runat="server" />
-<asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtMemo" runat="server" />
+<asp:Label ID="lblAddress" runat="server" Text="Vendor Address:" /> <asp:TextBox ID="txtVendorAddress" runat="server" TextMode="MultiLine" />
+<asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
 </asp:Panel>
 <asp:DataGrid ID="GridPOHistory" runat="server" AutoGenerateColumns="false" AllowSorting="true">
 <Columns>
@@ -34,7 +34,7 @@
 </Columns>
 </asp:DataGrid>
 <span id="txtMsg" runat="server">No history for this purchase order.</span>
-<asp:Panel ID="pnlMemo" runat="server"><asp:TextBox ID="txtliMemo" runat="server" /></asp:Panel>
+<asp:Panel ID="pnlMemo" runat="server"><asp:TextBox ID="txtliMemo" runat="server" TextMode="MultiLine" /></asp:Panel>
 </form>
 </body>
 </html>

@@ -52,7 +52,7 @@
 <asp:BoundField DataField="RowTotal" HeaderText="Total" />
 </Columns>
 </asp:GridView>
-<asp:TextBox ID="txtMemo" runat="server" />
+<asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
 <asp:CheckBox ID="chkBillable" runat="server" Text="Billable" /><asp:CheckBox ID="chkOT" runat="server" Text="Overtime" /><asp:CheckBox ID="chkXtra" runat="server" Text="Extra" />
 <asp:CheckBox ID="chkMemoOnInvoice" runat="server" Text="Show memo on invoice" /><asp:CheckBox ID="chkMemoOnJournal" runat="server" Text="Show memo on journal" />
 <asp:Panel ID="pnlTotal" runat="server">
