@@ -5,7 +5,7 @@
 <body>
 <form id="form1" runat="server">
 <div>
-<b>Quick Summary</b> <asp:Label ID="Label4" runat="server" Text="Employee:" Visible="false" /> <asp:DropDownList ID="ddEmployeeID" runat="server" Visible="false" />
+<b>Quick Summary</b> <asp:Label ID="Label4" runat="server" Text="Employee:" Visible="false" /> <asp:DropDownList ID="ddEmployeeID" runat="server" Visible="false" AutoPostBack="true" />
 <asp:Label ID="QuickSummaryContent" runat="server" />
 </div>
 <div>

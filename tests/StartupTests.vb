@@ -188,6 +188,18 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub HomeShowsTheSummaryOfTheEmployeePicked()
+        Dim b = Session.LoginAndSeed(Site,
+            "INSERT INTO Employee (EmployeeID, EmpFName, EmpLName) VALUES ('HOME2', 'Bo', 'Day'), ('HOME3', 'Cy', 'Day');" &
+            "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, aHours, TEDate, TEBillStatus) VALUES ('{6D0E7A4E-0000-4000-8000-000000000004}', 'HOME2', 'P1', 1.25, datetime('now', 'start of month'), 'N'), ('{6D0E7A4E-0000-4000-8000-000000000005}', 'HOME3', 'P1', 3.5, datetime('now', 'start of month'), 'N')")
+        b.Get("Home.aspx")
+        b.PostBack("ddEmployeeID", "", Fields("ddEmployeeID", "HOME2"))
+        Assert.Contains("<td>Month</td><td align='center'>0.00</td><td align='center'>1.25</td>", b.Html)
+        b.PostBack("ddEmployeeID", "", Fields("ddEmployeeID", "HOME3"))
+        Assert.Contains("<td>Month</td><td align='center'>0.00</td><td align='center'>3.50</td>", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub HomeOpensDueMemorizedInvoicesOncePerSession()
         Session.LoginAsSupervisor(Site)
         Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('MEMO1', 'Memo', 'Active'); " &

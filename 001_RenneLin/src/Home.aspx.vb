@@ -45,6 +45,10 @@ Public Class Home
         End If
     End Sub
 
+    Protected Sub ddEmployeeID_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddEmployeeID.SelectedIndexChanged
+        fp_GetQuickSummary()
+    End Sub
+
     Protected Sub TN1_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TN1.SelectedNodeChanged
         If TN1.SelectedNode.Value = "TE" Or TN1.SelectedNode.Value = "EL" Or TN1.SelectedNode.Value = "IR" Or TN1.SelectedNode.Value = "RTE" Or TN1.SelectedNode.Value = "REL" Or TN1.SelectedNode.Value = "PO" Then
         Else
