@@ -253,6 +253,20 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub UserWithoutASecurityRowChangesThePasswordAndLogsInWithIt()
+        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, EmpLName) VALUES ('NOSEC', 'No', 'Sec')")
+        Dim b = Site.NewClient()
+        b.Get("Default.aspx")
+        b.Click("cmdOK", Fields("txtID", "NOSEC", "txtPW", "NOSEC"))
+        b.Get("changePwd.aspx")
+        b.PostBack("lnkSave", "", Fields("txtPW", "NOSEC", "txtNewPwd", "newpass", "txtConfirmPwd", "newpass"))
+        Dim again = Site.NewClient()
+        again.Get("Default.aspx")
+        again.Click("cmdOK", Fields("txtID", "NOSEC", "txtPW", "newpass"))
+        Assert.EndsWith("/wbFrmMain.aspx", again.Url)
+    End Sub
+
+    <Fact>
     Public Sub ChangePasswordRefusesAWrongOldPassword()
         Dim b = Session.LoginAsSupervisor(Site)
         b.Get("changePwd.aspx")

@@ -92,9 +92,7 @@ Partial Public Class changePwd
 
             Dim lsBuffer As String = lsPwd & PSettings
 
-            Dim lsQuery As String = "UPDATE SecurityTable SET Settings='" & Replace(lsBuffer, "'", "''") & "'" & " WHERE ModuleID=0 AND EmployeeID='" & Replace(pEmpID, "'", "''") & "';"
-
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsQuery)
+            gf_setSecuritySettings(0, pEmpID, lsBuffer, "")
 
             lblStatus.Text = "Password changed successfully."
             lblStatus.ForeColor = Drawing.Color.Blue
