@@ -28,7 +28,7 @@ Partial Public Class FolderList
             Dim strTempRT As String = Server.MapPath(".")
             strTempRT = Path.GetPathRoot(strTempRT).TrimEnd("\"c, "/"c)
 
-            Session("pRootFolder") = strTempRT & "\" & Session("pRootFolder")
+            Session("pRootFolder") = Path.Combine(strTempRT & Path.DirectorySeparatorChar, Session("pRootFolder"))
         Else
             Session("pRootFolder") = Server.MapPath(".\" & Session("pRootFolder"))
         End If
@@ -88,8 +88,8 @@ Partial Public Class FolderList
             For Each grp As String In groupfolders
                 Dim group0 As New TreeNode()
                 group0.SelectAction = TreeNodeSelectAction.SelectExpand
-                group0.Text = grp.Substring(grp.LastIndexOf("\") + 1, grp.Length - (grp.LastIndexOf("\") + 1))
-                group0.Value = grp.Substring(grp.LastIndexOf("\") + 1, grp.Length - (grp.LastIndexOf("\") + 1))
+                group0.Text = System.IO.Path.GetFileName(grp)
+                group0.Value = System.IO.Path.GetFileName(grp)
                 group0.Expanded = False
                 group0.PopulateOnDemand = True
                 root0.ChildNodes.Add(group0)
@@ -117,7 +117,7 @@ Partial Public Class FolderList
         Else
             Dim nFn As String = inode.ValuePath
 
-            nFn = nFn.Substring(nFn.LastIndexOf("\") + 1)
+            nFn = nFn.Substring(Path.GetDirectoryName(Session("pRootFolder")).Length + 1)
             nFn = nFn.Substring(nFn.IndexOf("/") + 1)
             nFn = nFn.Replace("/", "\")
             nFn = nFn.Replace("\", "\\")

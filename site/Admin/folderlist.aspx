@@ -5,7 +5,7 @@
 <body>
 <form id="form1" runat="server">
 <asp:LinkButton ID="LinkButton1" runat="server" Text="Close" OnClientClick="window.close();return false;" />
-<asp:TreeView ID="tv" runat="server" />
+<asp:TreeView ID="tv" runat="server" PopulateNodesFromClient="false" />
 </form>
 </body>
 </html>
