@@ -429,6 +429,20 @@ Public Class SettingsTests
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM Company WHERE CompanyLogo IS NOT NULL"))
     End Sub
 
+    <Fact>
+    Public Sub Company_StoresAndShowsABmpLogo()
+        ' a 2 x 2 24-bit BMP, no DPI in its header
+        Dim bmp = New Byte(69) {}
+        bmp(0) = AscW("B") : bmp(1) = AscW("M") : bmp(2) = 70 : bmp(10) = 54 : bmp(14) = 40 : bmp(18) = 2 : bmp(22) = 2 : bmp(26) = 1 : bmp(28) = 24
+        Dim b = Login()
+        b.Get("frmComp.aspx")
+        Img(b, "cmdAdd")
+        b.Post(Fields("cmdAddLogo", "Add"), Tuple.Create("myFile", "logo.bmp", bmp))
+        Assert.Contains("<img id=""LogoPic"" src=""frmCompanyLogo.aspx""", b.Html)
+        Assert.StartsWith("BM", b.Get("frmCompanyLogo.aspx"))
+        Site.Query("UPDATE Company SET CompanyLogo = NULL")
+    End Sub
+
     ' ---- Navigator shells, workspace summary, help search
 
     <Fact>

@@ -861,6 +861,8 @@ Partial Public Class frmComp
             Dim l_iDecreasedHeight As Integer
             'Load the new image.
             TheImg = Image.FromStream(New MemoryStream(File.ReadAllBytes(l_sFileSavedAs)))
+            'No DPI (a BMP on this host, a JPEG without one) is taken as the screen's 96
+            If TheImg.HorizontalResolution < 1 Or TheImg.VerticalResolution < 1 Then CType(TheImg, Bitmap).SetResolution(96, 96)
 
             'Get the new image's height.
             newHeight = TheImg.Height
