@@ -123,8 +123,10 @@ Public Class StartupTests
     Public Sub FolderPickerListsTheServerFoldersAndHandsBackTheChosenOne()
         Dim b = Site.NewClient()
         b.Get("Admin/folderlist.aspx?frm=frmNewDatabase&txtBox=txtLogPath&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
-        b.PostBack("tv", Regex.Match(b.Html, "(sel\|[0-9_]+)&#39;\)"" style=""text-decoration:none;"">/tmp<").Groups(1).Value)
-        Assert.Contains("updateWin('\\\\tmp','txtLogPath')", b.Html)
+        b.PostBack("tv", "ec|" & Regex.Match(b.Html, "sel\|([0-9_]+)&#39;\)"" style=""text-decoration:none;"">tmp<").Groups(1).Value)
+        Dim name = Path.GetFileName(Site.Root)
+        b.PostBack("tv", Regex.Match(b.Html, "(sel\|[0-9_]+)&#39;\)"" style=""text-decoration:none;"">" & name & "<").Groups(1).Value)
+        Assert.Contains("updateWin('\\tmp\\" & name & "','txtLogPath')", b.Html)
     End Sub
 
     <Fact>
@@ -188,6 +190,18 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub HomeShowsTheSummaryOfTheEmployeePicked()
+        Dim b = Session.LoginAndSeed(Site,
+            "INSERT INTO Employee (EmployeeID, EmpFName, EmpLName) VALUES ('HOME2', 'Bo', 'Day'), ('HOME3', 'Cy', 'Day');" &
+            "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, aHours, TEDate, TEBillStatus) VALUES ('{6D0E7A4E-0000-4000-8000-000000000004}', 'HOME2', 'P1', 1.25, datetime('now', 'start of month'), 'N'), ('{6D0E7A4E-0000-4000-8000-000000000005}', 'HOME3', 'P1', 3.5, datetime('now', 'start of month'), 'N')")
+        b.Get("Home.aspx")
+        b.PostBack("ddEmployeeID", "", Fields("ddEmployeeID", "HOME2"))
+        Assert.Contains("<td>Month</td><td align='center'>0.00</td><td align='center'>1.25</td>", b.Html)
+        b.PostBack("ddEmployeeID", "", Fields("ddEmployeeID", "HOME3"))
+        Assert.Contains("<td>Month</td><td align='center'>0.00</td><td align='center'>3.50</td>", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub HomeOpensDueMemorizedInvoicesOncePerSession()
         Session.LoginAsSupervisor(Site)
         Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('MEMO1', 'Memo', 'Active'); " &
@@ -238,6 +252,20 @@ Public Class StartupTests
         Assert.EndsWith("/wbFrmMain.aspx", again.Url)
         again.Get("changePwd.aspx")
         again.PostBack("lnkSave", "", Fields("txtPW", "secret", "txtNewPwd", Session.Password, "txtConfirmPwd", Session.Password))
+    End Sub
+
+    <Fact>
+    Public Sub UserWithoutASecurityRowChangesThePasswordAndLogsInWithIt()
+        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, EmpLName) VALUES ('NOSEC', 'No', 'Sec')")
+        Dim b = Site.NewClient()
+        b.Get("Default.aspx")
+        b.Click("cmdOK", Fields("txtID", "NOSEC", "txtPW", "NOSEC"))
+        b.Get("changePwd.aspx")
+        b.PostBack("lnkSave", "", Fields("txtPW", "NOSEC", "txtNewPwd", "newpass", "txtConfirmPwd", "newpass"))
+        Dim again = Site.NewClient()
+        again.Get("Default.aspx")
+        again.Click("cmdOK", Fields("txtID", "NOSEC", "txtPW", "newpass"))
+        Assert.EndsWith("/wbFrmMain.aspx", again.Url)
     End Sub
 
     <Fact>
