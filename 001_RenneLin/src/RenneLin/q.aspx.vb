@@ -71,7 +71,7 @@ Partial Public Class BillingReviewPage
         Dim sl_RetainerAmt As Double      'Total amount owed for Transaction
         Dim sl_Credit As Double           'invoice credit amount
         Dim sl_AmtBillable As Double      'billable time and expense amount
-        Dim lngResult As Long
+        Dim lngResult As Double
         Dim paymethod As String
         Dim paydate As String
         Dim lastinvnum As String            'the most recent invoice number
