@@ -357,6 +357,7 @@ Partial Public Class BillingReviewPage
         ' Counts are cleared so the next refresh does not report them again.
         fs_UnApprovedTE = ""
         fs_UnApprovedEL = ""
+        If lsMessage <> "" Then Alert.Show(lsMessage.Replace(vbCrLf, "\n"))
 
         ' Security is reapplied only when the grid has rows. It can end the response for a user
         ' without access.

@@ -188,6 +188,7 @@ Partial Public Class BillingReviewPage
                     dialogErrMSG = "Please select the appropriate value for the View By box before generating bills."
             End Select
             If Not canBuildProjectFilter Then
+                Alert.Show(dialogErrMSG)
                 Return
 
             Else
