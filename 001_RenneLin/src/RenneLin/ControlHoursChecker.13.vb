@@ -166,10 +166,7 @@ Partial Public Module ControlHoursChecker
         If grid.Items.Count <= 1 AndAlso (grid.CurrentPageIndex <= grid.PageCount And grid.CurrentPageIndex > 0) Then
             grid.CurrentPageIndex = grid.CurrentPageIndex - 1
         End If
-        'Bind only when the datatable has rows
-        If pTable.Rows.Count <> 0 Then
-            grid.DataBind()
-        End If
+        grid.DataBind()
     End Sub
 
     Public Sub PopulateStartTimeAndEndTimeCombos(ByVal ddStartTime As DropDownList, ByVal ddStopTime As DropDownList, ByVal pIncrement As Double, ByVal pClearItems As Boolean)
