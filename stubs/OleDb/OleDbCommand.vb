@@ -115,7 +115,7 @@ Namespace System.Data.OleDb
 
         Public Shadows Function ExecuteReader(ByVal behavior As CommandBehavior) As OleDbDataReader
             Try
-                Return New OleDbDataReader(MakeCommand().ExecuteReader(behavior))
+                Return New OleDbDataReader(MakeCommand().ExecuteReader(behavior), behavior)
             Catch ex As SqliteException
                 Throw New OleDbException(ex.Message, ex)
             End Try
@@ -282,10 +282,12 @@ Namespace System.Data.OleDb
         Inherits DbDataReader
 
         Private ReadOnly _inner As SqliteDataReader
+        Private ReadOnly _behavior As CommandBehavior
         Private _firstRowAhead As Boolean
 
-        Friend Sub New(ByVal inner As SqliteDataReader)
+        Friend Sub New(ByVal inner As SqliteDataReader, ByVal behavior As CommandBehavior)
             _inner = inner
+            _behavior = behavior
             _firstRowAhead = inner.FieldCount > 0 AndAlso inner.Read()
         End Sub
 
@@ -331,8 +333,17 @@ Namespace System.Data.OleDb
             _inner.Close()
         End Sub
 
+        ' Key columns only when asked with KeyInfo, as a Jet reader reports them (DataTable.Load would
+        ' otherwise key a join's rows by one table's key and merge them).
         Public Overrides Function GetSchemaTable() As DataTable
-            Return _inner.GetSchemaTable()
+            Dim schema As DataTable = _inner.GetSchemaTable()
+            If (_behavior And CommandBehavior.KeyInfo) = 0 Then
+                For Each column As DataRow In schema.Rows
+                    column("IsKey") = False
+                    column("IsUnique") = False
+                Next
+            End If
+            Return schema
         End Function
 
         Public Overrides ReadOnly Property Depth As Integer
