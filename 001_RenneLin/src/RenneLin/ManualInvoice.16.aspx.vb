@@ -37,7 +37,7 @@ Partial Public Class ManualInvoice
         Dim strLastPayInvNum As String
         Dim strCurType As String
         Dim intCurType As Integer
-        Dim lngHrs As Long
+        Dim lngHrs As Double
         Dim strSQLComm As String
         Dim drsView() As DataRow
         Dim dr() As DataRow
@@ -237,9 +237,7 @@ Partial Public Class ManualInvoice
             strSQLComm = strSQLComm & "WHERE (((TimeEntry.TransactionID)= '" & transaction.ToString & "') AND "
             strSQLComm = strSQLComm & "((TimeEntry.TEBillStatus)='P'));"
             ole_cmd.CommandText = strSQLComm
-            ' Hours are held in a Long, so a fractional sum is rounded to a whole number, for
-            ' example 7.25 becomes 7. ExecuteScalar runs the query once for the test and again for
-            ' the value.
+            ' ExecuteScalar runs the query once for the test and again for the value.
             If Not IsDBNull(ole_cmd.ExecuteScalar) Then
                 lngHrs = ole_cmd.ExecuteScalar
             End If
@@ -251,8 +249,7 @@ Partial Public Class ManualInvoice
                 dblHrsWorked = 0
             End If
 
-            ' This is the pending billable amount (hours × rate). It is also stored through the
-            ' Long, so it is rounded to whole units.
+            ' This is the pending billable amount (hours × rate).
             strSQLComm = "SELECT Sum(TEHours*TEBillRate) AS AmtBillabletoDate "
             strSQLComm = strSQLComm & "From TimeEntry "
             strSQLComm = strSQLComm & "WHERE (((TimeEntry.TransactionID)= '" & transaction.ToString & "') AND "
@@ -300,7 +297,6 @@ Partial Public Class ManualInvoice
                 dr(0).Item("calcMETBilledToDate") = dblMainExpenseTaxAmt
                 dr(0).Item("calcExpTaxAmtBilledToDate") = dblExpenseTaxAmt
                 dr(0).EndEdit()
-                rsTrans2.AcceptChanges()
                 fb_flag = True
             End If
 
