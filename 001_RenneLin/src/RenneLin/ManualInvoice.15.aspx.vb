@@ -342,7 +342,7 @@ Partial Public Class ManualInvoice
             Dim projectBillGross As String
 
             ls_projectID = Trim(txtProjectID.Text.Trim())
-            If Session("AutoCompleted") = True Then
+            If gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMBILLREV_AUTO_COMPLETED", "0", False, "") = "-1" Then
                 ProjConAmount = gf_ExecuteQueryScalar("SELECT SUM(TransactionTable.ServiceAmt) FROM TransactionTable where ProjectID ='" & Replace(ls_projectID, "'", "''") & "'", Session("cnGlobal"))
                 projectBillGross = gf_ExecuteQueryScalar("SELECT ProjectConAmt FROM Project where ProjectID ='" & Replace(ls_projectID, "'", "''") & "' AND  ProjectStatus <>'Completed'", Session("cnGlobal"))
                 If Not ProjConAmount = "" And Not projectBillGross = "" Then
