@@ -73,7 +73,7 @@ Namespace RenneLin
                     lInvoiceNum = lTrans.Rows(0).Item("TransactionInvNum") & ""
                     lProject = lTrans.Rows(0).Item("ProjectID") & ""
                     If Not IsDBNull(lTrans.Rows(0).Item("IsLateFeeInvoice")) Then
-                        lDraft = lTrans.Rows(0).Item("IsLateFeeInvoice")
+                        lDraft = CInt(lTrans.Rows(0).Item("IsLateFeeInvoice"))
                     Else
                         lDraft = "0"
                     End If
