@@ -179,9 +179,8 @@ Public Class AddNewEFS
             Dim intCtr As Integer
             For intCtr = 0 To dt_ExpScheduleDetails.Rows.Count - 1
                 Dim drScheduleDetails As DataRow
-                drScheduleDetails = CType(Session("dt_ExpScheduleDetails"), DataTable).NewRow
-                ' The copy works by column position, so the source and session detail tables must
-                ' have the same columns in the same order.
+                drScheduleDetails = dt_ExpScheduleDetails.NewRow
+                ' The copy is a new row of the same table, holding the source row's values.
                 drScheduleDetails.ItemArray = dt_ExpScheduleDetails.Rows.Item(intCtr).ItemArray
                 ' A new FSCounter keeps the copies from clashing with the source rows' keys.
                 drScheduleDetails("FSCounter") = System.Guid.NewGuid
@@ -189,9 +188,9 @@ Public Class AddNewEFS
 
                 ' Point each copy at the new schedule instead of the source one.
                 drScheduleDetails("FSExpID") = txtNewScheduleID.Text.Trim
-                CType(Session("dt_ExpScheduleDetails"), DataTable).Rows.Add(drScheduleDetails)
+                dt_ExpScheduleDetails.Rows.Add(drScheduleDetails)
             Next
-            CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
+            da_ExpScheduleDetails.Update(dt_ExpScheduleDetails)
         Catch ex As Exception
            
         End Try
