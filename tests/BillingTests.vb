@@ -28,7 +28,18 @@ Public Class BillingTests
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID) VALUES ('BLP10', 'Ten', 'Active', 'Hourly', 'BLC9', 'BLE1');" &
         "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) VALUES " &
         "('{BBBBBBBB-0000-0000-0000-000000000010}', 'BLE1', 'BLP10', 'GEN:COMP', '2025-03-10 00:00:00', 2, 2, 100, -1, -1, 1, 'N', '2025-03-10 00:00:00');" &
-        "INSERT INTO FeeSchedule (FSID, FSName, Status) VALUES ('BLFS', 'Billing rates', 'Active')"
+        "INSERT INTO FeeSchedule (FSID, FSName, Status) VALUES ('BLFS', 'Billing rates', 'Active');" &
+        "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC10', 'Client 10', 'Active'), ('BLC11', 'Client 11', 'Active'), ('BLC12', 'Client 12', 'Active');" &
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID, ProjectIRate, ProjectIRateDays) VALUES " &
+        "('BLP11','Eleven','Active','Hourly',0,'BLC10','BLE1',0,0), ('BLP12','Twelve','Active','Hourly',0,'BLC11','BLE1',0,0), ('BLP13','Thirteen','Active','Hourly',0,'BLC12','BLE1',0,0)," &
+        "('BLP14','Fourteen','Active','Fixed',300,'BLC12','BLE1',0,0), ('BLP15','Fifteen','Active','Hourly',0,'BLC12','BLE1',1.5,30);" &
+        "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) VALUES " &
+        "('{BBBBBBBB-0000-0000-0000-000000000011}', 'BLE1', 'BLP11', 'GEN:COMP', '2025-03-11 00:00:00', 10, 10, 100, -1, -1, 1, 'N', '2025-03-11 00:00:00')," &
+        "('{BBBBBBBB-0000-0000-0000-000000000012}', 'BLE1', 'BLP11', 'GEN:COMP', '2025-03-12 00:00:00', 7.5, 7.5, 100, -1, -1, 1, 'N', '2025-03-12 00:00:00')," &
+        "('{BBBBBBBB-0000-0000-0000-000000000013}', 'BLE1', 'BLP12', 'GEN:COMP', '2025-03-13 00:00:00', 2, 2, 100, -1, 0, 1, 'N', '2025-03-13 00:00:00')," &
+        "('{BBBBBBBB-0000-0000-0000-000000000014}', 'BLE1', 'BLP13', 'GEN:COMP', '2025-03-14 00:00:00', 7.5, 7.5, 120, -1, -1, 1, 'N', '2025-03-14 00:00:00');" &
+        "INSERT INTO FeeScheduleExp (FSExpID, FSName, Status) VALUES ('BLEFS0', 'Travel', 'Active');" &
+        "INSERT INTO FeeScheduleDetailExp (FSCounter, FSExpID, ExpID, Amount, FSExpMarkup) VALUES ('{BBBBBBBB-2222-0000-0000-000000000001}', 'BLEFS0', 'BLX', 0.65, 10), ('{BBBBBBBB-2222-0000-0000-000000000002}', 'BLEFS0', 'BLY', 40, 15)"
 
     Public Sub New(site As Site)
         Me.Site = site
@@ -144,6 +155,25 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub BillingReviewBillsFractionalHours()
+        Dim b = Review("BLC10")
+        Assert.Equal(CStr((10 + 7.5) * 100), Box(b, "gridBR$ctl02$txtAmtNextDue"))
+        b.PostBack("lnkProcess", "", Fields("gridBR$ctl02$chkBill", "on"))
+        Dim r = Q("SELECT TransactionInvBillAmt * 1, calcHoursWorked * 1 FROM TransactionTable WHERE ProjectID = 'BLP11'")(0)
+        Assert.Equal({CStr((10 + 7.5) * 100), CStr(10 + 7.5)}, r.ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub BillingReviewSaysWhatIsMissingAndWhatIsNotApproved()
+        Dim b = Login()
+        b.Get("Billing/BR.aspx")
+        b.PostBack("lnkRefresh", "", Fields("txtIDFrom", "", "txtIDTo", "", "cmbPeriod", "Custom", "txtDateFrom", "3/1/2025", "txtDateTo", "3/31/2025"))
+        Assert.Contains("alert('You must enter a Client ID before generating bills.')", b.Html)
+        b = Review("BLC11")
+        Assert.Contains("alert('Web Suite found 1 Un-Approved Time Record(s) that are within the time\nperiod", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub ManualInvoiceSavesItsLinesWithTaxAndDiscount()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
@@ -199,6 +229,54 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub ManualInvoiceOpensASavedInvoiceWithAllItsLines()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
+        For Each line In {"Survey", "Plans"}
+            Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+            b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", line, row & "txtNewUnits", "2", row & "txtNewRate", "40", row & "txtNewAmount", CStr(2 * 40), row & "txtNewTaxPerc", "0"))
+        Next
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
+        b.PostBack("ddPrevInvoice", "", Fields("ddPrevInvoice", number))
+        Assert.Contains("Survey", b.Html)
+        Assert.Contains("Plans", b.Html)
+        Assert.Equal("$" & (2 * (2 * 40)).ToString("N2"), Box(b, "lblTotal"))
+    End Sub
+
+    <Fact>
+    Public Sub ManualInvoiceStoresItsToDateFigures()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP13"))
+        b.PostBack("lnkRefreshTE", "", Fields("ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
+        Dim first = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Dim number = ManualInvoice(b, "BLP13", "2", "50", "0")
+        Dim sql = "SELECT TransactionInvBillAmt * 1, calcHoursWorked * 1, calcAmtBilledtoDate * 1, calcLastBillInvNum FROM TransactionTable WHERE TransactionInvNum = '"
+        Assert.Equal({CStr(7.5 * 120), CStr(7.5), "0", "0"}, Q(sql & first & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal({CStr(2 * 50), "0", CStr(7.5 * 120), first}, Q(sql & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub ManualInvoiceMarksAFullyBilledProjectCompleted()
+        Dim b = Login()
+        Site.Query("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('FRMBILLREV_AUTO_COMPLETED', '-1')")
+        Try
+            ManualInvoice(b, "BLP14", "3", "100", "0")
+            Assert.Contains("have been billed 100% of the Contract Amount", b.Html)
+            Assert.Equal("Completed", Q("SELECT ProjectStatus FROM Project WHERE ProjectID = 'BLP14'")(0)(0))
+        Finally
+            Site.Query("DELETE FROM BQSTable WHERE ParamName = 'FRMBILLREV_AUTO_COMPLETED'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub InvoiceReviewListsApprovesAndRenumbersAnInvoice()
         Dim b = Login()
         Dim number = ManualInvoice(b, "BLP8", "3", "100", "0")
@@ -234,6 +312,33 @@ Public Class BillingTests
         Invoice(b, number).PostBack("lnkReverse")
         Assert.Equal(0, Q("SELECT * FROM TransactionTable WHERE TransactionInvNum = '" & number & "'").Count)
         Assert.Equal({"N", ""}, Q("SELECT TEBillStatus, TransactionID FROM TimeEntry WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000010}'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceReviewFilterMatchingNothingEmptiesTheList()
+        Dim b = Login()
+        Dim number = ManualInvoice(b, "BLP8", "1", "90", "0")
+        Invoice(b, number)
+        Assert.Contains("gridIR$ctl02$", b.Html)
+        b.PostBack("lnkRefresh", "", Fields("chkInv", "on", "lbInvNo", number, "chkDated", "on", "ddFromMonth", "1", "ddFromDay", "1", "ddFromYear", "2000", "ddToMonth", "1", "ddToDay", "2", "ddToYear", "2000"))
+        Assert.DoesNotContain("gridIR$ctl02$", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceReviewAddsALateFeeToAManualInvoice()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP15"))
+        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Work", row & "txtNewUnits", "3", row & "txtNewRate", "100", row & "txtNewAmount", CStr(3 * 100), row & "txtNewTaxPerc", "0"))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess", "", Fields("ddMonth", "3", "ddday", "1", "ddYear", "2025"))
+        b.Click("btnYes")
+        Invoice(b, number).PostBack("lnkCalLateFee", "", Fields("ddLFMonth", "4", "ddLFDay", "30", "ddLFYear", "2025"))
+        Assert.Contains("A total of 1 late fee invoice was generated", b.Html)
+        ' 1.5% a month on the balance for the 60 days from 3/1 to 4/30.
+        Dim r = Q("SELECT LateFee.TransactionInvBillAmt * 1, LateFee.TransactionInvNum FROM TransactionTable LateFee JOIN TransactionTable Inv ON LateFee.LinkedTransactionID = Inv.TransactionID WHERE Inv.TransactionInvNum = '" & number & "' AND LateFee.IsLateFeeInvoice = -1")(0)
+        Assert.Equal({CStr(3 * 100 * 1.5 / 100 * 60 / 30), "LF-" & number}, r.ItemArray.Select(Function(v) v.ToString()))
     End Sub
 
     <Fact>
@@ -320,5 +425,13 @@ Public Class BillingTests
         b.PostBack("lnk_Nsave", "", Fields("txtNewScheduleID", "BLEFS", "txtNewScheduleDesc", "Mileage"))
         Assert.Contains("RefreshOpener()", b.Html)
         Assert.Equal("Mileage", Q("SELECT FSName FROM FeeScheduleExp WHERE FSExpID = 'BLEFS'")(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseFeeScheduleBasedOnAnotherTakesItsRates()
+        Dim b = Login()
+        b.Get("FeeSchedule/frmAddNewEFS.aspx")
+        b.PostBack("lnk_Nsave", "", Fields("txtNewScheduleID", "BLEFS1", "txtNewScheduleDesc", "Travel copy", "chkBasedOn", "on", "ddbasedOn", "BLEFS0"))
+        Assert.Equal({"BLX 0.65 10", "BLY 40 15"}, Q("SELECT ExpID || ' ' || Amount || ' ' || FSExpMarkup FROM FeeScheduleDetailExp WHERE FSExpID = 'BLEFS1' ORDER BY ExpID").Cast(Of DataRow).Select(Function(d) d(0).ToString()))
     End Sub
 End Class
