@@ -59,10 +59,10 @@ Namespace RenneLin.DORVEDOR_TimeEntry
 
             If autoOT = "TRUE" OrElse Val(autoOT) <> 0 Then
                 If dayStandard > 0 Then regular = Math.Min(regular, Math.Max(0, dayStandard - lf_Number(SumOfHours("TEDate = ?", employeeID, entryDate))))
-                If weekStandard > 0 Then regular = Math.Min(regular, Math.Max(0, weekStandard - lf_Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
+                If weekStandard > 0 Then regular = Math.Min(regular, Math.Max(0, weekStandard - lf_Number(SumOfHours("TEDate BETWEEN ? AND ? AND TEOT = 0 AND TECompTime = 0", employeeID, weekStart, weekStart.AddDays(6)))))
                 If regular < hours Then IsOTEntry = -1
             ElseIf weekStandard > 0 Then
-                regular = Math.Min(regular, Math.Max(0, weekStandard - lf_Number(SumOfHours("TEDate BETWEEN ? AND ?", employeeID, weekStart, weekStart.AddDays(6)))))
+                regular = Math.Min(regular, Math.Max(0, weekStandard - lf_Number(SumOfHours("TEDate BETWEEN ? AND ? AND TEOT = 0 AND TECompTime = 0", employeeID, weekStart, weekStart.AddDays(6)))))
                 If regular < hours Then IsCompTimeEntry = -1
             End If
 
