@@ -427,6 +427,7 @@ Namespace RenneLin
                 End If
             Else
                 sSort = e.SortExpression.ToString & " ASC"
+                Session("TCSV_LastSortOrder") = "ASC"
             End If
             Session("TCSV_OrderBy") = "ORDER BY " & sSort
             ' The sort is rebuilt on top of the current WHERE text and employee filter, so it
