@@ -328,7 +328,7 @@ Partial Public Class WebiTimer
 
 #Region " Protected Method Declarations "
 
-    Private Sub lnkClear_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkClear.Click
+    Private Sub lnkClear_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkClear.Click, lnkNew.Click
         fp_Clear()
     End Sub
 
@@ -613,7 +613,7 @@ Partial Public Class WebiTimer
         Return sTemp
     End Function
 
-    Private Sub btnClear_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnClear.Click
+    Private Sub btnClear_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnClear.Click, btnNew.Click
         fp_Clear()
     End Sub
 
