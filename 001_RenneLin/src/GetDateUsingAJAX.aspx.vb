@@ -12,14 +12,14 @@ Partial Public Class Billing_GetDateUsingAJAX
         ' A missing parameter compares equal to "" in Visual Basic, so it falls back to the
         ' default. IIf evaluates both branches either way.
         Dim dateFrom As Date = IIf(Request.QueryString("dateFrom") = "", gf_ConvertDateToString("1", "1", "1980"), Request.QueryString("dateFrom"))
-        Dim dateTo As Date = IIf(Request.QueryString("dateTo") = "", gf_ConvertDateToString("1", "1", "2020"), Request.QueryString("dateTo"))
+        Dim dateTo As Date = IIf(Request.QueryString("dateTo") = "", gf_ConvertDateToString("1", "1", Math.Max(2020, Date.Today.Year + 1)), Request.QueryString("dateTo"))
         ' The value parameter must be present, because ToUpper is called on it directly.
         Dim filterType As String = Request.QueryString("value").ToUpper
 
         Select Case filterType
             Case "ALL"
                 dateFrom = gf_ConvertDateToString("1", "1", "1980")
-                dateTo = gf_ConvertDateToString("1", "1", "2020")
+                dateTo = gf_ConvertDateToString("1", "1", Math.Max(2020, Date.Today.Year + 1))
 
             Case "THIS MONTH"
                 Dim valReturn As Integer

@@ -74,7 +74,7 @@ Partial Class PTO_PTOReview
                 ddYearFrom.SelectedValue = 1980
                 ddDayTo.SelectedValue = 1
                 ddMonthTo.SelectedValue = 1
-                ddYearTo.SelectedValue = 2020
+                ddYearTo.SelectedValue = Math.Max(2020, Date.Today.Year + 1)
             Case "THIS MONTH"
                 larrTodayDate = Now
                 ldtStartdate = CDate(larrTodayDate.ToString)

@@ -56,7 +56,7 @@ Partial Public Class PTO_PTORequest
             ddUsageYearFrom.SelectedValue = 1980
             ddUsageDayTo.SelectedValue = 1
             ddUsageMonthTo.SelectedValue = 1
-            ddUsageYearTo.SelectedValue = 2020
+            ddUsageYearTo.SelectedValue = Math.Max(2020, Date.Today.Year + 1)
         End If
         Dim ll_number_days As Integer
         Dim ldt_current_date, ldt_start_date, ldt_end_date As Date

@@ -85,7 +85,7 @@ Partial Public Class BillingReviewPage
         Select Case vPeriodType
             Case "ALL"
                 txtDateFrom.Text = gf_ConvertDateToString("1", "1", "1980")
-                txtDateTo.Text = gf_ConvertDateToString("1", "1", "2020")
+                txtDateTo.Text = gf_ConvertDateToString("1", "1", Math.Max(2020, Date.Today.Year + 1))
             Case "THIS MONTH"
                 vDateFrom = Now.ToString
                 vDateTo = Now.ToString
