@@ -28,9 +28,9 @@
 <a id="tab_timer" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/WbfrmTimer.aspx','ts_time','Timer','tab_timer')">Timer</a>
 <a id="tab_sheetview" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/TC1_AJAX.aspx','ts_time','Sheet View','tab_sheetview')">Sheet View</a>
 <a id="tab_expenselog" runat="server">Expense Log</a>
-<a id="tab_reviewer" runat="server">Reviewer</a>
+<a id="tab_reviewer" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/Reviewer.aspx','ts_time','Reviewer','tab_reviewer')">Reviewer</a>
 <a id="tab_ptorequest" runat="server" href="javascript:pageLoadfromTabs('PTO/PTORequest.aspx','ts_time','PTO Request','tab_ptorequest')">PTO Request</a>
-<a id="tab_ptoreview" runat="server">PTO Review</a>
+<a id="tab_ptoreview" runat="server" href="javascript:pageLoadfromTabs('PTO/PTOReview.aspx','ts_time','PTO Review','tab_ptoreview')">PTO Review</a>
 <a id="tab_employee" runat="server">Employee</a>
 <a id="tab_vendor" runat="server">Vendor</a>
 <a id="tab_client" runat="server">Client</a>
