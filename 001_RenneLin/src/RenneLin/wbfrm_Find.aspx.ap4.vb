@@ -42,9 +42,6 @@ Partial Public Class Wbfrm_Find
             fp_getUserSecurity()
             fp_ControlAttributes()
             fp_FillList()
-            If lb_DataTables.SelectedIndex <> -1 Then
-                fp_FillCombo(lb_DataTables.SelectedItem.Value)
-            End If
             lb_DataTables.Focus()
 
             If Not (Request.QueryString("requestedBy") Is Nothing) Then
@@ -60,6 +57,9 @@ Partial Public Class Wbfrm_Find
                         lb_DataTables.Items.FindByValue("Expense Log").Selected = True
                     End If
                 End If
+            End If
+            If lb_DataTables.SelectedIndex <> -1 Then
+                fp_FillCombo(lb_DataTables.SelectedItem.Value)
             End If
         End If
         If lb_DataTables.SelectedIndex <> -1 Then
