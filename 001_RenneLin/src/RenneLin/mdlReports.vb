@@ -95,7 +95,7 @@ Public Module mdlReports
     ''' <summary>
     ''' The first and last day of a named period, in any letter case. Weeks begin on
     ''' Session("FirstDayOfWeek") (1 = Sunday); "All Dates" and any other name run from 1 January
-    ''' 1980 to today.
+    ''' 1980 to 1 January 2099, where the sheet view's "All" ends.
     ''' </summary>
     Public Sub gp_selStaticDate(ByVal pPeriod As String, ByRef pStartDate As Date, ByRef pEndDate As Date)
         Dim li_FirstDay As Integer = Val(HttpContext.Current.Session("FirstDayOfWeek") & "")
@@ -119,7 +119,7 @@ Public Module mdlReports
             Case "THIS YEAR TO DATE"
                 pStartDate = DateSerial(Today.Year, 1, 1) : pEndDate = Today
             Case Else
-                pStartDate = DateSerial(1980, 1, 1) : pEndDate = Today
+                pStartDate = DateSerial(1980, 1, 1) : pEndDate = DateSerial(2099, 1, 1)
         End Select
     End Sub
 
