@@ -6,12 +6,12 @@
 Public Class TimeEntryTests
     Private ReadOnly Site As Site
 
-    ' The lists the entries are made on (the list pages belong to other areas): TE1-TE5 work 8-hour standard days at
+    ' The lists the entries are made on (the list pages belong to other areas): TE1-TE8 work 8-hour standard days at
     ' 100/50 (overtime 150/75), TEP1 bills by fee schedule TEFS (TE1 on TEA1 at 120/60, overtime x1.5), TEP2 by the
     ' employees' rates; TEA1 is billable, TEA2 not.
     Private Const Lists As String =
         "INSERT INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate, EmpOTBillRate, EmpOTCostRate, StandardDayHours, StandardHours, AutoOTCheck) " &
-        "SELECT 'TE' || n, 'Emp' || n, 'Active', 100, 50, 150, 75, 8, 40, -1 FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5);" &
+        "SELECT 'TE' || n, 'Emp' || n, 'Active', 100, 50, 150, 75, 8, 40, -1 FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5 UNION SELECT 6 UNION SELECT 7 UNION SELECT 8);" &
         "INSERT INTO FeeSchedule (FSID, FSName, Status) VALUES ('TEFS', 'Standard', 'Active');" &
         "INSERT INTO FeeScheduleDetail (FSCounter, FSID, EmployeeID, ActivityID, FSBillRate, FSCostRate, FSOTMulti) VALUES ('7e000000-0000-0000-0000-000000000001', 'TEFS', 'TE1', 'TEA1', 120, 60, 1.5);" &
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, FSID) VALUES ('TEP1', 'TE Alpha', 'Active', 'Hourly', 'TEFS');" &
@@ -156,6 +156,99 @@ Public Class TimeEntryTests
         b.Click("cmdSave", Fields("txtTEHours", "3"))
         Dim r = Rows("EmployeeID='TE3' AND ProjectID='TEP1'")
         Assert.Equal({"3", "-1", "100"}, Values(r(0), "aHours", "TEBill", "TEBillRate"))
+    End Sub
+
+    <Fact>
+    Public Sub SimpleTimeCardCountsTheWeeksOvertimeOnce()
+        Dim b = OpenWeek("TE6")
+        b.PostBack("lnkSave", "", Fields(Row1 & "txtProjectID", "TEP2", Row1 & "txtActivityID", "TEA1", Row1 & "H1", "9", Row1 & "H2", "9", Row1 & "H3", "9", Row1 & "H4", "9", Row1 & "H5", "9"))
+        Dim totals = Site.Query("SELECT TEOT * 1 AS TEOT, SUM(aHours) AS Hours FROM TimeEntry WHERE EmployeeID='TE6' GROUP BY TEOT ORDER BY TEOT DESC").Rows
+        Assert.Equal({"0", "40", "-1", "5"}, Values(totals(0), "TEOT", "Hours").Concat(Values(totals(1), "TEOT", "Hours")))
+    End Sub
+
+    <Fact>
+    Public Sub SheetViewSortsDescendingOnTheSecondClick()
+        Dim b = OpenSheet("TE7")
+        b.PostBack("NewLink")
+        b.PostBack("lnkSave", "", Fields("txtEmpProj2", "TEP2", "txtActivity", "TEA1", "ddMonth2", "1", "ddDay2", "13", "ddYear2", "2026", "txtaHours", "2", "chkBillable", "on"))
+        b.PostBack("lnkRefresh")
+        Dim header = Text.RegularExpressions.Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Actual hours<").Groups(1).Value
+        b.PostBack(header)
+        Assert.Equal({"2", "5"}, Hours(b))
+        b.PostBack(header)
+        Assert.Equal({"5", "2"}, Hours(b))
+    End Sub
+
+    ' The actual hours of the sheet view's rows, in the order shown.
+    Private Shared Function Hours(b As Browser) As String()
+        Return Text.RegularExpressions.Regex.Matches(b.Html, "<td>\d+/\d+/\d+</td><td>TEP2</td><td>TEA1</td><td>([\d.]+)</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub TimerNewClearsTheEntry()
+        Dim b = Login()
+        b.Get("TimeExpense/WbfrmTimer.aspx")
+        b.PostBack("lnkNew", "", Fields("txtTime", "1.5", "txtTEMemo", "call back"))
+        Assert.Equal("0", Box(b, "txtTime"))
+        Assert.Equal("", Box(b, "txtTEMemo"))
+    End Sub
+
+    <Fact>
+    Public Sub AllPeriodsReachThePresent()
+        Dim b = Login()
+        Assert.True(CDate(b.Get("Billing/GetDateUsingAJAX.aspx?value=ALL").Split({"###"}, StringSplitOptions.None)(1)) > Today)
+        b.Get("Billing/BR.aspx")
+        b.PostBack("cmbPeriod", "", Fields("cmbPeriod", "All"))
+        Assert.True(CDate(Box(b, "txtDateTo")) > Today)
+        b.Get("PTO/PTOReview.aspx")
+        b.PostBack("ddPTOPeriod", "", Fields("ddPTOPeriod", "All"))
+        Assert.Contains("<option selected=""selected"" value=""" & (Today.Year + 1) & """>", b.Html.Substring(b.Html.IndexOf("name=""ddYearTo""")))
+        b.Get("PTO/PTORequest.aspx")
+        b.PostBack("ddPTOPeriod", "", Fields("ddPTOPeriod", "All"))
+        Assert.Contains("<option selected=""selected"" value=""" & (Today.Year + 1) & """>", b.Html.Substring(b.Html.IndexOf("name=""ddUsageYearTo""")))
+    End Sub
+
+    <Fact>
+    Public Sub ReviewerKeepsTheSavedRowsPerPage()
+        Dim b = Login()
+        b.Get("TimeExpense/Reviewer.aspx")
+        b.PostBack("lnkRefresh", "", Fields("ddRows", "20"))
+        b.Get("TimeExpense/Reviewer.aspx")
+        Assert.Contains("<option selected=""selected"" value=""20"">", b.Html.Substring(b.Html.IndexOf("name=""ddRows""")))
+    End Sub
+
+    <Fact>
+    Public Sub MenuOpensReviewerAndPTOReview()
+        Dim b = Login()
+        Dim menu = Net.WebUtility.HtmlDecode(b.Html)
+        Assert.Contains("id=""tab_reviewer"" href=""javascript:pageLoadfromTabs('TimeExpense/Reviewer.aspx','ts_time','Reviewer','tab_reviewer')""", menu)
+        Assert.Contains("id=""tab_ptoreview"" href=""javascript:pageLoadfromTabs('PTO/PTOReview.aspx','ts_time','PTO Review','tab_ptoreview')""", menu)
+    End Sub
+
+    <Fact>
+    Public Sub FindForTheSheetViewSearchesTimeEntries()
+        Dim b = OpenSheet("TE8")
+        b.Get("Wbfrm_Find.aspx?requestedBy=SV")
+        Assert.Contains("<option value=""TEDescription"">", b.Html)
+        b.PostBack("cmdSearch", "", Fields("ddl_values", "EmployeeID", "ckb_1", "on", "txt_keyword1", "TE8"))
+        Assert.EndsWith("Wbfrm_result.aspx", b.Url)
+        Assert.Contains(">TE8<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub MobileAllDatesShowsAnEntryDatedAhead()
+        Login()
+        Dim b = Site.NewClient()
+        b.Get("Mobile/Default.aspx")
+        b.Click("bn_login", Fields("Txt_Userid", "TE8", "Txt_Passcode", "TE8"))
+        b.Get("Mobile/mAddEditTE.aspx")
+        Dim ahead = Today.AddDays(20)
+        Dim month = Text.RegularExpressions.Regex.Matches(b.Html.Substring(b.Html.IndexOf("name=""ddMonth""")), "<option[^>]*value=""([^""]*)""")(ahead.Month - 1).Groups(1).Value
+        b.PostBack("ddMonth", "", Fields("ddMonth", month, "ddYear", ahead.Year.ToString()))
+        b.Click("cmdSave", Fields("ddProjID", "TEP2 |. TE Beta", "ddActID", "TEA2 |. Admin |. NB |. 0.0", "txtTEHours", "1", "txtTEDescription", "dated ahead", "ddDay", ahead.Day.ToString()))
+        Assert.Equal(ahead.ToString("yyyy-MM-dd"), Rows("EmployeeID='TE8' AND ProjectID='TEP2' AND aHours=1")(0)("Day"))
+        b.PostBack("ddPeriod", "", Fields("ddPeriod", "All Dates"))
+        Assert.Contains("dated ahead", b.Html)
     End Sub
 
     <Fact>
