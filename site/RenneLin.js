@@ -134,3 +134,91 @@ function StoreState(id) {
 function RefreshOpener() { document.forms[0].submit(); }
 // masters1
 function PrintMe() { window.print(); }
+// Type-ahead lists and page openers
+var taList = null, taFill = null, currentTab = '';
+function typeAhead(box, e, list, url, fill) {
+    var l = document.getElementById(list), k = e.keyCode, typed = box.value, r = new XMLHttpRequest();
+    if (taList && taList != l) hideListbox(taList.id);
+    taList = l; taFill = fill || function (p) { box.value = p[0]; };
+    if (k == 38 || k == 40) { l.selectedIndex = Math.max(0, Math.min(l.options.length - 1, l.selectedIndex + k - 39)); return; }
+    if (k == 9 || k == 13 || k == 16) return;
+    l.selectedIndex = -1;
+    if (typed.replace(/\s/g, '') == '') { l.style.visibility = 'hidden'; return; }
+    r.open('GET', url + '&ids=' + encodeURIComponent(typed));
+    r.onload = function () {
+        if (box.value != typed) return;
+        var a = r.responseText ? JSON.parse(r.responseText) : [], b = box.getBoundingClientRect();
+        l.options.length = 0;
+        for (var i = 0; i < a.length; i++) l.options.add(new Option(a[i].ID));
+        l.style.position = 'absolute'; l.style.left = b.left + pageXOffset + 'px'; l.style.top = b.bottom + pageYOffset + 'px';
+        l.style.visibility = a.length ? 'visible' : 'hidden';
+        l.onmousedown = function (ev) { if (ev.target.tagName == 'OPTION') { ev.preventDefault(); l.selectedIndex = ev.target.index; hideListbox(list); } };
+    };
+    r.send();
+}
+function hideListbox(list) {
+    var l = document.getElementById(list);
+    if (l == taList && l.selectedIndex >= 0) taFill(l.options[l.selectedIndex].text.split(' |. '));
+    l.selectedIndex = -1; l.style.visibility = 'hidden';
+}
+var hideListboxAC = hideListbox, hideListboxBR = hideListbox, hideListboxBudg = hideListbox, hideListboxClient = hideListbox, hideListboxFS = hideListbox, hideListboxGen = hideListbox, hideTimerListbox = hideListbox;
+function gf_HideListBox(list, box, page, separator) { var b = document.getElementById(box); hideListbox(list); b.value = b.value.split(separator)[0]; }
+function engine(page, table) { return '/ServerEngines/' + page + '.aspx?SnName=' + table; }
+function GetItems(box, e, table) { typeAhead(box, e, 'lstMatch', table == 'FilterComboTableAjax' ? '/ServerEnginesRpt/getProjects.aspx?SnName=' + table : engine('getProjects', table)); }
+function GetItemsTE(box, viewBy, e) {
+    var g = function (id) { return document.getElementById(id); }, id = box.id.replace(/^.*_/, ''), v = g(viewBy).value;
+    var p = g('txtEmpProj2') ? 'TcSV' : g('gridELSimple') ? 'ELST' : 'TcST', name = g(id == 'txtProjectID' ? box.id.replace(/ID$/, 'Name') : 'txtProjectName');
+    if (id == 'txtActivity' || id == 'txtActivityID') typeAhead(box, e, 'lstMatch', engine('ActEngine', p + 'ActivityTableAJAX'));
+    else if (id == 'txtExpID') typeAhead(box, e, 'lstMatch', engine('ExpEngine', 'ExpenseTableAJAX'));
+    else if (id == 'txtProjectName') typeAhead(box, e, 'lstMatch', engine('getProjects', p + 'ProjectNameTableAJAX'), function (q) { box.value = q[0]; g(box.id.replace(/Name$/, 'ID')).value = q[1]; });
+    else if (id == 'txtProjectID' || (id == 'txtEmpProj' ? v == 'Project' : id == 'txtEmpProj2' && v != 'Project'))
+        typeAhead(box, e, 'lstMatch', engine('getProjects', p + 'ProjectTableAJAX') + (g('chkMatchByName').checked ? '&matchbyname=True' : ''), function (q) { box.value = q[0]; name.value = q[1]; });
+    else typeAhead(box, e, 'lstMatch', engine('ExpEngine', p + (id == 'txtEmpProj2' ? 'EmpVen' : v != 'Vendor' ? 'Employee' : p == 'TcST' ? 'EmpVen' : 'Vendor') + 'TableAJAX'));
+}
+function GetItemsTimer(box, e) { typeAhead(box, e, 'lstMatch', box.id == 'txtActivity' ? engine('ActEngine', 'TimerActivityTableAJAX') : box.id == 'txtempProj' ? engine('getProjects', 'TimerProjectTableAJAX') : engine('ExpEngine', 'TimerEmpVenTableAJAX')); }
+function GetItemsPC(box, e, table) {
+    var group = document.getElementById(box.id == 'txtEmployee' ? 'txtIsEmpGroup' : 'txtIsGroup');
+    if (box.id != 'txtProject' && e.keyCode != 38 && e.keyCode != 40) group.value = '';
+    box.onblur = function () { hideListbox('lstMatch'); };
+    typeAhead(box, e, 'lstMatch', engine(table == 'ProjCtrl2Act' ? 'ActEngine' : table == 'ProjCtrl2Proj' ? 'getProjects' : 'ExpEngine', table), function (q) { box.value = q[0]; if (box.id != 'txtProject') group.value = q[2] || ''; });
+}
+function GetItemsBudget(box, list, e) { typeAhead(box, e, list, box.id == 'txtact' ? engine('ActEngine', 'BudgetActTableAJAX') : engine('ExpEngine', box.id == 'txtExp' ? 'BudgetExpTableAJAX' : 'BudgetEmployeeTableAJAX')); }
+function GetItemsBR(box, viewBy, e) { typeAhead(box, e, 'lstMatch', engine('getProjects', 'BRTableAjax')); }
+function GetItemsIR(box, list, e) {
+    var tables = { lstMatch: 'Project', lbPM: 'Employee', lbClient: 'Client', lbInvNo: 'Invoice', lbPG: 'ProjGrp', lbCG: 'ClientGrp' };
+    box.onblur = function () { hideListbox(list); };
+    typeAhead(box, e, list, engine('getProjects', 'InvReview' + tables[list] + 'TableAJAX'));
+}
+function GetItemsFS(box, kind, e) { typeAhead(box, e, 'lstMatch', kind == 'Act' ? engine('ActEngine', 'FeeSchActivityTable') : engine('ExpEngine', 'FeeSchSEmpTable')); }
+function GetItemsAC(box, e) { typeAhead(box, e, 'lstMatch', engine('ActEngine', 'cActivityIDGroupTableAjax')); }
+function GetItemsClient(box, e) {
+    var tables = { txtcClientID: 'cClientTableAjax', txtcClientConID: 'cClientConTableAjax', txtcClientIDGr: 'cClientIDGroupTableAjax', txtcProjectID: 'cProjectTableAjax', txtcClientManager: 'cEmployeeTableAjax' };
+    typeAhead(box, e, 'lstMatch', engine(box.id == 'txtcClientManager' ? 'ExpEngine' : 'getProjects', tables[box.id]));
+}
+function GetItemsEmpClone(box, e) { typeAhead(box, e, 'lstMatch', engine('ExpEngine', 'EmpCloneData')); }
+function GetItemsVendClone(box, e) { typeAhead(box, e, 'lstMatch', engine('ExpEngine', 'VendCloneData')); }
+function GetItemsProjClone(box, e) { typeAhead(box, e, 'lstMatch', engine('getProjects', 'ProjCloneData')); }
+function GetItemsCL(e) { var c = String.fromCharCode(e.which); return e.which < 32 || '()&?9-:.'.indexOf(c) >= 0; }
+function OpenPage(url, name) { window.open(url, name, 'status=0,toolbar=0,scrollbars=1,resizable=1,width=800,height=600'); }
+var OpenPageFrmBudget = OpenPage;
+function FindScreen() { OpenPage('../Wbfrm_Find.aspx?requestedBy=SV', 'Find'); }
+function DisplayHelp(page, popup) { OpenPage(page, 'Help'); }
+function SetList(box, viewBy, skip) {
+    window.open('../TimeExpense/frmList.aspx?reqtextbxName=' + box + (viewBy ? '&ViewBy=' + document.getElementById(viewBy).selectedIndex : '') + '&SkipEmployeeControl=' + (skip || ''), 'List_Form', 'status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');
+}
+function returnValue(box) { return encodeURIComponent(document.getElementById(box).value); }
+function returnPCVal() { return returnValue('txtProject') != ''; }
+function setTextValue(tab) { currentTab = tab; }
+function OpenURL(box, e) { if (e.keyCode != 13) return true; window.open(/^\w+:/.test(box.value) ? box.value : 'http://' + box.value); return false; }
+function OpenDefaultEmailClient(box, e) { if (e.keyCode != 13) return true; location.href = 'mailto:' + box.value; return false; }
+function displayDatePicker(box, below, format) {
+    var t = document.getElementById(box), p = document.createElement('input');
+    p.type = 'date';
+    p.onchange = function () {
+        var d = p.value.split('-');
+        t.value = format.replace('YYYY', d[0]).replace(/MM?/, function (m) { return m.length == 2 ? d[1] : +d[1]; }).replace(/DD?/, function (m) { return m.length == 2 ? d[2] : +d[2]; });
+        p.parentNode.removeChild(p);
+    };
+    t.parentNode.insertBefore(p, t.nextSibling);
+    p.focus();
+}

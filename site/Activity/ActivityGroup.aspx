@@ -26,6 +26,7 @@
 <asp:BoundColumn DataField="AGDesc" HeaderText="Description" />
 </Columns>
 </asp:DataGrid>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

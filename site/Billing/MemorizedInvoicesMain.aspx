@@ -51,6 +51,7 @@
 <asp:CheckBox ID="chkUseMemo" runat="server" Text="Use memo" /> <asp:CheckBox ID="chkReleaseTime" runat="server" Text="Release time" /> <asp:CheckBox ID="chkReleaseExpenses" runat="server" Text="Release expenses" /> <asp:CheckBox ID="chkInactive" runat="server" Text="Inactive" /><br />
 <asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

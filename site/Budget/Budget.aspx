@@ -120,6 +120,7 @@
 <img id="cmdHelp" runat="server" alt="Help" /> <asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
 <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" /> <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

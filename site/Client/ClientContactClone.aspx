@@ -14,6 +14,7 @@
 <asp:ImageButton ID="cmbSave" runat="server" AlternateText="Save" /> <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
 <asp:ImageButton ID="cmbCancel" runat="server" AlternateText="Cancel" /> <asp:LinkButton ID="lnkCancel" runat="server" Text="Cancel" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

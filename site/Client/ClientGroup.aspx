@@ -30,6 +30,7 @@
 <asp:ImageButton ID="cmdClearAll" runat="server" AlternateText="Clear All" /> <asp:LinkButton ID="lnkClearAll" runat="server" Text="Clear All" />
 <asp:ImageButton ID="cmdReturn" runat="server" AlternateText="Return" /> <asp:LinkButton ID="LnkReturn" runat="server" Text="Return" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

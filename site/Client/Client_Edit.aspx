@@ -114,6 +114,7 @@
 <asp:Label ID="Label57" runat="server" Text="Message on invoice:" /> <asp:TextBox ID="txtMsgOnInvoice" runat="server" />
 <asp:CheckBox ID="chkEmailInvoice" runat="server" Text="E-mail invoice" /> <asp:CheckBox ID="chkJointInvoice" runat="server" Text="Joint invoice" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

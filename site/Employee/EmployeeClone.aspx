@@ -12,6 +12,7 @@
 <asp:Label ID="Label1" runat="server" Text="Clone from:" /><asp:TextBox ID="txtEmpClone" runat="server" /><asp:Image ID="imgList" runat="server" ImageUrl="~/images/Buttons/List.gif" /><br />
 <asp:Label ID="Label2" runat="server" Text="New ID:" /><asp:TextBox ID="txtCloneID" runat="server" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

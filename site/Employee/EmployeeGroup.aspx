@@ -27,6 +27,7 @@
 <asp:BoundColumn DataField="EGName" HeaderText="Group Name" SortExpression="EGName" />
 </Columns>
 </asp:DataGrid>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -46,6 +46,7 @@
 </Columns>
 </asp:GridView>
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

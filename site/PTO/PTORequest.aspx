@@ -44,6 +44,7 @@
 <asp:Panel ID="PnlConfirmPanel" runat="server" Visible="False">
   <asp:Label ID="lblConfirm" runat="server" /><asp:Button ID="btnYesConfirm" runat="server" Text="Yes" /><asp:Button ID="btnNoConfirm" runat="server" Text="No" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

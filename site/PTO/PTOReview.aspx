@@ -57,6 +57,7 @@
   <asp:Label ID="lblApprovedNote" runat="server" Text="Approver's note:" /><textarea id="txtAreaPTOApproval" runat="server" rows="4" cols="60"></textarea>
 </asp:Panel>
 <asp:HiddenField ID="HiddenMessage" runat="server" />
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -77,6 +77,7 @@
 <asp:CheckBox ID="chkNewJournalActive" runat="server" Text="Active" Checked="true" />
 </asp:Panel>
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -35,6 +35,7 @@
 </asp:DataGrid>
 <span id="txtMsg" runat="server">No history for this purchase order.</span>
 <asp:Panel ID="pnlMemo" runat="server"><asp:TextBox ID="txtliMemo" runat="server" /></asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -46,6 +46,7 @@
 <asp:Panel ID="pnlMemo" runat="server">
 <asp:TextBox ID="TxtBxID_Hidden" runat="server" /> <asp:TextBox ID="txtMemo" runat="server" /> <asp:LinkButton ID="lnkSaveMemo" runat="server" Text="OK" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -76,6 +76,7 @@
 <asp:Label ID="lblCaptionTotalNonBillableAmt" runat="server" Text="Non-billable amount:" /> <asp:Label ID="lblTotalNonBillableAmt" runat="server" />
 <asp:Label ID="lblTotalBillablePerc" runat="server" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

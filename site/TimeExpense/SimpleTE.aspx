@@ -59,6 +59,7 @@
 <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
 <asp:Label ID="lblTotHrs" runat="server" /> <asp:Label ID="lblBillableHours" runat="server" /> <asp:Label ID="lblNonBillableHours" runat="server" /> <asp:Label ID="lblBillablePercentage" runat="server" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

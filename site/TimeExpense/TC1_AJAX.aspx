@@ -4,7 +4,7 @@
 <head><title>Sheet View</title><script type="text/javascript" src="/RenneLin.js"></script></head>
 <body>
 <form id="Form1" runat="server">
-<asp:HiddenField ID="txtDecPlaces" runat="server" /><asp:HiddenField ID="txtBufferState" runat="server" /><asp:HiddenField ID="HiddenField1" runat="server" />
+<asp:HiddenField ID="txtDecPlaces" runat="server" /><asp:HiddenField ID="txtBufferState" runat="server" /><asp:HiddenField ID="HiddenField1" runat="server" /><input type="hidden" id="HdnDoPostBkActLst" value="0" />
 <asp:Panel ID="pnlMain" runat="server">
 <asp:Label ID="lblCompany" runat="server" />
 <asp:ImageButton ID="cmdNew" runat="server" AlternateText="New" /><asp:LinkButton ID="NewLink" runat="server" Text="New" />
@@ -89,6 +89,7 @@
 <asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="Close" />
 <asp:Label ID="lblTotHrs" runat="server" /> <asp:Label ID="lblBillableHours" runat="server" /> <asp:Label ID="lblNonBillableHours" runat="server" /> <asp:Label ID="lblBillablePercentage" runat="server" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

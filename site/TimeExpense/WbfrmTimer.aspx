@@ -40,6 +40,7 @@
 <asp:Panel ID="pnlMemo" runat="server"><asp:Label ID="lblMemo" runat="server" Text="Memo:" /> <asp:TextBox ID="txtTEMemo" runat="server" /></asp:Panel>
 <asp:Label ID="lblStatus" runat="server" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -129,6 +129,7 @@
 <asp:Label ID="lblAlertTextDesc" runat="server" />
 <asp:Button ID="cmdAlertOk" runat="server" Text="OK" /> <asp:Button ID="cmdAlertCancel" runat="server" Text="Cancel" />
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -77,6 +77,7 @@
 </asp:Panel>
 </td></tr></table>
 </asp:Panel>
+<select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

@@ -51,11 +51,11 @@ Partial Public Class ServerEnginesRpt_getProjects
             m_dt = Session.Item(SnName)
         End If
 
-        '--- Set up a DataView that we can use to get a filtered View by ProjectID
+        '--- Set up a DataView that we can use to get a filtered View by ID
         m_DV = New DataView(m_dt)
         ' Doubling single quotes keeps the typed text inside the filter's string literal, and the
-        ' trailing % makes this a prefix match, so "AB" becomes ProjectID Like 'AB%'.
-        m_DV.RowFilter = ("ProjectID Like '" _
+        ' trailing % makes this a prefix match, so "AB" becomes ID Like 'AB%'.
+        m_DV.RowFilter = ("ID Like '" _
          & (m_InputDataString.Replace("'", "''") + "%'"))
         m_DV1 = m_DV
 
@@ -63,16 +63,16 @@ Partial Public Class ServerEnginesRpt_getProjects
         Dim jWriter As Jayrock.Json.JsonTextWriter = New Jayrock.Json.JsonTextWriter(Response.Output)
         jWriter.WriteStartArray()
 
-        '-- Populate with the Project records filtered by the ProjectID sent up from the main Screen
+        '-- Populate with the records filtered by the ID sent up from the main Screen
         Dim iloop As Short
         Dim iPipe As String
         For iloop = 0 To m_DV1.Count - 1
 
             jWriter.WriteStartObject()
-            jWriter.WriteMember("ProjectID")
-            ' A row with a null ProjectID still produces an entry, holding an empty string.
-            If Not IsDBNull(m_DV(iloop).Item("ProjectID")) Then
-                iPipe = m_DV(iloop).Item("ProjectID") & " |. " & m_DV(iloop).Item("ProjectName")
+            jWriter.WriteMember("ID")
+            ' A row with a null ID still produces an entry, holding an empty string.
+            If Not IsDBNull(m_DV(iloop).Item("ID")) Then
+                iPipe = m_DV(iloop).Item("ID")
             Else
                 iPipe = String.Empty
             End If

@@ -42,14 +42,14 @@ Partial Class Project_ProjectControl2
                 End If
             End If
             If txtActivity.Text <> "" Then
-                If txtIsGroup.Text.Trim = "IsGroup" Or txtIsGroup.Text.Trim = "undefined" Or txtIsGroup.Text.Trim = "" Then
+                If txtIsGroup.Text.Trim = "IsGroup" Then
                     Obj_ProjCtrl2.IsGroup = -1
                 Else
                     Obj_ProjCtrl2.IsGroup = 0
                 End If
             End If
             If txtExpense.Text <> "" Then
-                If txtIsGroup.Text.Trim = "IsGroup" Or txtIsGroup.Text.Trim = "undefined" Or txtIsGroup.Text.Trim = "" Then
+                If txtIsGroup.Text.Trim = "IsGroup" Then
                     Obj_ProjCtrl2.IsExpGroup = -1
                 Else
                     Obj_ProjCtrl2.IsExpGroup = 0
