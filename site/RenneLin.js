@@ -216,9 +216,9 @@ function displayDatePicker(box, below, format) {
     p.type = 'date';
     p.onchange = function () {
         var d = p.value.split('-');
-        t.value = format.replace('YYYY', d[0]).replace(/MM?/, function (m) { return m.length == 2 ? d[1] : +d[1]; }).replace(/DD?/, function (m) { return m.length == 2 ? d[2] : +d[2]; });
-        p.parentNode.removeChild(p);
+        if (p.value) t.value = format.replace('YYYY', d[0]).replace(/MM?/, function (m) { return m.length == 2 ? d[1] : +d[1]; }).replace(/DD?/, function (m) { return m.length == 2 ? d[2] : +d[2]; });
     };
+    p.onblur = function () { p.parentNode.removeChild(p); };
     t.parentNode.insertBefore(p, t.nextSibling);
     p.focus();
 }

@@ -26,7 +26,7 @@
 <asp:BoundColumn DataField="AGDesc" HeaderText="Description" />
 </Columns>
 </asp:DataGrid>
-<select id="lstMatch" size="5" style="visibility:hidden"></select>
+<input type="hidden" id="Hidden1" value="0" /><select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>

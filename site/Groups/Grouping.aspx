@@ -46,7 +46,7 @@
 </Columns>
 </asp:GridView>
 </asp:Panel>
-<select id="lstMatch" size="5" style="visibility:hidden"></select>
+<input type="hidden" id="Hidden2" value="0" /><select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>
