@@ -46,6 +46,7 @@
 </Columns>
 </asp:GridView>
 </asp:Panel>
+<input type="hidden" id="Hidden2" value="0" /><select id="lstMatch" size="5" style="visibility:hidden"></select>
 </form>
 </body>
 </html>
