@@ -98,6 +98,22 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub ProjectListKeepsTheSavedSortAndShowActiveAtTheNextLogin()
+        Login()
+        Site.Query("DELETE FROM BQSTable WHERE ParamName LIKE '%AUTO_PROJECTID'") ' Global Settings never saved
+        Dim b = OpenProjects()
+        Dim header = Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Project Name<").Groups(1).Value
+        b.PostBack(header)
+        b.PostBack(header)
+        b.PostBack("chkShowActive", "", Fields("chkShowActive", "on"))
+        Dim again = OpenProjects()
+        Assert.True(again.Html.IndexOf(">Gamma list<") < again.Html.IndexOf(">Alpha list<"))
+        Assert.Matches("<input[^>]*name=""chkShowActive""[^>]*checked", again.Html)
+        again.PostBack("chkShowActive", "", Fields("chkShowActive", Nothing))
+        Assert.Equal("0", Scalar("SELECT ParamValue FROM BQSTable WHERE ParamName LIKE '%SUPERVISOR_SHOW_ACTIVE_PROJECT'"))
+    End Sub
+
+    <Fact>
     Public Sub ProjectListShowsTheNextPage()
         Dim b = Login()
         b.Get("Project/Project.aspx")

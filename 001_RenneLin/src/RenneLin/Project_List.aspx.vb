@@ -98,7 +98,7 @@ Public Class Project
 
     Private Sub fp_GetProjectSettings()
         Try
-            Session("chk_Auto_Inc_Proj_Code") = CBool(gf_GetSettings(Session("cnGlobal"), "AUTO_PROJECTID", "", False, "")) 'set the autonumber setting on this screen as session obj
+            Session("chk_Auto_Inc_Proj_Code") = CBool(gf_GetSettings(Session("cnGlobal"), "AUTO_PROJECTID", "0", False, "")) 'set the autonumber setting on this screen as session obj
             Session("pfs_OrderBy") = " ORDER BY " & gf_GetSettings(Session("cnGlobal"), "PROJ_GRID_SORTFLD", "ProjectID", True, Session("gs_UserID").ToUpper)
             fs_MaxRecords = CInt(gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", CStr(Session("MaximumRecords")), False, ""))
             chkShowActive.Checked = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_ACTIVE_PROJECT", "0", True, Session("gs_UserID").ToUpper))  '000089 date  08/16/2.00 added for the setting memory for Show Active
