@@ -10,7 +10,7 @@ Public Class ProjectsTests
     Private ReadOnly Site As Site
 
     ' PJL1-3 for the list (PJL3 has time, so it can't be deleted), PJG1 groups, PJJ1-3 the journal, PJN1-3 allocations,
-    ' PJK1 is renamed; budgets PJB1-5 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
+    ' PJK1 is renamed, PJH1 has two phases; budgets PJB1-5 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
     Private Const Data As String =
         "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PJC1', 'Acme', 'Active');" &
         "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('PJE1', 'Eve', 'Active', 0, 100, 40);" &
@@ -22,6 +22,7 @@ Public Class ProjectsTests
         "UNION SELECT 'PJG1', 'Grouped' UNION SELECT 'PJJ1', 'Journal one' UNION SELECT 'PJJ2', 'Journal two' UNION SELECT 'PJJ3', 'Journal three' " &
         "UNION SELECT 'PJN1', 'Allocated one' UNION SELECT 'PJN2', 'Allocated two' UNION SELECT 'PJN3', 'Allocated three' UNION SELECT 'PJK1', 'Renamed');" &
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, BudgetID) VALUES ('PJBP:', 'Budgeted', 'Active', 'PJB4');" &
+        "INSERT INTO Project (ProjectID, ProjectCode, ProjectPhase, ProjectName, ProjectStatus, ProjectIsPhase, ParentProjectID) VALUES ('PJH1:', 'PJH1', NULL, 'Phased', 'Active', 0, NULL), ('PJH1:1', 'PJH1', '1', 'Phase one', 'Active', -1, 'PJH1:'), ('PJH1:2', 'PJH1', '2', 'Phase two', 'Active', -1, 'PJH1:');" &
         "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEHours) VALUES ('{7E000000-0000-4000-8000-00000000A001}', 'PJE1', 'PJL3:', 'PJA1:', 2);" &
         "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEHours) VALUES ('{7E000000-0000-4000-8000-00000000A002}', 'PJE1', 'PJK1:', 'PJA3:', 3);" &
         "INSERT INTO ProjectGroup (PGID, PGName, IsInActive) VALUES ('PJPG1', 'Key', 0);" &
@@ -147,6 +148,14 @@ Public Class ProjectsTests
         Dim r = Site.Query("SELECT ProjectCode, ProjectPhase, ProjectName, ClientID, EmployeeID, ProjectStatus FROM Project WHERE ProjectID='PJCL:1'").Rows(0)
         Assert.Equal({"PJCL", "1", "Alpha copy", "PJC1", "PJE1", "Active"}, r.ItemArray.Select(Function(v) v.ToString()))
         Assert.Equal("ALL", Scalar("SELECT PGID FROM ProjectGroupDetail WHERE ProjectID='PJCL:1'"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectCloneWithPhasesPutsEachNewPhaseInTheAllGroup()
+        Dim b = Login()
+        b.Get("Project/ProjectClone.aspx")
+        b.PostBack("lnkSave", "", Fields("txtProjClone", "PJH1:", "chkClonePhase", "on", "txtCloneCode", "PJHC", "txtClonePhase", ""))
+        Assert.Equal("PJHC:,PJHC:1,PJHC:2", Scalar("SELECT group_concat(ProjectID) FROM (SELECT ProjectID FROM ProjectGroupDetail WHERE ProjectID LIKE 'PJHC:%' AND PGID = 'ALL' ORDER BY ProjectID)"))
     End Sub
 
     <Fact>

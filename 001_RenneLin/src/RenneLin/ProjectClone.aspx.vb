@@ -268,7 +268,7 @@ Public Class ProjectClone
                     dt.Rows.Add(dr)
 
                     ''Update the Group Tables so that the new Object can show up in the Objects List
-                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), txtCloneCode.Text + ":" + CType(i, String), "Project", CType(Session("gs_DataProvider"), String), "")
+                    gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), CType(dr(0), String), "Project", CType(Session("gs_DataProvider"), String), "")
                 Next
 
                 '' Push this new Update in the Database
