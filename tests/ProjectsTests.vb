@@ -9,7 +9,7 @@ Imports System.Text.RegularExpressions
 Public Class ProjectsTests
     Private ReadOnly Site As Site
 
-    ' PJL1-3 for the list (PJL3 has time, so it can't be deleted), PJG1 groups, PJJ1-3 the journal, PJN1-3 allocations,
+    ' PJL1-3 for the list (PJL3 has time, so it can't be deleted), PJG1-2 groups, PJJ1-3 the journal, PJN1-3 allocations,
     ' PJK1 is renamed, PJH1 has two phases; budgets PJB1-5 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
     Private Const Data As String =
         "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PJC1', 'Acme', 'Active');" &
@@ -19,13 +19,14 @@ Public Class ProjectsTests
         "INSERT INTO Expense (ExpID, ExpCode, ExpDescription, ExpCost, ExpMarkup, IsInActive) VALUES ('PJX1:', 'PJX1', 'Travel', 50, 10, 0);" &
         "INSERT INTO Project (ProjectID, ProjectCode, ProjectName, ClientID, EmployeeID, ProjectStatus, ProjectIsPhase) " &
         "SELECT id || ':', id, name, 'PJC1', 'PJE1', 'Active', 0 FROM (SELECT 'PJL1' id, 'Alpha list' name UNION SELECT 'PJL2', 'Beta list' UNION SELECT 'PJL3', 'Gamma list' " &
-        "UNION SELECT 'PJG1', 'Grouped' UNION SELECT 'PJJ1', 'Journal one' UNION SELECT 'PJJ2', 'Journal two' UNION SELECT 'PJJ3', 'Journal three' " &
+        "UNION SELECT 'PJG1', 'Grouped' UNION SELECT 'PJG2', 'Grouped two' UNION SELECT 'PJJ1', 'Journal one' UNION SELECT 'PJJ2', 'Journal two' UNION SELECT 'PJJ3', 'Journal three' " &
         "UNION SELECT 'PJN1', 'Allocated one' UNION SELECT 'PJN2', 'Allocated two' UNION SELECT 'PJN3', 'Allocated three' UNION SELECT 'PJK1', 'Renamed');" &
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, BudgetID) VALUES ('PJBP:', 'Budgeted', 'Active', 'PJB4');" &
         "INSERT INTO Project (ProjectID, ProjectCode, ProjectPhase, ProjectName, ProjectStatus, ProjectIsPhase, ParentProjectID) VALUES ('PJH1:', 'PJH1', NULL, 'Phased', 'Active', 0, NULL), ('PJH1:1', 'PJH1', '1', 'Phase one', 'Active', -1, 'PJH1:'), ('PJH1:2', 'PJH1', '2', 'Phase two', 'Active', -1, 'PJH1:');" &
         "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEHours) VALUES ('{7E000000-0000-4000-8000-00000000A001}', 'PJE1', 'PJL3:', 'PJA1:', 2);" &
         "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEHours) VALUES ('{7E000000-0000-4000-8000-00000000A002}', 'PJE1', 'PJK1:', 'PJA3:', 3);" &
         "INSERT INTO ProjectGroup (PGID, PGName, IsInActive) VALUES ('PJPG1', 'Key', 0);" &
+        "INSERT INTO ProjectGroupDetail (PGDetailID, ProjectID, PGID) VALUES ('{7E000000-0000-4000-8000-0000000A0001}', 'PJG2:', 'PJPG1');" &
         "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) SELECT 'PJB' || n, 'Budget ' || n, 'Active', 0, 0, 'PJE1' FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5);" &
         "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) VALUES ('PJEST1', 'Base estimate', 'Active', -1, 0, 'PJE2');" &
         "INSERT INTO BudgetActivity (BAID, BudgetID, EmployeeID, EGID, ActivityID, AGID, BADescription, BAHours, BARate, BACostRate, LastUpdated) " &
@@ -167,6 +168,20 @@ Public Class ProjectsTests
         Assert.Contains(">Grouped<", b.Html)
         b.PostBack("lnkSave", "", Fields("txtProjGrp", "PJG1:", Row(b, "PJPG1") & "chkSel", "on"))
         Assert.Equal("PJPG1", Scalar("SELECT PGID FROM ProjectGroupDetail WHERE ProjectID='PJG1:'"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectGroupClearAllUnticksTheGroupsAndSaveRemovesThem()
+        Dim b = Login()
+        b.Get("Project/Project.aspx")
+        b.Get("Project/ProjectGroup.aspx")
+        b.PostBack("txtProjGrp", "", Fields("txtProjGrp", "PJG2:"))
+        Dim box = Function() Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(Row(b, "PJPG1")) & "chkSel""[^>]*>").Value
+        Assert.Contains("checked", box())
+        b.PostBack("lnkClearAll")
+        Assert.DoesNotContain("checked", box())
+        b.PostBack("lnkSave")
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM ProjectGroupDetail WHERE ProjectID='PJG2:' AND PGID='PJPG1'"))
     End Sub
 
     Private Function OpenJournal(project As String) As Browser

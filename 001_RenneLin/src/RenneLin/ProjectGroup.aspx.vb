@@ -36,6 +36,7 @@ Public Class ProjectGroup
 
     Private designerPlaceholderDeclaration As System.Object
     Dim dt As New DataTable
+    Dim fb_ClearAll As Boolean 'Clear All leaves the boxes unticked until the next request
 
     Protected ReadOnly Property Profile() As System.Web.Profile.DefaultProfile
         Get
@@ -372,6 +373,7 @@ Public Class ProjectGroup
 
         Me.gridProject.DataSource = dtGrid
         Me.gridProject.DataBind()
+        fb_ClearAll = True
     End Sub
     Private Sub cmdClearAll_Click(ByVal sender As Object, _
             ByVal e As System.Web.UI.ImageClickEventArgs) _
@@ -525,7 +527,7 @@ Public Class ProjectGroup
     End Sub
 
     Protected Sub lblProjName_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblProjName.PreRender
-        fp_DisplaySelectedGroupValues()
+        If Not fb_ClearAll Then fp_DisplaySelectedGroupValues()
     End Sub
 End Class
 End Namespace
