@@ -10,7 +10,7 @@ Public Class ProjectsTests
     Private ReadOnly Site As Site
 
     ' PJL1-3 for the list (PJL3 has time, so it can't be deleted), PJG1-2 groups, PJJ1-3 the journal, PJN1-3 allocations,
-    ' PJK1 is renamed, PJH1 has two phases; budgets PJB1-5 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
+    ' PJK1 is renamed, PJH1 has two phases; budgets PJB1-6 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
     Private Const Data As String =
         "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PJC1', 'Acme', 'Active');" &
         "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('PJE1', 'Eve', 'Active', 0, 100, 40);" &
@@ -29,6 +29,7 @@ Public Class ProjectsTests
         "INSERT INTO ProjectGroupDetail (PGDetailID, ProjectID, PGID) VALUES ('{7E000000-0000-4000-8000-0000000A0001}', 'PJG2:', 'PJPG1');" &
         "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) SELECT 'PJB' || n, 'Budget ' || n, 'Active', 0, 0, 'PJE1' FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5);" &
         "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) VALUES ('PJEST1', 'Base estimate', 'Active', -1, 0, 'PJE2');" &
+        "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID, BudgetMiscAmt) VALUES ('PJB6', 'Budget 6', 'Active', 0, 0, 'PJE1', 25);" &
         "INSERT INTO BudgetActivity (BAID, BudgetID, EmployeeID, EGID, ActivityID, AGID, BADescription, BAHours, BARate, BACostRate, LastUpdated) " &
         "SELECT '{7E000000-0000-4000-8000-0000000B000' || n || '}', b, 'PJE1', '', a, '', 'Work', h, 100, 40, '2026-01-05' FROM (SELECT 1 n, 'PJB2' b, 'PJA1:' a, 10 h " &
         "UNION SELECT 2, 'PJB3', 'PJA1:', 10 UNION SELECT 3, 'PJB3', 'PJA2:', 3 UNION SELECT 4, 'PJB4', 'PJA1:', 1 UNION SELECT 5, 'PJB5', 'PJA1:', 10 UNION SELECT 6, 'PJEST1', 'PJA2:', 4);" &
@@ -274,6 +275,16 @@ Public Class ProjectsTests
         b.PostBack("lnkSave", "", Fields("txtHrs", "5"))
         Assert.Equal({"PJE2", "PJA1:", "Work 1", "5", "80", "30"}, Site.Query("SELECT EmployeeID, ActivityID, BADescription, BAHours, BARate, BACostRate FROM BudgetActivity WHERE BudgetID='PJB1'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
         Assert.Equal("$400.00", Box(b, "txtLabTotal"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetTotalKeepsTheMiscAmountWhenALineIsAdded()
+        Dim b = OpenBudget("PJB6")
+        b.PostBack("lnkAddNewAct")
+        b.PostBack("txtEmp", "", Fields("txtEmp", "PJE2"))
+        b.PostBack("txtact", "", Fields("txtact", "PJA1:"))
+        b.PostBack("lnkSave", "", Fields("txtHrs", "5"))
+        Assert.Equal("$425.00", Box(b, "txtTotal"))
     End Sub
 
     <Fact>

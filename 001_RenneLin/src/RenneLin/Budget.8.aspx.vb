@@ -235,8 +235,9 @@ Namespace RenneLin
             GridExpense.SelectedIndex = -1
             fp_FillExpenseGrid()
             Dim TempCostVal As Double
-            'Adding up the total from the service grid and the expense grid
-            TempCostVal = totalLab + totalMisc + totalExp
+            'Adding up the total from the service grid, the misc amount and the expense grid
+            If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
+            TempCostVal = totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp
             txtTotal.Text = Format(TempCostVal, "currency")
 
             'turn off save button
