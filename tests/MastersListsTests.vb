@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 Public Class MastersListsTests
     Private ReadOnly Site As Site
 
-    ' The lists the jobs work on: ML activities and expenses, two employees (MLA manages project MLP), one group of each.
+    ' The lists the jobs work on: ML activities and expenses, two employees (MLA manages project MLP), one group of each (and an inactive employee group MLGI).
     Private Const Lists As String =
         "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, AC_BillRate) SELECT 'MLP:' || n, 'MLP', n, 'Paged ' || n, n FROM (SELECT 10 n UNION SELECT 11 UNION SELECT 12 UNION SELECT 13 UNION SELECT 14 UNION SELECT 15 UNION SELECT 16 UNION SELECT 17 UNION SELECT 18 UNION SELECT 19 UNION SELECT 20);" &
         "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, AC_BillRate) VALUES ('MLU:', 'MLU', '', 'To update', 10);" &
@@ -25,6 +25,7 @@ Public Class MastersListsTests
         "INSERT INTO ExpenseGroup (XGID, XGName, IsInActive) VALUES ('MLXG', 'ML expenses', 0);" &
         "INSERT INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('MLEG', 'ML staff', 0, 0);" &
         "INSERT INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('MLGG', 'ML grouping', 0, 0);" &
+        "INSERT INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('MLGI', 'ML idle', -1, 0);" &
         "INSERT INTO EmployeeGroupDetail (EGDetailID, EmployeeID, EGID) VALUES ('{7E100000-0000-0000-0000-000000000001}', 'MLB', 'MLGG');" &
         "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEDescription) VALUES ('{7E100000-0000-0000-0000-000000000002}', 'MLA', 'MLP', 'MLU:', '2025-06-03 00:00:00', 3, 3, 'Floor plans')"
 
@@ -285,6 +286,26 @@ Public Class MastersListsTests
         Assert.Equal("MLG", Value("SELECT group_concat(EmployeeID) FROM EmployeeGroupDetail WHERE EGID = 'MLGG'"))
         b.Click("cmdAdd")
         Assert.Equal("Select at least one row from the Items Available table", Alert(b))
+    End Sub
+
+    <Fact>
+    Public Sub GroupingSavesANewGroupUnderItsTypedID()
+        Dim b = Login()
+        b.Get("Groups/Grouping.aspx?VWBY=Employee")
+        b.PostBack("txtGrpID", "", Fields("txtGrpID", "MLGN"))
+        b.PostBack("lnkSave", "", Fields("txtGrpName", "ML new"))
+        Assert.Equal("ML new|0", Value("SELECT EGName || '|' || IsInactive FROM EmployeeGroup WHERE EGID = 'MLGN'"))
+    End Sub
+
+    <Fact>
+    Public Sub GroupingOpenedByItsIDShowsTheNameAndInactiveAndSavesThem()
+        Dim b = Login()
+        b.Get("Groups/Grouping.aspx?VWBY=Employee")
+        b.PostBack("txtGrpID", "", Fields("txtGrpID", "MLGI"))
+        Assert.Contains("value=""ML idle""", Regex.Match(b.Html, "<input[^>]*name=""txtGrpName""[^>]*>").Value)
+        Assert.Contains("checked", Regex.Match(b.Html, "<input[^>]*name=""chkInActive""[^>]*>").Value)
+        b.PostBack("lnkSave")
+        Assert.Equal("ML idle|-1", Value("SELECT EGName || '|' || IsInactive FROM EmployeeGroup WHERE EGID = 'MLGI'"))
     End Sub
 
     <Fact>

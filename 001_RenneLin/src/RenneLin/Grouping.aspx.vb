@@ -731,6 +731,7 @@ Partial Class Grouping
 
         Try
             Dim objdbCommand2 As New OleDbCommand(sSQL, Session("CnGlobal"))
+            objdbCommand2.Parameters.AddWithValue("@GrpID", txtGrpID.Text.Trim)
             Dim objDataReader2 As OleDbDataReader
             objDataReader2 = objdbCommand2.ExecuteReader
 
@@ -758,6 +759,7 @@ Partial Class Grouping
 
         txtGrpID.Text = Session("CGID")
         txtGrpName.Text = Session("CGNAME")
+        chkInActive.Checked = Session("CGIsInActive")
 
     End Sub
 
@@ -890,6 +892,7 @@ Partial Class Grouping
 
             ls_fields = String.Empty
 
+            dr(0) = txtGrpID.Text.Trim
             dr(1) = txtGrpName.Text.Trim
 
             If chkInActive.Checked = True Then
@@ -1327,6 +1330,8 @@ Partial Class Grouping
 
     Protected Sub txtGrpID_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtGrpID.TextChanged
 
+        fp_UpdateSessionVars("SELECT * FROM " & fs_GrpTbl & " WHERE " & fs_GID & " = ?;")
+        If UCase(Session("CGID")) = UCase(txtGrpID.Text.Trim) Then fp_fillControls()
         fp_GetDetails()
 
         If Session("Groups_AllowDelete") = False And UCase(Session("gs_UserID")) <> "SUPERVISOR" Then
