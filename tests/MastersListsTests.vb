@@ -221,6 +221,21 @@ Public Class MastersListsTests
     End Sub
 
     <Fact>
+    Public Sub ExpenseAndEmployeeListsSortEveryRowWhenReopenedAfterAFind()
+        Dim b = Login()
+        b.Get("ExpenseCode.aspx")
+        Find(b, "MLE:")
+        b.Get("ExpenseCode.aspx")
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Description<").Groups(1).Value)
+        Assert.True(Column(b, "gridExp", 1).Where(Function(c) c <> "").Count() > 1)
+        b.Get("Employee/Employee.aspx")
+        Find(b, "MLB")
+        b.Get("Employee/Employee.aspx")
+        b.PostBack("gridEmp$ctl01$ctl01")
+        Assert.True(Column(b, "gridEmp", 1).Where(Function(c) c <> "").Count() > 1)
+    End Sub
+
+    <Fact>
     Public Sub EmployeeGroupSaveStoresTheCheckedGroupsOfTheSelectedEmployee()
         Dim b = Login()
         b.Get("Employee/Employee.aspx")

@@ -726,6 +726,7 @@ Partial Public Class Employee_Employee
         If Not Me.Page.IsPostBack Then
 
             Session("EmpMode") = ""
+            Session("fs_EmpWhere") = ""
 
             fp_GetEmployeeSecurity(Session("gs_UserID").ToString)
             fp_GetVendorSecurity(Session("gs_UserID").ToString)

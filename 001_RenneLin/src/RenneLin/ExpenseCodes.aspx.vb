@@ -68,6 +68,7 @@ Partial Class ExpenseCodes
          fp_ControlAttributes()
          fp_DisplayCustomLabels()
          Session("fs_ExpLastSortOrder") = "ASC"
+         Session("fs_ExpWhere") = ""
          fp_HideShowControls()
 
          Session("fs_ExpOrderBy") = "ORDER BY " & gf_GetSettings(Session("cnGlobal"), "EXP_GRID_SORTFLD", "ExpID", True, Session("gs_UserID").ToUpper)
