@@ -88,6 +88,16 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub ClientSaveAutoAddsItsProject()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("Client/Client_Edit.aspx")
+        b.PostBack("chkAutoAdd", "", Fields("chkAutoAdd", "on", "txtCliID", "T11E", "txtCliCo", "Elm Co"))
+        Assert.DoesNotContain("You do not have Permission to Add new project", b.Html)
+        ClickImage(b, "cmdSave", "chkAutoAdd", "on", "txtProjCode", "T11E", "txtcClientManager", "SUPERVISOR")
+        Assert.Equal("T11E|Elm Co|SUPERVISOR", Value("SELECT ClientID || '|' || ProjectName || '|' || EmployeeID FROM Project WHERE ProjectID='T11E:'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientIsClonedUnderANewID()
         Dim b = Session.LoginAsSupervisor(Site)
         b.Get("Client/Client_Edit.aspx")

@@ -187,7 +187,7 @@ Partial Public Class Client_Edit
 
         ' Runs after the panel has been shown or hidden, so the layout changes above apply even
         ' when permission is refused.
-        If Session.Item("AllowAddNew_ProjthroClient") = False Then
+        If Session.Item("AllowAutoAddProject") = False Then
             Page.ClientScript.RegisterStartupScript(GetType(Client_Edit), "Alert Message", "<script language=Javascript>alert('You do not have Permission to Add new project'); </script>")
             chkAutoAdd.Checked = False
             Exit Sub

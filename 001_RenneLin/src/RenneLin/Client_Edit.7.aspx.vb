@@ -271,7 +271,7 @@ Partial Public Class Client_Edit
             'Code modified for the add a new project whenever a client is added
 
 
-            If Session("AllowAddNew_ProjthroClient") = True Then
+            If Session("AllowAutoAddProject") = True Then
                 'Code Modified for add a new project and active clientproject
                 If chkAutoAdd.Checked = True Then
                     ' The project is created only when both the permission and the checkbox are
