@@ -132,6 +132,24 @@ Public Class ClientsVendorsTests
         Assert.Equal("1", Value("SELECT COUNT(*) FROM ClientGroupDetail WHERE ClientID='T11D' AND CGID='T11G'"))
     End Sub
 
+    ''' <summary>The tag of the box in the grid row whose cell shows the text.</summary>
+    Private Shared Function GroupBox(b As Browser, box As String, text As String) As String
+        Return Regex.Match(b.Html, "<input[^>]*name=""gridGroup\$ctl\d+\$" & box & """[^>]*>(?=(?:(?!<tr).)*?<td>" & text & "<)", RegexOptions.Singleline).Value
+    End Function
+
+    <Fact>
+    Public Sub ClientGroupsShowTheClientsGroupsAfterSorting()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO ClientGroup (CGID, CGName, IsInActive, IncludesAll) VALUES ('T11S', 'Sorted', 0, 0)")
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('T11SC', 'Sorted client', 'Active')")
+        Site.Query("INSERT INTO ClientGroupDetail (CGDetailID, CGID, ClientID) VALUES ('{11111111-1111-1111-1111-1111111111A1}', 'T11S', 'T11SC')")
+        b.Get("Client/ClientGroup.aspx")
+        b.PostBack("txtcClientIDGr", "", Fields("txtcClientIDGr", "T11SC"))
+        Assert.Contains("checked", GroupBox(b, "chkSel", "T11S"))
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Group Name<").Groups(1).Value)
+        Assert.Contains("checked", GroupBox(b, "chkSel", "T11S"))
+    End Sub
+
     <Fact>
     Public Sub VendorsAreFoundSortedAndDeleted()
         Dim b = Session.LoginAsSupervisor(Site)

@@ -336,7 +336,7 @@ Public Class ClientGroup
         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_Sql, 0, 10, Session("MaximumRecords"), True)
         gridGroup.DataSource = dt
         gridGroup.DataBind()
-        fp_LoadGroups()
+        fp_DisplaySelectedGroupValues()
         ' Sorting rebinds the rows, so stored per-page selections are discarded.
         Session("ClieGroupPageList") = ""
 
