@@ -146,8 +146,45 @@ Public Class ClientsVendorsTests
         b.Get("Client/ClientGroup.aspx")
         b.PostBack("txtcClientIDGr", "", Fields("txtcClientIDGr", "T11SC"))
         Assert.Contains("checked", GroupBox(b, "chkSel", "T11S"))
-        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Group Name<").Groups(1).Value)
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Group ID<").Groups(1).Value)
         Assert.Contains("checked", GroupBox(b, "chkSel", "T11S"))
+    End Sub
+
+    ''' <summary>Ten groups T11Zn (client) or T11Yn (vendor), so that the last ones fall on the second page.</summary>
+    Private Sub TenGroups(prefix As String, vendor As Boolean)
+        For n = 1 To 10
+            Site.Query(If(vendor, "INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IsInActive, IncludesAll) VALUES ('", "INSERT INTO ClientGroup (CGID, CGName, IsInActive, IncludesAll) VALUES ('") & prefix & n.ToString("00") & "', 'Paged', " & If(vendor, "-1, ", "") & "0, 0)")
+        Next
+    End Sub
+
+    Private Shared Function SecondPage(b As Browser) As String
+        Return Regex.Match(b.Html, "__doPostBack\(&#39;(gridGroup\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">2</a>").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub ClientGroupsPastTheFirstPageCanBeTicked()
+        Dim b = Session.LoginAsSupervisor(Site)
+        TenGroups("T11Z", False)
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('T11PC', 'Paged client', 'Active')")
+        b.Get("Client/Client_Edit.aspx")
+        b.Get("Client/ClientGroup.aspx")
+        b.PostBack("txtcClientIDGr", "", Fields("txtcClientIDGr", "T11PC"))
+        b.PostBack(SecondPage(b))
+        ClickImage(b, "cmdSave", Regex.Match(GroupBox(b, "chkSel", "T11Z10"), "name=""([^""]+)""").Groups(1).Value, "on", "Hidden1", "1")
+        Assert.Equal("T11Z10", Value("SELECT group_concat(CGID) FROM ClientGroupDetail WHERE ClientID='T11PC'"))
+    End Sub
+
+    <Fact>
+    Public Sub VendorGroupsPastTheFirstPageCanBeTicked()
+        Dim b = Session.LoginAsSupervisor(Site)
+        TenGroups("T11Y", True)
+        Vendor("T11PV", "Paged vendor")
+        b.Get("Vendor/Vendor.aspx")
+        b.Get("Vendor/VendorGroup.aspx")
+        b.PostBack("txtEmpGrp", "", Fields("txtEmpGrp", "T11PV"))
+        b.PostBack(SecondPage(b))
+        ClickImage(b, "cmdSave", Regex.Match(GroupBox(b, "chkSel", "T11Y10"), "name=""([^""]+)""").Groups(1).Value, "on")
+        Assert.Equal("T11Y10", Value("SELECT group_concat(EGID) FROM EmployeeGroupDetail WHERE EmployeeID='T11PV'"))
     End Sub
 
     <Fact>

@@ -223,7 +223,9 @@ Public Class ClientGroup
     End Sub
 
     Private Sub gridGroup_PageIndexChanged(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridGroup.PageIndexChanged
-        Call fp_LoadGroups(True, gridGroup.CurrentPageIndex)
+        gridGroup.CurrentPageIndex = e.NewPageIndex
+        Call fp_GridRecords()
+        Call fp_DisplaySelectedGroupValues()
 
     End Sub
     ''' <summary>

@@ -432,6 +432,8 @@ Partial Public Class VendorGroup
     End Sub
 
     Private Sub gridGroup_PageIndexChanged(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridGroup.PageIndexChanged
+        gridGroup.CurrentPageIndex = e.NewPageIndex
+        fp_GridRecords()
         fp_LoadGroups(True, gridGroup.CurrentPageIndex)
     End Sub
 
