@@ -188,6 +188,20 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub VendorGroupsRemovesEveryUntickedGroup()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Vendor("T11RV", "Regrouped vendor")
+        Site.Query("INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IsInActive, IncludesAll) VALUES ('T11R1', 'One', -1, 0, 0), ('T11R2', 'Two', -1, 0, 0), ('T11R3', 'Three', -1, 0, 0)")
+        Site.Query("INSERT INTO EmployeeGroupDetail (EGDetailID, EmployeeID, EGID) VALUES ('{11111111-1111-1111-1111-1111111111B1}', 'T11RV', 'T11R1'), ('{11111111-1111-1111-1111-1111111111B2}', 'T11RV', 'T11R2'), ('{11111111-1111-1111-1111-1111111111B3}', 'T11RV', 'T11R3')")
+        b.Get("Vendor/Vendor.aspx")
+        b.Get("Vendor/VendorGroup.aspx")
+        b.PostBack("txtEmpGrp", "", Fields("txtEmpGrp", "T11RV"))
+        Dim name = Function(id As String) Regex.Match(GroupBox(b, "chkSel", id), "name=""([^""]+)""").Groups(1).Value
+        ClickImage(b, "cmdSave", name("T11R1"), Nothing, name("T11R2"), Nothing)
+        Assert.Equal("T11R3", Value("SELECT group_concat(EGID) FROM EmployeeGroupDetail WHERE EmployeeID='T11RV'"))
+    End Sub
+
+    <Fact>
     Public Sub VendorsAreFoundSortedAndDeleted()
         Dim b = Session.LoginAsSupervisor(Site)
         Vendor("T11V1", "Adams") : Vendor("T11V2", "Brown") : Vendor("T11V3", "Clark")

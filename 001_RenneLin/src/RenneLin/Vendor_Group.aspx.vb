@@ -326,7 +326,7 @@ Partial Public Class VendorGroup
                             ls_SQLfalse = ls_SQLfalse & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
                         End If
                     ElseIf lo_CheckBox.Checked = False Then
-                        If ls_SQLfalse = "" Then
+                        If ls_SQLDelete = "" Then
                             ls_SQLDelete = gridGroup.Items(li_GridCtr).Cells(1).Text
                         Else
                             ls_SQLDelete = ls_SQLDelete & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
