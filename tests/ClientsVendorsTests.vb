@@ -260,6 +260,35 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub VendorBillLineWithATypedActivityIsSavedAsTime()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B3", "Typing vendor")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        Dim bill = BillNumber(b)
+        b.PostBack("txtVendorID", "", Fields("txtVendorID", "T11B3"))
+        b.PostBack("txtProj", "", Fields("txtProj", "T11P"))
+        b.PostBack("txtActivity", "", Fields("txtActivity", "T11DES"))
+        ClickImage(b, "cmdSave", "txtUnits", "3")
+        Dim id = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & bill & "' AND VendorID='T11B3')"
+        Assert.Equal("1", Value("SELECT COUNT(*) FROM TimeEntry WHERE TEHours = 3 AND TECostRate = 40 AND ActivityID = 'T11DES' AND VendorBillID = " & id))
+        Assert.Equal("0", Value("SELECT COUNT(*) FROM ExpenseLog WHERE VendorBillID = " & id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorBillLineEditedKeepsItsItemAndChargesTheNewUnits()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B4", "Editing vendor")
+        Dim bill = NewBill(b, "T11B4", {"T11MIL", "120", "E"}, {"T11DES", "2", "S"})
+        Dim id = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & bill & "' AND VendorID='T11B4')"
+        b.PostBack(RowLink(b, "gridVendorBills", "T11MIL", "Select"))
+        ClickImage(b, "cmdSave", "txtUnits", "100")
+        Assert.Equal("T11MIL|1", Value("SELECT ExpID || '|' || (ELUnits = 100 AND ELChgAmt = 50) FROM ExpenseLog WHERE VendorBillID = " & id))
+        b.PostBack(RowLink(b, "gridVendorBills", "T11DES", "Select"))
+        ClickImage(b, "cmdSave", "txtUnits", "5")
+        Assert.Equal("T11DES|1", Value("SELECT ActivityID || '|' || (TEHours = 5) FROM TimeEntry WHERE VendorBillID = " & id))
+    End Sub
+
+    <Fact>
     Public Sub VendorBillNeedsAProjectAndItemForALine()
         Dim b = Session.LoginAsSupervisor(Site)
         Vendor("T11B2", "Lineless")

@@ -62,7 +62,7 @@ Partial Public Class frmVendorBills
             '** Remove ProjectName from txtProject
             If txtProj.Text.Length > 0 And txtProj.Text.IndexOf(" |. ") > 0 Then txtProj.Text = txtProj.Text.Substring(0, txtProj.Text.IndexOf(" |. "))
             '** Remove Activity Name from Activity
-            If txtActivity.Text.Length > 0 And txtActivity.Text.IndexOf("|.") > 0 Then txtActivity.Text = txtActivity.Text.Substring(0, txtActivity.Text.IndexOf("|."))
+            If txtActivity.Text.Length > 0 And txtActivity.Text.IndexOf("|.") > 0 Then txtActivity.Text = txtActivity.Text.Substring(0, txtActivity.Text.IndexOf("|.")).Trim
 
             '** Check IF Valid Date.
             If (ddMonth.SelectedValue = "MM" Or ddday.SelectedValue = "DD" Or ddYear.SelectedValue = "YYYY") Then
@@ -206,9 +206,8 @@ Partial Public Class frmVendorBills
                     Dim ls_ReturnValue As String
                     ' The returned code decides which rate columns are rewritten.
                     ' "ExemptTaxReimbChrgAmnt" and "ReimbChrgAmnt" rewrite reimbursable, markup,
-                    ' taxes and charge. "ExemptTax" rewrites taxes and charge only when the
-                    ' project differs from grid cell 3. An empty string leaves all of them
-                    ' unchanged.
+                    ' taxes and charge. "ExemptTax" rewrites taxes only when the project differs
+                    ' from grid cell 3. The charge is rewritten in every case.
                     ls_ReturnValue = fp_CheckAllowUpdateTheseFileds(lb_IsEFSRate, txtProj.Text.Trim, txtActivity.Text.Trim, gridVendorBills.SelectedItem.Cells(3).Text.Trim, ls_AccountID, lb_isTaxedExempted)
 
                     If ls_ReturnValue = "ExemptTaxReimbChrgAmnt" OrElse ls_ReturnValue = "ReimbChrgAmnt" Then
@@ -226,9 +225,12 @@ Partial Public Class frmVendorBills
                             strCheckQuery = strCheckQuery & "ELTax2 = " & lde_Tax2 & ", "
                             strCheckQuery = strCheckQuery & "ELTax3 = " & lde_Tax3 & ", "
                             strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
+                        Else
+                            strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                         End If
                     ElseIf ls_ReturnValue = "" Then
-
+                        ' The same item: its charge follows the new units and rate.
+                        strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                     End If
 
                     ' AutoApproveEL "-1" leaves the approval columns as they are. Otherwise an
@@ -320,9 +322,12 @@ Partial Public Class frmVendorBills
                             strCheckQuery = strCheckQuery & "ELTax2 = " & lde_Tax2 & ", "
                             strCheckQuery = strCheckQuery & "ELTax3 = " & lde_Tax3 & ", "
                             strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
+                        Else
+                            strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                         End If
                     ElseIf ls_ReturnValue = "" Then
-
+                        ' The same item: its charge follows the new units and rate.
+                        strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                     End If
 
                     If ls_AutoApproveEL.Trim = "-1" Then

@@ -138,6 +138,8 @@ Partial Public Class frmVendorBills
 #Region " Control Events "
 
     Protected Sub txtActivity_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtActivity.TextChanged
+        ' A typed item is a service when it is an activity, as the lookup list would mark it.
+        If txtActivity.Text.Trim <> "" Then chkdServiceOrExp.Checked = (fp_ExpenseOrService(txtActivity.Text.Trim) = 1)
         If txtProj.Text.Trim <> "" And txtActivity.Text.Trim <> "" Then
             If chkdServiceOrExp.Checked Then
                 chkXtra.Enabled = True                

@@ -23,7 +23,7 @@ Partial Public Class frmVendorBills
             Dim activitystr As String
             If txtActivity.Text.Length > 0 And txtActivity.Text.IndexOf("|.") > 0 Then
                 activitystr = txtActivity.Text
-                txtActivity.Text = activitystr.Substring(0, activitystr.IndexOf("|."))
+                txtActivity.Text = activitystr.Substring(0, activitystr.IndexOf("|.")).Trim
             End If
             If UCase(Session("gs_DataProvider")) = "JET" Then
                 If Session("ls_GridVBGuid") IsNot Nothing Then
