@@ -318,6 +318,18 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub ReceiveOpenedFromTheHistoryLinkEditsTheClickedRow()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Vendor("T11R3", "Receiver three") : PurchaseOrder("T11PO3", "T11R3", 3)
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T11Q', 'Side St', 'Active')")
+        Site.Query("UPDATE PurchaseOrderDetail SET ProjectID = 'T11Q' WHERE PODetailID = '{33333333-3333-3333-3333-333333333333}'")
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=T11PO3&RIcaldFrm=POHistry")
+        b.PostBack(RowLink(b, "GridPODetail", "T11DES", "Receive"))
+        Dim edited = Regex.Matches(b.Html, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().First(Function(r) r.Value.Contains(">Update<")).Value
+        Assert.Contains(">T11DES<", edited)
+    End Sub
+
+    <Fact>
     Public Sub ItemsAreReceivedBilledAndShownInTheHistory()
         Dim b = Session.LoginAsSupervisor(Site)
         Vendor("T11R", "Receiver") : PurchaseOrder("T11PO1", "T11R", 1)

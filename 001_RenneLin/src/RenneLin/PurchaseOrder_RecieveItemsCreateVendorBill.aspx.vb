@@ -28,6 +28,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
         If Not IsPostBack Then
             fp_CheckSecurityRI(Session("gs_UserID").ToString)
             fp_getUserSecurity_VBill(Session("gs_UserID").ToString)
+            Session("sortfield_PODetailRecieveItems") = "ProjectID"
             fp_showFirstRecordOnlOad()
 
             GridPODetail.EditItemIndex = -1
@@ -37,7 +38,6 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
 
             gp_SetDDmonthDDdayLocation(cmbMonth, cmbDay)
 
-            Session("sortfield_PODetailRecieveItems") = "ProjectID"
             Session("OprsnModePORecieveItems") = "new"
             cmbDay.SelectedValue = Today.Day
             cmbMonth.SelectedValue = Today.Month
