@@ -88,6 +88,16 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub ClientSaveAutoAddsItsProject()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("Client/Client_Edit.aspx")
+        b.PostBack("chkAutoAdd", "", Fields("chkAutoAdd", "on", "txtCliID", "T11E", "txtCliCo", "Elm Co"))
+        Assert.DoesNotContain("You do not have Permission to Add new project", b.Html)
+        ClickImage(b, "cmdSave", "chkAutoAdd", "on", "txtProjCode", "T11E", "txtcClientManager", "SUPERVISOR")
+        Assert.Equal("T11E|Elm Co|SUPERVISOR", Value("SELECT ClientID || '|' || ProjectName || '|' || EmployeeID FROM Project WHERE ProjectID='T11E:'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientIsClonedUnderANewID()
         Dim b = Session.LoginAsSupervisor(Site)
         b.Get("Client/Client_Edit.aspx")
@@ -120,6 +130,75 @@ Public Class ClientsVendorsTests
         Dim box = Regex.Match(b.Html, "name=""(gridGroup\$ctl\d+\$chkSel)""(?:(?!<tr).)*?</td><td>T11G<", RegexOptions.Singleline).Groups(1).Value
         ClickImage(b, "cmdSave", box, "on", "Hidden1", "1")
         Assert.Equal("1", Value("SELECT COUNT(*) FROM ClientGroupDetail WHERE ClientID='T11D' AND CGID='T11G'"))
+    End Sub
+
+    ''' <summary>The tag of the box in the grid row whose cell shows the text.</summary>
+    Private Shared Function GroupBox(b As Browser, box As String, text As String) As String
+        Return Regex.Match(b.Html, "<input[^>]*name=""gridGroup\$ctl\d+\$" & box & """[^>]*>(?=(?:(?!<tr).)*?<td>" & text & "<)", RegexOptions.Singleline).Value
+    End Function
+
+    <Fact>
+    Public Sub ClientGroupsShowTheClientsGroupsAfterSorting()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO ClientGroup (CGID, CGName, IsInActive, IncludesAll) VALUES ('T11S', 'Sorted', 0, 0)")
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('T11SC', 'Sorted client', 'Active')")
+        Site.Query("INSERT INTO ClientGroupDetail (CGDetailID, CGID, ClientID) VALUES ('{11111111-1111-1111-1111-1111111111A1}', 'T11S', 'T11SC')")
+        b.Get("Client/ClientGroup.aspx")
+        b.PostBack("txtcClientIDGr", "", Fields("txtcClientIDGr", "T11SC"))
+        Assert.Contains("checked", GroupBox(b, "chkSel", "T11S"))
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Group ID<").Groups(1).Value)
+        Assert.Contains("checked", GroupBox(b, "chkSel", "T11S"))
+    End Sub
+
+    ''' <summary>Ten groups T11Zn (client) or T11Yn (vendor), so that the last ones fall on the second page.</summary>
+    Private Sub TenGroups(prefix As String, vendor As Boolean)
+        For n = 1 To 10
+            Site.Query(If(vendor, "INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IsInActive, IncludesAll) VALUES ('", "INSERT INTO ClientGroup (CGID, CGName, IsInActive, IncludesAll) VALUES ('") & prefix & n.ToString("00") & "', 'Paged', " & If(vendor, "-1, ", "") & "0, 0)")
+        Next
+    End Sub
+
+    Private Shared Function SecondPage(b As Browser) As String
+        Return Regex.Match(b.Html, "__doPostBack\(&#39;(gridGroup\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">2</a>").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub ClientGroupsPastTheFirstPageCanBeTicked()
+        Dim b = Session.LoginAsSupervisor(Site)
+        TenGroups("T11Z", False)
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('T11PC', 'Paged client', 'Active')")
+        b.Get("Client/Client_Edit.aspx")
+        b.Get("Client/ClientGroup.aspx")
+        b.PostBack("txtcClientIDGr", "", Fields("txtcClientIDGr", "T11PC"))
+        b.PostBack(SecondPage(b))
+        ClickImage(b, "cmdSave", Regex.Match(GroupBox(b, "chkSel", "T11Z10"), "name=""([^""]+)""").Groups(1).Value, "on", "Hidden1", "1")
+        Assert.Equal("T11Z10", Value("SELECT group_concat(CGID) FROM ClientGroupDetail WHERE ClientID='T11PC'"))
+    End Sub
+
+    <Fact>
+    Public Sub VendorGroupsPastTheFirstPageCanBeTicked()
+        Dim b = Session.LoginAsSupervisor(Site)
+        TenGroups("T11Y", True)
+        Vendor("T11PV", "Paged vendor")
+        b.Get("Vendor/Vendor.aspx")
+        b.Get("Vendor/VendorGroup.aspx")
+        b.PostBack("txtEmpGrp", "", Fields("txtEmpGrp", "T11PV"))
+        b.PostBack(SecondPage(b))
+        ClickImage(b, "cmdSave", Regex.Match(GroupBox(b, "chkSel", "T11Y10"), "name=""([^""]+)""").Groups(1).Value, "on")
+        Assert.Equal("T11Y10", Value("SELECT group_concat(EGID) FROM EmployeeGroupDetail WHERE EmployeeID='T11PV'"))
+    End Sub
+
+    <Fact>
+    Public Sub VendorGroupsRemovesEveryUntickedGroup()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Vendor("T11RV", "Regrouped vendor")
+        Site.Query("INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IsInActive, IncludesAll) VALUES ('T11R1', 'One', -1, 0, 0), ('T11R2', 'Two', -1, 0, 0), ('T11R3', 'Three', -1, 0, 0)")
+        Site.Query("INSERT INTO EmployeeGroupDetail (EGDetailID, EmployeeID, EGID) VALUES ('{11111111-1111-1111-1111-1111111111B1}', 'T11RV', 'T11R1'), ('{11111111-1111-1111-1111-1111111111B2}', 'T11RV', 'T11R2'), ('{11111111-1111-1111-1111-1111111111B3}', 'T11RV', 'T11R3')")
+        b.Get("Vendor/Vendor.aspx")
+        b.Get("Vendor/VendorGroup.aspx")
+        b.PostBack("txtEmpGrp", "", Fields("txtEmpGrp", "T11RV"))
+        Dim name = Function(id As String) Regex.Match(GroupBox(b, "chkSel", id), "name=""([^""]+)""").Groups(1).Value
+        ClickImage(b, "cmdSave", name("T11R1"), Nothing, name("T11R2"), Nothing)
+        Assert.Equal("T11R3", Value("SELECT group_concat(EGID) FROM EmployeeGroupDetail WHERE EmployeeID='T11RV'"))
     End Sub
 
     <Fact>
@@ -181,6 +260,35 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub VendorBillLineWithATypedActivityIsSavedAsTime()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B3", "Typing vendor")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        Dim bill = BillNumber(b)
+        b.PostBack("txtVendorID", "", Fields("txtVendorID", "T11B3"))
+        b.PostBack("txtProj", "", Fields("txtProj", "T11P"))
+        b.PostBack("txtActivity", "", Fields("txtActivity", "T11DES"))
+        ClickImage(b, "cmdSave", "txtUnits", "3")
+        Dim id = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & bill & "' AND VendorID='T11B3')"
+        Assert.Equal("1", Value("SELECT COUNT(*) FROM TimeEntry WHERE TEHours = 3 AND TECostRate = 40 AND ActivityID = 'T11DES' AND VendorBillID = " & id))
+        Assert.Equal("0", Value("SELECT COUNT(*) FROM ExpenseLog WHERE VendorBillID = " & id))
+    End Sub
+
+    <Fact>
+    Public Sub VendorBillLineEditedKeepsItsItemAndChargesTheNewUnits()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B4", "Editing vendor")
+        Dim bill = NewBill(b, "T11B4", {"T11MIL", "120", "E"}, {"T11DES", "2", "S"})
+        Dim id = "(SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & bill & "' AND VendorID='T11B4')"
+        b.PostBack(RowLink(b, "gridVendorBills", "T11MIL", "Select"))
+        ClickImage(b, "cmdSave", "txtUnits", "100")
+        Assert.Equal("T11MIL|1", Value("SELECT ExpID || '|' || (ELUnits = 100 AND ELChgAmt = 50) FROM ExpenseLog WHERE VendorBillID = " & id))
+        b.PostBack(RowLink(b, "gridVendorBills", "T11DES", "Select"))
+        ClickImage(b, "cmdSave", "txtUnits", "5")
+        Assert.Equal("T11DES|1", Value("SELECT ActivityID || '|' || (TEHours = 5) FROM TimeEntry WHERE VendorBillID = " & id))
+    End Sub
+
+    <Fact>
     Public Sub VendorBillNeedsAProjectAndItemForALine()
         Dim b = Session.LoginAsSupervisor(Site)
         Vendor("T11B2", "Lineless")
@@ -207,6 +315,18 @@ Public Class ClientsVendorsTests
         b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;(GridPODetail\$ctl\d+\$ctl00)&#39;,&#39;&#39;\)"">Update").Groups(1).Value, "",
                    Fields(Regex.Match(b.Html, "name=""(GridPODetail\$ctl\d+\$TxtBxunitsRcvd)""").Groups(1).Value, "4", "ChkBxCreateVndrBill", "on"))
         Assert.Equal("1", Value("SELECT COUNT(*) FROM TimeEntry t JOIN VendorBill v ON v.VendorBillID = t.VendorBillID JOIN PurchaseOrderReceived r ON r.VendorBillID = v.VendorBillID WHERE v.VendorID = 'T11R2' AND t.TEHours = 4 AND r.UnitsReceived = 4 AND t.TEBill = -1"))
+    End Sub
+
+    <Fact>
+    Public Sub ReceiveOpenedFromTheHistoryLinkEditsTheClickedRow()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Vendor("T11R3", "Receiver three") : PurchaseOrder("T11PO3", "T11R3", 3)
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T11Q', 'Side St', 'Active')")
+        Site.Query("UPDATE PurchaseOrderDetail SET ProjectID = 'T11Q' WHERE PODetailID = '{33333333-3333-3333-3333-333333333333}'")
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=T11PO3&RIcaldFrm=POHistry")
+        b.PostBack(RowLink(b, "GridPODetail", "T11DES", "Receive"))
+        Dim edited = Regex.Matches(b.Html, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().First(Function(r) r.Value.Contains(">Update<")).Value
+        Assert.Contains(">T11DES<", edited)
     End Sub
 
     <Fact>

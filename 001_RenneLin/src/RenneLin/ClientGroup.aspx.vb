@@ -223,7 +223,9 @@ Public Class ClientGroup
     End Sub
 
     Private Sub gridGroup_PageIndexChanged(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridGroup.PageIndexChanged
-        Call fp_LoadGroups(True, gridGroup.CurrentPageIndex)
+        gridGroup.CurrentPageIndex = e.NewPageIndex
+        Call fp_GridRecords()
+        Call fp_DisplaySelectedGroupValues()
 
     End Sub
     ''' <summary>
@@ -336,7 +338,7 @@ Public Class ClientGroup
         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_Sql, 0, 10, Session("MaximumRecords"), True)
         gridGroup.DataSource = dt
         gridGroup.DataBind()
-        fp_LoadGroups()
+        fp_DisplaySelectedGroupValues()
         ' Sorting rebinds the rows, so stored per-page selections are discarded.
         Session("ClieGroupPageList") = ""
 

@@ -326,7 +326,7 @@ Partial Public Class VendorGroup
                             ls_SQLfalse = ls_SQLfalse & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
                         End If
                     ElseIf lo_CheckBox.Checked = False Then
-                        If ls_SQLfalse = "" Then
+                        If ls_SQLDelete = "" Then
                             ls_SQLDelete = gridGroup.Items(li_GridCtr).Cells(1).Text
                         Else
                             ls_SQLDelete = ls_SQLDelete & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
@@ -432,6 +432,8 @@ Partial Public Class VendorGroup
     End Sub
 
     Private Sub gridGroup_PageIndexChanged(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridGroup.PageIndexChanged
+        gridGroup.CurrentPageIndex = e.NewPageIndex
+        fp_GridRecords()
         fp_LoadGroups(True, gridGroup.CurrentPageIndex)
     End Sub
 
