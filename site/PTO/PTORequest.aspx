@@ -12,7 +12,7 @@
   <asp:ImageButton ID="cmdNew" runat="server" AlternateText="New" /><asp:LinkButton ID="lnkNew" runat="server" Text="New" />
   <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" /><asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </asp:Panel>
-<asp:ListBox ID="lstReporttypes" runat="server" Visible="False"><asp:ListItem Value="PTO Request">PTO Request</asp:ListItem><asp:ListItem Value="Cancel">Cancel</asp:ListItem></asp:ListBox>
+<asp:ListBox ID="lstReporttypes" runat="server" Visible="False"><asp:ListItem Value="PTO Request">PTO Request</asp:ListItem></asp:ListBox>
 <asp:Panel ID="pnlMain" runat="server">
   <asp:Label ID="lblEmployee" runat="server" Text="Employee:" /><asp:TextBox ID="txtEmpFrom" runat="server" AutoPostBack="True" /><asp:Image ID="lstFromID" runat="server" ImageUrl="~/images/Buttons/List.gif" />
   <asp:Label ID="lblEmployeeTo" runat="server" Text="Approver:" /><asp:TextBox ID="txtEmpTo" runat="server" /><asp:Image ID="lstToID" runat="server" ImageUrl="~/images/Buttons/List.gif" />

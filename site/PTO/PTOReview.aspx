@@ -17,7 +17,7 @@
   <asp:ImageButton ID="cmdRefresh" runat="server" AlternateText="Refresh" /><asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
   <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" /><asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </asp:Panel>
-<asp:ListBox ID="lstReporttypes" runat="server" Visible="False"><asp:ListItem Value="PTO Review">PTO Review</asp:ListItem><asp:ListItem Value="Cancel">Cancel</asp:ListItem></asp:ListBox>
+<asp:ListBox ID="lstReporttypes" runat="server" Visible="False"><asp:ListItem Value="PTO Review">PTO Review</asp:ListItem></asp:ListBox>
 <asp:Panel ID="pnlMain" runat="server">
   <asp:Panel ID="PanFilter" runat="server">
     <asp:Label ID="lblViewBy" runat="server" Text="View by:" /><asp:DropDownList ID="ddViewBy" runat="server" AutoPostBack="True" />

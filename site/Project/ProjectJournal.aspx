@@ -42,7 +42,7 @@
 <asp:TemplateColumn HeaderText="Active"><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" Enabled="false" Checked='<%# ff_IsNull(Eval("Status")) %>' /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
-<asp:ListBox ID="lstReporttypes" runat="server" Visible="false" />
+<asp:ListBox ID="lstReporttypes" runat="server" Visible="false"><asp:ListItem Value="Project Journal">Project Journal</asp:ListItem></asp:ListBox>
 <asp:Label ID="lblJournalNotes" runat="server" Text="Note:" /> <asp:TextBox ID="txtJournalNotes" runat="server" TextMode="MultiLine" />
 <asp:CheckBox ID="chkEditJournalActive" runat="server" Text="Active" />
 </asp:Panel>

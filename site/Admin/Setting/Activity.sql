@@ -39,3 +39,10 @@ INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, R
 INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('24', -1, 'Lists\Terms.rpt', 'Lists', 'Terms');
 INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('25', -1, 'Lists\VendorBills.rpt', 'Lists', 'VendorBills');
 INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('26', -1, 'Lists\VendorReport.rpt', 'Lists', 'VendorReport');
+INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('27', -1, 'Time and Expense\Time and Expense Review.rpt', 'Time and Expense', 'Time and Expense Review');
+INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('28', -1, 'Time and Expense\PTO Request.rpt', 'Time and Expense', 'PTO Request');
+INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('29', -1, 'Time and Expense\PTO Review.rpt', 'Time and Expense', 'PTO Review');
+INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('30', -1, 'Time and Expense\Simple Time Card.rpt', 'Time and Expense', 'Simple Time Card');
+INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('31', -1, 'Time and Expense\Sheet View.rpt', 'Time and Expense', 'Sheet View');
+INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('32', -1, 'Time and Expense\Simple Expense Log.rpt', 'Time and Expense', 'Simple Expense Log');
+INSERT INTO ReportList (ReportID, isSystemReport, ReportFileName, ReportGroup, ReportName) VALUES ('33', -1, 'Project\Project Journal.rpt', 'Project', 'Project Journal');
