@@ -8,7 +8,8 @@ Partial Public Module ControlHoursChecker
     ''' Prints a report of a list or edit page and opens it in WebiReports/Report_View.aspx. The
     ''' file comes from ReportList by name, except for the invoices, whose template and number the
     ''' caller leaves in the session. A selection formula left in Session("ls_SelFormula") is used
-    ''' once.
+    ''' once; the PTO, project journal, vendor bill and purchase order prints make theirs from the
+    ''' IDs and numbers that their pages leave in the session.
     ''' </summary>
     Public Sub gp_OpenReport(ByVal pReportName As String, ByVal pSession As HttpSessionState, ByVal pPage As Page, ByVal pAppend As Boolean, ByVal pEmail As Boolean)
         Dim ls_ReportFile As String
@@ -25,6 +26,19 @@ Partial Public Module ControlHoursChecker
                 Dim lo_Command As New OleDbCommand("SELECT ReportFileName FROM ReportList WHERE ReportName = ?", CType(pSession("cnGlobal"), OleDbConnection))
                 lo_Command.Parameters.AddWithValue("@p0", pReportName)
                 ls_ReportFile = lo_Command.ExecuteScalar() & ""
+                ' The print pages of these reports leave their choice in the session.
+                Select Case pReportName
+                    Case "PTO Request"
+                        If pSession("PTORequest_AppendFormula") Then ls_Formula = "{PTORequests.EmployeeID} = '" & Replace(pSession("PTORequestFromID"), "'", "''") & "'"
+                    Case "PTO Review"
+                        If pSession("PTOReview_AppendFormula") Then ls_Formula = "{PTORequests.EmployeeID} >= '" & Replace(pSession("PTOReviewFromID"), "'", "''") & "' AND {PTORequests.EmployeeID} <= '" & Replace(pSession("PTOReviewToID"), "'", "''") & "'"
+                    Case "Project Journal"
+                        If pSession("ProjJour_AppendFormula") Then ls_Formula = "{ProjectJournal.ProjectID} = '" & Replace(pSession("ProjJourProjectID"), "'", "''") & "'"
+                    Case "VendorBills"
+                        If pSession("BillNumber") <> "" Then ls_Formula = "{VendorBill.BillNumber} = '" & Replace(pSession("BillNumber"), "'", "''") & "'"
+                    Case "Purchase Orders History", "Purchase Orders Received Details"
+                        If pSession("PONumber") <> "" Then ls_Formula = "{PurchaseOrder.PONumber} = '" & Replace(pSession("PONumber"), "'", "''") & "'"
+                End Select
         End Select
 
         Dim ls_Message As String = mdlReports.gp_PrintReportNET("PV", pPage.Server.MapPath("~/Reports") & "\" & ls_ReportFile, ls_Formula, 0, New String() {""}, New String() {""}, "", pAppend)
