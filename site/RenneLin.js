@@ -134,3 +134,6 @@ function StoreState(id) {
 function RefreshOpener() { document.forms[0].submit(); }
 // masters1
 function PrintMe() { window.print(); }
+// Report prints
+function PrintTEReport(view, page) { return true; }
+function PrintELReport(view) { return true; }

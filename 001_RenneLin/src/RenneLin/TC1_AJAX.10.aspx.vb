@@ -168,6 +168,33 @@ Partial Public Class TC1_AJAX
         End If
     End Function
 
+    Protected Sub cmdPrint_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdPrint.Click
+        fp_PrintReport()
+    End Sub
+
+    Protected Sub lnkPrint_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrint.Click, lnkPrintTE.Click
+        fp_PrintReport()
+    End Sub
+
+    ''' <summary>
+    ''' Prints the time entries of the shown employee, project or vendor in the shown period.
+    ''' </summary>
+    Private Sub fp_PrintReport()
+        Dim ls_FromDate As String = ""
+        Dim ls_ToDate As String = ""
+        GetDateFilter(cmbPeriod.SelectedItem.Text, CDate(gf_ConvertDateToString(ddDay.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue)), True, ls_FromDate, ls_ToDate)
+        ' The box holds "ID|. label" in the employee and vendor views.
+        Dim ls_ID As String = txtEmpProj.Text
+        If ls_ID.IndexOf("|. ") > -1 Then ls_ID = ls_ID.Substring(0, ls_ID.IndexOf("|. "))
+        ' The print branch gives the period as MM/dd/yyyy.
+        Dim ls_From() As String = ls_FromDate.Split("/"c)
+        Dim ls_To() As String = ls_ToDate.Split("/"c)
+        Session("ls_SelFormula") = "{TimeEntry." & IIf(cmbViewBy.SelectedIndex = 1, "ProjectID", "EmployeeID") & "} = '" & Replace(ls_ID, "'", "''") & "' " & _
+            "AND ({TimeEntry.TEDate} >= Date(" & CInt(ls_From(2)) & ", " & CInt(ls_From(0)) & ", " & CInt(ls_From(1)) & ") AND " & _
+            "{TimeEntry.TEDate} <= Date(" & CInt(ls_To(2)) & ", " & CInt(ls_To(0)) & ", " & CInt(ls_To(1)) & "))"
+        gp_OpenReport("Sheet View", Session, Page, True, False)
+    End Sub
+
     Private Sub fp_ColorCoding()
 
         Dim i As Short, j As Integer
