@@ -12,8 +12,12 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public ReadOnly Property Database As New Database
         Public ReadOnly Property DataDefinition As New DataDefinition
 
+        ''' <summary>The report file as Load was given it.</summary>
+        Public ReadOnly Property FileName As String = ""
+
         ''' <summary>Throws when the file is missing, as the real Load does.</summary>
         Public Sub Load(ByVal filename As String)
+            _FileName = filename
             fs_FileName = filename.Replace("\", "/")
             Database.Tables.Clear()
             For Each ls_Line As String In File.ReadAllLines(fs_FileName)
