@@ -614,6 +614,7 @@ fp_GetFilterListNET_Error:
                     ls_Message = "Error #:" & li_Error & " - "
                     ls_Message = ls_Message & CStr(CType("Not a BillQuick compatible Report file", Char())) & "." & "Please ask your system administrator to contact technical support immediately."
                 End If
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ls_Message) & "'); </script>")
 
         End Select
 

@@ -75,6 +75,10 @@ Partial Public Class MoreReports
 
         End Select
 
+        ' The ticks of the page being left are kept before the grid turns the page.
+        For li_Item As Integer = 0 To gridSI.Items.Count - 1
+            Session("ds_Filters").Tables(TableName).Rows(gridSI.CurrentPageIndex * gridSI.PageSize + li_Item).Item("Sel") = CType(gridSI.Items(li_Item).Cells(0).Controls(1), CheckBox).Checked
+        Next
         gridSI.CurrentPageIndex = e.NewPageIndex
         fp_MakeGridColumns(CType(Session("ds_Filters"), DataSet).Tables(TableName))
 
@@ -375,10 +379,11 @@ Partial Public Class MoreReports
                 If Not Session("ds_Filters") Is Nothing Then
                     For p_idx = 0 To gridSI.Items.Count - 1
                         ' The checkbox is taken from the first cell as its second control. Grid
-                        ' items are matched to table rows by position.
+                        ' items are matched to table rows by position, after the rows of the
+                        ' pages before the shown one.
                         ItemChecked = CType(gridSI.Items(p_idx).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(p_idx).Item("Sel") = ItemChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + p_idx).Item("Sel") = ItemChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -406,7 +411,7 @@ Partial Public Class MoreReports
                     For p_idx = 0 To gridSI.Items.Count - 1
                         ItemChecked = CType(gridSI.Items(p_idx).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(p_idx).Item("Sel") = ItemChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + p_idx).Item("Sel") = ItemChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -428,7 +433,7 @@ Partial Public Class MoreReports
                     For p_idx = 0 To gridSI.Items.Count - 1
                         ItemChecked = CType(gridSI.Items(p_idx).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(p_idx).Item("Sel") = ItemChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + p_idx).Item("Sel") = ItemChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -450,7 +455,7 @@ Partial Public Class MoreReports
                     For p_idx = 0 To gridSI.Items.Count - 1
                         ItemChecked = CType(gridSI.Items(p_idx).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(p_idx).Item("Sel") = ItemChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + p_idx).Item("Sel") = ItemChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -472,7 +477,7 @@ Partial Public Class MoreReports
                     For p_idx = 0 To gridSI.Items.Count - 1
                         ItemChecked = CType(gridSI.Items(p_idx).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem5").Rows(p_idx).Item("Sel") = ItemChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem5").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + p_idx).Item("Sel") = ItemChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -494,7 +499,7 @@ Partial Public Class MoreReports
                     For p_idx = 0 To gridSI.Items.Count - 1
                         ItemChecked = CType(gridSI.Items(p_idx).Cells(0).Controls(1), CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem6").Rows(p_idx).Item("Sel") = ItemChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem6").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + p_idx).Item("Sel") = ItemChecked
                         Catch ex As Exception
                         End Try
                     Next

@@ -75,6 +75,8 @@ Partial Public Module ControlHoursChecker
             iMonth = Array.IndexOf(CultureInfo.CurrentCulture.DateTimeFormat.AbbreviatedMonthNames, pMonth) + 1
             If iMonth = 0 Then iMonth = Array.IndexOf(CultureInfo.CurrentCulture.DateTimeFormat.MonthNames, pMonth) + 1
         End If
+        'An impossible date (30 February) gives "", which fails the callers' IsDate
+        If iMonth < 1 OrElse iMonth > 12 OrElse CInt(pDay) > Date.DaysInMonth(CInt(pYear), iMonth) Then Return ""
         Return DateSerial(CInt(pYear), iMonth, CInt(pDay)).ToShortDateString
     End Function
 
