@@ -1,18 +1,47 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Reports: More Reports with filters, the navigator's canned reports, a list page's print.</summary>
+''' <summary>
+''' Reports: More Reports with filters, the navigator's canned reports, the pages' prints with the selection made
+''' from their input, and the mail of a shown report.
+''' </summary>
 <Collection("Site")>
 Public Class ReportsTests
-    Private ReadOnly Site As Site
+    Implements IClassFixture(Of MailSink)
 
-    Public Sub New(site As Site)
+    Private ReadOnly Site As Site
+    Private ReadOnly Mail As MailSink
+
+    Public Sub New(site As Site, mail As MailSink)
         Me.Site = site
+        Me.Mail = mail
     End Sub
 
-    ''' <summary>The report text that the print left for the Report_View.aspx popup it opens.</summary>
+    ''' <summary>The report text that the print left for the Report_View.aspx popup it opens (the PDF in the view's frame).</summary>
     Private Shared Function ReportView(b As Browser) As String
         Assert.Contains("Report_View.aspx", b.Html)
-        Return b.Get("WebiReports/Report_View.aspx").Replace("\(", "(").Replace("\)", ")")
+        Dim frame = Regex.Match(b.Get("WebiReports/Report_View.aspx"), "<iframe src=""([^""]+)""").Groups(1).Value
+        Return b.Get("WebiReports/" & frame).Replace("\(", "(").Replace("\)", ")")
+    End Function
+
+    ''' <summary>Clicks an image button (posted as name.x / name.y).</summary>
+    Private Shared Sub ClickImage(b As Browser, name As String)
+        b.Post(Fields(name & ".x", "1", name & ".y", "1"))
+    End Sub
+
+    ''' <summary>The rows that the prints below choose: an employee, a project, a vendor's bill and purchase order.</summary>
+    Private Function Login() As Browser
+        Return LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('RPE1', 'Reporter', 'Active', 0), ('RPV1', 'Report vendor', 'Active', -1);" &
+            "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('RPP1', 'Reported', 'Active', 'RPE1');" &
+            "INSERT INTO VendorBill (VendorBillID, BillNumber, BillDate, VendorID, ApprovalStatus) VALUES ('{44444444-4444-4444-4444-444444444441}', 'RPB1', '2026-01-05', 'RPV1', 0);" &
+            "INSERT INTO PurchaseOrder (POID, PONumber, PODate, VendorID, ProjectID, ApprovalStatus, IsInActive) VALUES ('{55555555-5555-5555-5555-555555555551}', 'RPO1', '2026-01-05', 'RPV1', 'RPP1', 2, 0)")
+    End Function
+
+    ''' <summary>A page's print with a report list: Print shows the list, a click on the report prints it.</summary>
+    Private Shared Function PrintFromList(b As Browser, report As String, Optional fields As Dictionary(Of String, String) = Nothing) As String
+        b.PostBack("lnkPrint", "", fields)
+        Assert.Contains(">" & report & "</option>", b.Html)
+        b.PostBack("lstReporttypes", report)
+        Return ReportView(b)
     End Function
 
     ''' <summary>Logs in and picks in More Reports a Company report that reads these fields.</summary>
@@ -81,6 +110,134 @@ Public Class ReportsTests
         b.Get("ReportsNavigator.aspx")
         b.PostBack("LinkCashReceipt")
         Assert.Contains("alert('Could not locate the report file", b.Html)
+        Assert.DoesNotContain("Report_View.aspx", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ReviewerPrintsTheChosenEmployeesAndDates()
+        Dim b = Login()
+        b.Get("TimeExpense/Reviewer.aspx")
+        Dim report = PrintFromList(b, "Time and Expense Review", Fields("txtFrom", "RPE1", "txtTo", "RPE9", "ddFromMonth", "1", "ddFromDay", "1", "ddFromYear", "2026", "ddToMonth", "1", "ddToDay", "31", "ddToYear", "2026"))
+        Assert.Contains("(Time and Expense Review)", report)
+        Assert.Contains("Selection: ({TimeExpense.EmployeeID} >= 'RPE1' AND {TimeExpense.EmployeeID} <= 'RPE9') AND ({TimeExpense.TEDate} >= Date(2026, 1, 1) AND {TimeExpense.TEDate} <= Date(2026, 1, 31))", report)
+    End Sub
+
+    <Fact>
+    Public Sub TimeOffRequestPrintsTheEmployeesRequests()
+        Dim b = Login()
+        b.Get("PTO/PTORequest.aspx")
+        b.PostBack("txtEmpFrom", "", Fields("txtEmpFrom", "RPE1"))
+        Dim report = PrintFromList(b, "PTO Request")
+        Assert.Contains("(PTO Request)", report)
+        Assert.Contains("Selection: {PTORequests.EmployeeID} = 'RPE1'", report)
+    End Sub
+
+    <Fact>
+    Public Sub TimeOffReviewPrintsTheChosenEmployees()
+        Dim b = Login()
+        b.Get("PTO/PTOReview.aspx")
+        Dim report = PrintFromList(b, "PTO Review", Fields("txtFrom", "RPE1", "txtTo", "RPE9"))
+        Assert.Contains("(PTO Review)", report)
+        Assert.Contains("Selection: {PTORequests.EmployeeID} >= 'RPE1' AND {PTORequests.EmployeeID} <= 'RPE9'", report)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectJournalPrintsTheProjectsJournal()
+        Dim b = Login()
+        b.Get("Project/ProjectJournal.aspx?jProjectID=RPP1&ViewBy=4")
+        Dim report = PrintFromList(b, "Project Journal")
+        Assert.Contains("(Project Journal)", report)
+        Assert.Contains("Selection: {ProjectJournal.ProjectID} = 'RPP1'", report)
+    End Sub
+
+    <Fact>
+    Public Sub VendorBillPrintsTheShownBill()
+        Dim b = Login()
+        b.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=44444444-4444-4444-4444-444444444441")
+        ClickImage(b, "cmdPrint")
+        Assert.Contains("Selection: {VendorBill.BillNumber} = 'RPB1'", ReportView(b))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseOrderHistoryPrintsTheShownOrder()
+        Dim b = Login()
+        b.Get("PurchaseOrder/POTransHistory.aspx?ParamPONumber=RPO1")
+        ClickImage(b, "cmdPrint")
+        Assert.Contains("Selection: {PurchaseOrder.PONumber} = 'RPO1'", ReportView(b))
+    End Sub
+
+    <Fact>
+    Public Sub ReceivedItemsPrintTheShownOrder()
+        Dim b = Login()
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=RPO1")
+        ClickImage(b, "cmdPrint")
+        Dim report = ReportView(b)
+        Assert.Contains("(Purchase Orders Received Details)", report)
+        Assert.Contains("Selection: {PurchaseOrder.PONumber} = 'RPO1'", report)
+    End Sub
+
+    <Fact>
+    Public Sub SimpleTimeCardPrintsTheShownWeek()
+        Dim b = Login()
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "RPE1", "ddMonth", "1", "ddDay", "14", "ddYear", "2026"))
+        Assert.Contains("return PrintTEReport(", b.Html)
+        b.PostBack("lnkPrint")
+        Dim report = ReportView(b)
+        Assert.Contains("(Simple Time Card)", report)
+        Assert.Contains("Selection: {TimeEntry.EmployeeID} = 'RPE1' AND ({TimeEntry.TEDate} >= Date(2026, 1, 11) AND {TimeEntry.TEDate} <= Date(2026, 1, 17))", report)
+    End Sub
+
+    <Fact>
+    Public Sub SheetViewPrintsTheShownPeriod()
+        Dim b = Login()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.PostBack("lnkRefresh", "", Fields("txtEmpProj", "RPE1", "cmbPeriod", "Month", "ddMonth", "2", "ddDay", "14", "ddYear", "2026"))
+        Assert.Contains("return PrintTEReport(", b.Html)
+        b.PostBack("lnkPrint")
+        Dim report = ReportView(b)
+        Assert.Contains("(Sheet View)", report)
+        Assert.Contains("Selection: {TimeEntry.EmployeeID} = 'RPE1' AND ({TimeEntry.TEDate} >= Date(2026, 2, 1) AND {TimeEntry.TEDate} <= Date(2026, 2, 28))", report)
+    End Sub
+
+    <Fact>
+    Public Sub SimpleExpenseLogPrintsTheShownWeek()
+        Dim b = Login()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "RPE1", "ddMonth", "1", "ddDay", "14", "ddYear", "2026"))
+        Assert.Contains("return PrintELReport(", b.Html)
+        b.PostBack("lnkPrint")
+        Dim report = ReportView(b)
+        Assert.Contains("(Simple Expense Log)", report)
+        Assert.Contains("Selection: {ExpenseLog.EmployeeID} = 'RPE1' AND ({ExpenseLog.ELDate} >= Date(2026, 1, 11) AND {ExpenseLog.ELDate} <= Date(2026, 1, 17))", report)
+    End Sub
+
+    <Fact>
+    Public Sub ShownReportIsMailedInTheChosenFormat()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('SMTPPORTNO', '" & Mail.Port & "'), ('SMTPDELIVERYMETHOD', '1'), ('SMTPOUTGOINGEMAILADD', 'office@example.com'), ('SMTPUSESSL', '0')")
+        b.Get("Terms.aspx")
+        b.PostBack("lnkPrint")
+        Assert.Contains("Report_View.aspx", b.Html)
+        b.Get("WebiReports/Report_View.aspx")
+        ' The view's E-mail opens the mail page with the format chosen in its list: 1 = Excel.
+        Dim open = Regex.Match(Net.WebUtility.HtmlDecode(b.Html), "window.open\('(frmGlobalEmail.aspx\?EmailType=)' \+ document.getElementById\('ddEmailType'\).value \+ '([^']*)'")
+        b.Get("WebiReports/" & open.Groups(1).Value & "1" & open.Groups(2).Value)
+        Assert.Contains("value=""Terms.xls""", b.Html)
+        b.PostBack("lnkSend", "", Fields("txtTo", "reports@example.com"))
+        Dim message = Mail.WaitFor("reports@example.com")
+        Assert.Contains("Subject: Terms", message)
+        ' The sink prints each line of the message as b'...'; the attachment's base64 lines follow its headers.
+        Dim attachment = Regex.Match(message, "filename=Terms.xls'\s+b''\s+((?:b'[A-Za-z0-9+/=]+'\s+)+)").Groups(1).Value
+        Assert.Contains("<h3>Terms</h3>", Text.Encoding.UTF8.GetString(Convert.FromBase64String(Regex.Replace(attachment, "b'|'|\s", ""))))
+    End Sub
+
+    <Fact>
+    Public Sub MoreReportsRefusesAnImpossibleDate()
+        Dim b = OpenReport("Dated", "TimeEntry.TEDate")
+        b.PostBack("cmbDate1", "", Fields("cmbField1", "{TimeEntry.TEDate}", "cmbDate1", "Last Year"))
+        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "FilterCheck1", "on", "ddFromMonth1", "2", "ddFromDay1", "30", "ddFromYear1", "2025"))
+        Assert.Contains("alert('Please Enter Valid Date(s).')", b.Html)
         Assert.DoesNotContain("Report_View.aspx", b.Html)
     End Sub
 End Class
