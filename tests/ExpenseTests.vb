@@ -207,6 +207,16 @@ Public Class MailSink
                                                   End SyncLock
                                               End Sub
         Server.BeginOutputReadLine()
+        ' Python takes a moment to listen: a mail sent before that is refused.
+        For i = 1 To 100
+            Try
+                Using probe = New Sockets.TcpClient("127.0.0.1", Port)
+                End Using
+                Exit For
+            Catch ex As Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
     End Sub
 
     ''' <summary>The last message to the address, waiting up to 10 seconds for it; a message is taken once.</summary>

@@ -215,7 +215,7 @@ Public Class ReportsTests
     <Fact>
     Public Sub ShownReportIsMailedInTheChosenFormat()
         Dim b = Session.LoginAsSupervisor(Site)
-        Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('SMTPPORTNO', '" & Mail.Port & "'), ('SMTPDELIVERYMETHOD', '1'), ('SMTPOUTGOINGEMAILADD', 'office@example.com'), ('SMTPUSESSL', '0')")
+        Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('SMTPPORTNO', '" & Mail.Port & "'), ('SMTPDELIVERYMETHOD', '1'), ('SMTPOUTGOINGEMAILADD', 'office@example.com'), ('SMTPUSESSL', '0'), ('SMTPAUTHTYPE', '1')")
         b.Get("Terms.aspx")
         b.PostBack("lnkPrint")
         Assert.Contains("Report_View.aspx", b.Html)
