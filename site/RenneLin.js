@@ -381,3 +381,6 @@ function displayDatePicker(box, below, format) {
     t.parentNode.insertBefore(p, t.nextSibling);
     p.focus();
 }
+// Report prints
+function PrintTEReport(view, page) { return true; }
+function PrintELReport(view) { return true; }
