@@ -134,7 +134,7 @@ Partial Public Class VendorGroup
             If ls_List <> "" Then
                 For li_GridCtr As Integer = 0 To li_GridCount - 1
                     'Get ID from Session List has Vendor Name so
-                    If li_GridCtr < 10 Then
+                    If li_GridCtr < 8 Then
                         ls_PageNumber = 0 & li_GridCtr + 2
                     Else
                         ls_PageNumber = li_GridCtr + 2
@@ -210,7 +210,7 @@ Partial Public Class VendorGroup
                     txtEmpName.Text = ""
                 End If
                 For li_GridCtr = 0 To Endlooping 'clear the check-boxes before loading the user's groups
-                    If li_GridCtr < 10 Then
+                    If li_GridCtr < 8 Then
                         ls_PageNumber = 0 & li_GridCtr + 2
                     Else
                         ls_PageNumber = li_GridCtr + 2
@@ -257,7 +257,7 @@ Partial Public Class VendorGroup
                 Do While lo_gridreader.Read
 
                     For li_GridCtr = 0 To Endlooping 'check check-boxes depending on the user
-                        If li_GridCtr < 10 Then
+                        If li_GridCtr < 8 Then
                             ls_PageNumber = 0 & li_GridCtr + 2
                         Else
                             ls_PageNumber = li_GridCtr + 2
@@ -272,7 +272,7 @@ Partial Public Class VendorGroup
                 Loop
             Else
                 For li_GridCtr = 0 To Endlooping
-                    If li_GridCtr < 10 Then
+                    If li_GridCtr < 8 Then
                         ls_PageNumber = 0 & li_GridCtr + 2
                     Else
                         ls_PageNumber = li_GridCtr + 2
@@ -312,7 +312,7 @@ Partial Public Class VendorGroup
 
         Try
             For li_GridCtr = 0 To li_GridCount - 1 'check the checkbox of current items
-                If li_GridCtr < 10 Then
+                If li_GridCtr < 8 Then
                     ls_PageNumber = 0 & li_GridCtr + 2
                 Else
                     ls_PageNumber = li_GridCtr + 2
