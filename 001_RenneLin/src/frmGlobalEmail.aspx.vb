@@ -158,9 +158,7 @@ Partial Class WebiReports_frmGlobalEmail
                     If arrNewID(2) <> "" Then
                         objMessage.Subject = arrNewID(2)
                     End If
-                    If arrNewID(3) <> "" Then
-                        objMessage.Body = arrNewID(3)
-                    End If
+                    objMessage.Body = arrNewID(3) ' an empty body too: Mono's SmtpClient fails on a message with attachments and no body
                     objMessage.Attachments.Add(files)
 
 
