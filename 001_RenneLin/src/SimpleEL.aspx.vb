@@ -345,12 +345,8 @@ SEL_Page_Load_Error:
         Dim ls_FromDate As String = ""
         Dim ls_ToDate As String = ""
         GetDateFilter(txtEmpProj.Text, CDate(gf_ConvertDateToString(ddDay.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue)), True, ls_FromDate, ls_ToDate)
-        ' The print branch gives the week as MM/dd/yyyy.
-        Dim ls_From() As String = ls_FromDate.Split("/"c)
-        Dim ls_To() As String = ls_ToDate.Split("/"c)
-        Session("ls_SelFormula") = "{ExpenseLog.EmployeeID} = '" & Replace(txtEmpProj.Text.Trim, "'", "''") & "' " & _
-            "AND ({ExpenseLog.ELDate} >= Date(" & CInt(ls_From(2)) & ", " & CInt(ls_From(0)) & ", " & CInt(ls_From(1)) & ") AND " & _
-            "{ExpenseLog.ELDate} <= Date(" & CInt(ls_To(2)) & ", " & CInt(ls_To(0)) & ", " & CInt(ls_To(1)) & "))"
+        ' The print branch gives the dates as MM/dd/yyyy.
+        Session("ls_SelFormula") = "{ExpenseLog.EmployeeID} = '" & Replace(txtEmpProj.Text.Trim, "'", "''") & "' AND " & gf_DateRangeFormula("ExpenseLog.ELDate", ls_FromDate, ls_ToDate)
         gp_OpenReport("Simple Expense Log", Session, Page, True, False)
     End Sub
 

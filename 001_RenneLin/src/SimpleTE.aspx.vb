@@ -370,12 +370,8 @@ Partial Class TimeExpense_SimpleTE
         Dim ls_FromDate As String = ""
         Dim ls_ToDate As String = ""
         GetDateFilter("", gf_ConvertDateToString(ddDay.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue), True, ls_FromDate, ls_ToDate)
-        ' The print branch gives the week as MM/dd/yyyy.
-        Dim ls_From() As String = ls_FromDate.Split("/"c)
-        Dim ls_To() As String = ls_ToDate.Split("/"c)
-        Session("ls_SelFormula") = "{TimeEntry.EmployeeID} = '" & Replace(txtEmpProj.Text.Trim, "'", "''") & "' " & _
-            "AND ({TimeEntry.TEDate} >= Date(" & CInt(ls_From(2)) & ", " & CInt(ls_From(0)) & ", " & CInt(ls_From(1)) & ") AND " & _
-            "{TimeEntry.TEDate} <= Date(" & CInt(ls_To(2)) & ", " & CInt(ls_To(0)) & ", " & CInt(ls_To(1)) & "))"
+        ' The print branch gives the dates as MM/dd/yyyy.
+        Session("ls_SelFormula") = "{TimeEntry.EmployeeID} = '" & Replace(txtEmpProj.Text.Trim, "'", "''") & "' AND " & gf_DateRangeFormula("TimeEntry.TEDate", ls_FromDate, ls_ToDate)
         gp_OpenReport("Simple Time Card", Session, Page, True, False)
     End Sub
 #End Region

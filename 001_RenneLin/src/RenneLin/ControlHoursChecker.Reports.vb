@@ -107,5 +107,15 @@ Partial Public Module ControlHoursChecker
         Next
     End Sub
 
+    ''' <summary>
+    ''' A report's selection of the records whose date field lies from one MM/dd/yyyy date to another.
+    ''' </summary>
+    Public Function gf_DateRangeFormula(ByVal pField As String, ByVal pFrom As String, ByVal pTo As String) As String
+        Dim ls_From() As String = pFrom.Split("/"c)
+        Dim ls_To() As String = pTo.Split("/"c)
+        Return "({" & pField & "} >= Date(" & CInt(ls_From(2)) & ", " & CInt(ls_From(0)) & ", " & CInt(ls_From(1)) & ") AND " & _
+            "{" & pField & "} <= Date(" & CInt(ls_To(2)) & ", " & CInt(ls_To(0)) & ", " & CInt(ls_To(1)) & "))"
+    End Function
+
 End Module
 End Namespace

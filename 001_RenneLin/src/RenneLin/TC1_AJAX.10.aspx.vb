@@ -186,12 +186,8 @@ Partial Public Class TC1_AJAX
         ' The box holds "ID|. label" in the employee and vendor views.
         Dim ls_ID As String = txtEmpProj.Text
         If ls_ID.IndexOf("|. ") > -1 Then ls_ID = ls_ID.Substring(0, ls_ID.IndexOf("|. "))
-        ' The print branch gives the period as MM/dd/yyyy.
-        Dim ls_From() As String = ls_FromDate.Split("/"c)
-        Dim ls_To() As String = ls_ToDate.Split("/"c)
-        Session("ls_SelFormula") = "{TimeEntry." & IIf(cmbViewBy.SelectedIndex = 1, "ProjectID", "EmployeeID") & "} = '" & Replace(ls_ID, "'", "''") & "' " & _
-            "AND ({TimeEntry.TEDate} >= Date(" & CInt(ls_From(2)) & ", " & CInt(ls_From(0)) & ", " & CInt(ls_From(1)) & ") AND " & _
-            "{TimeEntry.TEDate} <= Date(" & CInt(ls_To(2)) & ", " & CInt(ls_To(0)) & ", " & CInt(ls_To(1)) & "))"
+        ' The print branch gives the dates as MM/dd/yyyy.
+        Session("ls_SelFormula") = "{TimeEntry." & IIf(cmbViewBy.SelectedIndex = 1, "ProjectID", "EmployeeID") & "} = '" & Replace(ls_ID, "'", "''") & "' AND " & gf_DateRangeFormula("TimeEntry.TEDate", ls_FromDate, ls_ToDate)
         gp_OpenReport("Sheet View", Session, Page, True, False)
     End Sub
 
