@@ -17,8 +17,8 @@ function OpenTabbedPage(page, name, tab) { window.event.preventDefault(); locati
 function setCustomLabel(table, field, caption, mask, type) {
     var f = document.forms[0];
     f.lblTableName.value = table; f.lblFieldName.value = field; f.txtcaption.value = caption; f.txtMask.value = mask; f.cmbDataType.value = type;
-    f.txtcaption.disabled = f.txtMask.disabled = f.cmbMask.disabled = f.cmbDataType.disabled = f.cmdUpdate.disabled = (field == '');
-    f.cmdDelete.disabled = false;
+    f.txtcaption.disabled = f.txtMask.disabled = f.cmbMask.disabled = f.cmbDataType.disabled = document.getElementById('cmdUpdate').disabled = (field == '');
+    document.getElementById('cmdDelete').disabled = false;
 }
 function fillCustomLabels(values, names, tree) { var v = values.split('||'), n = names.split('||'); setCustomLabel(n[0], n[1], v[0] || '', v[1] || '', v[2] || 'String'); }
 function clearControls(table, node) { setCustomLabel(table, '', '', '', 'String'); }
