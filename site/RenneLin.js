@@ -90,8 +90,10 @@ function chkAmountOnChange(row, mode) {
     if (u != '' && r != '') document.getElementById(p + 'Amount').value = (parseFloat(u) * parseFloat(r)).toFixed(2);
 }
 // expense
-var currentRow = '', currentDay = -1, currentEntryID = '';
+var currentRow = '', currentDay = -1, currentEntryID = '', currentProjectCell = '', currentProjectValue = '', currentActivityCell = '', currentExpenseCell = '';
+function setCurrentCells(el) { var row = el.id.replace(/[^_]*$/, ''); currentProjectCell = row + 'txtProjectID'; currentProjectValue = document.getElementById(currentProjectCell).value; currentActivityCell = row + 'txtActivityID'; currentExpenseCell = row + 'txtExpID'; }
 function SimpleELOnFocus(el) {
+    setCurrentCells(el);
     var m = /^(.*_)[HA](\d)$/.exec(el.id), g = function (n) { return document.getElementById(currentRow + n + currentDay); };
     if (!m) return;
     currentRow = m[1]; currentDay = m[2]; currentEntryID = g('ELID').value;
@@ -265,6 +267,7 @@ function rowTotal(el, col) {
     r.cells[r.cells.length - 1].innerHTML = s.toFixed(2);
 }
 function SimpleTEOnFocus(el) {
+    setCurrentCells(el);
     var m = /^(.*_)H(\d)$/.exec(el.id), g = function (n) { return document.getElementById(currentRow + n + currentDay); };
     if (!m) return;
     currentRow = m[1]; currentDay = m[2];
