@@ -223,7 +223,7 @@ function getValue2() { getValue(); }
 function CheckMe() { for (var i = 1; i <= 5; i++) document.getElementById('ckb_' + i).checked = document.getElementById('txt_keyword' + i).value != ''; }
 function CheckMe_ddl() { document.getElementById('chk_optall_1').checked = true; }
 function FindRow() {
-    var s = document.getElementById('txtFind').value.toLowerCase(), rows = document.getElementById('gridAvailableItems').rows;
+    var s = document.getElementById('txtFind').value.toLowerCase(), g = document.getElementById('gridAvailableItems'), rows = g ? g.rows : [];
     for (var i = 1; i < rows.length; i++) rows[i].style.backgroundColor = '';
     for (i = 1; s && i < rows.length; i++) if (rows[i].innerText.toLowerCase().indexOf(s) >= 0) { rows[i].style.backgroundColor = 'yellow'; rows[i].scrollIntoView(); return; }
 }
