@@ -205,9 +205,9 @@ Partial Public Class frmVendorBills
 
                     Dim ls_ReturnValue As String
                     ' The returned code decides which rate columns are rewritten.
-                    ' "ExemptTaxReimbChrgAmnt" and "ReimbChrgAmnt" rewrite reimbursable, markup,
-                    ' taxes and charge. "ExemptTax" rewrites taxes only when the project differs
-                    ' from grid cell 3. The charge is rewritten in every case.
+                    ' "ExemptTaxReimbChrgAmnt" and "ReimbChrgAmnt" rewrite reimbursable, markup
+                    ' and taxes. "ExemptTax" rewrites taxes only when the project differs from
+                    ' grid cell 3. An empty string leaves them unchanged.
                     ls_ReturnValue = fp_CheckAllowUpdateTheseFileds(lb_IsEFSRate, txtProj.Text.Trim, txtActivity.Text.Trim, gridVendorBills.SelectedItem.Cells(3).Text.Trim, ls_AccountID, lb_isTaxedExempted)
 
                     If ls_ReturnValue = "ExemptTaxReimbChrgAmnt" OrElse ls_ReturnValue = "ReimbChrgAmnt" Then
@@ -218,20 +218,17 @@ Partial Public Class frmVendorBills
                         strCheckQuery = strCheckQuery & "ELTax1 = " & lde_Tax1 & ", "
                         strCheckQuery = strCheckQuery & "ELTax2 = " & lde_Tax2 & ", "
                         strCheckQuery = strCheckQuery & "ELTax3 = " & lde_Tax3 & ", "
-                        strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                     ElseIf ls_ReturnValue = "ExemptTax" Then
                         If txtProj.Text.Trim <> gridVendorBills.SelectedItem.Cells(3).Text.Trim Then
                             strCheckQuery = strCheckQuery & "ELTax1 = " & lde_Tax1 & ", "
                             strCheckQuery = strCheckQuery & "ELTax2 = " & lde_Tax2 & ", "
                             strCheckQuery = strCheckQuery & "ELTax3 = " & lde_Tax3 & ", "
-                            strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
-                        Else
-                            strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                         End If
                     ElseIf ls_ReturnValue = "" Then
-                        ' The same item: its charge follows the new units and rate.
-                        strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
+
                     End If
+                    ' The charge follows the new units and rate whatever the item.
+                    strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
 
                     ' AutoApproveEL "-1" leaves the approval columns as they are. Otherwise an
                     ' entry whose grid cell 16 is blank ("&nbsp;") or "0" is reset to pending,
@@ -315,20 +312,17 @@ Partial Public Class frmVendorBills
                         strCheckQuery = strCheckQuery & "ELTax1 = " & lde_Tax1 & ", "
                         strCheckQuery = strCheckQuery & "ELTax2 = " & lde_Tax2 & ", "
                         strCheckQuery = strCheckQuery & "ELTax3 = " & lde_Tax3 & ", "
-                        strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                     ElseIf ls_ReturnValue = "ExemptTax" Then
                         If txtProj.Text.Trim <> gridVendorBills.SelectedItem.Cells(3).Text.Trim Then
                             strCheckQuery = strCheckQuery & "ELTax1 = " & lde_Tax1 & ", "
                             strCheckQuery = strCheckQuery & "ELTax2 = " & lde_Tax2 & ", "
                             strCheckQuery = strCheckQuery & "ELTax3 = " & lde_Tax3 & ", "
-                            strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
-                        Else
-                            strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
                         End If
                     ElseIf ls_ReturnValue = "" Then
-                        ' The same item: its charge follows the new units and rate.
-                        strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
+
                     End If
+                    ' The charge follows the new units and rate whatever the item.
+                    strCheckQuery = strCheckQuery & "ELChgAmt = " & lde_finalCharge & ", "
 
                     If ls_AutoApproveEL.Trim = "-1" Then
                         ' do nothing
