@@ -158,7 +158,7 @@ function showSecurityAlert(name) { alert('You do not have permission to use ' + 
 function CleanString(el) { el.value = el.value.replace(/^\s+|\s+$/g, ''); }
 function Focused(el) { el.select(); }
 function checklength(el, n) { if (el.value.length > n) el.value = el.value.substr(0, n); }
-function textLimit(el, n) { if (el.value.length > n) el.value = el.value.substr(0, n); }
+var textLimit = checklength;
 function IsNumeric2(el) { if (!isNaN(el.value)) return true; alert('Please enter a numeric value.'); el.value = ''; return false; }
 function IsValidNo(el) { if (/^\d*$/.test(el.value)) return true; alert('Please enter a whole number.'); el.value = ''; return false; }
 function CheckNumeric(el) { return IsNumeric2(el); }
