@@ -541,13 +541,15 @@ Public Class ClientGroup
             If grp >= 1 Then
 
                 For k = 0 To grp - 1
-                    uniqueID = System.Guid.NewGuid()
-                    llst_Insert = "INSERT INTO ClientGroupDetail" & "(CGDetailID, ClientID, CGID, LastUpdated) VALUES(" & "'" & uniqueID.ToString() & "' , " & "?,?," & ls_UpdateDate & ");"
-                    Dim loleCmd_Insert As New OleDb.OleDbCommand(llst_Insert, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-                    loleCmd_Insert.Parameters.AddWithValue("@ClientID", pID & "")
-                    loleCmd_Insert.Parameters.AddWithValue("@CGID", arr_CheckedArr(k))
-                    loleCmd_Insert.ExecuteNonQuery()
-                    loleCmd_Insert.Dispose()
+                    If ff_ChechDupe(pID & "", arr_CheckedArr(k)) = False Then
+                        uniqueID = System.Guid.NewGuid()
+                        llst_Insert = "INSERT INTO ClientGroupDetail" & "(CGDetailID, ClientID, CGID, LastUpdated) VALUES(" & "'" & uniqueID.ToString() & "' , " & "?,?," & ls_UpdateDate & ");"
+                        Dim loleCmd_Insert As New OleDb.OleDbCommand(llst_Insert, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                        loleCmd_Insert.Parameters.AddWithValue("@ClientID", pID & "")
+                        loleCmd_Insert.Parameters.AddWithValue("@CGID", arr_CheckedArr(k))
+                        loleCmd_Insert.ExecuteNonQuery()
+                        loleCmd_Insert.Dispose()
+                    End If
                 Next k
             End If
             ' The setting keeps its trailing comma, and fp_LoadGroups reads it back by substring
@@ -565,6 +567,13 @@ Public Class ClientGroup
             uniqueID = Nothing
         End Try
     End Sub
+
+    Private Function ff_ChechDupe(ByVal val1 As String, ByVal val2 As String) As Boolean
+        Dim lo_Cmd As New OleDb.OleDbCommand("SELECT Count(*) FROM ClientGroupDetail WHERE ClientID=? AND CGID=?", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        lo_Cmd.Parameters.AddWithValue("@ClientID", val1)
+        lo_Cmd.Parameters.AddWithValue("@CGID", val2)
+        Return lo_Cmd.ExecuteScalar > 0
+    End Function
 
 #Region "CLICK EVENT HANDLER"
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click

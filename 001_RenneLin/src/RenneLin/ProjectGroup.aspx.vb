@@ -485,17 +485,26 @@ Public Class ProjectGroup
         intLast = gs_AddGroup.Length - 1
         If intLast >= 1 Then
             For intI = 0 To intLast - 1
-                strIns = "INSERT INTO ProjectGroupDetail(PGDetailID,ProjectID, PGID,LastUpdated) VALUES(?,?,?," & sDateTime & ");"
-                Dim cmdIns As New OleDbCommand(strIns, CType(Session.Item("cnGlobal"), OleDbConnection))
-                cmdIns.Parameters.AddWithValue("?", System.Guid.NewGuid().ToString)
-                cmdIns.Parameters.AddWithValue("?", strProjectID)
-                cmdIns.Parameters.AddWithValue("?", gs_AddGroup(intI))
-                cmdIns.ExecuteNonQuery()
-                cmdIns.Dispose()
+                If ff_ChechDupe(strProjectID, gs_AddGroup(intI)) = False Then
+                    strIns = "INSERT INTO ProjectGroupDetail(PGDetailID,ProjectID, PGID,LastUpdated) VALUES(?,?,?," & sDateTime & ");"
+                    Dim cmdIns As New OleDbCommand(strIns, CType(Session.Item("cnGlobal"), OleDbConnection))
+                    cmdIns.Parameters.AddWithValue("?", System.Guid.NewGuid().ToString)
+                    cmdIns.Parameters.AddWithValue("?", strProjectID)
+                    cmdIns.Parameters.AddWithValue("?", gs_AddGroup(intI))
+                    cmdIns.ExecuteNonQuery()
+                    cmdIns.Dispose()
+                End If
             Next
         End If
 
     End Sub
+
+    Private Function ff_ChechDupe(ByVal val1 As String, ByVal val2 As String) As Boolean
+        Dim cmdDupe As New OleDbCommand("SELECT Count(*) FROM ProjectGroupDetail WHERE ProjectID=? AND PGID=?", CType(Session.Item("cnGlobal"), OleDbConnection))
+        cmdDupe.Parameters.AddWithValue("?", val1)
+        cmdDupe.Parameters.AddWithValue("?", val2)
+        Return cmdDupe.ExecuteScalar > 0
+    End Function
 
     Private Sub cmdReturn_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdReturn.Click
         Me.MaintainScrollPositionOnPostBack = False
