@@ -11,22 +11,16 @@
   <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
   <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </asp:Panel>
-<asp:Panel ID="pnlTimeExp" runat="server">
-</asp:Panel>
-<asp:Panel ID="pnlTabActivity" runat="server">
-</asp:Panel>
-<asp:Panel ID="pnlTabTemplate" runat="server">
-</asp:Panel>
-<asp:Panel ID="pnlTabOptions" runat="server">
-</asp:Panel>
-<asp:Panel ID="pnlTabMisc" runat="server">
-</asp:Panel>
-<asp:Panel ID="pnlTabMore" runat="server">
-</asp:Panel>
-<asp:Panel ID="pnlMailSettings" runat="server">
-</asp:Panel>
+<asp:Panel ID="pnlTimeExp" runat="server">Time &amp; Expense</asp:Panel>
+<asp:Panel ID="pnlTabActivity" runat="server">Activity</asp:Panel>
+<asp:Panel ID="pnlTabTemplate" runat="server">Templates</asp:Panel>
+<asp:Panel ID="pnlTabOptions" runat="server">Options</asp:Panel>
+<asp:Panel ID="pnlTabMisc" runat="server">Miscellaneous</asp:Panel>
+<asp:Panel ID="pnlTabMore" runat="server">More</asp:Panel>
+<asp:Panel ID="pnlMailSettings" runat="server">Mail Settings</asp:Panel>
 <asp:Panel ID="pnlHdrMain" runat="server">
 </asp:Panel>
+<div>
 <asp:Panel ID="pnlTE" runat="server">
   <asp:Label ID="lblTimeEntry" runat="server" />
   <asp:CheckBox ID="chkTEAuto" runat="server" />
@@ -259,6 +253,7 @@
   <asp:ImageButton ID="cmdTestSMTP" runat="server" AlternateText="Test" />
   <div id="divSettingTest" runat="server"></div>
 </asp:Panel>
+</div>
 <asp:TextBox ID="txtpnl" runat="server" />
 </form>
 </body>

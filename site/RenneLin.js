@@ -36,7 +36,7 @@ function gf_DisplayUpdateAddMessage(msg) { alert(msg.replace(/<br>/gi, '\n')); }
 function btn_onmouseover(img, src) { img.src = src; }
 // masters2
 function chkEmptyTxt(id) { if (document.getElementById(id).value.replace(/\s/g, '') != '') return true; alert('Please enter the ID to clone from.'); return false; }
-function showPanel(show, ids) { for (var i = 0; i < ids.length; i++) document.getElementById(ids[i]).style.display = ids[i] == show ? 'block' : 'none'; return false; }
+function showPanel(show, ids) { if (typeof ids == 'string') ids = [].map.call(document.getElementById(show).parentNode.children, function (p) { return p.id; }); for (var i = 0; i < ids.length; i++) document.getElementById(ids[i]).style.display = ids[i] == show ? 'block' : 'none'; return false; }
 function showGeneralPanel(g, a, d) { return showPanel(g, [g, a, d]); }
 function showOtherPanel(g, a, d) { return showPanel(d, [g, a, d]); }
 function showAccountPanel(g, a, d) { return showPanel(a, [g, a, d]); }

@@ -8,6 +8,15 @@ Imports System.Text.RegularExpressions
 Public Class ReportsTests
     Implements IClassFixture(Of MailSink)
 
+    ''' <summary>A folder picked in More Reports' tree (it expands) is no report: the picked report stays, no alert.</summary>
+    <Fact>
+    Public Sub MoreReportsFolderPickKeepsThePickedReport()
+        Dim b = OpenReport("Folder pick", "Activity.ActivityID")
+        b.PostBack("tv", Regex.Match(b.Html, "&#39;tv&#39;,&#39;([^&]+)&#39;\)""[^>]*>Company<").Groups(1).Value)
+        Assert.DoesNotContain("alert(", b.Html)
+        Assert.Contains(">\Company\Folder pick.rpt<", b.Html)
+    End Sub
+
     Private ReadOnly Site As Site
     Private ReadOnly Mail As MailSink
 

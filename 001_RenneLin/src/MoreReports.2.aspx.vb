@@ -151,9 +151,9 @@ Partial Public Class MoreReports
         gs_ReportDir = Server.MapPath("..\Reports")
         tn = tv.SelectedNode
         NodeThatIsSelected = tn.ValuePath
-        ' The root's value path is just "Reports" and is ignored. "Reports/Sales/x.rpt" becomes
-        ' "\Sales\x.rpt".
-        If NodeThatIsSelected.IndexOf("/") >= 0 Then
+        ' The root's value path is just "Reports" and is ignored, as are the folders (SelectExpand).
+        ' "Reports/Sales/x.rpt" becomes "\Sales\x.rpt".
+        If NodeThatIsSelected.IndexOf("/") >= 0 AndAlso tn.SelectAction = TreeNodeSelectAction.Select Then
             NodePath = NodeThatIsSelected.Substring(NodeThatIsSelected.IndexOf("/"))
             NodePath = NodePath.Replace("/", "\")
             ' Selecting the same report again leaves its current filter settings untouched.
