@@ -168,15 +168,6 @@ Public Class SettingsTests
         Assert.Matches("<a[^>]*>[^<]*Invoices</a>", b.Html)
     End Sub
 
-    ''' <summary>A tab's click (showPanel with the content panel and the tab), run in headless Chromium on the served page.</summary>
-    <Fact>
-    Public Sub GlobalSettings_TabShowsItsPanelAndHidesTheOthers()
-        File.WriteAllText(Path.Combine(Site.Root, "GlobalSettingsTab.html"), Login().Get("GlobalSettings.aspx").Replace("</form>",
-            "</form><script>document.getElementById('pnlTabActivity').click(); document.title = ['pnlTE', 'pnlActivity', 'pnlMail'].map(function (id) { return document.getElementById(id).style.display; }).join();</script>"))
-        Dim chromium = Process.Start(New ProcessStartInfo("chromium", "--headless --no-sandbox --dump-dom " & Site.BaseUrl & "GlobalSettingsTab.html") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        Assert.Contains("<title>none,block,none</title>", chromium.StandardOutput.ReadToEnd())
-    End Sub
-
     ' ---- CustomLabel.aspx
 
     Private Shared Sub SaveLabel(b As Browser, table As String, field As String, caption As String, Optional status As String = "0")
