@@ -395,6 +395,9 @@ Partial Public Class Budget
                     ' at the removed row.
                     GridExpense.SelectedIndex = -1
                     fp_FillExpenseGrid()
+                    fp_FillServiceGrid()
+                    If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
+                    txtTotal.Text = Format(totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp, "currency")
                     HideShowCombos()
                 End If
 
@@ -418,6 +421,9 @@ Partial Public Class Budget
                     gridService.CurrentPageIndex = 0
                     gridService.SelectedIndex = -1
                     fp_FillServiceGrid()
+                    fp_FillExpenseGrid()
+                    If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
+                    txtTotal.Text = Format(totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp, "currency")
                     HideShowCombos()
                 End If
             Else
