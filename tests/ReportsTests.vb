@@ -233,6 +233,24 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub ClientAccountSummaryPrintsTheShownClient()
+        Dim b = LoginAndSeed(Site, "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('RPC1', 'First', 'Active'), ('RPC2', 'Second', 'Active')")
+        b.Get("Client/Client_Edit.aspx?ClientID=RPC2")
+        ClickImage(b, "btnPrint")
+        Dim report = ReportView(b)
+        Assert.Contains("(Client Account Summary)", report)
+        Assert.Contains("Selection: {Client.ClientID} = 'RPC2'", report)
+    End Sub
+
+    <Fact>
+    Public Sub MoreReportsWholeNumberRangeComparesNumbers()
+        Dim b = OpenReport("Approvals", "TimeExpense.ApprovalStatus")
+        b.PostBack("cmbField3", "", Fields("cmbField3", "{TimeExpense.ApprovalStatus}"))
+        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", "1", "cmbTo3", "4"))
+        Assert.Contains("Selection: ({TimeExpense.ApprovalStatus} >= 1 AND {TimeExpense.ApprovalStatus} <= 4)", ReportView(b))
+    End Sub
+
+    <Fact>
     Public Sub MoreReportsRefusesAnImpossibleDate()
         Dim b = OpenReport("Dated", "TimeEntry.TEDate")
         b.PostBack("cmbDate1", "", Fields("cmbField1", "{TimeEntry.TEDate}", "cmbDate1", "Last Year"))

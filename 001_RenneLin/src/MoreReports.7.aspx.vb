@@ -228,7 +228,7 @@ Partial Public Class MoreReports
                         ls_InnerString += "("
                     End If
 
-                    ls_InnerString += ls_BindString & " >= '" & Replace(ls_TempField2, "'", "''") & " '"
+                    ls_InnerString += ls_BindString & " >= " & CInt(ls_TempField2) & " "
                     ls_InnerString += "AND " & ls_BindString & " <= " & CInt(ls_TempOperator) & ""
                     ls_InnerString += ")"
                 End If

@@ -8,8 +8,8 @@ Partial Public Module ControlHoursChecker
     ''' Prints a report of a list or edit page and opens it in WebiReports/Report_View.aspx. The
     ''' file comes from ReportList by name, except for the invoices, whose template and number the
     ''' caller leaves in the session. A selection formula left in Session("ls_SelFormula") is used
-    ''' once; the PTO, project journal, vendor bill and purchase order prints make theirs from the
-    ''' IDs and numbers that their pages leave in the session.
+    ''' once; the PTO, project journal, vendor bill, purchase order and client account summary
+    ''' prints make theirs from the IDs and numbers that their pages leave in the session.
     ''' </summary>
     Public Sub gp_OpenReport(ByVal pReportName As String, ByVal pSession As HttpSessionState, ByVal pPage As Page, ByVal pAppend As Boolean, ByVal pEmail As Boolean)
         Dim ls_ReportFile As String
@@ -38,6 +38,8 @@ Partial Public Module ControlHoursChecker
                         If pSession("BillNumber") <> "" Then ls_Formula = "{VendorBill.BillNumber} = '" & Replace(pSession("BillNumber"), "'", "''") & "'"
                     Case "Purchase Orders History", "Purchase Orders Received Details"
                         If pSession("PONumber") <> "" Then ls_Formula = "{PurchaseOrder.PONumber} = '" & Replace(pSession("PONumber"), "'", "''") & "'"
+                    Case "Client Account Summary"
+                        If pSession("cClientID") <> "" Then ls_Formula = "{Client.ClientID} = '" & Replace(pSession("cClientID"), "'", "''") & "'"
                 End Select
         End Select
 
