@@ -8,9 +8,9 @@ PORT=${PORT:-8080}
 FCGI=$((PORT + 1))
 RUN=/tmp/rennelin-$PORT
 [ -f "$WEB/bin/RenneLin.Web.dll" ] || dotnet build "$ROOT/001_RenneLin/src/App.vbproj" >&2
-# The seed database of the new-database page and the sample data file, made from their SQL when absent.
+# The seed database of the new-database page and the sample data file (with the seed's report list, as a new data file gets), made from their SQL when absent.
 [ -f "$WEB/Admin/Setting/Activity.cdb" ] || sqlite3 "$WEB/Admin/Setting/Activity.cdb" < "$WEB/Admin/Setting/Activity.sql"
-[ -f "$WEB/Admin/Setting/Sample_Datafile2010.mdb" ] || cat "$WEB/Setting/Schema.sql" "$WEB/Admin/Setting/Sample_Datafile2010.sql" | sqlite3 "$WEB/Admin/Setting/Sample_Datafile2010.mdb"
+[ -f "$WEB/Admin/Setting/Sample_Datafile2010.mdb" ] || (cat "$WEB/Setting/Schema.sql" "$WEB/Admin/Setting/Sample_Datafile2010.sql"; grep "^INSERT INTO ReportList" "$WEB/Admin/Setting/Activity.sql") | sqlite3 "$WEB/Admin/Setting/Sample_Datafile2010.mdb"
 mkdir -p "$RUN"
 cat > "$RUN/nginx.conf" <<CONF
 daemon off;

@@ -22,7 +22,7 @@
 <a id="tab_dashboard" runat="server" href="javascript:pageLoadfromTabs('Home.aspx','ts_home','Home','tab_dashboard')">Dashboard</a>
 <a id="tab_message" runat="server" href="javascript:pageLoadfromTabs('Message/MessageList.aspx','ts_home','Messages','tab_message')">Messages</a>
 <a id="tab_help" runat="server">Help</a>
-<a id="tab_find" runat="server">Find</a>
+<a id="tab_find" runat="server" href="javascript:pageLoadfromTabs('Wbfrm_Find.aspx','ts_home','Find','tab_find')">Find</a>
 <a id="tab_simpletc" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/SimpleTE.aspx','ts_time','Simple Time Card','tab_simpletc')">Simple Time Card</a>
 <a id="tab_simpleel" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/SimpleEL.aspx','ts_time','Simple Expense Log','tab_simpleel')">Simple Expense Log</a>
 <a id="tab_timer" runat="server" href="javascript:pageLoadfromTabs('TimeExpense/WbfrmTimer.aspx','ts_time','Timer','tab_timer')">Timer</a>
@@ -43,18 +43,18 @@
 <a id="tab_billingreview" runat="server" href="javascript:pageLoadfromTabs('Billing/BR.aspx','ts_billing','Billing Review','tab_billingreview')">Billing Review</a>
 <a id="tab_manualinvoice" runat="server" href="javascript:pageLoadfromTabs('Billing/ManualInvoice.aspx','ts_billing','Manual Invoice','tab_manualinvoice')">Manual Invoice</a>
 <a id="tab_invoicereview" runat="server" href="javascript:pageLoadfromTabs('Billing/InvReview.aspx','ts_billing','Invoice Review','tab_invoicereview')">Invoice Review</a>
-<a id="tab_memorizedinvoices" runat="server">Memorized Invoices</a>
+<a id="tab_memorizedinvoices" runat="server" href="javascript:pageLoadfromTabs('Billing/MemorizedInvoicesMain.aspx','ts_billing','Memorized Invoices','tab_memorizedinvoices')">Memorized Invoices</a>
 <a id="tab_payment" runat="server" href="javascript:pageLoadfromTabs('Payments/Payment.aspx','ts_billing','Payments','tab_payment')">Payments</a>
 <a id="tab_budget" runat="server">Budget</a>
 <a id="tab_estimate" runat="server">Estimate</a>
-<a id="tab_sfs" runat="server">Service Fee</a>
+<a id="tab_sfs" runat="server" href="javascript:pageLoadfromTabs('FeeSchedule/ServiceFeeSchedule.aspx','ts_management','Service Fee','tab_sfs')">Service Fee</a>
 <a id="tab_efs" runat="server" href="javascript:pageLoadfromTabs('FeeSchedule/ExpenseFeeSchedule.aspx','ts_management','Expense Fee','tab_efs')">Expense Fee</a>
 <a id="tab_projectcontrol" runat="server">Project Control</a>
 <a id="tab_employeecontrol" runat="server">Employee Control</a>
 <a id="tab_projectjournal" runat="server">Project Journal</a>
 <a id="tab_allocate" runat="server" href="javascript:pageLoadfromTabs('Project/ProjectControl2.aspx','ts_management','Allocate','tab_allocate')">Allocate</a>
 <a id="tab_assign" runat="server" href="javascript:pageLoadfromTabs('Project/assign.aspx','ts_management','Assign','tab_assign')">Assign</a>
-<a id="tab_chartofaccount" runat="server">Chart of Accounts</a>
+<a id="tab_chartofaccount" runat="server" href="javascript:pageLoadfromTabs('ChartofAccounts/ChartofAccounts.aspx','ts_accounting','Chart of Accounts','tab_chartofaccount')">Chart of Accounts</a>
 <a id="tab_vendorbill" runat="server">Vendor Bills</a>
 <a id="tab_purchaseorder" runat="server">Purchase Order</a>
 <a id="tab_receiveitem" runat="server" href="javascript:pageLoadfromTabs('PurchaseOrder/ShowReceiveItems.aspx','ts_accounting','Receive Items','tab_receiveitem')">Receive Items</a>

@@ -61,6 +61,30 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub SampleDataFilePrintFindsItsReport()
+        Using fresh As New Site()
+            Dim copy = "/BillQuickData/2010/Sample_Datafile2010.mdb" ' the start-up page copies the sample there once: a new start copies it anew
+            If File.Exists(copy) Then File.Delete(copy) : File.Delete(copy & "-wal") : File.Delete(copy & "-shm")
+            Dim b = fresh.NewClient()
+            b.Get("Default.aspx")
+            b.Click("cmdOK", Fields("radCompanyFileOptions", "2"))
+            b.Click("cmdOK", Fields("txtID", "SUPERVISOR", "txtPW", Session.Password))
+            b.Get("Terms.aspx")
+            b.PostBack("lnkPrint")
+            Assert.Contains("WebiReports/Report_View.aspx", b.Html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowTabsOfFindMemorizedInvoicesServiceFeeAndChartOfAccountsLoadTheirPages()
+        Dim html = Net.WebUtility.HtmlDecode(Session.LoginAsSupervisor(Site).Html)
+        Assert.Contains("javascript:pageLoadfromTabs('Wbfrm_Find.aspx','ts_home','Find','tab_find')", html)
+        Assert.Contains("javascript:pageLoadfromTabs('Billing/MemorizedInvoicesMain.aspx','ts_billing','Memorized Invoices','tab_memorizedinvoices')", html)
+        Assert.Contains("javascript:pageLoadfromTabs('FeeSchedule/ServiceFeeSchedule.aspx','ts_management','Service Fee','tab_sfs')", html)
+        Assert.Contains("javascript:pageLoadfromTabs('ChartofAccounts/ChartofAccounts.aspx','ts_accounting','Chart of Accounts','tab_chartofaccount')", html)
+    End Sub
+
+    <Fact>
     Public Sub SupervisorLogsInToTheMainWindowInEvaluationWithHomeInItsFrame()
         Dim b = Session.LoginAsSupervisor(Site)
         Assert.Contains("evaluation copy", b.Html)

@@ -1,4 +1,4 @@
--- Sample data file (Setting/Sample_Datafile2010.mdb): built as Setting/Schema.sql followed by these rows.
+-- Sample data file (Setting/Sample_Datafile2010.mdb): built as Setting/Schema.sql followed by these rows and Activity.sql's ReportList rows (start.sh).
 INSERT INTO Company (CoName, CoAddress, CoCity, CoState, CoZip, CoCountry, CoPhone, MainServiceTax, MainExpenseTax, LastUpdated) VALUES ('Sample Company', '1 Main Street', 'Springfield', 'IL', '62701', 'United States', '555-0100', 0, 0, '2010-01-01 00:00:00');
 INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName) VALUES (0, 'Bank');
 INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName) VALUES (1, 'Accounts Receivable');
