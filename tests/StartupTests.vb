@@ -63,8 +63,6 @@ Public Class StartupTests
     <Fact>
     Public Sub SampleDataFilePrintFindsItsReport()
         Using fresh As New Site()
-            Dim copy = "/BillQuickData/2010/Sample_Datafile2010.mdb" ' the start-up page copies the sample there once: a new start copies it anew
-            If File.Exists(copy) Then File.Delete(copy) : File.Delete(copy & "-wal") : File.Delete(copy & "-shm")
             Dim b = fresh.NewClient()
             b.Get("Default.aspx")
             b.Click("cmdOK", Fields("radCompanyFileOptions", "2"))
