@@ -129,32 +129,8 @@ Public Class ClientsVendorsTests
         b.Get("Client/ClientGroup.aspx")
         Dim box = Regex.Match(b.Html, "name=""(gridGroup\$ctl\d+\$chkSel)""(?:(?!<tr).)*?</td><td>T11G<", RegexOptions.Singleline).Groups(1).Value
         ClickImage(b, "cmdSave", box, "on", "Hidden1", "1")
-        Assert.Equal("1", Value("SELECT COUNT(*) FROM ClientGroupDetail WHERE ClientID='T11D' AND CGID='T11G'"))
-    End Sub
-
-    <Fact>
-    Public Sub ClientGroupSavedTwiceHoldsTheClientOnce()
-        Dim b = Session.LoginAsSupervisor(Site)
-        Site.Query("INSERT INTO ClientGroup (CGID, CGName, IsInActive, IncludesAll) VALUES ('T11T', 'Twice', 0, 0)")
-        b.Get("Client/Client_Edit.aspx")
-        ClickImage(b, "cmdSave", "txtCliID", "T11TC", "txtCliCo", "Twice Co")
-        b.Get("Client/ClientGroup.aspx")
-        ClickImage(b, "cmdSave", Regex.Match(GroupBox(b, "chkSel", "T11T"), "name=""([^""]+)""").Groups(1).Value, "on", "Hidden1", "1")
-        ClickImage(b, "cmdSave", "Hidden1", "1")
-        Assert.Equal("ALL,T11T", Value("SELECT group_concat(CGID) FROM (SELECT CGID FROM ClientGroupDetail WHERE ClientID='T11TC' ORDER BY CGID)"))
-    End Sub
-
-    <Fact>
-    Public Sub ProjectGroupSavedTwiceHoldsTheProjectOnce()
-        Dim b = Session.LoginAsSupervisor(Site)
-        Site.Query("INSERT INTO ProjectGroup (PGID, PGName, IsInActive) VALUES ('T11PG', 'Twice', 0)")
-        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T11PT:', 'Twice', 'Active')")
-        b.Get("Project/Project.aspx")
-        b.Get("Project/ProjectGroup.aspx")
-        b.PostBack("txtProjGrp", "", Fields("txtProjGrp", "T11PT:"))
-        b.PostBack("lnkSave", "", Fields(Regex.Match(b.Html, "name=""(gridProject\$ctl\d+\$chkSel)""(?:(?!<tr).)*?</td><td>T11PG<", RegexOptions.Singleline).Groups(1).Value, "on"))
-        b.PostBack("lnkSave")
-        Assert.Equal("T11PG", Value("SELECT group_concat(PGID) FROM ProjectGroupDetail WHERE ProjectID='T11PT:'"))
+        ClickImage(b, "cmdSave", "Hidden1", "1") ' saved again: the client stays once in each group
+        Assert.Equal("ALL,T11G", Value("SELECT group_concat(CGID) FROM (SELECT CGID FROM ClientGroupDetail WHERE ClientID='T11D' ORDER BY CGID)"))
     End Sub
 
     ''' <summary>The tag of the box in the grid row whose cell shows the text.</summary>

@@ -168,7 +168,8 @@ Public Class ProjectsTests
         b.PostBack("txtProjGrp", "", Fields("txtProjGrp", "PJG1:"))
         Assert.Contains(">Grouped<", b.Html)
         b.PostBack("lnkSave", "", Fields("txtProjGrp", "PJG1:", Row(b, "PJPG1") & "chkSel", "on"))
-        Assert.Equal("PJPG1", Scalar("SELECT PGID FROM ProjectGroupDetail WHERE ProjectID='PJG1:'"))
+        b.PostBack("lnkSave") ' saved again: the project stays once in the group
+        Assert.Equal("PJPG1", Scalar("SELECT group_concat(PGID) FROM ProjectGroupDetail WHERE ProjectID='PJG1:'"))
     End Sub
 
     <Fact>
