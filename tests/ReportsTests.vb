@@ -8,15 +8,6 @@ Imports System.Text.RegularExpressions
 Public Class ReportsTests
     Implements IClassFixture(Of MailSink)
 
-    ''' <summary>A folder picked in More Reports' tree (it expands) is no report: the picked report stays, no alert.</summary>
-    <Fact>
-    Public Sub MoreReportsFolderPickKeepsThePickedReport()
-        Dim b = OpenReport("Folder pick", "Activity.ActivityID")
-        b.PostBack("tv", Regex.Match(b.Html, "&#39;tv&#39;,&#39;([^&]+)&#39;\)""[^>]*>Company<").Groups(1).Value)
-        Assert.DoesNotContain("alert(", b.Html)
-        Assert.Contains(">\Company\Folder pick.rpt<", b.Html)
-    End Sub
-
     Private ReadOnly Site As Site
     Private ReadOnly Mail As MailSink
 
@@ -257,6 +248,15 @@ Public Class ReportsTests
         b.PostBack("cmbField3", "", Fields("cmbField3", "{TimeExpense.ApprovalStatus}"))
         b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", "1", "cmbTo3", "4"))
         Assert.Contains("Selection: ({TimeExpense.ApprovalStatus} >= 1 AND {TimeExpense.ApprovalStatus} <= 4)", ReportView(b))
+    End Sub
+
+    ''' <summary>A folder picked in More Reports' tree (it expands) is no report: the picked report stays, no alert.</summary>
+    <Fact>
+    Public Sub MoreReportsFolderPickKeepsThePickedReport()
+        Dim b = OpenReport("Folder pick", "Activity.ActivityID")
+        b.PostBack("tv", Regex.Match(b.Html, "&#39;tv&#39;,&#39;([^&]+)&#39;\)""[^>]*>Company<").Groups(1).Value)
+        Assert.DoesNotContain("alert(", b.Html)
+        Assert.Contains(">\Company\Folder pick.rpt<", b.Html)
     End Sub
 
     <Fact>
