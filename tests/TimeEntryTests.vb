@@ -89,6 +89,29 @@ Public Class TimeEntryTests
         Assert.EndsWith("TimeExpense/SubmitForm.aspx", b.Url)
     End Sub
 
+    <Fact>
+    Public Sub SimpleTimeCardTakesTheDaysOldLimitForPastEntries()
+        ' TE9 is held to the date limits (time card right 12 off): 3650 days back, 365 ahead by default.
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('TE9', 'Emp9', 'Active')")
+        Site.Query("WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 55), r(s) AS (SELECT replace(hex(zeroblob(55)), '00', '1|')) " &
+                   "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'TE9', i, CASE i WHEN 0 THEN (SELECT Settings FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) WHEN 8 THEN substr(s, 1, 24) || '0' || substr(s, 26) ELSE s END FROM n, r")
+        Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('FRMTIMECARD_TEDATELIMIT', '3650')")
+        Dim b = Site.NewClient()
+        Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '1' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
+        Try
+            b.Get("Default.aspx")
+            b.Click("cmdOK", Fields("txtID", "TE9", "txtPW", Session.Password))
+        Finally
+            Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '0' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
+        End Try
+        Dim day = Today.AddDays(-400)
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "TE9", "ddMonth", day.Month.ToString(), "ddDay", day.Day.ToString(), "ddYear", day.Year.ToString()))
+        b.PostBack("lnkSave", "", Fields(Row1 & "txtProjectID", "TEP2", Row1 & "txtActivityID", "TEA2", Row1 & "H" & CInt(day.DayOfWeek), "6"))
+        Assert.Equal(day.ToString("yyyy-MM-dd"), Rows("EmployeeID='TE9'")(0)("Day"))
+    End Sub
+
     ' The sheet view on the week of 12 January 2026, its edit panel opened by New.
     Private Function OpenSheet(employee As String) As Browser
         Dim b = Login()

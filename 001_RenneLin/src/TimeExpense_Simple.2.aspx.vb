@@ -155,7 +155,7 @@ Partial Public Class TimeExpense_SimpleTE
         Dim liDiffValue As Integer = DateDiff(liDateDiffIntervalID, ldEntryDate, CDate(ldTodayDate.ToShortDateString), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1)
 
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then
-            Dim liDaysOld As Integer = CInt(Session("DATE_ENT_GREATER"))
+            Dim liDaysOld As Integer = CInt(Session("DATE_ENT_OLDER"))
             Dim liDaysAhead As Integer = CInt(Session("DATE_ENT_GREATER"))
             Select Case liDiffValue
                 Case Is > 0
