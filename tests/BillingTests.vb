@@ -39,7 +39,10 @@ Public Class BillingTests
         "('{BBBBBBBB-0000-0000-0000-000000000013}', 'BLE1', 'BLP12', 'GEN:COMP', '2025-03-13 00:00:00', 2, 2, 100, -1, 0, 1, 'N', '2025-03-13 00:00:00')," &
         "('{BBBBBBBB-0000-0000-0000-000000000014}', 'BLE1', 'BLP13', 'GEN:COMP', '2025-03-14 00:00:00', 7.5, 7.5, 120, -1, -1, 1, 'N', '2025-03-14 00:00:00');" &
         "INSERT INTO FeeScheduleExp (FSExpID, FSName, Status) VALUES ('BLEFS0', 'Travel', 'Active');" &
-        "INSERT INTO FeeScheduleDetailExp (FSCounter, FSExpID, ExpID, Amount, FSExpMarkup) VALUES ('{BBBBBBBB-2222-0000-0000-000000000001}', 'BLEFS0', 'BLX', 0.65, 10), ('{BBBBBBBB-2222-0000-0000-000000000002}', 'BLEFS0', 'BLY', 40, 15)"
+        "INSERT INTO FeeScheduleDetailExp (FSCounter, FSExpID, ExpID, Amount, FSExpMarkup) VALUES ('{BBBBBBBB-2222-0000-0000-000000000001}', 'BLEFS0', 'BLX', 0.65, 10), ('{BBBBBBBB-2222-0000-0000-000000000002}', 'BLEFS0', 'BLY', 40, 15);" &
+        "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC13', 'Client 13', 'Active');" &
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID) VALUES ('BLP16', 'Sixteen', 'Active', 'Fixed', 1000, 'BLC13', 'BLE1');" &
+        "INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDDate, BSDAmount) VALUES ('{BBBBBBBB-3333-0000-0000-000000000001}', 'BLP16', 1, '2025-03-15 00:00:00', 400)"
 
     Public Sub New(site As Site)
         Me.Site = site
@@ -161,6 +164,14 @@ Public Class BillingTests
         b.PostBack("lnkProcess", "", Fields("gridBR$ctl02$chkBill", "on"))
         Dim r = Q("SELECT TransactionInvBillAmt * 1, calcHoursWorked * 1 FROM TransactionTable WHERE ProjectID = 'BLP11'")(0)
         Assert.Equal({CStr((10 + 7.5) * 100), CStr(10 + 7.5)}, r.ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub BillingReviewMarksTheBilledScheduleInstallment()
+        Dim b = Review("BLC13")
+        Assert.Equal("400", Box(b, "gridBR$ctl02$txtAmtNextDue"))
+        b.PostBack("lnkProcess", "", Fields("gridBR$ctl02$chkBill", "on"))
+        Assert.Equal({"P", "400"}, Q("SELECT BSDStatus, TransactionInvBillAmt * 1 FROM BillingScheduleDetail JOIN TransactionTable USING (TransactionID) WHERE BSDCounter = '{BBBBBBBB-3333-0000-0000-000000000001}'")(0).ItemArray.Select(Function(v) v.ToString()))
     End Sub
 
     <Fact>

@@ -49,6 +49,7 @@ Partial Public Class BillingReviewPage
         If ls_Filter = "" Then Exit Sub
         ls_Filter = " (Project.ProjectID IN (" & ls_Filter.Substring(1) & ")) "
         fp_CreateDataStructure()
+        fp_GetProjSettings(ls_Filter)
         fp_RetrieveBills(ls_Filter)
         fp_AddRecurringProjects(ls_Filter)
         For li As Integer = 0 To fi_Rows - 1
