@@ -41,8 +41,8 @@ Public Class BillingTests
         "INSERT INTO FeeScheduleExp (FSExpID, FSName, Status) VALUES ('BLEFS0', 'Travel', 'Active');" &
         "INSERT INTO FeeScheduleDetailExp (FSCounter, FSExpID, ExpID, Amount, FSExpMarkup) VALUES ('{BBBBBBBB-2222-0000-0000-000000000001}', 'BLEFS0', 'BLX', 0.65, 10), ('{BBBBBBBB-2222-0000-0000-000000000002}', 'BLEFS0', 'BLY', 40, 15);" &
         "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC13', 'Client 13', 'Active');" &
-        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID) VALUES ('BLP16', 'Sixteen', 'Active', 'Fixed', 1000, 'BLC13', 'BLE1');" &
-        "INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDDate, BSDAmount) VALUES ('{BBBBBBBB-3333-0000-0000-000000000001}', 'BLP16', 1, '2025-03-15 00:00:00', 400)"
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID) VALUES ('BLP16', 'Sixteen', 'Active', 'Fixed', 1000, 'BLC13', 'BLE1'), ('BLP17', 'Seventeen', 'Active', 'Fixed', 1000, 'BLC6', 'BLE1');" &
+        "INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDDate, BSDAmount) VALUES ('{BBBBBBBB-3333-0000-0000-000000000001}', 'BLP16', 1, '2025-03-15 00:00:00', 400), ('{BBBBBBBB-3333-0000-0000-000000000002}', 'BLP17', 1, '2025-03-15 00:00:00', 400)"
 
     Public Sub New(site As Site)
         Me.Site = site
@@ -215,6 +215,18 @@ Public Class BillingTests
         b.PostBack("lnkProcess")
         b.Click("btnYes")
         Assert.Equal({"P", number}, Q("SELECT TEBillStatus, TransactionInvNum FROM TimeEntry JOIN TransactionTable USING (TransactionID) WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000009}'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub ManualInvoiceFromTheBillingScheduleMarksItsInstallmentBilled()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP17"))
+        b.PostBack("ddBillingSchedule", "", Fields("ddBillingSchedule", "1"))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Assert.Equal({"P", number}, Q("SELECT BSDStatus, TransactionInvNum FROM BillingScheduleDetail JOIN TransactionTable USING (TransactionID) WHERE BSDCounter = '{BBBBBBBB-3333-0000-0000-000000000002}'")(0).ItemArray.Select(Function(v) v.ToString()))
     End Sub
 
     <Fact>

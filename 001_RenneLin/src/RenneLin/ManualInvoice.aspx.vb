@@ -63,11 +63,7 @@ Namespace RenneLin
         Private Shared fs_CurrTotal As String
         Private Shared fi_CurrTEProcessed As Integer
         Private Shared fi_CurrExpProcessed As Integer
-        ''' <summary>
-        ''' Unlike the Shared time-entry and expense counters beside it, this counter is an instance
-        ''' field. It starts at zero on every request and keeps nothing from an earlier postback.
-        ''' </summary>
-        Private fi_CurrBSProcessed As Integer
+        Private Shared fi_CurrBSProcessed As Integer
         Private Shared fs_CurrClientID As String
         Private Shared fs_CurrCliConID As String
         Private Shared fb_IsInvByEstimate As Boolean
