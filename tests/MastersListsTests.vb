@@ -236,6 +236,23 @@ Public Class MastersListsTests
     End Sub
 
     <Fact>
+    Public Sub VendorAndProjectListsSortEveryRowWhenReopenedAfterAFind()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('MLV1', 'Vale', 'Active', -1), ('MLV2', 'Vine', 'Active', -1)")
+        Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('MLQ1', 'ML first', 'Active'), ('MLQ2', 'ML second', 'Active')")
+        b.Get("Vendor/Vendor.aspx")
+        Find(b, "MLV1")
+        b.Get("Vendor/Vendor.aspx")
+        b.PostBack("gridEmp$ctl01$ctl00")
+        Assert.True(Column(b, "gridEmp", 1).Where(Function(c) c <> "").Count() > 1)
+        b.Get("Project/Project.aspx")
+        Find(b, "MLQ1")
+        b.Get("Project/Project.aspx")
+        b.PostBack("gridProject$ctl01$ctl00")
+        Assert.True(Column(b, "gridProject", 1).Where(Function(c) c <> "").Count() > 1)
+    End Sub
+
+    <Fact>
     Public Sub EmployeeGroupSaveStoresTheCheckedGroupsOfTheSelectedEmployee()
         Dim b = Login()
         b.Get("Employee/Employee.aspx")

@@ -65,6 +65,7 @@ Public Class Project
             Call fp_ControlAttributes() 'add attributes to controls
 
             Session("pfs_LastSortOrder") = "ASC" '// initialize sort option for the datagrid
+            Session("fs_ProjectWhere") = ""
 
             Call fp_PopulateAjaxTable() 'Populate master client,employee and project data for page and write to session object
 

@@ -835,6 +835,7 @@ Partial Public Class Vendor_Vendor
         ControlHoursChecker.gp_AddGlobalClientVar(Me.Page)
         If Not Me.Page.IsPostBack Then
             Session.Item("EmpMode") = ""
+            Session.Item("fs_EmpWhere") = ""
 
             'Get security settings from DB
             fp_GetVendorSecurity(Session.Item("gs_UserID").ToString)
