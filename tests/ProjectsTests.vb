@@ -10,7 +10,7 @@ Public Class ProjectsTests
     Private ReadOnly Site As Site
 
     ' PJL1-3 for the list (PJL3 has time, so it can't be deleted), PJG1-2 groups, PJJ1-3 the journal, PJN1-3 allocations,
-    ' PJK1 is renamed, PJH1 has two phases; budgets PJB1-7 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
+    ' PJK1 is renamed, PJH1 has two phases; budgets PJB1-8 (one job each), estimate PJEST1; journal categories 30-32 (32 in use).
     Private Const Data As String =
         "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PJC1', 'Acme', 'Active');" &
         "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub, EmpBillRate, EmpCostRate) VALUES ('PJE1', 'Eve', 'Active', 0, 100, 40);" &
@@ -27,12 +27,12 @@ Public Class ProjectsTests
         "INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEHours) VALUES ('{7E000000-0000-4000-8000-00000000A002}', 'PJE1', 'PJK1:', 'PJA3:', 3);" &
         "INSERT INTO ProjectGroup (PGID, PGName, IsInActive) VALUES ('PJPG1', 'Key', 0);" &
         "INSERT INTO ProjectGroupDetail (PGDetailID, ProjectID, PGID) VALUES ('{7E000000-0000-4000-8000-0000000A0001}', 'PJG2:', 'PJPG1');" &
-        "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) SELECT 'PJB' || n, 'Budget ' || n, 'Active', 0, 0, 'PJE1' FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5);" &
+        "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) SELECT 'PJB' || n, 'Budget ' || n, 'Active', 0, 0, 'PJE1' FROM (SELECT 1 n UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5 UNION SELECT 8);" &
         "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID) VALUES ('PJEST1', 'Base estimate', 'Active', -1, 0, 'PJE2');" &
         "INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked, EmployeeID, BudgetMiscAmt) VALUES ('PJB6', 'Budget 6', 'Active', 0, 0, 'PJE1', 25), ('PJB7', 'Budget 7', 'Active', 0, 0, 'PJE1', 25);" &
         "INSERT INTO BudgetActivity (BAID, BudgetID, EmployeeID, EGID, ActivityID, AGID, BADescription, BAHours, BARate, BACostRate, LastUpdated) " &
         "SELECT '{7E000000-0000-4000-8000-0000000B000' || n || '}', b, 'PJE1', '', a, '', 'Work', h, 100, 40, '2026-01-05' FROM (SELECT 1 n, 'PJB2' b, 'PJA1:' a, 10 h " &
-        "UNION SELECT 2, 'PJB3', 'PJA1:', 10 UNION SELECT 3, 'PJB3', 'PJA2:', 3 UNION SELECT 4, 'PJB4', 'PJA1:', 1 UNION SELECT 5, 'PJB5', 'PJA1:', 10 UNION SELECT 6, 'PJEST1', 'PJA2:', 4 UNION SELECT 7, 'PJB7', 'PJA1:', 10 UNION SELECT 8, 'PJB7', 'PJA2:', 3);" &
+        "UNION SELECT 2, 'PJB3', 'PJA1:', 10 UNION SELECT 3, 'PJB3', 'PJA2:', 3 UNION SELECT 4, 'PJB4', 'PJA1:', 1 UNION SELECT 5, 'PJB5', 'PJA1:', 10 UNION SELECT 6, 'PJEST1', 'PJA2:', 4 UNION SELECT 7, 'PJB7', 'PJA1:', 10 UNION SELECT 8, 'PJB7', 'PJA2:', 3 UNION SELECT 9, 'PJB8', 'PJA1:', 10 UNION SELECT 'A', 'PJB8', 'PJA2:', 3);" &
         "INSERT INTO BudgetExpense (BEID, BudgetID, EmployeeID, EGID, ExpID, XGID, BEDescription, BEUnits, BEAmt, BEMarkup, LastUpdated) VALUES ('{7E000000-0000-4000-8000-0000000C0001}', 'PJB5', 'PJE1', '', 'PJX1:', '', 'Travel', 2, 50, 10, '2026-01-05'), ('{7E000000-0000-4000-8000-0000000C0002}', 'PJB7', 'PJE1', '', 'PJX1:', '', 'Travel', 2, 50, 10, '2026-01-05');" &
         "INSERT INTO ProjectJournal (JournalID, ProjectID, JDate, EmployeeID, Notes, Status, jType, LinkID) SELECT '{7E000000-0000-4000-8000-0000000D000' || n || '}', p, '2026-01-10', 'PJE1', t, -1, j, '' " &
         "FROM (SELECT 1 n, 'PJJ2:' p, 'Draft plan' t, 4 j UNION SELECT 2, 'PJJ3:', 'Old note', 4 UNION SELECT 3, 'PJK1:', 'Renamed note', 4 UNION SELECT 4, 'PJJ1:', 'Used category', 32);" &
@@ -312,6 +312,16 @@ Public Class ProjectsTests
         Dim b = OpenBudget("PJB7")
         ClickImage(b, Row(b, "PJA2:") & "imgDeleteButtonSrvc")
         Assert.Equal("$1,135.00", Box(b, "txtTotal"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetLinesSortByTheClickedColumnBothWays()
+        Dim b = OpenBudget("PJB8")
+        Dim hours = Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Hours<").Groups(1).Value
+        b.PostBack(hours)
+        Assert.True(b.Html.IndexOf(">PJA2:<") < b.Html.IndexOf(">PJA1:<"))
+        b.PostBack(hours)
+        Assert.True(b.Html.IndexOf(">PJA1:<") < b.Html.IndexOf(">PJA2:<"))
     End Sub
 
     <Fact>

@@ -33,6 +33,7 @@ Partial Public Class Budget
                 End If
             Else
                 sSortStr = e.SortExpression.ToString() & " ASC"
+                Session("BudgGridExp_LastSortOrder") = "ASC"
             End If
 
             ' The ORDER BY is kept in session apart from the base query, so other refills of the
@@ -79,6 +80,7 @@ Partial Public Class Budget
                 End If
             Else
                 sSortStr = e.SortExpression.ToString() & " ASC"
+                Session("BudgGridServ_LastSortOrder") = "ASC"
             End If
 
             Session("fs_BudgServOrderBy") = " ORDER BY " & sSortStr
