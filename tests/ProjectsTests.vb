@@ -186,6 +186,14 @@ Public Class ProjectsTests
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM ProjectGroupDetail WHERE ProjectID='PJG2:' AND PGID='PJPG1'"))
     End Sub
 
+    <Fact>
+    Public Sub HomeRemindsOfTheProjectsDueToday()
+        Dim b = Login()
+        Site.Query("UPDATE Project SET DueDate = date('now', 'localtime') || ' 00:00:00' WHERE ProjectID='PJG1:'")
+        b.Get("Home.aspx")
+        Assert.Matches("Due Date Reminder : \d+ Projects? \[[^\]]*PJG1:", b.Html)
+    End Sub
+
     Private Function OpenJournal(project As String) As Browser
         Dim b = Login()
         b.Get("Project/ProjectJournal.aspx?jProjectID=" & project & "&ViewBy=4")

@@ -29,6 +29,8 @@ Public Class Home
 
             If Session("MainSecurity_Reminder") = False Or Session("giReminder_AllowRead") = False Or Session("AllowReminders_EmpVen") = False Then
                 lblReminderContent.Text = "<br><br><center><b>You do not have permission to view reminders</b></center>"
+            Else
+                fp_getReminder(Today)
             End If
 
             If Session("MainSecurity_Message") = False Or Session("giMS_AllowRead") = False Then
