@@ -155,6 +155,7 @@ Public Class ExpenseTests
         recipient("txtMessage") = "Lunch at noon"
         b.PostBack("lnkSend", "", recipient)
         Dim id = Site.Query("SELECT MessageID FROM MessageTable WHERE Message = 'Lunch at noon'").Rows(0)(0).ToString().Trim("{"c, "}"c)
+        Assert.Contains("<b>Lunch at noon ...  From : ", Session.LoginAsSupervisor(Site).Get("Home.aspx")) ' Home lists the unread message
         b.Get("Message/MessageView.aspx?MessageID=" & id)
         Assert.Contains("Lunch at noon", b.Html)
         Assert.Equal({"SUPERVISOR|-1"}, Rows("SELECT MessageTo, CAST(MessageReaded AS INT) FROM MessageTable WHERE Message = 'Lunch at noon'"))

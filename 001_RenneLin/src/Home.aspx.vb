@@ -35,6 +35,8 @@ Public Class Home
 
             If Session("MainSecurity_Message") = False Or Session("giMS_AllowRead") = False Then
                 lblMessagesContent.Text = "<br><br><center><b>You do not have permission to view messages</b></center>"
+            Else
+                fp_getMessage()
             End If
 
             fp_FillTreeNode()
