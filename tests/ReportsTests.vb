@@ -250,6 +250,14 @@ Public Class ReportsTests
         Assert.Contains("Selection: ({TimeExpense.ApprovalStatus} >= 1 AND {TimeExpense.ApprovalStatus} <= 4)", ReportView(b))
     End Sub
 
+    <Fact>
+    Public Sub MoreReportsExpenseLogBilledRangeSelectsTheStatus()
+        Dim b = OpenReport("Billed", "ExpenseLog.ELBilled")
+        b.PostBack("cmbField3", "", Fields("cmbField3", "{ExpenseLog.ELBilled}"))
+        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", "P", "cmbTo3", "P"))
+        Assert.Contains("Selection: ({ExpenseLog.ELBilled} >= 'P' AND {ExpenseLog.ELBilled} <= 'P')", ReportView(b))
+    End Sub
+
     ''' <summary>A folder picked in More Reports' tree (it expands) is no report: the picked report stays, no alert.</summary>
     <Fact>
     Public Sub MoreReportsFolderPickKeepsThePickedReport()

@@ -111,7 +111,7 @@ Partial Public Class MoreReports
                 ls_ReportLabels(14) = Session("ELCustomLabel") & " Billable"
                 ls_ReportFormulas(14) = "{ExpenseLog.ELBillable}"
 
-                ls_ReportLabels(15) = Session("ELCustomLabel") & " Log Billed"
+                ls_ReportLabels(15) = Session("ELCustomLabel") & " Billed"
                 ls_ReportFormulas(15) = "{ExpenseLog.ELBilled}"
 
                 ls_ReportLabels(16) = Session("ELCustomLabel") & " Employee ID"
