@@ -258,6 +258,14 @@ Public Class ReportsTests
         Assert.Contains("Selection: ({ExpenseLog.ELBilled} >= 'P' AND {ExpenseLog.ELBilled} <= 'P')", ReportView(b))
     End Sub
 
+    <Fact>
+    Public Sub MoreReportsTimeEntryFlag1RangeSelectsTheFlag()
+        Dim b = OpenReport("Flagged", "TimeEntry.TEFlag1")
+        b.PostBack("cmbField3", "", Fields("cmbField3", "{TimeEntry.TEFlag1}"))
+        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", "-1", "cmbTo3", "-1"))
+        Assert.Contains("Selection: ({TimeEntry.TEFlag1} >= -1 AND {TimeEntry.TEFlag1} <= -1)", ReportView(b))
+    End Sub
+
     ''' <summary>A folder picked in More Reports' tree (it expands) is no report: the picked report stays, no alert.</summary>
     <Fact>
     Public Sub MoreReportsFolderPickKeepsThePickedReport()

@@ -591,8 +591,6 @@ Partial Public Class MoreReports
                 iDisplayOption = 0
                 iTableDirection = 0
 
-            Case "Time Entry Flag 1", "Time Expense Flag 1"
-
             Case Session("TECustomLabel") & " " & Session("TECustomLabelFlag1"), "Time Expense Flag 1"
                 ItemLabelmDT.Columns.Add("BoolText")
                 ItemLabelmDT.Columns.Add("BoolDBvalue")
