@@ -56,6 +56,13 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub GlobalSettings_StatementTemplatePickersFillTheirOwnBoxes()
+        Dim html = Login().Get("GlobalSettings.aspx")
+        Assert.Matches("id=""cmdBrowseSHnte""[^>]*txtBox=txtDSHnte&", html)
+        Assert.Matches("id=""cmdBrowseSRnte""[^>]*txtBox=txtDSRnte&", html)
+    End Sub
+
+    <Fact>
     Public Sub GlobalSettings_SavesTheNumberingAndTheEncryptedSmtpPassword()
         Dim b = Login()
         b.Get("GlobalSettings.aspx")
