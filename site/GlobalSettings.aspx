@@ -61,7 +61,7 @@
   <asp:TextBox ID="itxtDateEntGreaterexp" runat="server" />
   <asp:Label ID="lblELNumberDays2" runat="server" />
 </asp:Panel>
-<asp:Panel ID="pnlActivity" runat="server">
+<asp:Panel ID="pnlActivity" runat="server" style="display:none">
   <asp:Label ID="lblActivity" runat="server" />
   <asp:Label ID="Label2" runat="server" />
   <asp:Label ID="Label5" runat="server" />
@@ -73,7 +73,7 @@
   <asp:DropDownList ID="ddHolidayTime" runat="server" />
   <asp:DropDownList ID="ddCompTime" runat="server" />
 </asp:Panel>
-<asp:Panel ID="pnlTemplate" runat="server">
+<asp:Panel ID="pnlTemplate" runat="server" style="display:none">
   <asp:Label ID="lblDefaultInvoice" runat="server" />
   <asp:Label ID="lblDefaultStatement" runat="server" />
   <asp:Label ID="Label22" runat="server" />
@@ -140,7 +140,7 @@
   <asp:Image ID="cmdBrowseCostPlus" runat="server" AlternateText="..." />
   <asp:Image ID="cmdBrowseJoint" runat="server" AlternateText="..." />
 </asp:Panel>
-<asp:Panel ID="pnlOptions" runat="server">
+<asp:Panel ID="pnlOptions" runat="server" style="display:none">
   <asp:Label ID="Label1" runat="server" />
   <asp:Label ID="Label3" runat="server" />
   <asp:TextBox ID="txtEmpStndHrsWeek" runat="server" />
@@ -171,7 +171,7 @@
   <asp:DropDownList ID="ddLDOYMonth" runat="server"><asp:ListItem>01</asp:ListItem><asp:ListItem>02</asp:ListItem><asp:ListItem>03</asp:ListItem><asp:ListItem>04</asp:ListItem><asp:ListItem>05</asp:ListItem><asp:ListItem>06</asp:ListItem><asp:ListItem>07</asp:ListItem><asp:ListItem>08</asp:ListItem><asp:ListItem>09</asp:ListItem><asp:ListItem>10</asp:ListItem><asp:ListItem>11</asp:ListItem><asp:ListItem>12</asp:ListItem></asp:DropDownList>
   <asp:DropDownList ID="ddLDOYYear" runat="server"><asp:ListItem>2000</asp:ListItem><asp:ListItem>2001</asp:ListItem><asp:ListItem>2002</asp:ListItem><asp:ListItem>2003</asp:ListItem><asp:ListItem>2004</asp:ListItem><asp:ListItem>2005</asp:ListItem><asp:ListItem>2006</asp:ListItem><asp:ListItem>2007</asp:ListItem><asp:ListItem>2008</asp:ListItem><asp:ListItem>2009</asp:ListItem><asp:ListItem>2010</asp:ListItem><asp:ListItem>2011</asp:ListItem><asp:ListItem>2012</asp:ListItem><asp:ListItem>2013</asp:ListItem><asp:ListItem>2014</asp:ListItem><asp:ListItem>2015</asp:ListItem><asp:ListItem>2016</asp:ListItem><asp:ListItem>2017</asp:ListItem><asp:ListItem>2018</asp:ListItem><asp:ListItem>2019</asp:ListItem><asp:ListItem>2020</asp:ListItem><asp:ListItem>2021</asp:ListItem><asp:ListItem>2022</asp:ListItem><asp:ListItem>2023</asp:ListItem><asp:ListItem>2024</asp:ListItem><asp:ListItem>2025</asp:ListItem><asp:ListItem>2026</asp:ListItem><asp:ListItem>2027</asp:ListItem><asp:ListItem>2028</asp:ListItem><asp:ListItem>2029</asp:ListItem><asp:ListItem>2030</asp:ListItem><asp:ListItem>2031</asp:ListItem><asp:ListItem>2032</asp:ListItem><asp:ListItem>2033</asp:ListItem><asp:ListItem>2034</asp:ListItem><asp:ListItem>2035</asp:ListItem><asp:ListItem>2036</asp:ListItem><asp:ListItem>2037</asp:ListItem><asp:ListItem>2038</asp:ListItem><asp:ListItem>2039</asp:ListItem><asp:ListItem>2040</asp:ListItem></asp:DropDownList>
 </asp:Panel>
-<asp:Panel ID="pnlMisc" runat="server">
+<asp:Panel ID="pnlMisc" runat="server" style="display:none">
   <asp:Label ID="lblBillingInvoice" runat="server" />
   <asp:CheckBox ID="ichkAutoCompleteProject" runat="server" />
   <asp:Label ID="lblInvoiceNo" runat="server" />
@@ -202,7 +202,7 @@
   <asp:LinkButton ID="lnkSetLogFileLocation" runat="server" Text="Set Log File Location" />
   <asp:LinkButton ID="lnkSetLinkFileLocation" runat="server" Text="Set Linked File Location" />
 </asp:Panel>
-<asp:Panel ID="pnlMore" runat="server">
+<asp:Panel ID="pnlMore" runat="server" style="display:none">
   <asp:Label ID="lblMaxRecords" runat="server" />
   <asp:TextBox ID="itxtMaxRecords" runat="server" />
   <asp:CheckBox ID="chkAutoIncrProjCode" runat="server" />
@@ -223,7 +223,7 @@
   <asp:CheckBox ID="chkApplyDiscountToPreTaxAmount" runat="server" />
   <asp:CheckBox ID="chkAllowReceiveUnapprovedPO" runat="server" />
 </asp:Panel>
-<asp:Panel ID="pnlMail" runat="server">
+<asp:Panel ID="pnlMail" runat="server" style="display:none">
   <asp:Label ID="Label47" runat="server" />
   <asp:Label ID="lblOutgoingserver" runat="server" />
   <asp:TextBox ID="txtOutGoingMailServer" runat="server" />
