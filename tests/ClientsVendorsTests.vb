@@ -98,6 +98,16 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub ClientAccountShowsItsHours()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('T11H', 'Hours Co', 'Active')")
+        Site.Query("INSERT INTO Project (ProjectID, ClientID, ProjectStatus) VALUES ('T11HP', 'T11H', 'Active')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours) VALUES ('{11111111-1111-1111-1111-1111111111C1}', 'SUPERVISOR', 'T11HP', '2026-01-05', 2.5, 3)")
+        b.Get("Client/Client_Edit.aspx?ClientID=T11H")
+        Assert.Contains("value=""2.50""", Regex.Match(b.Html, "<input[^>]*name=""lblTEHours""[^>]*>").Value)
+    End Sub
+
+    <Fact>
     Public Sub ClientIsClonedUnderANewID()
         Dim b = Session.LoginAsSupervisor(Site)
         b.Get("Client/Client_Edit.aspx")

@@ -60,6 +60,7 @@ Partial Class Client_Edit
         lblTotAmtPaid.Text = Format("0", "Currency")
         lblTotalAmtOwed.Text = Format("0", "Currency")
         lblaHours.Text = "0.00"
+        lblTEHours.Text = "0.00"
 
         lblServicesBilled.Text = Format("0", "Currency")
         lblExtraServicesBilled.Text = Format("0", "Currency")
@@ -484,6 +485,7 @@ Partial Class Client_Edit
 
         ' Hours are shown only when positive. Otherwise the label stays "0.00".
         If AHOURSUM > 0 Then lblaHours.Text = Format(CDec(AHOURSUM), "########.00")
+        If SESHOURSUM > 0 Then lblTEHours.Text = Format(CDec(SESHOURSUM), "########.00")
 
         lblNetAmtBilled.Text = Format(CDec(TotalBilledToClt) - PreTaxInvUsed, "Currency")
         lblTotAmtPaid.Text = Format(CDec(TotalPaidToClt), "Currency")
