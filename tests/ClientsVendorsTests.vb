@@ -88,6 +88,15 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub ClientUpdateKeepsADateTypedInACustomFieldAsTyped()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("Client/Client_Edit.aspx")
+        ClickImage(b, "cmdSave", "txtCliID", "T11U", "txtCliCo", "Umber", "txtOther1", "3/4/2020")
+        ClickImage(b, "cmdUpdate", "txtOther1", "5/6/2021")
+        Assert.Equal("5/6/2021", Value("SELECT ClientOther1 FROM Client WHERE ClientID='T11U'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientSaveAutoAddsItsProject()
         Dim b = Session.LoginAsSupervisor(Site)
         b.Get("Client/Client_Edit.aspx")

@@ -70,6 +70,7 @@ Namespace System.Data.OleDb
             Private ReadOnly _out As New List(Of String)
             Private ReadOnly _at As New List(Of Integer) ' indexes of the tokens that are not spaces
             Private ReadOnly _wrapped As New HashSet(Of Integer)
+            Private ReadOnly _typed As New Dictionary(Of Integer, String) ' a date-like quoted text as typed, by token index
 
             Public Sub New(ByVal sql As String, ByVal connection As OleDbConnection)
                 _connection = connection
@@ -93,6 +94,7 @@ Namespace System.Data.OleDb
                             i += If(sql(i) = c, 2, 1)
                         End While
                         i += 1
+                        If DatePattern.IsMatch(content.ToString()) Then _typed(_kind.Count) = "'" & content.ToString().Replace("'", "''") & "'"
                         Add("S"c, Literal(content.ToString()))
                     ElseIf closing > 0 AndAlso Date.TryParse(sql.Substring(i + 1, closing - i - 1), US, DateTimeStyles.None, dateValue) Then
                         i = closing + 1
@@ -274,6 +276,11 @@ Namespace System.Data.OleDb
                         SetOut(k, "||")
                         For Each operand As Integer() In {PreviousOperand(k), NextOperand(k)}
                             If Kind(operand(0)) <> "S"c AndAlso Kind(operand(0)) <> "N"c AndAlso _wrapped.Add(operand(0)) Then Wrap(operand, "ifnull(", ",'')")
+                        Next
+                    ElseIf Text(k) = "=" OrElse Text(k) = "<>" Then
+                        ' A date-like text set into or compared with a text column stays as typed (Jet keeps text as it is).
+                        For Each pair As Integer() In {New Integer() {k + 1, k - 1}, New Integer() {k - 1, k + 1}}
+                            If _typed.ContainsKey(_at(pair(0))) AndAlso Kind(pair(1)) = "I"c AndAlso IsText({pair(1), pair(1)}) Then SetOut(pair(0), _typed(_at(pair(0))))
                         Next
                     ElseIf Text(k) = "+" AndAlso ("ISNQ".Contains(Kind(k - 1)) OrElse Text(k - 1) = ")") Then
                         Dim left As Integer() = PreviousOperand(k), right As Integer() = NextOperand(k)
