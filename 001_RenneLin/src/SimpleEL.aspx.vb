@@ -21,7 +21,6 @@ Partial Public Class TimeExpense_SimpleEL
 #Region "INITIALIZE PAGE"
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Response.Cache.SetCacheability(HttpCacheability.NoCache)
-        On Error GoTo SEL_Page_Load_Error
         ' Stops the response when the session ID does not match the one stored at login.
         If Session("ID") <> Session.SessionID Then
             MaintainScrollPositionOnPostBack = False
@@ -32,6 +31,8 @@ Partial Public Class TimeExpense_SimpleEL
             Response.Write(gs_SecurityPermissionMessage)
             Response.End()
         End If
+        ' Set after the checks: on Mono this handler swallowed Response.End's abort and the page ran on to fail
+        On Error GoTo SEL_Page_Load_Error
 
         ' Any provider value other than "JET" is treated as SQL.
         If Session("gs_DataProvider").ToString.ToUpper() = "JET" Then
