@@ -675,7 +675,7 @@ Proc_Exit:
         'Calculate ELDate
         '~~~~~~~~~~~~~~~~~~~~~~~~~
         Dim _DateDiff As Integer = CType(DateDiff(DateInterval.Day, CType(strELDate, Date), CType(Now.ToShortDateString, Date), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1), Integer)
-        If Session("giELAdjustDateBeyondSystemSettings") = False Then
+        If Session("giELAllowAdjustDate") = False Then
 
             '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
             'Verify that Timesheet Date is not older or younger from Today's Date	
@@ -853,7 +853,7 @@ Proc_Exit:
         'Calculate ELDate
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~
         Dim _DateDiff As Integer = CType(DateDiff(DateInterval.Day, CType(strELDate, Date), CType(Now.ToShortDateString, Date), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1), Integer)
-        If Session("giELAdjustDateBeyondSystemSettings") = False Then
+        If Session("giELAllowAdjustDate") = False Then
             '---------------- Code Modified and Added (Feb 07th, 2008)
             '---------------- Description: We need restrict user to add Expense log based on the setting from System
             '----------------              Global Settings
