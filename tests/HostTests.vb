@@ -24,13 +24,17 @@ Public Class HostTests
         Assert.Equal("Line one" & vbCrLf & "Line two", Site.Query("SELECT Notes FROM ProjectJournal WHERE ProjectID='HTJ1:'").Rows(0)(0))
     End Sub
 
+    ' HMEL has every right (the SUPERVISOR password), HMD no security rows; both log expenses on HMP1 against HMX1.
+    Private Const Mobile As String =
+        "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('HMEL', 'Mo', 'Active', 0), ('HMD', 'Day', 'Active', 0);" &
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType) VALUES ('HMP1', 'Host mobile', 'Active', 'Hourly');" &
+        "INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpMarkup, ExpBillable, IsInactive) VALUES ('HMX1', 'Fare', 20, 0, -1, 0);" &
+        "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46) INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'HMEL', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) ELSE '' END || replace(hex(zeroblob(55)), '00', '1|') FROM n"
+
     ''' <summary>Security on, a user with every right (expense log right 13: dates beyond the limits) logs an expense two years back on the mobile page (the default limit is 365 days).</summary>
     <Fact>
     Public Sub MobileExpenseBeyondTheDateLimitsIsSavedForAUserFreeOfThem()
-        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('HMEL', 'Mo', 'Active', 0);" &
-            "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType) VALUES ('HMP1', 'Host mobile', 'Active', 'Hourly');" &
-            "INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpMarkup, ExpBillable, IsInactive) VALUES ('HMX1', 'Fare', 20, 0, -1, 0);" &
-            "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46) INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'HMEL', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) ELSE '' END || replace(hex(zeroblob(55)), '00', '1|') FROM n")
+        Session.LoginAndSeed(Site, Mobile)
         Dim b = Site.NewClient()
         Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '1' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
         Try
@@ -42,5 +46,19 @@ Public Class HostTests
         b.Get("Mobile/mAddEditEL.aspx")
         b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX1 [^""]*)""").Groups(1).Value, "txtUnits", "1", "ddYear", (Today.Year - 2).ToString()))
         Assert.Equal(Today.AddYears(-2).ToString("yyyy-MM-dd"), Site.Query("SELECT substr(ELDate, 1, 10) FROM ExpenseLog WHERE EmployeeID = 'HMEL'").Rows(0)(0))
+    End Sub
+
+    ''' <summary>On the mobile expense page the user picks last month, then the 10th (a browser posts the month as it is picked only if the list posts back), and saves.</summary>
+    <Fact>
+    Public Sub MobileExpenseKeepsTheDayPickedAfterTheMonth()
+        Session.LoginAndSeed(Site, Mobile)
+        Dim b = Site.NewClient()
+        b.Get("Mobile/Default.aspx")
+        b.Click("bn_login", Session.Fields("Txt_Userid", "HMD", "Txt_Passcode", "HMD"))
+        b.Get("Mobile/mAddEditEL.aspx")
+        Dim day = New Date(Today.AddMonths(-1).Year, Today.AddMonths(-1).Month, 10), month = day.ToString("MMM", Globalization.CultureInfo.InvariantCulture)
+        If b.Html.Contains("<select name=""ddMonth"" onchange=") Then b.PostBack("ddMonth", "", Session.Fields("ddMonth", month))
+        b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX1 [^""]*)""").Groups(1).Value, "txtUnits", "1", "ddMonth", month, "ddDay", "10", "ddYear", day.Year.ToString()))
+        Assert.Equal(day.ToString("yyyy-MM-dd"), Site.Query("SELECT substr(ELDate, 1, 10) FROM ExpenseLog WHERE EmployeeID = 'HMD'").Rows(0)(0))
     End Sub
 End Class

@@ -9,7 +9,7 @@
   <asp:Label ID="lblProect" runat="server" /><asp:DropDownList ID="ddProjID" runat="server" /><br />
   <asp:Label ID="lblName" runat="server" Text="Name:" /><asp:TextBox ID="lblProjectName" runat="server" ReadOnly="True" /><br />
   <asp:Label ID="lblExpense" runat="server" /><asp:DropDownList ID="ddExpID" runat="server" /><br />
-  <asp:Label ID="lblDate" runat="server" Text="Date:" /><asp:DropDownList ID="ddMonth" runat="server" /><asp:DropDownList ID="ddDay" runat="server" /><asp:DropDownList ID="ddYear" runat="server" /><br />
+  <asp:Label ID="lblDate" runat="server" Text="Date:" /><asp:DropDownList ID="ddMonth" runat="server" AutoPostBack="True" /><asp:DropDownList ID="ddDay" runat="server" /><asp:DropDownList ID="ddYear" runat="server" /><br />
   <asp:Label ID="lblUnits" runat="server" Text="Units:" /><asp:TextBox ID="txtUnits" runat="server" /><br />
   <asp:Label ID="lblCost" runat="server" Text="Cost:" /><asp:TextBox ID="txtCost" runat="server" /><br />
   <asp:Label ID="lblMU" runat="server" Text="Markup %:" /><asp:TextBox ID="txtMU" runat="server" /><br />
