@@ -457,4 +457,15 @@ Public Class BillingTests
         b.PostBack("lnk_Nsave", "", Fields("txtNewScheduleID", "BLEFS1", "txtNewScheduleDesc", "Travel copy", "chkBasedOn", "on", "ddbasedOn", "BLEFS0"))
         Assert.Equal({"BLX 0.65 10", "BLY 40 15"}, Q("SELECT ExpID || ' ' || Amount || ' ' || FSExpMarkup FROM FeeScheduleDetailExp WHERE FSExpID = 'BLEFS1' ORDER BY ExpID").Cast(Of DataRow).Select(Function(d) d(0).ToString()))
     End Sub
+
+    <Fact>
+    Public Sub VendorBillWithoutADueDateIsSaved()
+        Dim b = Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('BLV1', 'No due', 'Active', -1)")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        b.PostBack("txtVendorID", "", Fields("txtVendorID", "BLV1"))
+        b.PostBack("lnkSave", "", Fields("txtReference", "R1", "ddDuemonth", "MM", "ddDueDay", "DD", "ddDueYear", "YYYY"))
+        Assert.Equal(1, Q("SELECT * FROM VendorBill WHERE VendorID = 'BLV1' AND BillRef = 'R1' AND BillDueDate IS NULL").Count)
+    End Sub
+
 End Class

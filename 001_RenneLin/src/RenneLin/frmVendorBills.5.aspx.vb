@@ -133,7 +133,7 @@ Partial Class frmVendorBills
             'Check if Due Date is entered
             If ddDuemonth.SelectedValue = "MM" Or ddDueDay.SelectedValue = "DD" Or _
                 ddDueYear.SelectedValue = "YYYY" Then
-                ls_VBduedate = "NULL"
+                ls_VBduedate = "NULL,"
             Else
                 ls_VBduedate = gf_ConvertDateToString(ddDueDay.SelectedValue, ddDuemonth.SelectedValue, ddDueYear.SelectedValue)
 
@@ -156,10 +156,10 @@ Partial Class frmVendorBills
                     ' Both literals are rebuilt through MakeUSDATE and keep the trailing comma the
                     ' SQL text depends on.
                     ls_VBdate = "#" & MakeUSDATE(CDate(ls_VBdate.Replace("'", "").Replace(",", "")), False) & "#,"
-                    ls_VBduedate = "#" & MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "#,"
+                    If ls_VBduedate <> "NULL," Then ls_VBduedate = "#" & MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "#,"
                 Else
                     ls_VBdate = "'" & MakeUSDATE(CDate(ls_VBdate.Replace("'", "").Replace(",", "")), False) & "',"
-                    ls_VBduedate = "'" & MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "',"
+                    If ls_VBduedate <> "NULL," Then ls_VBduedate = "'" & MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "',"
                 End If
                 ' An existing bill number means update; a count of zero means insert.
                 If CInt(ls_TotalItems) > 0 Then 'item found - update it
