@@ -468,4 +468,16 @@ Public Class BillingTests
         Assert.Equal(1, Q("SELECT * FROM VendorBill WHERE VendorID = 'BLV1' AND BillRef = 'R1' AND BillDueDate IS NULL").Count)
     End Sub
 
+    <Fact>
+    Public Sub VendorBillOpenedAfterAnotherShowsItsOwnMemo()
+        Dim b = Login()
+        Site.Query("INSERT INTO VendorBill (VendorBillID, BillNumber, BillDate, BillDueDate, VendorID, BillMemo, BillRef) VALUES " &
+                   "('{BBBBBBBB-4444-0000-0000-000000000001}', 'BLVB1', '2026-12-01', '2026-12-01', 'BLE1', 'First memo', ''), ('{BBBBBBBB-4444-0000-0000-000000000002}', 'BLVB2', '2026-12-01', '2026-12-01', 'BLE1', '', '')")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        b.PostBack("LnkBtnViewVB")
+        b.PostBack("txtBillNo", "", Fields("txtBillNo", "BLVB1"))
+        Assert.Contains("First memo", b.Html)
+        b.PostBack("txtBillNo", "", Fields("txtBillNo", "BLVB2"))
+        Assert.DoesNotContain("First memo", b.Html)
+    End Sub
 End Class

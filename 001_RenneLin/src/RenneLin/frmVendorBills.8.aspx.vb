@@ -350,7 +350,7 @@ Partial Public Class frmVendorBills
                 txtVendorID.Text = myReader("VendorID") & ""
                 Dim strBillMemo As String
                 strBillMemo = myReader("BillMemo") & ""
-                If strBillMemo.Length > 0 Then txtMemo.Text = CRTF2Text(strBillMemo)
+                txtMemo.Text = CRTF2Text(strBillMemo)
                 txtReference.Text = myReader("BillRef") & ""
                 If Not IsDBNull(myReader("BillDate")) Then
                     Dim mydate As Date = CDate(myReader("BillDate"))
