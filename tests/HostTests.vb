@@ -36,13 +36,10 @@ Public Class HostTests
     Public Sub MobileExpenseBeyondTheDateLimitsIsSavedForAUserFreeOfThem()
         Session.LoginAndSeed(Site, Mobile)
         Dim b = Site.NewClient()
-        Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '1' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
-        Try
+        Session.WithSecurityOn(Site, Sub()
             b.Get("Mobile/Default.aspx")
             b.Click("bn_login", Session.Fields("Txt_Userid", "HMEL", "Txt_Passcode", Session.Password))
-        Finally
-            Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '0' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
-        End Try
+        End Sub)
         b.Get("Mobile/mAddEditEL.aspx")
         b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX1 [^""]*)""").Groups(1).Value, "txtUnits", "1", "ddYear", (Today.Year - 2).ToString()))
         Assert.Equal(Today.AddYears(-2).ToString("yyyy-MM-dd"), Site.Query("SELECT substr(ELDate, 1, 10) FROM ExpenseLog WHERE EmployeeID = 'HMEL'").Rows(0)(0))

@@ -39,6 +39,16 @@ Public Class Session
         Return b
     End Function
 
+    ''' <summary>Runs a login with security turned on (the SUPERVISOR row's first flag) for that login only.</summary>
+    Public Shared Sub WithSecurityOn(site As Site, login As Action)
+        site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '1' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
+        Try
+            login()
+        Finally
+            site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '0' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
+        End Try
+    End Sub
+
     ''' <summary>Form fields from name, value pairs.</summary>
     Public Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
         Dim d = New Dictionary(Of String, String)

@@ -305,13 +305,10 @@ Public Class StartupTests
             "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46), r(s) AS (SELECT replace(hex(zeroblob(55)), '00', '1|')) " &
             "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'SECEL', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) || substr(s, 1, 20) || '0' || substr(s, 22) ELSE s END FROM n, r")
         Dim b = Site.NewClient()
-        Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '1' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
-        Try
+        Session.WithSecurityOn(Site, Sub()
             b.Get("Default.aspx")
             b.Click("cmdOK", Fields("txtID", "SECEL", "txtPW", Session.Password))
-        Finally
-            Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '0' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
-        End Try
+        End Sub)
         b.Get("TimeExpense/SimpleEL.aspx")
         Assert.StartsWith("<center><font face=Arial><b>You do not have permission to access this page.", b.Html)
     End Sub

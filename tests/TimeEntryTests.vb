@@ -98,13 +98,10 @@ Public Class TimeEntryTests
                    "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'TE9', i, CASE i WHEN 0 THEN (SELECT Settings FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) WHEN 8 THEN substr(s, 1, 24) || '0' || substr(s, 26) ELSE s END FROM n, r")
         Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('FRMTIMECARD_TEDATELIMIT', '3650')")
         Dim b = Site.NewClient()
-        Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '1' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
-        Try
+        Session.WithSecurityOn(Site, Sub()
             b.Get("Default.aspx")
             b.Click("cmdOK", Fields("txtID", "TE9", "txtPW", Session.Password))
-        Finally
-            Site.Query("UPDATE SecurityTable SET Settings = substr(Settings, 1, instr(Settings, '|')) || '0' WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0")
-        End Try
+        End Sub)
         Dim day = Today.AddDays(-400)
         b.Get("TimeExpense/SimpleTE.aspx")
         b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "TE9", "ddMonth", day.Month.ToString(), "ddDay", day.Day.ToString(), "ddYear", day.Year.ToString()))
