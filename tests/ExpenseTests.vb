@@ -186,6 +186,22 @@ Public Class ExpenseTests
         b.Get(path)
         b.Post(Fields("cmdAttach", "Attach"), Tuple.Create("myFile", name, Encoding.ASCII.GetBytes(content)))
     End Sub
+
+    <Fact>
+    Public Sub AMessageFromASecondUserAlertsOnThePageOfItsAction()
+        Login("EL9")
+        Dim b = Site.NewClient()
+        b.Get("Default.aspx")
+        b.Click("cmdOK", Fields("txtID", "EL9", "txtPW", "el9"))
+        b.Get("Message/MessageCompose.aspx")
+        b.PostBack("lnkSend", "", Fields("gridEmployee$ctl01$chkSelect", "on", "ddDiplayOption", "Records Time", "txtMessage", "Timesheets due"))
+        Dim id = Site.Query("SELECT MessageID FROM MessageTable WHERE MessageFrom = 'EL9'").Rows(0)(0).ToString().Trim("{"c, "}"c)
+        Dim s = Session.LoginAsSupervisor(Site)
+        Assert.Contains("gf_displayMessageAlert(1,'" & id.ToLower() & "','False' )", s.Get("TimeExpense/SimpleTE.aspx")) ' the time card's alert of the unread message
+        Assert.Matches("function gf_displayMessageAlert\(count, id, outside\).*'Message/MessageView.aspx\?MessageID=' \+ id", s.Get("RenneLin.js"))
+        s.Get("Message/MessageView.aspx?MessageID=" & id)
+        Assert.Contains("Timesheets due", s.Html)
+    End Sub
 End Class
 
 ''' <summary>A local mail sink (Python's DebuggingServer) on a free port; the tests read what it printed.</summary>
