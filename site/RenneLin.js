@@ -367,7 +367,8 @@ function FindScreen() { OpenPage('../Wbfrm_Find.aspx?requestedBy=SV', 'Find'); }
 function DisplayHelp(page, popup) { OpenPage(page, 'Help'); }
 function gf_displayMessageAlert(count, id, outside) { if (confirm('You have ' + count + ' unread message(s). Read the newest?')) OpenPage((outside == 'True' ? '' : '../') + 'Message/MessageView.aspx?MessageID=' + id, 'Message'); }
 function SetList(box, viewBy, skip) {
-    window.open('../TimeExpense/frmList.aspx?reqtextbxName=' + box + (viewBy ? '&ViewBy=' + document.getElementById(viewBy).selectedIndex : '') + '&SkipEmployeeControl=' + (skip || ''), 'List_Form', 'status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');
+    var list = document.getElementById(viewBy); if (!list && skip === undefined) skip = viewBy; // SetList(box, skip) has no list
+    window.open('../TimeExpense/frmList.aspx?reqtextbxName=' + box + (list ? '&ViewBy=' + list.selectedIndex : '') + '&SkipEmployeeControl=' + (skip || ''), 'List_Form', 'status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');
 }
 function returnValue(box) { return encodeURIComponent(document.getElementById(box).value); }
 function returnPCVal() { return returnValue('txtProject') != ''; }
