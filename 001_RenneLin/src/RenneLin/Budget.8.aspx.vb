@@ -234,11 +234,8 @@ Namespace RenneLin
             GridExpense.CurrentPageIndex = 0
             GridExpense.SelectedIndex = -1
             fp_FillExpenseGrid()
-            Dim TempCostVal As Double
             'Adding up the total from the service grid, the misc amount and the expense grid
-            If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
-            TempCostVal = totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp
-            txtTotal.Text = Format(TempCostVal, "currency")
+            fp_ShowTotal()
 
             'turn off save button
             cmdSave.Enabled = False

@@ -396,8 +396,7 @@ Partial Public Class Budget
                     GridExpense.SelectedIndex = -1
                     fp_FillExpenseGrid()
                     fp_FillServiceGrid()
-                    If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
-                    txtTotal.Text = Format(totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp, "currency")
+                    fp_ShowTotal()
                     HideShowCombos()
                 End If
 
@@ -422,8 +421,7 @@ Partial Public Class Budget
                     gridService.SelectedIndex = -1
                     fp_FillServiceGrid()
                     fp_FillExpenseGrid()
-                    If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
-                    txtTotal.Text = Format(totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp, "currency")
+                    fp_ShowTotal()
                     HideShowCombos()
                 End If
             Else

@@ -195,10 +195,7 @@ Partial Public Class Budget
 
             fp_FillServiceGrid()
             fp_FillExpenseGrid()
-            ' An empty misc amount counts as zero so the conversion below has a number to read.
-            If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
-            Dim sumGrid2 As Double = totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp
-            txtTotal.Text = Format(sumGrid2, "currency")
+            fp_ShowTotal()
             txtMiscAmt.Text = Format(txtMiscAmt.Text, "currency")
             HideShowCombos()
         Catch ex As Exception
@@ -209,6 +206,15 @@ Partial Public Class Budget
             End If
 
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows Total from the grids' last fill and the misc amount: labour + misc + expense.
+    ''' </summary>
+    Private Sub fp_ShowTotal()
+        ' An empty misc amount counts as zero so the conversion below has a number to read.
+        If txtMiscAmt.Text = "" Then txtMiscAmt.Text = 0
+        txtTotal.Text = Format(totalLab + Convert.ToDouble(txtMiscAmt.Text.Replace("$", "")) + totalExp, "currency")
     End Sub
 
     Private Sub fp_FillServiceGrid()
