@@ -223,16 +223,17 @@ Public Class MastersListsTests
     <Fact>
     Public Sub ExpenseAndEmployeeListsSortEveryRowWhenReopenedAfterAFind()
         Dim b = Login()
-        b.Get("ExpenseCode.aspx")
-        Find(b, "MLE:")
-        b.Get("ExpenseCode.aspx")
-        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Description<").Groups(1).Value)
-        Assert.True(Column(b, "gridExp", 1).Where(Function(c) c <> "").Count() > 1)
-        b.Get("Employee/Employee.aspx")
-        Find(b, "MLB")
-        b.Get("Employee/Employee.aspx")
-        b.PostBack("gridEmp$ctl01$ctl01")
-        Assert.True(Column(b, "gridEmp", 1).Where(Function(c) c <> "").Count() > 1)
+        SortsEveryRowWhenReopenedAfterAFind(b, "ExpenseCode.aspx", "MLE:", "gridExp", Function() Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Description<").Groups(1).Value)
+        SortsEveryRowWhenReopenedAfterAFind(b, "Employee/Employee.aspx", "MLB", "gridEmp", Function() "gridEmp$ctl01$ctl01")
+    End Sub
+
+    ''' <summary>A list found to one row, opened anew and sorted by its column header, shows every row again.</summary>
+    Private Sub SortsEveryRowWhenReopenedAfterAFind(b As Browser, page As String, found As String, grid As String, header As Func(Of String))
+        b.Get(page)
+        Find(b, found)
+        b.Get(page)
+        b.PostBack(header())
+        Assert.True(Column(b, grid, 1).Where(Function(c) c <> "").Count() > 1)
     End Sub
 
     <Fact>
@@ -240,16 +241,8 @@ Public Class MastersListsTests
         Dim b = Login()
         Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('MLV1', 'Vale', 'Active', -1), ('MLV2', 'Vine', 'Active', -1)")
         Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('MLQ1', 'ML first', 'Active'), ('MLQ2', 'ML second', 'Active')")
-        b.Get("Vendor/Vendor.aspx")
-        Find(b, "MLV1")
-        b.Get("Vendor/Vendor.aspx")
-        b.PostBack("gridEmp$ctl01$ctl00")
-        Assert.True(Column(b, "gridEmp", 1).Where(Function(c) c <> "").Count() > 1)
-        b.Get("Project/Project.aspx")
-        Find(b, "MLQ1")
-        b.Get("Project/Project.aspx")
-        b.PostBack("gridProject$ctl01$ctl00")
-        Assert.True(Column(b, "gridProject", 1).Where(Function(c) c <> "").Count() > 1)
+        SortsEveryRowWhenReopenedAfterAFind(b, "Vendor/Vendor.aspx", "MLV1", "gridEmp", Function() "gridEmp$ctl01$ctl00")
+        SortsEveryRowWhenReopenedAfterAFind(b, "Project/Project.aspx", "MLQ1", "gridProject", Function() "gridProject$ctl01$ctl00")
     End Sub
 
     <Fact>

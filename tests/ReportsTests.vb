@@ -54,6 +54,14 @@ Public Class ReportsTests
         Return b
     End Function
 
+    ''' <summary>The report view after a From/To range on the field in More Reports' third filter row.</summary>
+    Private Function RangeOfRowThree(name As String, field As String, fromValue As String, toValue As String) As String
+        Dim b = OpenReport(name, field)
+        b.PostBack("cmbField3", "", Fields("cmbField3", "{" & field & "}"))
+        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", fromValue, "cmbTo3", toValue))
+        Return ReportView(b)
+    End Function
+
     ''' <summary>Range filters on a date and a Yes/No field, picked items of another: the new data file's GEN activities.</summary>
     <Fact>
     Public Sub MoreReportsPreviewsThePickedReportWithTheFiltersSet()
@@ -244,26 +252,17 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub MoreReportsWholeNumberRangeComparesNumbers()
-        Dim b = OpenReport("Approvals", "TimeExpense.ApprovalStatus")
-        b.PostBack("cmbField3", "", Fields("cmbField3", "{TimeExpense.ApprovalStatus}"))
-        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", "1", "cmbTo3", "4"))
-        Assert.Contains("Selection: ({TimeExpense.ApprovalStatus} >= 1 AND {TimeExpense.ApprovalStatus} <= 4)", ReportView(b))
+        Assert.Contains("Selection: ({TimeExpense.ApprovalStatus} >= 1 AND {TimeExpense.ApprovalStatus} <= 4)", RangeOfRowThree("Approvals", "TimeExpense.ApprovalStatus", "1", "4"))
     End Sub
 
     <Fact>
     Public Sub MoreReportsExpenseLogBilledRangeSelectsTheStatus()
-        Dim b = OpenReport("Billed", "ExpenseLog.ELBilled")
-        b.PostBack("cmbField3", "", Fields("cmbField3", "{ExpenseLog.ELBilled}"))
-        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", "P", "cmbTo3", "P"))
-        Assert.Contains("Selection: ({ExpenseLog.ELBilled} >= 'P' AND {ExpenseLog.ELBilled} <= 'P')", ReportView(b))
+        Assert.Contains("Selection: ({ExpenseLog.ELBilled} >= 'P' AND {ExpenseLog.ELBilled} <= 'P')", RangeOfRowThree("Billed", "ExpenseLog.ELBilled", "P", "P"))
     End Sub
 
     <Fact>
     Public Sub MoreReportsTimeEntryFlag1RangeSelectsTheFlag()
-        Dim b = OpenReport("Flagged", "TimeEntry.TEFlag1")
-        b.PostBack("cmbField3", "", Fields("cmbField3", "{TimeEntry.TEFlag1}"))
-        b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", "", "cmbFrom3", "-1", "cmbTo3", "-1"))
-        Assert.Contains("Selection: ({TimeEntry.TEFlag1} >= -1 AND {TimeEntry.TEFlag1} <= -1)", ReportView(b))
+        Assert.Contains("Selection: ({TimeEntry.TEFlag1} >= -1 AND {TimeEntry.TEFlag1} <= -1)", RangeOfRowThree("Flagged", "TimeEntry.TEFlag1", "-1", "-1"))
     End Sub
 
     ''' <summary>A folder picked in More Reports' tree (it expands) is no report: the picked report stays, no alert.</summary>
