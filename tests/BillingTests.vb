@@ -213,6 +213,7 @@ Public Class BillingTests
         Assert.Equal("$150.00", Box(b, "lblTotal"))
         Dim number = Box(b, "txtInv")
         b.PostBack("lnkProcess")
+        Assert.Contains("Mark this project's unbilled time and expense entries as billed on this invoice?", b.Html)
         b.Click("btnYes")
         Assert.Equal({"P", number}, Q("SELECT TEBillStatus, TransactionInvNum FROM TimeEntry JOIN TransactionTable USING (TransactionID) WHERE TEID = '{BBBBBBBB-0000-0000-0000-000000000009}'")(0).ItemArray.Select(Function(v) v.ToString()))
     End Sub
@@ -396,7 +397,7 @@ Public Class BillingTests
     Public Sub InvoiceTemplatePickHandsTheFileToTheOpener()
         Dim b = Login()
         b.Get("Billing/InvoiceTemplate.aspx?pInvoiceFolder=Fixed%20Invoices&pInvoiceFile=Fixed%20Invoice.rpc&pTextBox=txtT")
-        Assert.Contains("Fixed Invoice(GST).rpc", b.Html)
+        Assert.Single(Regex.Matches(b.Html, ">Fixed Invoice\(GST\)\.rpc<"))
         b.PostBack("lnkOk")
         Assert.Contains("getElementById('txtT').value = 'Fixed Invoices/Fixed Invoice.rpc'", b.Html)
     End Sub

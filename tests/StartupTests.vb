@@ -299,7 +299,7 @@ Public Class StartupTests
     End Sub
 
     <Fact>
-    Public Sub SecurityOnUserWithoutExpenseLogRightsGetsThePermissionMessage()
+    Public Sub SecurityOnUserWithoutExpenseLogRightsGetsTheMenuAlertAndThePermissionMessage()
         ' SECEL has every right but the expense log (main right 10); the SUPERVISOR row's first flag turns security on
         Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('SECEL', 'Sec', 'Active');" &
             "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46), r(s) AS (SELECT replace(hex(zeroblob(55)), '00', '1|')) " &
@@ -309,6 +309,8 @@ Public Class StartupTests
             b.Get("Default.aspx")
             b.Click("cmdOK", Fields("txtID", "SECEL", "txtPW", Session.Password))
         End Sub)
+        Assert.Contains("showSecurityAlert(&#39;Simple Expense Log&#39;)", b.Html)
+        Assert.Contains("pageLoadfromTabs(&#39;UserPreference.aspx&#39;", b.Html)
         b.Get("TimeExpense/SimpleEL.aspx")
         Assert.StartsWith("<center><font face=Arial><b>You do not have permission to access this page.", b.Html)
     End Sub

@@ -62,8 +62,8 @@ Partial Class Billing_InvoiceTemplate
                 If ViewState("FolderName") = lsDirectory.Substring(lsDirectory.LastIndexOf("\") + 1, lsDirectory.Length - (lsDirectory.LastIndexOf("\") + 1)) Then
                     qChildNode.Selected = True
                     fp_CustomTreeNodePopulate()
-                    qChildNode.Expanded = True
                     qChildNode.PopulateOnDemand = False
+                    qChildNode.Expanded = True
                 End If
             Next
         Catch ex As Exception

@@ -74,7 +74,7 @@
 <asp:Label ID="Label10" runat="server" Text="Retainage:" /> <asp:TextBox ID="txtRetainage" runat="server" /><br />
 <asp:TextBox ID="lblBalDue" runat="server" /><br />
 </asp:Panel>
-<asp:Panel ID="conformationPanel" runat="server" Visible="false"><asp:Label ID="lblconformationCap" runat="server" /> <asp:Label ID="lblconformationText" runat="server" /> <asp:Button ID="btnYes" runat="server" Text="Yes" /> <asp:Button ID="btnNo" runat="server" Text="No" /> <asp:Button ID="btnCancel" runat="server" Text="Cancel" /></asp:Panel>
+<asp:Panel ID="conformationPanel" runat="server" Visible="false"><asp:Label ID="lblconformationCap" runat="server" Text="Process invoice" /> <asp:Label ID="lblconformationText" runat="server" Text="Mark this project's unbilled time and expense entries as billed on this invoice?" /> <asp:Button ID="btnYes" runat="server" Text="Yes" /> <asp:Button ID="btnNo" runat="server" Text="No" /> <asp:Button ID="btnCancel" runat="server" Text="Cancel" /></asp:Panel>
 <asp:Panel ID="pnlMemo" runat="server"><asp:TextBox ID="txtMemo" runat="server" TextMode="MultiLine" /> <asp:Image ID="memoTimeStamp" runat="server" /></asp:Panel>
 <input type="hidden" id="Hidden2" value="0" />
 </form>

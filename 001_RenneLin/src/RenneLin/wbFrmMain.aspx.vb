@@ -121,6 +121,7 @@ Public Class wbFrmMain
         If Not IsPostBack Then
             'SET CONTROL ATTRIBUTES
             Call fp_ControlAttributes()
+            Call fp_SetDropDownToolbarSecutity()
 
             If System.Configuration.ConfigurationManager.AppSettings("ShowPatchUpdateMessageTo") IsNot Nothing Then
                 Dim strusers As String = System.Configuration.ConfigurationManager.AppSettings("ShowPatchUpdateMessageTo")
