@@ -423,4 +423,13 @@ Public Class ProjectsTests
         Assert.Equal("PJA4:", Scalar("SELECT ActivityID FROM TimeEntry WHERE TEID='{7E000000-0000-4000-8000-00000000A002}'"))
         Assert.Null(Scalar("SELECT ActivityID FROM Activity WHERE ActivityID='PJA3:'"))
     End Sub
+
+    <Fact>
+    Public Sub JournalViewedByClientGroupShowsTheNotesOfTheGroupsClients()
+        Dim b = OpenJournal("PJJ1:")
+        Site.Query("INSERT OR IGNORE INTO ClientGroupDetail (CGDetailID, CGID, ClientID) VALUES ('{7E000000-0000-4000-8000-0000000A0C01}', 'PJCG1', 'PJC1')")
+        b.Post(Fields("__EVENTTARGET", "ddViewBy", "ddViewBy", "Client Group"))
+        b.Post(Fields("__EVENTTARGET", "txtProjectID", "txtProjectID", "PJCG1"))
+        Assert.Contains(">Used category<", b.Html)
+    End Sub
 End Class

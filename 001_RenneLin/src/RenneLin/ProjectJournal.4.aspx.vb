@@ -167,7 +167,7 @@ Partial Class ProjectJournal
         If ddViewBy.SelectedIndex = 0 Then
             ls_query = ls_query & "ClientID='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
         ElseIf ddViewBy.SelectedIndex = 1 Then
-            ls_query = ls_query & "ClientID IN(SELECT ClientID FROM ClientGroup WHERE CGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
+            ls_query = ls_query & "ClientID IN(SELECT ClientID FROM ClientGroupDetail WHERE CGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
         ElseIf ddViewBy.SelectedIndex = 2 Or ddViewBy.SelectedIndex = 6 Then
             ls_query = ls_query & "EmployeeID='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
         ElseIf ddViewBy.SelectedIndex = 3 Or ddViewBy.SelectedIndex = 7 Then

@@ -72,7 +72,7 @@ Partial Public Class ProjectJournal
                 lstrQuery &= "ClientID=?) "
                 lstrParams.Add(txtProjectID.Text.Trim)
             ElseIf ddViewBy.SelectedIndex = 1 Then
-                lstrQuery &= "ClientID IN(SELECT ClientID FROM ClientGroup WHERE CGID=?)) "
+                lstrQuery &= "ClientID IN(SELECT ClientID FROM ClientGroupDetail WHERE CGID=?)) "
                 lstrParams.Add(txtProjectID.Text.Trim)
             ElseIf ddViewBy.SelectedIndex = 2 Or ddViewBy.SelectedIndex = 6 Then
                 lstrQuery &= "EmployeeID=?) "
