@@ -432,4 +432,15 @@ Public Class ProjectsTests
         b.Post(Fields("__EVENTTARGET", "txtProjectID", "txtProjectID", "PJCG1"))
         Assert.Contains(">Used category<", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub JournalNoteOfALinkedRecordIsReopenedAndUpdated()
+        Dim b = Login()
+        Dim url = "Project/ProjectJournal.aspx?jProjectID=PJJ1:&jLinkID=PJV1&JType=9"
+        b.Get(url)
+        b.PostBack("lnkNewJournalSave", "", Fields("txtNewJournalNote", "Bill received"))
+        b.Get(url)
+        b.PostBack("lnkNewJournalSave", "", Fields("txtNewJournalNote", "Bill checked"))
+        Assert.Equal("Bill checked", Scalar("SELECT group_concat(Notes) FROM ProjectJournal WHERE LinkID='PJV1' AND jType=9"))
+    End Sub
 End Class

@@ -319,7 +319,7 @@ Partial Class ProjectJournal
             ' Only the first matching row is used. Appending "" turns a DBNull note into an empty
             ' string.
             txtNewJournalNote.Text = rdoDetailRet("Notes") & ""
-            chkNewJournalActive.Checked = Int32.Parse(rdoDetailRet("Status") & "")
+            chkNewJournalActive.Checked = CBool(rdoDetailRet("Status") & "")
             Dim ld_EventDate As Date = CDate(rdoDetailRet("JDate") & "")
             cmbMonth.SelectedValue = CStr(ld_EventDate.Month)
             cmbDay.SelectedValue = CStr(ld_EventDate.Day)
