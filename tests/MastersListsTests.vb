@@ -366,4 +366,26 @@ Public Class MastersListsTests
         b.PostBack("lnkSave", "", Fields("chkActivityScreen", "on"))
         Assert.Equal(before, Value("SELECT group_concat(Settings) FROM SecurityTable"))
     End Sub
+
+    <Fact>
+    Public Sub EmployeeVendorAndProjectListsSortASecondColumnBothWays()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('MLV1', 'Vale', 'Active', -1), ('MLV2', 'Vine', 'Active', -1)")
+        Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('MLQ1', 'ML first', 'Active'), ('MLQ2', 'ML second', 'Active')")
+        SortsDescendingOnTheSecondClickAfterAnotherColumn(b, "Employee/Employee.aspx", "gridEmp")
+        SortsDescendingOnTheSecondClickAfterAnotherColumn(b, "Vendor/Vendor.aspx", "gridEmp")
+        SortsDescendingOnTheSecondClickAfterAnotherColumn(b, "Project/Project.aspx", "gridProject")
+    End Sub
+
+    ''' <summary>The ID column sorted up and down, then the second column (last name, project name) clicked twice shows it descending.</summary>
+    Private Sub SortsDescendingOnTheSecondClickAfterAnotherColumn(b As Browser, page As String, grid As String)
+        b.Get(page)
+        b.PostBack(grid & "$ctl01$ctl00")
+        b.PostBack(grid & "$ctl01$ctl00")
+        b.PostBack(grid & "$ctl01$ctl01")
+        b.PostBack(grid & "$ctl01$ctl01")
+        Dim names = Column(b, grid, 2).Where(Function(c) c <> "" AndAlso c <> "&nbsp;").ToArray()
+        Assert.NotEqual(names.First(), names.Last())
+        Assert.Equal(names.OrderByDescending(Function(n) n, StringComparer.OrdinalIgnoreCase), names)
+    End Sub
 End Class

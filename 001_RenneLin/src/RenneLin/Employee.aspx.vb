@@ -661,6 +661,7 @@ Partial Public Class Employee_Employee
             End If
         Else
             ls_SortText = e.SortExpression.ToString & " ASC"
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
 
         Session("EmpSortField") = e.SortExpression.ToString

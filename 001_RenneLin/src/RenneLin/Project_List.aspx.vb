@@ -530,6 +530,7 @@ Public Class Project
         Else
             'new search
             sOrderBy = e.SortExpression.ToString & " ASC"
+            Session("pfs_LastSortOrder") = "ASC"
         End If
 
         Session("ProjectSortField") = e.SortExpression.ToString

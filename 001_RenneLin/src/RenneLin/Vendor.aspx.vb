@@ -754,6 +754,7 @@ Partial Public Class Vendor_Vendor
             End If
         Else
             ls_SortExpression = e.SortExpression.ToString & " ASC"
+            Session.Item("fs_EmpLastSortOrder") = "ASC"
         End If
         'for setting default text value in Search text box
         Session.Item("EmpSortField") = e.SortExpression.ToString
