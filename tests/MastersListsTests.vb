@@ -388,4 +388,29 @@ Public Class MastersListsTests
         Assert.NotEqual(names.First(), names.Last())
         Assert.Equal(names.OrderByDescending(Function(n) n, StringComparer.OrdinalIgnoreCase), names)
     End Sub
+
+    <Fact>
+    Public Sub GroupPagesSortTheirGroupsBothWays()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO ClientGroup (CGID, CGName, IsInActive) VALUES ('ZZMLC1', 'zz ML one', 0), ('ZZMLC2', 'zz ML two', 0)")
+        Site.Query("INSERT OR IGNORE INTO ProjectGroup (PGID, PGName, IsInActive) VALUES ('ZZMLP1', 'zz ML one', 0), ('ZZMLP2', 'zz ML two', 0)")
+        Site.Query("INSERT OR IGNORE INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('ZZMLE1', 'zz ML one', 0, 0), ('ZZMLE2', 'zz ML two', 0, 0), ('ZZMLV1', 'zz ML one', 0, -1), ('ZZMLV2', 'zz ML two', 0, -1)")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Client/Client_Edit.aspx", "Client/ClientGroup.aspx", "ZZMLC")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Project/Project.aspx", "Project/ProjectGroup.aspx", "ZZMLP")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Employee/Employee.aspx", "Employee/EmployeeGroup.aspx", "ZZMLE")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Vendor/Vendor.aspx", "Vendor/VendorGroup.aspx", "ZZMLV")
+    End Sub
+
+    ''' <summary>Opened from its list, a group page clicked twice on Group ID shows the IDs descending, then twice on Group Name the names.</summary>
+    Private Sub SortsTheGroupsDescendingOnTheSecondClick(b As Browser, list As String, page As String, id As String)
+        b.Get(list)
+        b.Get(page)
+        For Each header In {"Group ID", "Group Name"}
+            Dim link = Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">" & header & "<").Groups(1).Value
+            b.PostBack(link)
+            b.PostBack(link)
+            Dim shown = If(header = "Group ID", {">" & id & "2<", ">" & id & "1<"}, {">zz ML two<", ">zz ML one<"})
+            Assert.InRange(b.Html.IndexOf(shown(0)), 0, b.Html.IndexOf(shown(1)))
+        Next
+    End Sub
 End Class

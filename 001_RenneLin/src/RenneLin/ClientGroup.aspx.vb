@@ -329,6 +329,7 @@ Public Class ClientGroup
             End If
         Else
             sqlorderfld = e.SortExpression.ToString & " ASC"
+            Session("fs_ClieLastSortOrder") = "ASC"
         End If
         'save the field name from this sort
         Session("fs_ClieLastSortField") = e.SortExpression.ToString

@@ -518,6 +518,7 @@ Partial Class EmployeeGroup
             End If
         Else
             sSortString = e.SortExpression.ToString() & " ASC"
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
         Session("fs_EmpLastSortField") = e.SortExpression.ToString()
 

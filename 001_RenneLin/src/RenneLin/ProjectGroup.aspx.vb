@@ -303,6 +303,7 @@ Public Class ProjectGroup
             End If
         Else
             strSortString = e.SortExpression.ToString() + " ASC"
+            Session.Item("fs_LastSortOrder") = "ASC"
         End If
         Session.Item("fs_LastSortField") = e.SortExpression.ToString()
 

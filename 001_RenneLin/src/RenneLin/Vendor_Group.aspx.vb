@@ -449,6 +449,7 @@ Partial Public Class VendorGroup
             End If
         Else
             ls_Sort = e.SortExpression.ToString & " ASC"
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
 
         Session("fs_EmpLastSortField") = e.SortExpression.ToString
