@@ -366,4 +366,51 @@ Public Class MastersListsTests
         b.PostBack("lnkSave", "", Fields("chkActivityScreen", "on"))
         Assert.Equal(before, Value("SELECT group_concat(Settings) FROM SecurityTable"))
     End Sub
+
+    <Fact>
+    Public Sub EmployeeVendorAndProjectListsSortASecondColumnBothWays()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('MLV1', 'Vale', 'Active', -1), ('MLV2', 'Vine', 'Active', -1)")
+        Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('MLQ1', 'ML first', 'Active'), ('MLQ2', 'ML second', 'Active')")
+        SortsDescendingOnTheSecondClickAfterAnotherColumn(b, "Employee/Employee.aspx", "gridEmp")
+        SortsDescendingOnTheSecondClickAfterAnotherColumn(b, "Vendor/Vendor.aspx", "gridEmp")
+        SortsDescendingOnTheSecondClickAfterAnotherColumn(b, "Project/Project.aspx", "gridProject")
+    End Sub
+
+    ''' <summary>The ID column sorted up and down, then the second column (last name, project name) clicked twice shows it descending.</summary>
+    Private Sub SortsDescendingOnTheSecondClickAfterAnotherColumn(b As Browser, page As String, grid As String)
+        b.Get(page)
+        b.PostBack(grid & "$ctl01$ctl00")
+        b.PostBack(grid & "$ctl01$ctl00")
+        b.PostBack(grid & "$ctl01$ctl01")
+        b.PostBack(grid & "$ctl01$ctl01")
+        Dim names = Column(b, grid, 2).Where(Function(c) c <> "" AndAlso c <> "&nbsp;").ToArray()
+        Assert.NotEqual(names.First(), names.Last())
+        Assert.Equal(names.OrderByDescending(Function(n) n, StringComparer.OrdinalIgnoreCase), names)
+    End Sub
+
+    <Fact>
+    Public Sub GroupPagesSortTheirGroupsBothWays()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO ClientGroup (CGID, CGName, IsInActive) VALUES ('ZZMLC1', 'zz ML one', 0), ('ZZMLC2', 'zz ML two', 0)")
+        Site.Query("INSERT OR IGNORE INTO ProjectGroup (PGID, PGName, IsInActive) VALUES ('ZZMLP1', 'zz ML one', 0), ('ZZMLP2', 'zz ML two', 0)")
+        Site.Query("INSERT OR IGNORE INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('ZZMLE1', 'zz ML one', 0, 0), ('ZZMLE2', 'zz ML two', 0, 0), ('ZZMLV1', 'zz ML one', 0, -1), ('ZZMLV2', 'zz ML two', 0, -1)")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Client/Client_Edit.aspx", "Client/ClientGroup.aspx", "ZZMLC")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Project/Project.aspx", "Project/ProjectGroup.aspx", "ZZMLP")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Employee/Employee.aspx", "Employee/EmployeeGroup.aspx", "ZZMLE")
+        SortsTheGroupsDescendingOnTheSecondClick(b, "Vendor/Vendor.aspx", "Vendor/VendorGroup.aspx", "ZZMLV")
+    End Sub
+
+    ''' <summary>Opened from its list, a group page clicked twice on Group ID shows the IDs descending, then twice on Group Name the names.</summary>
+    Private Sub SortsTheGroupsDescendingOnTheSecondClick(b As Browser, list As String, page As String, id As String)
+        b.Get(list)
+        b.Get(page)
+        For Each header In {"Group ID", "Group Name"}
+            Dim link = Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">" & header & "<").Groups(1).Value
+            b.PostBack(link)
+            b.PostBack(link)
+            Dim shown = If(header = "Group ID", {">" & id & "2<", ">" & id & "1<"}, {">zz ML two<", ">zz ML one<"})
+            Assert.InRange(b.Html.IndexOf(shown(0)), 0, b.Html.IndexOf(shown(1)))
+        Next
+    End Sub
 End Class
