@@ -314,4 +314,10 @@ Public Class StartupTests
         b.Get("TimeExpense/SimpleEL.aspx")
         Assert.StartsWith("<center><font face=Arial><b>You do not have permission to access this page.", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub SupervisorLogsInWithSecurityOn()
+        Session.LoginAsSupervisor(Site)
+        Session.WithSecurityOn(Site, Sub() Session.LoginAsSupervisor(Site))
+    End Sub
 End Class

@@ -76,6 +76,7 @@ INSERT INTO EmployeeGroup (EGID, EGName, IsVendorGroup, IncludesAll) VALUES ('AL
 INSERT INTO ExpenseGroup (XGID, XGName, IncludesAll) VALUES ('ALL', 'All Expenses', -1);
 INSERT INTO ProjectGroup (PGID, PGName, IncludesAll) VALUES ('ALL', 'All Projects', -1);
 INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (0, 'SUPERVISOR', '1021243DCC50EB709BA8A8|0');
+WITH RECURSIVE m(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM m WHERE i < 46) INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) SELECT i, 'SUPERVISOR', replace(hex(zeroblob(55)), '00', '1|') FROM m;
 INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000001}', 1, 'Client', 0, -1);
 INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000002}', 2, 'Invoice', 0, -1);
 INSERT INTO ProjectJournaltype (JTypeID, JType, Description, isInActive, IsSystemType) VALUES ('{6A0E7D3C-0000-4000-8000-000000000003}', 3, 'Payment', 0, -1);
