@@ -123,6 +123,7 @@ Public Class TimeEntryTests
     <Fact>
     Public Sub SheetViewAddsUpdatesAndPostsAnEntry()
         Dim b = OpenSheet("TE2")
+        Assert.Contains("<span id=""lblCompany"">" & Session.CompanyName & "</span>", b.Html)
         b.Post(Fields("gridTE$ctl02$imgEdit.x", "1", "gridTE$ctl02$imgEdit.y", "1"))
         b.PostBack("lnkUpdate", "", Fields("txtaHours", "6", "chkApproved", "on"))
         Dim r = Rows("EmployeeID='TE2' AND date(TEDate)='2026-01-14'")

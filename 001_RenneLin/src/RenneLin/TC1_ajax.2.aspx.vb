@@ -62,7 +62,7 @@ Namespace RenneLin
                 Session("TcSVProjectTableAJAX") = Nothing
                 Session("TcSVActivityTableAJAX") = Nothing
 
-                lblCompany.Text = CStr(Session("CoName"))
+                lblCompany.Text = CStr(Session("gs_CoName"))
 
                 Session("ReturnURL") = "TimeExpense\TC1_ajax.aspx"
 
