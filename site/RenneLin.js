@@ -240,11 +240,19 @@ function txtIsValidInvNo(id) { var t = document.getElementById(id); if (t.value.
 function ShowToolTip(id, e) { var t = document.getElementById(id); t.title = t.value; }
 function HideToolTip() { }
 var topDayHours = 0;
+// The weekdays from the time off's From date to its To date (-1 when To is before From), as the server counts them;
+// rendered: of the dates the page was rendered with, for which the server wrote the hours.
+function topWeekdays(rendered) {
+    var g = function (s) { var v = function (n) { var e = document.getElementById('ddTimeOff' + n + s), o = [].filter.call(e.options, function (o) { return o.defaultSelected; })[0]; return rendered && o ? o.value : e.value; }; return new Date(v('Year'), v('Month') - 1, v('Day')); };
+    var day = g('From'), to = g('To'), n = 0;
+    if (to < day) return -1;
+    for (; day <= to; day.setDate(day.getDate() + 1)) if (day.getDay() % 6) n++;
+    return n;
+}
 function getTOPHours(id) {
-    var t = document.getElementById(id), g = function (s) { return new Date(document.getElementById('ddTimeOffYear' + s).value, document.getElementById('ddTimeOffMonth' + s).value - 1, document.getElementById('ddTimeOffDay' + s).value); };
-    var days = Math.round((g('To') - g('From')) / 864e5) + 1;
-    if (!topDayHours) topDayHours = +t.value || 8;
-    if (days > 0) t.value = days * topDayHours;
+    var t = document.getElementById(id), days = topWeekdays(false), was = topWeekdays(true);
+    if (!topDayHours) topDayHours = (was > 0 && +t.defaultValue / was) || 8;
+    if (days >= 0) t.value = days * topDayHours;
 }
 function onClickBhrs() { document.getElementById('txtBhrs').style.visibility = document.getElementById('chkBhrs').checked ? 'visible' : 'hidden'; }
 function calculatetime() {
