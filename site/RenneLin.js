@@ -347,9 +347,11 @@ function GetItemsPC(box, e, table) {
 function GetItemsBudget(box, list, e) { typeAhead(box, e, list, box.id == 'txtact' ? engine('ActEngine', 'BudgetActTableAJAX') : engine('ExpEngine', box.id == 'txtExp' ? 'BudgetExpTableAJAX' : 'BudgetEmployeeTableAJAX')); }
 function GetItemsBR(box, viewBy, e) { typeAhead(box, e, 'lstMatch', engine('getProjects', 'BRTableAjax')); }
 function GetItemsIR(box, list, e) {
-    var tables = { lstMatch: 'Project', lbPM: 'Employee', lbClient: 'Client', lbInvNo: 'Invoice', lbPG: 'ProjGrp', lbCG: 'ClientGrp' };
-    box.onblur = function () { hideListbox(list); };
-    typeAhead(box, e, list, engine('getProjects', 'InvReview' + tables[list] + 'TableAJAX'));
+    var tables = { lstMatch: 'Project', lbPM: 'Employee', lbClient: 'Client', lbInvNo: 'Invoice', lbPG: 'ProjGrp', lbCG: 'ClientGrp' }, l = document.getElementById(list);
+    // the list is also what the refresh filters by: the picked entry is selected again once the list hides
+    box.picked = -1;
+    box.onblur = function () { hideListbox(list); l.selectedIndex = box.picked; };
+    typeAhead(box, e, list, engine('getProjects', 'InvReview' + tables[list] + 'TableAJAX'), function (p) { box.value = p[0]; box.picked = l.selectedIndex; });
 }
 function GetItemsFS(box, kind, e) { typeAhead(box, e, 'lstMatch', kind == 'Act' ? engine('ActEngine', 'FeeSchActivityTable') : engine('ExpEngine', 'FeeSchSEmpTable')); }
 function GetItemsAC(box, e) { typeAhead(box, e, 'lstMatch', engine('ActEngine', 'cActivityIDGroupTableAjax')); }
