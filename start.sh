@@ -23,6 +23,7 @@ http {
   uwsgi_temp_path $RUN/uwsgi; scgi_temp_path $RUN/scgi;
   include /etc/nginx/mime.types;
   client_max_body_size 20m;
+  charset utf-8;
   server {
     listen 127.0.0.1:$PORT;
     root $WEB;

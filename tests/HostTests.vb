@@ -58,4 +58,12 @@ Public Class HostTests
         b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX1 [^""]*)""").Groups(1).Value, "txtUnits", "1", "ddMonth", month, "ddDay", "10", "ddYear", day.Year.ToString()))
         Assert.Equal(day.ToString("yyyy-MM-dd"), Site.Query("SELECT substr(ELDate, 1, 10) FROM ExpenseLog WHERE EmployeeID = 'HMD'").Rows(0)(0))
     End Sub
+
+    ''' <summary>Pages are sent as UTF-8 (the memorized invoice list's þ separators), and say so: a browser would read them as Latin-1.</summary>
+    <Fact>
+    Public Sub PagesSayTheyAreUtf8()
+        Using http As New Net.Http.HttpClient()
+            Assert.Equal("utf-8", http.GetAsync(Site.BaseUrl & "Default.aspx").Result.Content.Headers.ContentType.CharSet)
+        End Using
+    End Sub
 End Class
