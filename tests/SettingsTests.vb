@@ -494,6 +494,21 @@ Public Class SettingsTests
         b.Get("HelpSearch.aspx")
         Assert.Contains("<form method=""post"" action=""HelpSearch.aspx"" id=""form1"">", b.Html)
     End Sub
+
+    ' ---- ChangeID.aspx
+
+    <Fact>
+    Public Sub ChangeID_EstimateChangeNamesTheEstimate()
+        Dim b = Login()
+        Site.Query("DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
+        Site.Query("INSERT INTO Budget (BudgetID, BudgetGroupDesc, IsEstimate) VALUES ('SETQ1', 'Quote', -1)")
+        Dim label = If(Scalar("SELECT cFieldCaption FROM CustomLabel WHERE cTableName = 'Estimate' AND cFieldName = 'Caption'"), "Estimate")
+        b.Get("ChangeID.aspx")
+        b.PostBack("SelectIDtoChange$9", "", Fields("SelectIDtoChange", "Estimate"))
+        b.PostBack("lnkSave", "", Fields("txtOldID", "SETQ1", "txtNewID", "SETQ2"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM Budget WHERE BudgetID = 'SETQ2'"))
+        Assert.Contains("alert('" & label & " ID has been changed successfully.')", b.Html)
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>

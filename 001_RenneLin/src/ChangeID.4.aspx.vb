@@ -292,7 +292,7 @@ Partial Class ChangeID
 			If blnBudget = True Then
 				Alert.Show(Session("Budget_CustomLabel") & " ID has been changed successfully.")
 			Else
-				Alert.Show(Session("Budget_CustomLabel") & " ID has been changed successfully.")
+				Alert.Show(Session("Estimate_CustomLabel") & " ID has been changed successfully.")
 			End If
 
 		Catch excp As Exception
