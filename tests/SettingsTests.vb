@@ -509,6 +509,19 @@ Public Class SettingsTests
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM Budget WHERE BudgetID = 'SETQ2'"))
         Assert.Contains("alert('" & label & " ID has been changed successfully.')", b.Html)
     End Sub
+
+    ' ---- captions of settings and billing review fields
+
+    <Fact>
+    Public Sub Captions_NameTheGlobalSettingsAndBillingReviewFields()
+        Dim b = Login()
+        Dim html = b.Get("GlobalSettings.aspx")
+        Assert.Contains("<span id=""Label40"">Minimum time increment:</span>", html)
+        Assert.Contains("<span id=""lblInvoiceNo"">Last Invoice No:</span>", html)
+        Assert.Contains("<span id=""lblOutgoingserver"">Outgoing mail server:</span>", html)
+        html = b.Get("Billing/BR.aspx")
+        Assert.Contains("<span id=""lblConType"">Contract type:</span>", html)
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>

@@ -78,20 +78,20 @@
 </asp:GridView>
 <asp:Panel ID="pnlDetails" runat="server">
 <asp:Label ID="lblCurrentID" runat="server" />
-<asp:Label ID="lblProjectID" runat="server" /> <asp:Label ID="txtProjectID" runat="server" />
-<asp:Label ID="lblConType" runat="server" /> <asp:Label ID="txtConType" runat="server" />
-<asp:Label ID="lblConAmount" runat="server" /> <asp:Label ID="txtConAmount" runat="server" />
-<asp:Label ID="lblProjectName" runat="server" /> <asp:Label ID="txtProjectName" runat="server" />
-<asp:Label ID="lblManager" runat="server" /> <asp:Label ID="txtManager" runat="server" />
-<asp:Label ID="lblClientID" runat="server" /> <asp:Label ID="txtClientID" runat="server" />
-<asp:Label ID="lblBilled" runat="server" /> <asp:Label ID="txtBilled" runat="server" />
-<asp:Label ID="lblPaid" runat="server" /> <asp:Label ID="txtPaid" runat="server" />
-<asp:Label ID="lblOwed" runat="server" /> <asp:Label ID="txtOwed" runat="server" />
-<asp:Label ID="lblFixedFee" runat="server" /> <asp:Label ID="txtFixedFee" runat="server" />
-<asp:Label ID="lblRetainage" runat="server" /> <asp:Label ID="txtRetainage" runat="server" />
-<asp:Label ID="lblProjectRetainer" runat="server" /> <asp:Label ID="txtProjectRetainer" runat="server" />
-<asp:Label ID="lblClientRetainer" runat="server" /> <asp:Label ID="txtClientRetainer" runat="server" />
-<asp:Label ID="lblMST" runat="server" /> <asp:Label ID="txtMST" runat="server" />
+<asp:Label ID="lblProjectID" runat="server" Text="Project ID:" /> <asp:Label ID="txtProjectID" runat="server" />
+<asp:Label ID="lblConType" runat="server" Text="Contract type:" /> <asp:Label ID="txtConType" runat="server" />
+<asp:Label ID="lblConAmount" runat="server" Text="Contract amount:" /> <asp:Label ID="txtConAmount" runat="server" />
+<asp:Label ID="lblProjectName" runat="server" Text="Project name:" /> <asp:Label ID="txtProjectName" runat="server" />
+<asp:Label ID="lblManager" runat="server" Text="Manager:" /> <asp:Label ID="txtManager" runat="server" />
+<asp:Label ID="lblClientID" runat="server" Text="Client ID:" /> <asp:Label ID="txtClientID" runat="server" />
+<asp:Label ID="lblBilled" runat="server" Text="Billed:" /> <asp:Label ID="txtBilled" runat="server" />
+<asp:Label ID="lblPaid" runat="server" Text="Paid:" /> <asp:Label ID="txtPaid" runat="server" />
+<asp:Label ID="lblOwed" runat="server" Text="Owed:" /> <asp:Label ID="txtOwed" runat="server" />
+<asp:Label ID="lblFixedFee" runat="server" Text="Fixed fee:" /> <asp:Label ID="txtFixedFee" runat="server" />
+<asp:Label ID="lblRetainage" runat="server" Text="Retainage:" /> <asp:Label ID="txtRetainage" runat="server" />
+<asp:Label ID="lblProjectRetainer" runat="server" Text="Project retainer:" /> <asp:Label ID="txtProjectRetainer" runat="server" />
+<asp:Label ID="lblClientRetainer" runat="server" Text="Client retainer:" /> <asp:Label ID="txtClientRetainer" runat="server" />
+<asp:Label ID="lblMST" runat="server" Text="Service tax:" /> <asp:Label ID="txtMST" runat="server" />
 <asp:ListBox ID="lstDetails" runat="server" />
 </asp:Panel>
 </form>
