@@ -26,18 +26,18 @@
   <asp:CheckBox ID="chkTEAuto" runat="server" />
   <asp:ImageButton ID="cmdApplyAutoApproveTE" runat="server" AlternateText="Apply" />
   <asp:CheckBox ID="ichkAllowNegTE" runat="server" />
-  <asp:CheckBox ID="ichkDoNotShowTotals" runat="server" />
-  <asp:CheckBox ID="chkHNBEEI" runat="server" />
-  <asp:CheckBox ID="chkEvalTEBillableHrs" runat="server" />
-  <asp:CheckBox ID="ichkShowAHrs" runat="server" />
-  <asp:CheckBox ID="ichkShowBHrs" runat="server" />
-  <asp:CheckBox ID="chkAllowZeroHrTE" runat="server" />
-  <asp:CheckBox ID="ichkUseProjectCtrl" runat="server" />
+  <asp:CheckBox ID="ichkDoNotShowTotals" runat="server" Text="Do not show totals on entry pages" />
+  <asp:CheckBox ID="chkHNBEEI" runat="server" Text="Hide no-charge expense entries" />
+  <asp:CheckBox ID="chkEvalTEBillableHrs" runat="server" Text="Evaluate only billable hours against the contract amount" />
+  <asp:CheckBox ID="ichkShowAHrs" runat="server" Text="Show actual hours" />
+  <asp:CheckBox ID="ichkShowBHrs" runat="server" Text="Show billable hours" />
+  <asp:CheckBox ID="chkAllowZeroHrTE" runat="server" Text="Allow zero-hour time entries" />
+  <asp:CheckBox ID="ichkUseProjectCtrl" runat="server" Text="Use project control" />
   <asp:CheckBox ID="chkTnEentryEval" runat="server" />
   <asp:CheckBox ID="chkShowMemoOnInvoice" runat="server" />
-  <asp:CheckBox ID="chkHNBTEI" runat="server" />
+  <asp:CheckBox ID="chkHNBTEI" runat="server" Text="Hide no-charge time entries" />
   <asp:CheckBox ID="chkShowMemoOnJournal" runat="server" />
-  <asp:CheckBox ID="chkStartStopBHrs" runat="server" />
+  <asp:CheckBox ID="chkStartStopBHrs" runat="server" Text="Set the stop time from the billable hours" />
   <asp:Label ID="lblTEDateBefore" runat="server" />
   <asp:TextBox ID="itxtDateEntOlder" runat="server" />
   <asp:Label ID="lblTENumberDays1" runat="server" Text="days" />
@@ -50,7 +50,7 @@
   <asp:Label ID="Label40" runat="server" Text="Minimum time increment:" />
   <asp:TextBox ID="txtMinTIncVal" runat="server" />
   <asp:Label ID="Label43" runat="server" Text="(h:mm)" />
-  <asp:CheckBox ID="chkBHrsOnly" runat="server" />
+  <asp:CheckBox ID="chkBHrsOnly" runat="server" Text="Apply the minimum time increment to billable hours only" />
   <asp:Label ID="lblExpenseEntry" runat="server" />
   <asp:CheckBox ID="chkAppExpLog" runat="server" />
   <asp:ImageButton ID="cmdApplyAutoApproveEL" runat="server" AlternateText="Apply" />
@@ -173,7 +173,7 @@
 </asp:Panel>
 <asp:Panel ID="pnlMisc" runat="server" style="display:none">
   <asp:Label ID="lblBillingInvoice" runat="server" Text="Billing and Invoices:" />
-  <asp:CheckBox ID="ichkAutoCompleteProject" runat="server" />
+  <asp:CheckBox ID="ichkAutoCompleteProject" runat="server" Text="Mark projects completed when billed 100%" />
   <asp:Label ID="lblInvoiceNo" runat="server" Text="Last Invoice No:" />
   <asp:TextBox ID="itxtLastPrintInvoice" runat="server" />
   <asp:Label ID="lblLstVB" runat="server" />
@@ -184,14 +184,14 @@
   <asp:TextBox ID="txtAgingPeriod" runat="server" />
   <asp:Label ID="lblShowFields" runat="server" Text="Hide tax fields on entry pages:" />
   <asp:Label ID="Label42" runat="server" />
-  <asp:CheckBox ID="chkTETax1" runat="server" />
-  <asp:CheckBox ID="chkTETax2" runat="server" />
-  <asp:CheckBox ID="chkTETax3" runat="server" />
+  <asp:CheckBox ID="chkTETax1" runat="server" Text="Tax 1" />
+  <asp:CheckBox ID="chkTETax2" runat="server" Text="Tax 2" />
+  <asp:CheckBox ID="chkTETax3" runat="server" Text="Tax 3" />
   <asp:Label ID="Label41" runat="server" />
-  <asp:CheckBox ID="chkELTax1" runat="server" />
-  <asp:CheckBox ID="chkELTax2" runat="server" />
-  <asp:CheckBox ID="chkELTax3" runat="server" />
-  <asp:CheckBox ID="chkLogPath" runat="server" />
+  <asp:CheckBox ID="chkELTax1" runat="server" Text="Tax 1" />
+  <asp:CheckBox ID="chkELTax2" runat="server" Text="Tax 2" />
+  <asp:CheckBox ID="chkELTax3" runat="server" Text="Tax 3" />
+  <asp:CheckBox ID="chkLogPath" runat="server" Text="Log events" />
   <asp:Label ID="lblLogPath" runat="server" Text="Log file folder:" />
   <asp:TextBox ID="txtLogPath" runat="server" />
   <asp:Image ID="cmdBrowseLogPath" runat="server" AlternateText="..." />
@@ -205,23 +205,23 @@
 <asp:Panel ID="pnlMore" runat="server" style="display:none">
   <asp:Label ID="lblMaxRecords" runat="server" Text="Maximum records shown in lists:" />
   <asp:TextBox ID="itxtMaxRecords" runat="server" />
-  <asp:CheckBox ID="chkAutoIncrProjCode" runat="server" />
+  <asp:CheckBox ID="chkAutoIncrProjCode" runat="server" Text="Auto-increment project IDs, last ID:" />
   <asp:TextBox ID="txtAutoIncrProjCode" runat="server" />
   <asp:Label ID="lblAdditionalRules" runat="server" Text="Additional rules:" />
   <asp:CheckBox ID="chkDntDelInv" runat="server" />
-  <asp:CheckBox ID="chkContAmtIncTax" runat="server" />
+  <asp:CheckBox ID="chkContAmtIncTax" runat="server" Text="Contract amount includes tax" />
   <asp:CheckBox ID="chkMrkProCompWenBilled" runat="server" />
-  <asp:CheckBox ID="chkRevWrtUpWrtDwnWenInvRev" runat="server" />
+  <asp:CheckBox ID="chkRevWrtUpWrtDwnWenInvRev" runat="server" Text="Reverse write-ups and write-downs when an invoice is reversed" />
   <asp:CheckBox ID="chkShowProjMemoOnInv" runat="server" />
-  <asp:CheckBox ID="chkShowBillingThruOnInv" runat="server" />
-  <asp:CheckBox ID="chkAutoApplyRet" runat="server" />
-  <asp:CheckBox ID="chkVoidInvPayOnDel" runat="server" />
-  <asp:CheckBox ID="chkMSTExcludeServTax" runat="server" />
-  <asp:CheckBox ID="chkMETExcludeExpTax" runat="server" />
-  <asp:CheckBox ID="chkDisplayErrorMsg" runat="server" />
-  <asp:CheckBox ID="saveUpdateMsgAlerts" runat="server" />
-  <asp:CheckBox ID="chkApplyDiscountToPreTaxAmount" runat="server" />
-  <asp:CheckBox ID="chkAllowReceiveUnapprovedPO" runat="server" />
+  <asp:CheckBox ID="chkShowBillingThruOnInv" runat="server" Text="Show the billing through date on invoices" />
+  <asp:CheckBox ID="chkAutoApplyRet" runat="server" Text="Apply retainers automatically" />
+  <asp:CheckBox ID="chkVoidInvPayOnDel" runat="server" Text="Void invoices and payments when deleted" />
+  <asp:CheckBox ID="chkMSTExcludeServTax" runat="server" Text="New clients: exclude service item tax" />
+  <asp:CheckBox ID="chkMETExcludeExpTax" runat="server" Text="New clients: exclude expense item tax" />
+  <asp:CheckBox ID="chkDisplayErrorMsg" runat="server" Text="Display error messages" />
+  <asp:CheckBox ID="saveUpdateMsgAlerts" runat="server" Text="Turn off save and update message alerts" />
+  <asp:CheckBox ID="chkApplyDiscountToPreTaxAmount" runat="server" Text="Apply discounts to the pre-tax amount" />
+  <asp:CheckBox ID="chkAllowReceiveUnapprovedPO" runat="server" Text="Allow receiving unapproved purchase orders" />
 </asp:Panel>
 <asp:Panel ID="pnlMail" runat="server" style="display:none">
   <asp:Label ID="Label47" runat="server" Text="Outgoing mail (SMTP):" />

@@ -522,6 +522,15 @@ Public Class SettingsTests
         html = b.Get("Billing/BR.aspx")
         Assert.Contains("<span id=""lblConType"">Contract type:</span>", html)
     End Sub
+
+    <Fact>
+    Public Sub Captions_NameTheGlobalSettingsCheckBoxes()
+        Dim html = Login().Get("GlobalSettings.aspx")
+        Assert.Contains("<label for=""ichkShowBHrs"">Show billable hours</label>", html)
+        Assert.Contains("<label for=""chkTETax2"">Tax 2</label>", html)
+        Assert.Contains("<label for=""chkContAmtIncTax"">Contract amount includes tax</label>", html)
+        Assert.Contains("<label for=""chkAllowReceiveUnapprovedPO"">Allow receiving unapproved purchase orders</label>", html)
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>
