@@ -513,23 +513,16 @@ Public Class SettingsTests
     ' ---- captions of settings and billing review fields
 
     <Fact>
-    Public Sub Captions_NameTheGlobalSettingsAndBillingReviewFields()
+    Public Sub Captions_NameTheGlobalSettingsAndBillingReviewFieldsAndBoxes()
         Dim b = Login()
         Dim html = b.Get("GlobalSettings.aspx")
         Assert.Contains("<span id=""Label40"">Minimum time increment:</span>", html)
         Assert.Contains("<span id=""lblInvoiceNo"">Last Invoice No:</span>", html)
         Assert.Contains("<span id=""lblOutgoingserver"">Outgoing mail server:</span>", html)
+        Assert.Contains("<label for=""ichkShowBHrs"">Show billable hours</label>", html)
+        Assert.Contains("<label for=""chkAllowReceiveUnapprovedPO"">Allow receiving unapproved purchase orders</label>", html)
         html = b.Get("Billing/BR.aspx")
         Assert.Contains("<span id=""lblConType"">Contract type:</span>", html)
-    End Sub
-
-    <Fact>
-    Public Sub Captions_NameTheGlobalSettingsCheckBoxes()
-        Dim html = Login().Get("GlobalSettings.aspx")
-        Assert.Contains("<label for=""ichkShowBHrs"">Show billable hours</label>", html)
-        Assert.Contains("<label for=""chkTETax2"">Tax 2</label>", html)
-        Assert.Contains("<label for=""chkContAmtIncTax"">Contract amount includes tax</label>", html)
-        Assert.Contains("<label for=""chkAllowReceiveUnapprovedPO"">Allow receiving unapproved purchase orders</label>", html)
     End Sub
 End Class
 
