@@ -66,11 +66,19 @@ var stopWatch = {
         var s = document.getElementById('txtStartTime'), h = this.since.getHours();
         if (!s.value) s.value = (h % 12 || 12) + ':' + ('0' + this.since.getMinutes()).slice(-2) + ':' + ('0' + this.since.getSeconds()).slice(-2) + (h < 12 ? ' AM' : ' PM');
         this.tick = setInterval(function () { stopWatch.show(); }, 1000);
-        return false;
+        this.keep(); return false;
     },
     stop: function () {
-        if (this.since) { this.ms += new Date() - this.since; this.since = null; clearInterval(this.tick); this.show(); }
+        if (this.since) { this.ms += new Date() - this.since; this.since = null; clearInterval(this.tick); this.show(); this.keep(); }
         return false;
+    },
+    // The page posts back (project box, Log, New): the watch is kept in the window's session storage and taken up again on load, unless the page came back cleared.
+    keep: function () { sessionStorage.setItem('stopWatch', JSON.stringify({ since: this.since && +this.since, ms: this.ms })); },
+    resume: function () {
+        var t = document.getElementById('time'), s = JSON.parse(sessionStorage.getItem('stopWatch') || 'null');
+        if (!t || !s || t.value == '00:00:00') { sessionStorage.removeItem('stopWatch'); return; }
+        this.ms = s.ms;
+        if (s.since) { this.since = new Date(s.since); this.tick = setInterval(function () { stopWatch.show(); }, 1000); this.show(); }
     },
     show: function () {
         var ms = this.ms + (this.since ? new Date() - this.since : 0), s = Math.floor(ms / 1000);
@@ -78,6 +86,7 @@ var stopWatch = {
         document.getElementById('txtTime').value = (ms / 3600000).toFixed(2);
     }
 };
+window.addEventListener('load', function () { stopWatch.resume(); });
 // masters3
 function formValidation() {
     if (document.getElementById('txtEmployee').value && document.getElementById('txtProject').value) return true;

@@ -66,4 +66,13 @@ Public Class HostTests
             Assert.Equal("utf-8", http.GetAsync(Site.BaseUrl & "Default.aspx").Result.Content.Headers.ContentType.CharSet)
         End Using
     End Sub
+
+    ''' <summary>The timer keeps counting through the page's own postbacks (a project typed while it runs): the served script takes the watch up again on load.</summary>
+    <Fact>
+    Public Sub TimerScriptTakesTheRunningWatchUpAfterAPostBack()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("TimeExpense/WbfrmTimer.aspx")
+        Assert.Contains("__doPostBack(\&#39;txtempProj\&#39;", b.Html)
+        Assert.Contains("window.addEventListener('load', function () { stopWatch.resume(); });", b.Get("RenneLin.js"))
+    End Sub
 End Class
