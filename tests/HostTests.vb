@@ -24,11 +24,11 @@ Public Class HostTests
         Assert.Equal("Line one" & vbCrLf & "Line two", Site.Query("SELECT Notes FROM ProjectJournal WHERE ProjectID='HTJ1:'").Rows(0)(0))
     End Sub
 
-    ' HMEL has every right (the SUPERVISOR password), HMD no security rows; both log expenses on HMP1 against HMX1.
+    ' HMEL has every right (the SUPERVISOR password), HMD and HMM no security rows; they log expenses on HMP1 against HMX1 and HMX2 (with a markup).
     Private Const Mobile As String =
-        "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('HMEL', 'Mo', 'Active', 0), ('HMD', 'Day', 'Active', 0);" &
+        "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('HMEL', 'Mo', 'Active', 0), ('HMD', 'Day', 'Active', 0), ('HMM', 'Mark', 'Active', 0);" &
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType) VALUES ('HMP1', 'Host mobile', 'Active', 'Hourly');" &
-        "INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpMarkup, ExpBillable, IsInactive) VALUES ('HMX1', 'Fare', 20, 0, -1, 0);" &
+        "INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpMarkup, ExpBillable, IsInactive) VALUES ('HMX1', 'Fare', 20, 0, -1, 0), ('HMX2', 'Hotel', 50, 15, -1, 0);" &
         "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46) INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'HMEL', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) ELSE '' END || replace(hex(zeroblob(55)), '00', '1|') FROM n"
 
     ''' <summary>Security on, a user with every right (expense log right 13: dates beyond the limits) logs an expense two years back on the mobile page (the default limit is 365 days).</summary>
@@ -74,5 +74,17 @@ Public Class HostTests
         b.Get("TimeExpense/WbfrmTimer.aspx")
         Assert.Contains("__doPostBack(\&#39;txtempProj\&#39;", b.Html)
         Assert.Contains("window.addEventListener('load', function () { stopWatch.resume(); });", b.Get("RenneLin.js"))
+    End Sub
+
+    ''' <summary>On the mobile expense page the user picks an expense with a markup (the markup box still shows the first expense's, as loaded) and saves.</summary>
+    <Fact>
+    Public Sub MobileExpenseTakesThePickedExpensesMarkup()
+        Session.LoginAndSeed(Site, Mobile)
+        Dim b = Site.NewClient()
+        b.Get("Mobile/Default.aspx")
+        b.Click("bn_login", Session.Fields("Txt_Userid", "HMM", "Txt_Passcode", "HMM"))
+        b.Get("Mobile/mAddEditEL.aspx")
+        b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX2 [^""]*)""").Groups(1).Value, "txtUnits", "1"))
+        Assert.Equal(15D, CDec(Site.Query("SELECT ELMarkup FROM ExpenseLog WHERE ExpID = 'HMX2'").Rows(0)(0)))
     End Sub
 End Class

@@ -81,6 +81,7 @@ Partial Public Class mAddEditEL
                     chkBillable.Checked = False
                 End If
                 txtMU.Text = ddExpID.SelectedItem.Text.Split(CType(" ", Char))(8)
+                Session("PreviousMarkUP") = txtMU.Text
             End If
 
             '~~~~~~~~~~~~~~~~~~~~~~Set Subconstractor~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
