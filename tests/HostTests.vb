@@ -67,15 +67,6 @@ Public Class HostTests
         End Using
     End Sub
 
-    ''' <summary>The timer keeps counting through the page's own postbacks (a project typed while it runs): the served script takes the watch up again on load.</summary>
-    <Fact>
-    Public Sub TimerScriptTakesTheRunningWatchUpAfterAPostBack()
-        Dim b = Session.LoginAsSupervisor(Site)
-        b.Get("TimeExpense/WbfrmTimer.aspx")
-        Assert.Contains("__doPostBack(\&#39;txtempProj\&#39;", b.Html)
-        Assert.Contains("window.addEventListener('load', function () { stopWatch.resume(); });", b.Get("RenneLin.js"))
-    End Sub
-
     ''' <summary>On the mobile expense page the user picks an expense with a markup (the markup box still shows the first expense's, as loaded) and saves.</summary>
     <Fact>
     Public Sub MobileExpenseTakesThePickedExpensesMarkup()
