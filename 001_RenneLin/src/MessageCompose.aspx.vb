@@ -413,6 +413,7 @@ Partial Public Class Message_MessageCompose
 
         If Session("giMS_AllowSend") = False Then
             cmdSend.Enabled = False
+            lnkSend.Enabled = False
         End If
 
     End Sub
