@@ -320,4 +320,25 @@ Public Class StartupTests
         Session.LoginAsSupervisor(Site)
         Session.WithSecurityOn(Site, Sub() Session.LoginAsSupervisor(Site))
     End Sub
+    <Fact>
+    Public Sub SampleDataFilePrintsAJointInvoiceWithItsDefaultTemplate()
+        Using fresh As New Site()
+            ' The site's own sample file, opened as an existing data file (Open the sample copies it once per machine).
+            Dim b = fresh.NewClient()
+            b.Get("Default.aspx")
+            b.Click("cmdOK", Fields("radCompanyFileOptions", "0"))
+            b.Click("cmdOK", Fields("txtDatabaseName", Path.Combine(fresh.Root, "Admin/Setting/Sample_Datafile2010.mdb")))
+            b.Click("cmdOK", Fields("txtID", "SUPERVISOR", "txtPW", Session.Password))
+            fresh.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) " &
+                        "VALUES ('{5A000000-0000-0000-0000-000000000001}', 'EMP1', 'PROJ1:', 'CONSULT:GEN', '2025-03-03 00:00:00', 2, 2, 100, -1, -1, 1, 'N', '2025-03-03 00:00:00')")
+            b.Get("Billing/BR.aspx")
+            b.PostBack("lnkRefresh", "", Fields("txtIDFrom", "CLIENT1", "txtIDTo", "CLIENT1", "cmbPeriod", "Custom", "txtDateFrom", "3/1/2025", "txtDateTo", "3/31/2025"))
+            b.PostBack("lnkProcess", "", Fields("gridBR$ctl02$chkBill", "on", "gridBR$ctl02$chkJoint", "on"))
+            b.Get("Billing/InvReview.aspx")
+            b.PostBack("lnkRefresh")
+            b.PostBack("gridIR$ctl02$lnkSelect")
+            b.PostBack("lnkPrint")
+            Assert.Contains("Report_View.aspx", b.Html)
+        End Using
+    End Sub
 End Class

@@ -23,3 +23,14 @@ INSERT INTO ClientGroupDetail (CGDetailID, ClientID, CGID, LastUpdated) VALUES (
 INSERT INTO EmployeeGroupDetail (EGDetailID, EmployeeID, EGID, LastUpdated) VALUES ('{23AC80DB-0C54-4CFC-B5D4-173EEE57BABF}', 'EMP1', 'ALL', '2010-01-01 00:00:00');
 INSERT INTO ExpenseGroupDetail (XGDetailID, ExpID, XGID, LastUpdated) VALUES ('{D2CB60BA-9946-4A6C-B2E9-42AA920BE5E3}', 'TRAVEL:GEN', 'ALL', '2010-01-01 00:00:00');
 INSERT INTO ProjectGroupDetail (PGDetailID, ProjectID, PGID, LastUpdated) VALUES ('{54F019A6-DAEF-491E-B1CA-CC1DD91D7E5C}', 'PROJ1:', 'ALL', '2010-01-01 00:00:00');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_FIXEDINV', 'Fixed Invoices\Fixed Invoice.rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_HOURLYINV', 'Hourly Invoices\Hourly Invoice(acc sum).rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_HNTEINV', 'Hourly Invoices\Hourly Invoice(acc sum).rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_MARKETINGINV', 'Hourly Invoices\Hourly Invoice(acc sum).rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_OVERHEADINV', 'Hourly Invoices\Hourly Invoice(acc sum).rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_PERCENTAGEINV', 'Fixed Invoices\Fixed Invoice.rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_RECURRINGINV', 'Fixed Invoices\Fixed Invoice.rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_RNTEINV', 'Fixed Invoices\Fixed Invoice.rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_MANUALINV', 'Manual Invoices\Manual Invoice.rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_JOINTINV', 'Joint Invoices\Joint Invoice.rpc');
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('REPORTS_COSTPLUSINV', 'Cost Plus Invoices\Cost Plus(by emp title).rpc');
