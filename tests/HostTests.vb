@@ -24,9 +24,9 @@ Public Class HostTests
         Assert.Equal("Line one" & vbCrLf & "Line two", Site.Query("SELECT Notes FROM ProjectJournal WHERE ProjectID='HTJ1:'").Rows(0)(0))
     End Sub
 
-    ' HMEL has every right (the SUPERVISOR password), HMD and HMM no security rows; they log expenses on HMP1 against HMX1 and HMX2 (with a markup).
+    ' HMEL has every right (the SUPERVISOR password), HMD no security rows; they log expenses on HMP1 against HMX1 and HMX2 (with a markup).
     Private Const Mobile As String =
-        "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('HMEL', 'Mo', 'Active', 0), ('HMD', 'Day', 'Active', 0), ('HMM', 'Mark', 'Active', 0);" &
+        "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('HMEL', 'Mo', 'Active', 0), ('HMD', 'Day', 'Active', 0);" &
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType) VALUES ('HMP1', 'Host mobile', 'Active', 'Hourly');" &
         "INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpMarkup, ExpBillable, IsInactive) VALUES ('HMX1', 'Fare', 20, 0, -1, 0), ('HMX2', 'Hotel', 50, 15, -1, 0);" &
         "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46) INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'HMEL', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) ELSE '' END || replace(hex(zeroblob(55)), '00', '1|') FROM n"
@@ -45,9 +45,9 @@ Public Class HostTests
         Assert.Equal(Today.AddYears(-2).ToString("yyyy-MM-dd"), Site.Query("SELECT substr(ELDate, 1, 10) FROM ExpenseLog WHERE EmployeeID = 'HMEL'").Rows(0)(0))
     End Sub
 
-    ''' <summary>On the mobile expense page the user picks last month, then the 10th (a browser posts the month as it is picked only if the list posts back), and saves.</summary>
+    ''' <summary>On the mobile expense page the user picks last month, then the 10th (a browser posts the month as it is picked only if the list posts back), and an expense with a markup (the markup box still shows the first expense's, as loaded), and saves.</summary>
     <Fact>
-    Public Sub MobileExpenseKeepsTheDayPickedAfterTheMonth()
+    Public Sub MobileExpenseKeepsTheDayPickedAfterTheMonthAndThePickedExpensesMarkup()
         Session.LoginAndSeed(Site, Mobile)
         Dim b = Site.NewClient()
         b.Get("Mobile/Default.aspx")
@@ -55,8 +55,8 @@ Public Class HostTests
         b.Get("Mobile/mAddEditEL.aspx")
         Dim day = New Date(Today.AddMonths(-1).Year, Today.AddMonths(-1).Month, 10), month = day.ToString("MMM", Globalization.CultureInfo.InvariantCulture)
         If b.Html.Contains("<select name=""ddMonth"" onchange=") Then b.PostBack("ddMonth", "", Session.Fields("ddMonth", month))
-        b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX1 [^""]*)""").Groups(1).Value, "txtUnits", "1", "ddMonth", month, "ddDay", "10", "ddYear", day.Year.ToString()))
-        Assert.Equal(day.ToString("yyyy-MM-dd"), Site.Query("SELECT substr(ELDate, 1, 10) FROM ExpenseLog WHERE EmployeeID = 'HMD'").Rows(0)(0))
+        b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX2 [^""]*)""").Groups(1).Value, "txtUnits", "1", "ddMonth", month, "ddDay", "10", "ddYear", day.Year.ToString()))
+        Assert.Equal({day.ToString("yyyy-MM-dd"), "15"}, Site.Query("SELECT substr(ELDate, 1, 10), ELMarkup * 1 FROM ExpenseLog WHERE EmployeeID = 'HMD'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
     End Sub
 
     ''' <summary>Pages are sent as UTF-8 (the memorized invoice list's þ separators), and say so: a browser would read them as Latin-1.</summary>
@@ -65,17 +65,5 @@ Public Class HostTests
         Using http As New Net.Http.HttpClient()
             Assert.Equal("utf-8", http.GetAsync(Site.BaseUrl & "Default.aspx").Result.Content.Headers.ContentType.CharSet)
         End Using
-    End Sub
-
-    ''' <summary>On the mobile expense page the user picks an expense with a markup (the markup box still shows the first expense's, as loaded) and saves.</summary>
-    <Fact>
-    Public Sub MobileExpenseTakesThePickedExpensesMarkup()
-        Session.LoginAndSeed(Site, Mobile)
-        Dim b = Site.NewClient()
-        b.Get("Mobile/Default.aspx")
-        b.Click("bn_login", Session.Fields("Txt_Userid", "HMM", "Txt_Passcode", "HMM"))
-        b.Get("Mobile/mAddEditEL.aspx")
-        b.Click("cmdSave", Session.Fields("ddProjID", "HMP1 |. Host mobile", "ddExpID", Regex.Match(b.Html, "value=""(HMX2 [^""]*)""").Groups(1).Value, "txtUnits", "1"))
-        Assert.Equal(15D, CDec(Site.Query("SELECT ELMarkup FROM ExpenseLog WHERE ExpID = 'HMX2'").Rows(0)(0)))
     End Sub
 End Class
