@@ -282,4 +282,15 @@ Public Class ReportsTests
         Assert.Contains("alert('Please Enter Valid Date(s).')", b.Html)
         Assert.DoesNotContain("Report_View.aspx", b.Html)
     End Sub
+    ''' <summary>Find's results sorted by a column keep that order on the next page.</summary>
+    <Fact>
+    Public Sub FindResultsKeepTheSortOnTheNextPage()
+        Dim b = LoginAndSeed(Site, String.Join(";", Enumerable.Range(1, 20).Select(Function(i) String.Format("INSERT INTO Client (ClientID, ClientCompany) VALUES ('FRS{0:00}', 'Firm {1}')", i, ChrW(85 - i)))))
+        b.Get("Wbfrm_Find.aspx")
+        b.PostBack("cmdSearch", "", Fields("lb_DataTables", "Client", "ddl_values", "ClientID", "ckb_1", "on", "txt_keyword1", "FRS"))
+        Assert.EndsWith("Wbfrm_result.aspx", b.Url)
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Company<").Groups(1).Value)
+        b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">&gt;<").Groups(1).Value)
+        Assert.Equal(Enumerable.Range(1, 10).Reverse().Select(Function(i) "FRS" & i.ToString("00")), Regex.Matches(b.Html, ">(FRS\d\d)<").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
+    End Sub
 End Class

@@ -116,6 +116,7 @@ Partial Public Class Wbfrm_result
             dt = ControlHoursChecker.gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), ls_sql_string)
             dt.DefaultView.Sort = sortExpression
             dt = dt.DefaultView.ToTable()
+            Session("dv_Find") = dt.DefaultView
             gridResults.DataSource = dt
             gridResults.DataBind()
         Catch ex As Exception
