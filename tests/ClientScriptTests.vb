@@ -36,14 +36,8 @@ Public Class ClientScriptTests
     ' the link kept its __doPostBack, and clicking it sent the message.
     <Fact>
     Public Sub MessageComposeWithoutSendRightOffersNoSendLink()
-        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('MSGNS', 'No send', 'Active');" &
-            "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46), r(s) AS (SELECT replace(hex(zeroblob(55)), '00', '1|')) " &
-            "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'MSGNS', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) || s WHEN 37 THEN '1|0|1|' ELSE s END FROM n, r")
-        Dim b = Site.NewClient()
-        Session.WithSecurityOn(Site, Sub()
-            b.Get("Default.aspx")
-            b.Click("cmdOK", Fields("txtID", "MSGNS", "txtPW", Session.Password))
-        End Sub)
+        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('MSGNS', 'No send', 'Active');" & Session.SecurityRows("MSGNS", 37, 1))
+        Dim b = Session.LoginWithSecurityOn(Site, "MSGNS")
         b.Get("Message/MessageCompose.aspx")
         Assert.Matches("<a id=""lnkSend""[^>]*>Send</a>", b.Html)
         Assert.DoesNotMatch("<a id=""lnkSend""[^>]*href", b.Html)

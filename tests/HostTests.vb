@@ -25,11 +25,11 @@ Public Class HostTests
     End Sub
 
     ' HMEL has every right (the SUPERVISOR password), HMD no security rows; they log expenses on HMP1 against HMX1 and HMX2 (with a markup).
-    Private Const Mobile As String =
+    Private Shared ReadOnly Mobile As String =
         "INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('HMEL', 'Mo', 'Active', 0), ('HMD', 'Day', 'Active', 0);" &
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType) VALUES ('HMP1', 'Host mobile', 'Active', 'Hourly');" &
         "INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpMarkup, ExpBillable, IsInactive) VALUES ('HMX1', 'Fare', 20, 0, -1, 0), ('HMX2', 'Hotel', 50, 15, -1, 0);" &
-        "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46) INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'HMEL', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) ELSE '' END || replace(hex(zeroblob(55)), '00', '1|') FROM n"
+        Session.SecurityRows("HMEL")
 
     ''' <summary>Security on, a user with every right (expense log right 13: dates beyond the limits) logs an expense two years back on the mobile page (the default limit is 365 days).</summary>
     <Fact>

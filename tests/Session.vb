@@ -49,6 +49,27 @@ Public Class Session
         End Try
     End Sub
 
+    ''' <summary>
+    ''' SQL giving a user a security row for each module 0-46 with every right (module 0 after SUPERVISOR's password, so the
+    ''' user logs in with it); with a module and a flag (from 0) given, that one right is denied.
+    ''' </summary>
+    Public Shared Function SecurityRows(id As String, Optional moduleId As Integer = -1, Optional flag As Integer = 0) As String
+        Return "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46), r(s) AS (SELECT replace(hex(zeroblob(55)), '00', '1|')) " &
+            "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT '" & id & "', i, " &
+            "CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) ELSE '' END || " &
+            "CASE i WHEN " & moduleId & " THEN substr(s, 1, " & 2 * flag & ") || '0' || substr(s, " & 2 * flag + 2 & ") ELSE s END FROM n, r"
+    End Function
+
+    ''' <summary>Returns a browser logged in as the user (SUPERVISOR's password) with security on for that login.</summary>
+    Public Shared Function LoginWithSecurityOn(site As Site, id As String) As Browser
+        Dim b = site.NewClient()
+        WithSecurityOn(site, Sub()
+            b.Get("Default.aspx")
+            b.Click("cmdOK", Fields("txtID", id, "txtPW", Password))
+        End Sub)
+        Return b
+    End Function
+
     ''' <summary>Form fields from name, value pairs.</summary>
     Public Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
         Dim d = New Dictionary(Of String, String)

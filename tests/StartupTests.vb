@@ -301,14 +301,8 @@ Public Class StartupTests
     <Fact>
     Public Sub SecurityOnUserWithoutExpenseLogRightsGetsTheMenuAlertAndThePermissionMessage()
         ' SECEL has every right but the expense log (main right 10); the SUPERVISOR row's first flag turns security on
-        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('SECEL', 'Sec', 'Active');" &
-            "WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 46), r(s) AS (SELECT replace(hex(zeroblob(55)), '00', '1|')) " &
-            "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'SECEL', i, CASE i WHEN 0 THEN (SELECT substr(Settings, 1, instr(Settings, '|')) FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) || substr(s, 1, 20) || '0' || substr(s, 22) ELSE s END FROM n, r")
-        Dim b = Site.NewClient()
-        Session.WithSecurityOn(Site, Sub()
-            b.Get("Default.aspx")
-            b.Click("cmdOK", Fields("txtID", "SECEL", "txtPW", Session.Password))
-        End Sub)
+        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('SECEL', 'Sec', 'Active');" & Session.SecurityRows("SECEL", 0, 10))
+        Dim b = Session.LoginWithSecurityOn(Site, "SECEL")
         Assert.Contains("showSecurityAlert(&#39;Simple Expense Log&#39;)", b.Html)
         Assert.Contains("pageLoadfromTabs(&#39;UserPreference.aspx&#39;", b.Html)
         b.Get("TimeExpense/SimpleEL.aspx")
@@ -320,6 +314,7 @@ Public Class StartupTests
         Session.LoginAsSupervisor(Site)
         Session.WithSecurityOn(Site, Sub() Session.LoginAsSupervisor(Site))
     End Sub
+
     <Fact>
     Public Sub SampleDataFilePrintsAJointInvoiceWithItsDefaultTemplate()
         Using fresh As New Site()

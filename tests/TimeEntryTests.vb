@@ -94,14 +94,9 @@ Public Class TimeEntryTests
         ' TE9 is held to the date limits (time card right 12 off): 3650 days back, 365 ahead by default.
         Login()
         Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('TE9', 'Emp9', 'Active')")
-        Site.Query("WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 55), r(s) AS (SELECT replace(hex(zeroblob(55)), '00', '1|')) " &
-                   "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) SELECT 'TE9', i, CASE i WHEN 0 THEN (SELECT Settings FROM SecurityTable WHERE EmployeeID = 'SUPERVISOR' AND ModuleID = 0) WHEN 8 THEN substr(s, 1, 24) || '0' || substr(s, 26) ELSE s END FROM n, r")
+        Site.Query(Session.SecurityRows("TE9", 8, 12))
         Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('FRMTIMECARD_TEDATELIMIT', '3650')")
-        Dim b = Site.NewClient()
-        Session.WithSecurityOn(Site, Sub()
-            b.Get("Default.aspx")
-            b.Click("cmdOK", Fields("txtID", "TE9", "txtPW", Session.Password))
-        End Sub)
+        Dim b = Session.LoginWithSecurityOn(Site, "TE9")
         Dim day = Today.AddDays(-400)
         b.Get("TimeExpense/SimpleTE.aspx")
         b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "TE9", "ddMonth", day.Month.ToString(), "ddDay", day.Day.ToString(), "ddYear", day.Year.ToString()))
