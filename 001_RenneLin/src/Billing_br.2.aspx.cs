@@ -19,7 +19,7 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 		OleDbDataAdapter da = default(OleDbDataAdapter);
 		Guid lastPayID = default(Guid);
 		string lastPayDate = null;
-		long hours = 0;
+		double hours = 0;
 		DataSet ds = new DataSet();
 		OleDbCommand cm = new OleDbCommand();
 		string dataFormat = Conversions.ToString(Session["NumberFormat"]).Replace(",", ".");
@@ -184,9 +184,9 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 			cm.CommandText = mySQL;
 			if (!Information.IsDBNull(cm.ExecuteScalar()))
 			{
-				// ToLong rounds the summed hours to a whole number, so 7.5 hours is stored as 8
-				// (banker's rounding) before it reaches calcHoursWorked.
-				hours = Conversions.ToLong(cm.ExecuteScalar());
+				// The summed hours keep their fractional part, so 7.5 hours stays 7.5 when it
+				// reaches calcHoursWorked.
+				hours = Conversions.ToDouble(cm.ExecuteScalar());
 			}
 
 			calcHoursWorked = 0;
@@ -217,9 +217,9 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 			cm.CommandText = mySQL;
 			if (!System.Convert.IsDBNull(cm.ExecuteScalar()))
 			{
-				// The billable amount also passes through a long, so cents are rounded away:
-				// 123.45 becomes 123.
-				hours = Conversions.ToLong(Strings.FormatNumber(cm.ExecuteScalar(), 2));
+				// The billable amount is rounded to two decimals, so cents are kept:
+				// 123.45 stays 123.45.
+				hours = Math.Round(Conversions.ToDouble(cm.ExecuteScalar()), 2, MidpointRounding.AwayFromZero);
 				amtUnbilled = hours;
 			}
 			else
@@ -232,11 +232,11 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 			mySQL = mySQL + "WHERE (((ExpenseLog.TransactionID)= '" + transaction.ToString() + "') AND ";
 			mySQL += "((ExpenseLog.ElBilled)='P'));";
 
-			// cm.CommandText still holds the time-entry amount query here, so the scalar read is
-			// that query again.
+			// cm.CommandText is set to the expense query before the scalar read.
+			cm.CommandText = mySQL;
 			if (!System.Convert.IsDBNull(cm.ExecuteScalar()))
 			{
-				hours = Conversions.ToLong(cm.ExecuteScalar());
+				hours = Conversions.ToDouble(cm.ExecuteScalar());
 				amtUnbilled = amtUnbilled + hours;
 			}
 
@@ -335,6 +335,7 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 					// compute the mid-point in the invoice number;
 					iPos1 = checked((int)System.Math.Round((strInv[i].Length - 1) / 2d));
 					// parse the beginning of the invoice number for the right-most letter;
+					jPos1 = -1;
 					for (jPos = iPos1; jPos >= 0; jPos += -1)
 					{
 						kPos = Strings.Asc(strInv[i].Substring(jPos, 1));
@@ -359,8 +360,8 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 							break;
 						}
 					}
-					// jPos1 keeps its value from earlier invoice numbers when no letter is found
-					// left of the mid-point, since it is not reset per number.
+					// jPos1 stays -1 when no letter is found left of the mid-point, so the
+					// digits start at the beginning of the number.
 					jPos1 = checked(jPos1 + 1);
 					if (lPos < jPos1)
 					{
@@ -486,14 +487,14 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 					break;
 				}
 				string mySQL;
-				// The percentage is built into the SQL text with the current culture's number
-				// format; only the ProjectID is a parameter.
-				mySQL = "UPDATE PROJECT SET PercentComplete = " + Conversions.ToString(Convert.ToDouble(fs_PercentComplete[i])) + " WHERE ";
+				// The percentage and the ProjectID are both passed as parameters.
+				mySQL = "UPDATE PROJECT SET PercentComplete = ? WHERE ";
 				mySQL = mySQL + "ProjectID = ?;";
 
 				OleDbCommand withBlock1 = cn;
 				withBlock1.CommandText = mySQL;
 				withBlock1.Parameters.Clear();
+				withBlock1.Parameters.AddWithValue("@PercentComplete", Convert.ToDouble(fs_PercentComplete[i]));
 				withBlock1.Parameters.AddWithValue("@ProjectID", fs_ProjID[i]);
 				withBlock1.ExecuteNonQuery();
 
