@@ -286,7 +286,7 @@ public partial class Billing_br
 					fs_ProjMgr[i] = row["EmployeeID"] + "";
 					fs_Row[i] = i.ToString();
 
-					fs_ProjectFixedFee[i] = Conversions.ToString(row["FixedFee"]);
+					fs_ProjectFixedFee[i] = Information.IsDBNull(row["FixedFee"]) ? "0" : Conversions.ToString(row["FixedFee"]);
 					strDue = "SELECT TransactionTable.ProjectID, Sum(TransactionTable.TransactionInvBillAmt)";
 					strDue = strDue + " AS SumOfTransactionInvBillAmt, Sum(TransactionPayAmtApplied) AS AmtPaid, ";
 					strDue = strDue + " SUM(TransactionTable.ServiceAmt) AS ServiceAmtBilledtoDate, ";
@@ -410,8 +410,8 @@ public partial class Billing_br
 					fs_ClientRetAvail[i] = (gf_GetClientRetainerPaid(fs_ClientID[i]) - gf_GetClientRetainerApplied(fs_ClientID[i])).ToString();
 					//  Get Latest date of invoices or invoice receipts applied
 					strDue = "SELECT Max(TransactionTable.InvoiceDate) AS TDate, TransactionTable.ProjectID";
-					strDue = strDue + " From TransactionTable Where (((TransactionTable.TransactionInvBillAmt) > 0))";
-					strDue = strDue + " OR (TransactionTable.InvRetainerAmtApplied > 0)";
+					strDue = strDue + " From TransactionTable Where ((((TransactionTable.TransactionInvBillAmt) > 0))";
+					strDue = strDue + " OR (TransactionTable.InvRetainerAmtApplied > 0))";
 					strDue = strDue + " AND (TransactionTable.IsLateFeeInvoice IS NULL OR TransactionTable.IsLateFeeInvoice = 0) ";
 					strDue = strDue + " GROUP BY TransactionTable.ProjectID HAVING (((TransactionTable.ProjectID)='" + pid.Replace("'", "''") + "'));";
 					if (dsTemp.Tables["Reccurring"] != null)
