@@ -102,7 +102,7 @@ public partial class Billing_br : System.Web.UI.Page {
             vPeriod = _with3.cmbPeriod.SelectedValue.ToString().ToUpper();
             if ((vPeriod ?? "") == "ALL") {
                 _with3.txtDateFrom.Text = RenneLin.mdlGProc.gf_ConvertDateToString("1", "1", "1980");
-                _with3.txtDateTo.Text = RenneLin.mdlGProc.gf_ConvertDateToString("1", "1", "2020");
+                _with3.txtDateTo.Text = RenneLin.mdlGProc.gf_ConvertDateToString("1", "1", Conversions.ToString(Math.Max(2020, DateTime.Today.Year + 1)));
             } else if ((vPeriod ?? "") == "THIS MONTH") {
                 vRunDate = DateAndTime.Now;
                 // The round trip through a string keeps the time of day, so the derived dates
