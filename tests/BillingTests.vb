@@ -42,7 +42,12 @@ Public Class BillingTests
         "INSERT INTO FeeScheduleDetailExp (FSCounter, FSExpID, ExpID, Amount, FSExpMarkup) VALUES ('{BBBBBBBB-2222-0000-0000-000000000001}', 'BLEFS0', 'BLX', 0.65, 10), ('{BBBBBBBB-2222-0000-0000-000000000002}', 'BLEFS0', 'BLY', 40, 15);" &
         "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC13', 'Client 13', 'Active');" &
         "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID) VALUES ('BLP16', 'Sixteen', 'Active', 'Fixed', 1000, 'BLC13', 'BLE1'), ('BLP17', 'Seventeen', 'Active', 'Fixed', 1000, 'BLC6', 'BLE1');" &
-        "INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDDate, BSDAmount) VALUES ('{BBBBBBBB-3333-0000-0000-000000000001}', 'BLP16', 1, '2025-03-15 00:00:00', 400), ('{BBBBBBBB-3333-0000-0000-000000000002}', 'BLP17', 1, '2025-03-15 00:00:00', 400)"
+        "INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDDate, BSDAmount) VALUES ('{BBBBBBBB-3333-0000-0000-000000000001}', 'BLP16', 1, '2025-03-15 00:00:00', 400), ('{BBBBBBBB-3333-0000-0000-000000000002}', 'BLP17', 1, '2025-03-15 00:00:00', 400);" &
+        "INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC14', 'Client 14', 'Active');" &
+        "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID, ProjectBillSchedRecurrAmt, FixedFee) VALUES ('BLP18', 'Eighteen', 'Active', 'Recurring', 'BLC14', 'BLE1', 100, NULL);" &
+        "INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, IsLateFeeInvoice) VALUES " &
+        "('{BBBBBBBB-4444-0000-0000-000000000001}', 'BLP18', 'BLC14', 'BL18', strftime('%Y-%m-%d 00:00:00', 'now', 'start of month', '-2 months'), 100, 0)," &
+        "('{BBBBBBBB-4444-0000-0000-000000000002}', 'BLP18', 'BLC14', 'BL18L', strftime('%Y-%m-%d 00:00:00', 'now', 'start of month'), 5, -1)"
 
     Public Sub New(site As Site)
         Me.Site = site
@@ -182,6 +187,13 @@ Public Class BillingTests
         Assert.Contains("alert('You must enter a Client ID before generating bills.')", b.Html)
         b = Review("BLC11")
         Assert.Contains("alert('Web Suite found 1 Un-Approved Time Record(s) that are within the time\nperiod", b.Html)
+    End Sub
+
+    ' Billed two months ago, and a late fee this month: the late fee is no bill of the recurrence, so two months are due.
+    <Fact>
+    Public Sub BillingReviewListsARecurringProjectDueSinceItsLastBill()
+        Dim b = Review("BLC14")
+        Assert.Equal("200", Box(b, "gridBR$ctl02$txtAmtNextDue"))
     End Sub
 
     <Fact>

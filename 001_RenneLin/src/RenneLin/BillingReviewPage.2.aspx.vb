@@ -271,7 +271,8 @@ Partial Public Class BillingReviewPage
                     fs_ProjMgr(itemp) = lrow("EmployeeID") & ""
                     fs_Row(itemp) = itemp
 
-                    fs_ProjectFixedFee(itemp) = lrow("FixedFee")
+                    fs_ProjectFixedFee(itemp) = lrow("FixedFee") & ""
+                    If fs_ProjectFixedFee(itemp) = "" Then fs_ProjectFixedFee(itemp) = "0"
 
                     '*****  -- Let's also see if this project has received any billings to date.
                     '*****  -- COPY OF QUERY IN MAIN INVOICING MODULE.
@@ -385,8 +386,8 @@ Partial Public Class BillingReviewPage
                     fs_ClientRetAvail(itemp) = Decimal.Subtract(gf_GetClientRetainerPaid((fs_ClientID(itemp))), gf_GetClientRetainerApplied((fs_ClientID(itemp)))).ToString()
                     '  -- Get the last billing date for Recurring project only now.
                     sBillSelect = "SELECT Max(TransactionTable.InvoiceDate) AS TDate, TransactionTable.ProjectID"
-                    sBillSelect += " From TransactionTable Where (((TransactionTable.TransactionInvBillAmt) > 0))"
-                    sBillSelect += " OR (TransactionTable.InvRetainerAmtApplied > 0)"
+                    sBillSelect += " From TransactionTable Where ((((TransactionTable.TransactionInvBillAmt) > 0))"
+                    sBillSelect += " OR (TransactionTable.InvRetainerAmtApplied > 0))"
                     sBillSelect += " AND (TransactionTable.IsLateFeeInvoice IS NULL OR TransactionTable.IsLateFeeInvoice = 0) "
                     sBillSelect += " GROUP BY TransactionTable.ProjectID HAVING (((TransactionTable.ProjectID)=?));"
                     If tempDataSet.Tables("Reccurring") IsNot Nothing Then
