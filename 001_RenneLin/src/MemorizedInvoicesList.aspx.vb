@@ -809,7 +809,7 @@ Partial Public Class Billing_MemorizedInvoicesList
         Dim lg_PayId As Guid
         Dim ls_SQLStmt As String
 
-        Dim ln_Retainer As Int64
+        Dim ln_Retainer As Double
 
         Dim ls_PayMeth As String
 
@@ -1070,6 +1070,7 @@ Partial Public Class Billing_MemorizedInvoicesList
             ls_SQLStmt = ls_SQLStmt + "From ExpenseLog "
             ls_SQLStmt = ls_SQLStmt + "WHERE (((ExpenseLog.TransactionID)= '" + transaction.ToString() + "') AND "
             ls_SQLStmt = ls_SQLStmt + "((ExpenseLog.ElBilled)='P'));"
+            lcmd_CalcInvTotalsSQL.CommandText = ls_SQLStmt
             If Not IsDBNull(lcmd_CalcInvTotalsSQL.ExecuteScalar()) Then
                 ln_Retainer = lcmd_CalcInvTotalsSQL.ExecuteScalar()
                 ld_AmtAwaitingBilled += ln_Retainer

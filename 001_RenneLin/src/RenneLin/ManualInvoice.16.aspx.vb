@@ -267,6 +267,7 @@ Partial Public Class ManualInvoice
             strSQLComm = strSQLComm & "From ExpenseLog "
             strSQLComm = strSQLComm & "WHERE (((ExpenseLog.TransactionID)= '" & transaction.ToString & "') AND "
             strSQLComm = strSQLComm & "((ExpenseLog.ElBilled)='P'));"
+            ole_cmd.CommandText = strSQLComm
 
             If Not IsDBNull(ole_cmd.ExecuteScalar) Then
                 lngHrs = ole_cmd.ExecuteScalar

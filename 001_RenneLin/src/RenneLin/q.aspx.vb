@@ -264,6 +264,7 @@ Partial Public Class BillingReviewPage
             strSQL = strSQL & "From ExpenseLog "
             strSQL = strSQL & "WHERE (((ExpenseLog.TransactionID)= '" & transaction.ToString & "') AND "
             strSQL = strSQL & "((ExpenseLog.ElBilled)='P'));"
+            cmdTrans.CommandText = strSQL
 
             If Not IsDBNull(cmdTrans.ExecuteScalar) Then
                 lngResult = cmdTrans.ExecuteScalar
@@ -343,6 +344,7 @@ Partial Public Class BillingReviewPage
                 Else
                     '(found out, transaction #S contain both numbers and letters, remove letters)
                     int_middle = CInt((strInv(int_i).Length - 1) / 2)
+                    int_first = -1
                     For int_line = int_middle To 0 Step -1
                         int_char = Microsoft.VisualBasic.Asc(strInv(int_i).Substring(int_line, 1))
                         If int_char < 48 Or int_char > 57 Then
