@@ -19,7 +19,7 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 		OleDbDataAdapter da = default(OleDbDataAdapter);
 		Guid lastPayID = default(Guid);
 		string lastPayDate = null;
-		double hours = 0;
+		double queryResult = 0;
 		DataSet ds = new DataSet();
 		OleDbCommand cm = new OleDbCommand();
 		string dataFormat = Conversions.ToString(Session["NumberFormat"]).Replace(",", ".");
@@ -44,11 +44,11 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 			withBlock.Connection = (OleDbConnection)Session["cnGlobal"];
 
 			int i = default;
-			string pt = "5";
+			string payMethod = "5";
 
 			calcLastInvNum = Conversions.ToString(0);
-			string tmpLIDate = "1/1/1800";
-			string lpDate = "1/1/1800";
+			string latestPaidDate = "1/1/1800";
+			string latestInvDate = "1/1/1800";
 			calcLastBillDate = "";
 
 			string mySQL = "SELECT PayID, PayMethod, PayDate FROM Payment;";
@@ -78,56 +78,56 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 
 				if (xPayID == "" | xPayID == "0")
 				{
-					string x11 = Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["TransactionInvBillAmt"], ""));
-					if (x11 == "")
+					string invBillAmt = Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["TransactionInvBillAmt"], ""));
+					if (invBillAmt == "")
 					{
-						x11 = "0";
+						invBillAmt = "0";
 					}
-					amtBilledToDate = amtBilledToDate + Conversions.ToDouble(x11);
+					amtBilledToDate = amtBilledToDate + Conversions.ToDouble(invBillAmt);
 					// An invoice replaces the latest one when its date is later than the latest
 					// date so far, or on the same date when its number compares equal or higher,
 					// case-insensitively. Both dates start at 1/1/1800 so the first invoice always
 					// wins.
-					bool tNum = Conversions.ToDate(lpDate) < (DateTime)ds.Tables["Trans"].Rows[i]["InvoiceDate"] | ((lpDate == Conversions.ToString(ds.Tables["Trans"].Rows[i]["InvoiceDate"])) && Operators.CompareString(Strings.UCase(calcLastInvNum), Strings.UCase(Conversions.ToString(ds.Tables["Trans"].Rows[i]["TransactionInvNum"])), false) <= 0);
+					bool isLatestInv = Conversions.ToDate(latestInvDate) < (DateTime)ds.Tables["Trans"].Rows[i]["InvoiceDate"] | ((latestInvDate == Conversions.ToString(ds.Tables["Trans"].Rows[i]["InvoiceDate"])) && Operators.CompareString(Strings.UCase(calcLastInvNum), Strings.UCase(Conversions.ToString(ds.Tables["Trans"].Rows[i]["TransactionInvNum"])), false) <= 0);
 
-					if (Conversions.ToBoolean(tNum))
+					if (isLatestInv)
 					{
 						calcLastInvNum = Conversions.ToString(dbTrans.Rows[i]["TransactionInvNum"]);
-						lpDate = Conversions.ToString(dbTrans.Rows[i]["InvoiceDate"]);
-						string x12 = Conversions.ToString(Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["TransactionInvBillAmt"], "")));
-						if (Conversions.ToString(x12) == "")
+						latestInvDate = Conversions.ToString(dbTrans.Rows[i]["InvoiceDate"]);
+						string lastInvBillAmt = Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["TransactionInvBillAmt"], ""));
+						if (lastInvBillAmt == "")
 						{
-							x12 = "0";
+							lastInvBillAmt = "0";
 						}
-						calcLastBillAmt = Conversions.ToDouble(x12);
+						calcLastBillAmt = Conversions.ToDouble(lastInvBillAmt);
 
-						calcLastBillDate = lpDate;
+						calcLastBillDate = latestInvDate;
 					}
 				}
 				else
 				{
-					string x13 = Conversions.ToString(Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["InvRetainerAmtApplied"], "")));
-					if (Conversions.ToString(x13) == "")
+					string retainerApplied = Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["InvRetainerAmtApplied"], ""));
+					if (retainerApplied == "")
 					{
-						x13 = "0";
+						retainerApplied = "0";
 					}
-					calcRetAmtApplied = calcRetAmtApplied + Conversions.ToDouble(x13);
+					calcRetAmtApplied = calcRetAmtApplied + Conversions.ToDouble(retainerApplied);
 
 					// The Payment lookup runs only when the PayID changes from the previous row,
-					// so consecutive rows for one payment reuse pt and lastPayDate.
+					// so consecutive rows for one payment reuse payMethod and lastPayDate.
 					if (!lastPayID.Equals(dbTrans.Rows[i]["PayID"]))
 					{
 						lastPayID = (Guid)dbTrans.Rows[i]["PayID"];
 						dbRows = ds.Tables["Payment"].Select("PayID = '" + lastPayID.ToString() + "'");
 
-						// When no Payment row matches, pt and lastPayDate keep the values from the
-						// previous payment, and pt starts at "5".
+						// When no Payment row matches, payMethod and lastPayDate keep the values from the
+						// previous payment, and payMethod starts at "5".
 						if (dbRows.Length > 0)
 						{
-							pt = Conversions.ToString(Conversions.ToString(Operators.ConcatenateObject(dbRows[0]["PayMethod"], "")));
-							if (pt == "")
+							payMethod = Conversions.ToString(Operators.ConcatenateObject(dbRows[0]["PayMethod"], ""));
+							if (payMethod == "")
 							{
-								pt = "5";
+								payMethod = "5";
 							}
 
 							lastPayDate = Conversions.ToString(dbRows[0]["PayDate"]);
@@ -135,39 +135,38 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 					}
 					// Ties on pay date go to the later row, so the last row read with the latest
 					// pay date sets calcLastBillPayAmt.
-					if (DateTime.Compare(Conversions.ToDate(tmpLIDate), Conversions.ToDate(lastPayDate)) <= 0)
+					if (DateTime.Compare(Conversions.ToDate(latestPaidDate), Conversions.ToDate(lastPayDate)) <= 0)
 					{
-						tmpLIDate = lastPayDate;
+						latestPaidDate = lastPayDate;
 
 						lastPayID = (Guid)dbTrans.Rows[i]["PayID"];
 						calcLastBillPayAmt = Conversions.ToDouble(dbTrans.Rows[i]["TransactionPayAmtApplied"]);
 					}
 
-					string x14 = Conversions.ToString(Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["TransactionPayAmtApplied"], "")));
-					if (Conversions.ToString(x14) == "")
+					string payApplied = Conversions.ToString(Operators.ConcatenateObject(dbTrans.Rows[i]["TransactionPayAmtApplied"], ""));
+					if (payApplied == "")
 					{
-						x14 = "0";
+						payApplied = "0";
 					}
 
-					var account = Conversions.ToString(pt);
 					// Methods 1, 2, 5, 6, 7, 8, 9 and A count as paid, 3 as credit and 4 as
 					// write-off; any other method adds to no total.
-					if ((Operators.CompareString(account, "1", false) == 0) | (Operators.CompareString(account, "2", false) == 0) | (Operators.CompareString(account, "5", false) == 0) |
-						(Operators.CompareString(account, "7", false) == 0) | (Operators.CompareString(account, "8", false) == 0) | (Operators.CompareString(account, "9", false) == 0) | (Operators.CompareString(account, "A", false) == 0))
+					if ((Operators.CompareString(payMethod, "1", false) == 0) | (Operators.CompareString(payMethod, "2", false) == 0) | (Operators.CompareString(payMethod, "5", false) == 0) |
+						(Operators.CompareString(payMethod, "7", false) == 0) | (Operators.CompareString(payMethod, "8", false) == 0) | (Operators.CompareString(payMethod, "9", false) == 0) | (Operators.CompareString(payMethod, "A", false) == 0))
 					{
-						amtPaidToDate = amtPaidToDate + Conversions.ToDouble(x14);
+						amtPaidToDate = amtPaidToDate + Conversions.ToDouble(payApplied);
 					}
-					else if (Operators.CompareString(account, "3", false) == 0)
+					else if (Operators.CompareString(payMethod, "3", false) == 0)
 					{
-						amtCredToDate = amtCredToDate + Conversions.ToDouble(x14);
+						amtCredToDate = amtCredToDate + Conversions.ToDouble(payApplied);
 					}
-					else if (Operators.CompareString(account, "4", false) == 0)
+					else if (Operators.CompareString(payMethod, "4", false) == 0)
 					{
-						amtWROffToDate = amtWROffToDate + Conversions.ToDouble(x14);
+						amtWROffToDate = amtWROffToDate + Conversions.ToDouble(payApplied);
 					}
-					else if (Operators.CompareString(account, "6", false) == 0)
+					else if (Operators.CompareString(payMethod, "6", false) == 0)
 					{
-						amtPaidToDate = amtPaidToDate + Conversions.ToDouble(x14);
+						amtPaidToDate = amtPaidToDate + Conversions.ToDouble(payApplied);
 					}
 				}
 			}
@@ -186,13 +185,13 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 			{
 				// The summed hours keep their fractional part, so 7.5 hours stays 7.5 when it
 				// reaches calcHoursWorked.
-				hours = Conversions.ToDouble(cm.ExecuteScalar());
+				queryResult = Conversions.ToDouble(cm.ExecuteScalar());
 			}
 
 			calcHoursWorked = 0;
-			if (!Information.IsDBNull(hours))
+			if (!Information.IsDBNull(queryResult))
 			{
-				calcHoursWorked = hours;
+				calcHoursWorked = queryResult;
 			}
 			else
 			{
@@ -219,8 +218,8 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 			{
 				// The billable amount is rounded to two decimals, so cents are kept:
 				// 123.45 stays 123.45.
-				hours = Math.Round(Conversions.ToDouble(cm.ExecuteScalar()), 2, MidpointRounding.AwayFromZero);
-				amtUnbilled = hours;
+				queryResult = Math.Round(Conversions.ToDouble(cm.ExecuteScalar()), 2, MidpointRounding.AwayFromZero);
+				amtUnbilled = queryResult;
 			}
 			else
 			{
@@ -236,8 +235,8 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 			cm.CommandText = mySQL;
 			if (!System.Convert.IsDBNull(cm.ExecuteScalar()))
 			{
-				hours = Conversions.ToDouble(cm.ExecuteScalar());
-				amtUnbilled = amtUnbilled + hours;
+				queryResult = Conversions.ToDouble(cm.ExecuteScalar());
+				amtUnbilled = amtUnbilled + queryResult;
 			}
 
 			// Only the first row in rsTrans2 with this TransactionID receives the totals.
@@ -263,7 +262,7 @@ public partial class Billing_br : System.Web.UI.Page, System.Web.SessionState.IR
 				if (Operators.CompareString(calcLastBillDate, "", false) != 0)
 				{
 					// calcLastBillDate is left unchanged when no invoice row was found.
-					dbRows[0]["calcLastBillDate"] = (DateTime)Conversions.ToDate(calcLastBillDate);
+					dbRows[0]["calcLastBillDate"] = Conversions.ToDate(calcLastBillDate);
 				}
 				dbRows[0]["calcTotRetAmtApplied"] = calcRetAmtApplied;
 				dbRows[0]["calcLastBillInvNum"] = calcLastInvNum;
