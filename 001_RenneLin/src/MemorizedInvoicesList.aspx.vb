@@ -809,7 +809,7 @@ Partial Public Class Billing_MemorizedInvoicesList
         Dim lg_PayId As Guid
         Dim ls_SQLStmt As String
 
-        Dim ln_Retainer As Double
+        Dim ld_QueryResult As Double
 
         Dim ls_PayMeth As String
 
@@ -1042,12 +1042,12 @@ Partial Public Class Billing_MemorizedInvoicesList
             ls_SQLStmt = ls_SQLStmt + "((TimeEntry.TEBillStatus)='P'));"
             lcmd_CalcInvTotalsSQL.CommandText = ls_SQLStmt
             If Not IsDBNull(lcmd_CalcInvTotalsSQL.ExecuteScalar()) Then
-                ln_Retainer = lcmd_CalcInvTotalsSQL.ExecuteScalar()
+                ld_QueryResult = lcmd_CalcInvTotalsSQL.ExecuteScalar()
             End If
 
             ld_HoursWorked = 0
-            If Not IsDBNull(ln_Retainer) Then
-                ld_HoursWorked = ln_Retainer
+            If Not IsDBNull(ld_QueryResult) Then
+                ld_HoursWorked = ld_QueryResult
             Else
                 ld_HoursWorked = 0
             End If
@@ -1059,8 +1059,8 @@ Partial Public Class Billing_MemorizedInvoicesList
             ls_SQLStmt = ls_SQLStmt + "((TimeEntry.TEBillStatus)='P'));"
             lcmd_CalcInvTotalsSQL.CommandText = ls_SQLStmt
             If Not IsDBNull(lcmd_CalcInvTotalsSQL.ExecuteScalar()) Then
-                ln_Retainer = lcmd_CalcInvTotalsSQL.ExecuteScalar()
-                ld_AmtAwaitingBilled = ln_Retainer
+                ld_QueryResult = lcmd_CalcInvTotalsSQL.ExecuteScalar()
+                ld_AmtAwaitingBilled = ld_QueryResult
             Else
                 ld_AmtAwaitingBilled = 0
             End If
@@ -1072,8 +1072,8 @@ Partial Public Class Billing_MemorizedInvoicesList
             ls_SQLStmt = ls_SQLStmt + "((ExpenseLog.ElBilled)='P'));"
             lcmd_CalcInvTotalsSQL.CommandText = ls_SQLStmt
             If Not IsDBNull(lcmd_CalcInvTotalsSQL.ExecuteScalar()) Then
-                ln_Retainer = lcmd_CalcInvTotalsSQL.ExecuteScalar()
-                ld_AmtAwaitingBilled += ln_Retainer
+                ld_QueryResult = lcmd_CalcInvTotalsSQL.ExecuteScalar()
+                ld_AmtAwaitingBilled += ld_QueryResult
             End If
 
             rsTrans2Row = rsTrans2.Select("TransactionID = '" + transaction.ToString() + "'")
