@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Issue 11: clients, vendors, vendor bills and purchase orders, driven through the served pages.</summary>
+''' <summary>Clients, vendors, vendor bills and purchase orders, driven through the served pages.</summary>
 <Collection("Site")>
 Public Class ClientsVendorsTests
     Private ReadOnly Site As Site

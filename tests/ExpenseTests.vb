@@ -3,9 +3,9 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 8's jobs through the served pages: the expense log and its mobile pages, the reviewer, submitting,
-''' time off, attachments, messages and e-mail. Master rows and mail settings, whose pages belong to other
-''' issues, are written straight into the data file.
+''' The expense jobs through the served pages: the expense log and its mobile pages, the reviewer, submitting,
+''' time off, attachments, messages and e-mail. Master rows and mail settings, whose pages are tested elsewhere,
+''' are written straight into the data file.
 ''' </summary>
 <Collection("Site")>
 Public Class ExpenseTests

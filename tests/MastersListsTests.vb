@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' The master lists of issue 10 (activities, expenses, employees, groups, grouping, find, column chooser, employee
+''' The master lists (activities, expenses, employees, groups, grouping, find, column chooser, employee
 ''' control for screens), driven as a user from a login; the rows are read back from the site's database.
 ''' </summary>
 <Collection("Site")>

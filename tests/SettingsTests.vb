@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text.RegularExpressions
 
-''' <summary>Settings and administration pages (issue 6), driven through the served pages as SUPERVISOR, on a site of
+''' <summary>Settings and administration pages, driven through the served pages as SUPERVISOR, on a site of
 ''' their own: their jobs change settings, post entries and relabel for the whole data file.</summary>
 <Collection("Settings")>
 Public Class SettingsTests

@@ -135,7 +135,6 @@ CloseColumnChooser:
                 End If
 
             Case ListItemType.Item, ListItemType.AlternatingItem
-                'Code Added for VSS Issue #380
                 'In Column Chooser(Excel Download) if the Display Name is blank that column should not come
                 'in the Grid.
                 If e.Item.Cells(1).Text.Trim = "" Or e.Item.Cells(1).Text.Trim = "&nbsp;" Then

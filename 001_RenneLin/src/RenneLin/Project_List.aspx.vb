@@ -824,7 +824,7 @@ Public Class Project
             Dim tmpCommand As OleDb.OleDbCommand = Nothing
             Dim sSQL As String = String.Empty
             Dim tmp As DateTime
-            Dim tmpString As String = String.Empty 'Added for #null# string issue #GD35734
+            Dim tmpString As String = String.Empty
 
 
             If pID <> "" Then
