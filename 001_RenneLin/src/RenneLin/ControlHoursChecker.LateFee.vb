@@ -56,11 +56,11 @@ Namespace RenneLin
                 lSQLStmt += "WHERE (TransactionID = {guid {" & pTransactionID & "}});"
             End If
 
-            Dim lcnSjis As OleDbConnection
+            Dim lcnGlobal As OleDbConnection
             Dim lTrans As DataTable
 
-            lcnSjis = HttpContext.Current.Session.Item("cnGlobal")
-            lTrans = gf_GetDataTable2(lcnSjis, lSQLStmt)
+            lcnGlobal = HttpContext.Current.Session.Item("cnGlobal")
+            lTrans = gf_GetDataTable2(lcnGlobal, lSQLStmt)
             If Not lTrans Is Nothing Then
                 If lTrans.Rows.Count > 0 Then
                     If Not IsDBNull((lTrans.Rows(0).Item("InvoiceDate"))) Then
@@ -149,8 +149,8 @@ Namespace RenneLin
             lSQLStmt = "SELECT ClientID, CliConID, CurrencyID FROM Project WHERE ProjectID = '" & gf_CleanString(lProject) & "';"
 
 
-            lcnSjis = HttpContext.Current.Session.Item("cnGlobal")
-            lTrans = gf_GetDataTable2(lcnSjis, lSQLStmt)
+            lcnGlobal = HttpContext.Current.Session.Item("cnGlobal")
+            lTrans = gf_GetDataTable2(lcnGlobal, lSQLStmt)
             If Not lTrans Is Nothing Then
                 If lTrans.Rows.Count > 0 Then
                     lClientID = lTrans.Rows(0).Item("ClientID") & ""
@@ -252,13 +252,13 @@ Namespace RenneLin
 
             'Next create a manual invoice line
 
-            Dim ldManInvDetailID As String
-            ldManInvDetailID = Guid.NewGuid.ToString
+            Dim lManInvDetailID As String
+            lManInvDetailID = Guid.NewGuid.ToString
 
             lSQLStmt = "INSERT INTO ManInvDetail(ManInvDetailID,TransactionID,ManInvDetailDesc,ManInvDetailAmt,ManInvDetailTot,ExpFlag,LastUpdated,"
             lSQLStmt = lSQLStmt & "ManInvLineNum,ManInvItemType,IsVoid,ItemUnits,ItemRate) "
             lSQLStmt = lSQLStmt & "VALUES("
-            lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(ldManInvDetailID, "GUID", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
+            lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(lManInvDetailID, "GUID", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
             lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(lNewTransID, "GUID", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
             lSQLStmt = lSQLStmt & gf_AppendSQLInsertString("Late Fee for Invoice Number " & lInvoiceNum, "String", "JET") & ","
             ' The amount and the total are both the full fee because the line has one unit.
