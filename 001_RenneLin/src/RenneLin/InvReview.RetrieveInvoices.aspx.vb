@@ -271,7 +271,6 @@ Partial Public Class InvReview
         ' The submitted-invoice view filters only once. Its session values are cleared below, so
         ' the next retrieve uses the normal filters.
         If Session("ShowSubmitted") = True Then
-            ' Fix for the WS-743
             If Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
                 If lsWhere <> "" Then
                     lsWhere = lsWhere & " AND "
@@ -303,7 +302,6 @@ Partial Public Class InvReview
         End If
         'If user has hide rates rights or they can only view/add their own
 
-        ' fix for WS-745
         If Session("AllowRUDAllEmpData_IR") = False Then
             ' Without rights to all employees' data, only invoices whose rows carry the user's own
             ' EmployeeID are counted. Rows with invoice number '0' are always excluded.
@@ -392,7 +390,6 @@ Partial Public Class InvReview
 
         'If user has hide rates rights or they can only view/add their own
 
-        ' fix for WS-745
         If Session("AllowRUDAllEmpData_IR") = False Then
 
             ' These two conditions must match the count query's, so that the warning and the

@@ -67,7 +67,7 @@ Partial Public Class InvReview
             dCmd.Parameters.AddWithValue("@ClientID", If(client, ""))
         End If
         Dim tID As String = dCmd.ExecuteScalar.ToString()
-        Dim gDays As Integer
+        Dim graceDays As Integer
         Dim rDate As DateTime
         If tID <> "" Then
             dCmd.Parameters.Clear()
@@ -77,9 +77,9 @@ Partial Public Class InvReview
             Else
                 dCmd.CommandText = "Select GraceDays from TermsTable Where TermID='{" & tID & "}'"
             End If
-            gDays = CInt(dCmd.ExecuteScalar)
+            graceDays = CInt(dCmd.ExecuteScalar)
             ' An invoice dated on the 1st with 15 grace days is due on the 16th.
-            rDate = DateAdd(DateInterval.Day, gDays, DateTime.Parse(invDate))
+            rDate = DateAdd(DateInterval.Day, graceDays, DateTime.Parse(invDate))
         Else
             ' Without a term on the project or client, payment is due 30 days after the invoice
             ' date.
@@ -440,18 +440,18 @@ Partial Public Class InvReview
 
 
         'auto decrement invoice number by one from the project table if it's the last Invoice created  
-        Dim tdv As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT UseCustomInvNum, InvPrefix, InvNum, InvPostFix FROM Project WHERE ProjectID='" & ff_SqlText(ProjectID) & "'", 0, 10, CInt(Session("MaximumRecords")), True)
+        Dim dtProject As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "SELECT UseCustomInvNum, InvPrefix, InvNum, InvPostFix FROM Project WHERE ProjectID='" & ff_SqlText(ProjectID) & "'", 0, 10, CInt(Session("MaximumRecords")), True)
 
 
         ' Invoice numbering is left unchanged when invoices are archived on reversal.
         If bIsArchiveInvSet = False Then
-            If tdv.Rows.Count > 0 Then
-                If tdv.Rows(0)("UseCustomInvNum") = True Then
+            If dtProject.Rows.Count > 0 Then
+                If dtProject.Rows(0)("UseCustomInvNum") = True Then
                     ' Only the latest custom number is rolled back. If "A-" & "17" & "" equals the
                     ' reversed "A-17", InvNum becomes 16; reversing an older invoice leaves the
                     ' counter alone.
-                    If InvNum.Trim = tdv.Rows(0)("InvPrefix").ToString.Trim & tdv.Rows(0)("InvNum").ToString.Trim & tdv.Rows(0)("InvPostFix").ToString.Trim Then
-                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "UPDATE Project SET InvNum = '" & CLng(tdv.Rows(0)("InvNum")) - 1 & "' WHERE ProjectID = '" & ff_SqlText(ProjectID.Trim) & "';")
+                    If InvNum.Trim = dtProject.Rows(0)("InvPrefix").ToString.Trim & dtProject.Rows(0)("InvNum").ToString.Trim & dtProject.Rows(0)("InvPostFix").ToString.Trim Then
+                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "UPDATE Project SET InvNum = '" & CLng(dtProject.Rows(0)("InvNum")) - 1 & "' WHERE ProjectID = '" & ff_SqlText(ProjectID.Trim) & "';")
                     End If
                 Else
                     ' The global counter is compared with braces stripped and case ignored.

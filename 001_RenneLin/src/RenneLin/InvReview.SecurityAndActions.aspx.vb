@@ -240,7 +240,7 @@ Partial Public Class InvReview
     Protected Sub lnkAttachFiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkAttachFiles.Click
         Dim strTransID As String = ""
         Dim tblIR As DataTable
-        Dim fildeTransID() As DataRow
+        Dim foundTransRows() As DataRow
         Try
             tblIR = Session("dtIR")
             If tblIR IsNot Nothing Then
@@ -248,11 +248,11 @@ Partial Public Class InvReview
                     ' If no row is selected, SelectedIndex is -1 and Items(-1) raises the
                     ' ArgumentOutOfRangeException caught below. The filter compares the grid's Row
                     ' column with the first cell's text.
-                    fildeTransID = tblIR.Select("Row=" & gridIR.Items(gridIR.SelectedIndex).Cells(0).Text)
-                    If fildeTransID IsNot Nothing Then
+                    foundTransRows = tblIR.Select("Row=" & gridIR.Items(gridIR.SelectedIndex).Cells(0).Text)
+                    If foundTransRows IsNot Nothing Then
                         ' If Select finds no match it returns an empty array. Index 0 then throws,
                         ' the general Catch blanks the ID, and no window opens.
-                        strTransID = fildeTransID(0)("TransactionID") & ""
+                        strTransID = foundTransRows(0)("TransactionID") & ""
                     End If
                 End If
             End If
