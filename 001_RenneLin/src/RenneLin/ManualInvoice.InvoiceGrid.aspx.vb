@@ -367,24 +367,24 @@ Partial Public Class ManualInvoice
 
                     ' Retainage is a percentage of the total after the retainer. For example, 10
                     ' percent of 2000 is 200.
-                    Dim StrRetainercalc As Decimal = Decimal.Parse(CStr(CDbl(Decimal.Parse(strRetainPer, NumberStyles.Currency) / 100) * CDbl(lblTotal.Text)), NumberStyles.Currency)
-                    Dim strrestain As Decimal
+                    Dim decRetainageCalc As Decimal = Decimal.Parse(CStr(CDbl(Decimal.Parse(strRetainPer, NumberStyles.Currency) / 100) * CDbl(lblTotal.Text)), NumberStyles.Currency)
+                    Dim decRetainage As Decimal
                     ' A maximum of 0 means no limit. The remainder, which is the maximum less the
                     ' retainage already recorded for the project, is used only when the calculated
                     ' amount exceeds the maximum itself. With a maximum of 500, 400 recorded and
                     ' 600 calculated, the result is 100.
                     If Decimal.Parse(strMaxRetainer, NumberStyles.Currency) = 0 Then
-                        strrestain = CDec(StrRetainercalc)
+                        decRetainage = decRetainageCalc
                     Else
-                        If StrRetainercalc <= Decimal.Parse(strMaxRetainer, NumberStyles.Currency) Then
-                            strrestain = CDec(StrRetainercalc)
+                        If decRetainageCalc <= Decimal.Parse(strMaxRetainer, NumberStyles.Currency) Then
+                            decRetainage = decRetainageCalc
                         Else
-                            strrestain = CDec(CDec(strMaxRetainer) - CDec(strTotalretainer))
+                            decRetainage = CDec(strMaxRetainer) - CDec(strTotalretainer)
 
                         End If
                     End If
 
-                    txtRetainage.Text = CStr(Decimal.Parse(CStr(strrestain), NumberStyles.Currency))
+                    txtRetainage.Text = CStr(Decimal.Parse(CStr(decRetainage), NumberStyles.Currency))
                 End If
             End If
             If txtRetainage.Text.Trim = "" Then txtRetainage.Text = 0

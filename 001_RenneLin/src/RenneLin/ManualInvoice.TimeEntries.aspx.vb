@@ -12,37 +12,35 @@ Partial Public Class ManualInvoice
     Private Sub fp_CurrExpProcessedForL(Optional ByVal startDate As String = "", Optional ByVal endDate As String = "")
         Dim cmdExpUpdate As OleDbCommand = New OleDbCommand()
         Try
-            Dim gs_SqlStatement As String
+            Dim ls_SqlStatement As String
 
             ' Update Expense File
             Select Case UCase(Session("gs_DataProvider"))
                 Case "SQL"
-                    'PM-38-Manual Invoice Label as 'L' issue
-                    gs_SqlStatement = "UPDATE ExpenseLog SET ELBilled = 'L', "
-                    gs_SqlStatement = gs_SqlStatement & "BRID='" & Session("ManInv_SessionGUID").ToString() & "' "
-                    gs_SqlStatement = gs_SqlStatement & "WHERE (((ELBilled) Is Null Or (ELBilled)='' "
-                    gs_SqlStatement = gs_SqlStatement & "Or (ELBilled)='N') AND "
+                    ls_SqlStatement = "UPDATE ExpenseLog SET ELBilled = 'L', "
+                    ls_SqlStatement = ls_SqlStatement & "BRID='" & Session("ManInv_SessionGUID").ToString() & "' "
+                    ls_SqlStatement = ls_SqlStatement & "WHERE (((ELBilled) Is Null Or (ELBilled)='' "
+                    ls_SqlStatement = ls_SqlStatement & "Or (ELBilled)='N') AND "
                     If startDate <> "" Then
-                        gs_SqlStatement = gs_SqlStatement & "((ELDate >= '" & startDate & "') AND (ElDate <= '" & endDate & "')) AND "
+                        ls_SqlStatement = ls_SqlStatement & "((ELDate >= '" & startDate & "') AND (ElDate <= '" & endDate & "')) AND "
                     End If
-                    gs_SqlStatement = gs_SqlStatement & "((ProjectID)= ?) AND "
-                    gs_SqlStatement = gs_SqlStatement & "((ELPosted)= -1 Or (ELPosted)=1 ));"
+                    ls_SqlStatement = ls_SqlStatement & "((ProjectID)= ?) AND "
+                    ls_SqlStatement = ls_SqlStatement & "((ELPosted)= -1 Or (ELPosted)=1 ));"
                 Case Else
-                    'PM-38-Manual Invoice Label as 'L' issue
-                    gs_SqlStatement = "UPDATE ExpenseLog AS EL SET EL.ELBilled = 'L' ,"
-                    gs_SqlStatement = gs_SqlStatement & "EL.BRID='" & Session("ManInv_SessionGUID").ToString() & "' "
-                    gs_SqlStatement = gs_SqlStatement & "WHERE (((EL.ELBilled) Is Null Or (EL.ELBilled)='' "
-                    gs_SqlStatement = gs_SqlStatement & "Or (EL.ELBilled)='N') AND "
+                    ls_SqlStatement = "UPDATE ExpenseLog AS EL SET EL.ELBilled = 'L' ,"
+                    ls_SqlStatement = ls_SqlStatement & "EL.BRID='" & Session("ManInv_SessionGUID").ToString() & "' "
+                    ls_SqlStatement = ls_SqlStatement & "WHERE (((EL.ELBilled) Is Null Or (EL.ELBilled)='' "
+                    ls_SqlStatement = ls_SqlStatement & "Or (EL.ELBilled)='N') AND "
                     If startDate <> "" Then
-                        gs_SqlStatement = gs_SqlStatement & "((ELDate >= #" & startDate & "#) AND (ElDate <= #" & endDate & "#)) AND "
+                        ls_SqlStatement = ls_SqlStatement & "((ELDate >= #" & startDate & "#) AND (ElDate <= #" & endDate & "#)) AND "
                     End If
-                    gs_SqlStatement = gs_SqlStatement & "((EL.ProjectID)= ?) AND "
-                    gs_SqlStatement = gs_SqlStatement & "((EL.ELPosted)=True Or (EL.ELPosted)=1 ));"
+                    ls_SqlStatement = ls_SqlStatement & "((EL.ProjectID)= ?) AND "
+                    ls_SqlStatement = ls_SqlStatement & "((EL.ELPosted)=True Or (EL.ELPosted)=1 ));"
             End Select
             With cmdExpUpdate
                 .Connection = Session("cnGlobal")
                 .CommandType = CommandType.Text
-                .CommandText = gs_SqlStatement
+                .CommandText = ls_SqlStatement
                 .Parameters.AddWithValue("@ProjectID", txtProjectID.Text.Trim)
                 .ExecuteNonQuery()
             End With
@@ -82,7 +80,7 @@ Partial Public Class ManualInvoice
                 Else
                     lsSQL = lsSQL & "IIF(TETax1 = NULL ,0,TETax1) + IIF(TETax2 = NULL ,0,TETax2) + IIF(TETax3 = NULL ,0,TETax3)"
                 End If
-                ' PM-1501 Multiple the Quantiy (WUD) to get the actual amount.
+                ' Multiply by the quantity (WUD) to get the actual amount.
                 lsSQL = lsSQL & ")/100))*WUD AS pChargeAmount "
                 lsSQL = lsSQL & "FROM TimeEntry WHERE TEBillStatus='L' AND ProjectID=? AND TEPosted=-1 AND (TEDate BETWEEN "
                 Select Case Session("gs_DataProvider").ToString().ToUpper
