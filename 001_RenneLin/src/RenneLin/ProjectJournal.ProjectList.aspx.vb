@@ -16,7 +16,7 @@ Partial Public Class ProjectJournal
     ''' match the item order in ddViewBy.
     ''' </summary>
     Private Sub fp_FillProjectID()
-        Dim imgsplit_str As String
+        Dim ls_LookupSql As String
         Dim ReqTxtBox As Integer
         Dim ReqObj As Integer
         ' Any error is swallowed, so the page still renders with the lookups and grid unchanged.
@@ -29,11 +29,11 @@ Partial Public Class ProjectJournal
                     ' display string null. The other branch uses &, which treats Null as empty.
                     ' Both branches alias the key as ProjectID and the display text "key |. name"
                     ' as ID, so the consumers see the same columns for every view.
-                    imgsplit_str = "SELECT  ClientID AS ProjectID, ClientID + ' |. ' + coalesce(ClientFName,'')  as ID "
+                    ls_LookupSql = "SELECT  ClientID AS ProjectID, ClientID + ' |. ' + coalesce(ClientFName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT ClientID AS ProjectID, ClientID & "" |. "" & ClientFName  as ID "
+                    ls_LookupSql = "SELECT ClientID AS ProjectID, ClientID & "" |. "" & ClientFName  as ID "
                 End If
-                imgsplit_str = imgsplit_str & " FROM Client WHERE Status = 'Active';"
+                ls_LookupSql = ls_LookupSql & " FROM Client WHERE Status = 'Active';"
                 ' ReqTxtBox and ReqObj are sent to the list form in the query string, so each
                 ' view-by entry needs its own pair.
                 ReqTxtBox = 5
@@ -42,57 +42,57 @@ Partial Public Class ProjectJournal
             ElseIf Me.ddViewBy.SelectedIndex = 1 Then
                 ' It is select View by Group ID
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  CGID AS ProjectID, CGID + ' |. ' + coalesce(CGName,'')  as ID "
+                    ls_LookupSql = "SELECT  CGID AS ProjectID, CGID + ' |. ' + coalesce(CGName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT CGID AS ProjectID, CGID & "" |. "" & CGName  as ID "
+                    ls_LookupSql = "SELECT CGID AS ProjectID, CGID & "" |. "" & CGName  as ID "
                 End If
-                imgsplit_str = imgsplit_str & " FROM ClientGroup WHERE IsInActive = 0;"
+                ls_LookupSql = ls_LookupSql & " FROM ClientGroup WHERE IsInActive = 0;"
                 ReqTxtBox = 10
                 ReqObj = 0
 
             ElseIf Me.ddViewBy.SelectedIndex = 2 Then
                 ' It is select View by Employee ID
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  EmployeeID AS ProjectID, EmployeeID + ' |. ' + coalesce(EmpFName,'')  as ID "
+                    ls_LookupSql = "SELECT  EmployeeID AS ProjectID, EmployeeID + ' |. ' + coalesce(EmpFName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT EmployeeID AS ProjectID, EmployeeID & "" |. "" & EmpFName  as ID "
+                    ls_LookupSql = "SELECT EmployeeID AS ProjectID, EmployeeID & "" |. "" & EmpFName  as ID "
                 End If
-                imgsplit_str = imgsplit_str & " FROM Employee WHERE Status = 'Active' AND IsSub=0;"
+                ls_LookupSql = ls_LookupSql & " FROM Employee WHERE Status = 'Active' AND IsSub=0;"
                 ReqTxtBox = 1
                 ReqObj = 0
 
             ElseIf Me.ddViewBy.SelectedIndex = 3 Then
                 ' It is select View by Employee group ID
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  EGID AS ProjectID, EGID + ' |. ' + coalesce(EGName,'')  as ID "
+                    ls_LookupSql = "SELECT  EGID AS ProjectID, EGID + ' |. ' + coalesce(EGName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT EGID AS ProjectID, EGID & "" |. "" & EGName  as ID "
+                    ls_LookupSql = "SELECT EGID AS ProjectID, EGID & "" |. "" & EGName  as ID "
                 End If
-                imgsplit_str = imgsplit_str & " FROM EmployeeGroup WHERE IsInActive = 0 AND IsVendorGroup=0;"
+                ls_LookupSql = ls_LookupSql & " FROM EmployeeGroup WHERE IsInActive = 0 AND IsVendorGroup=0;"
                 ReqTxtBox = 6
                 ReqObj = 0
 
             ElseIf Me.ddViewBy.SelectedIndex = 4 Then
                 ' It is select View by Project ID
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  ProjectID, ProjectID + ' |. ' + coalesce(ProjectName,'')  as ID "
+                    ls_LookupSql = "SELECT  ProjectID, ProjectID + ' |. ' + coalesce(ProjectName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT ProjectID, ProjectID & "" |. "" & ProjectName  as ID "
+                    ls_LookupSql = "SELECT ProjectID, ProjectID & "" |. "" & ProjectName  as ID "
                 End If
-                imgsplit_str += " FROM Project "
+                ls_LookupSql += " FROM Project "
 
                 ' The list is limited to projects linked to the user in EmployeeControl with
                 ' ControlType 1. This is skipped when the skip flag is set, security is off, or
                 ' the user is SUPERVISOR in any letter case. Quotes in the user ID are doubled
                 ' before it goes into the SQL.
                 If Session.Item("giProject_SkipEmployeeControl") = False And Session.Item("gb_SecurityOn") = True And Session.Item("gs_UserID").ToUpper <> "SUPERVISOR" Then
-                    imgsplit_str += " INNER JOIN (SELECT ControlID FROM EmployeeControl " &
+                    ls_LookupSql += " INNER JOIN (SELECT ControlID FROM EmployeeControl " &
                                     "WHERE  ControlType = 1 AND EmployeeControl.EmployeeID = '" & Replace(CStr(Session.Item("gs_UserID")), "'", "''") & "') EC "
-                    imgsplit_str += " ON Project.ProjectID = EC.ControlID "
+                    ls_LookupSql += " ON Project.ProjectID = EC.ControlID "
                 End If
 
                 ' Projects whose status is Main or Inactive are never listed.
-                imgsplit_str += " WHERE (( ProjectStatus <> 'Main') And (ProjectStatus <> 'Inactive')) "
+                ls_LookupSql += " WHERE (( ProjectStatus <> 'Main') And (ProjectStatus <> 'Inactive')) "
 
                 cnAR = CType(Session.Item("cnGlobal"), OleDbConnection)
                 Dim projids As String
@@ -104,61 +104,61 @@ Partial Public Class ProjectJournal
                 End If
                 projids = fp_QuoteIdList(projids)
                 If projids <> "" Then
-                    imgsplit_str += " AND ProjectID IN(" & projids & ") "
+                    ls_LookupSql += " AND ProjectID IN(" & projids & ") "
                 End If
 
-                imgsplit_str += " ORDER BY ProjectID;"
+                ls_LookupSql += " ORDER BY ProjectID;"
                 ReqTxtBox = 1
                 ReqObj = 1
 
             ElseIf Me.ddViewBy.SelectedIndex = 5 Then
                 ' It is select View by Project group ID
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  PGID AS ProjectID, PGID + ' |. ' + coalesce(PGName,'')  as ID "
+                    ls_LookupSql = "SELECT  PGID AS ProjectID, PGID + ' |. ' + coalesce(PGName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT PGID AS ProjectID, PGID & "" |. "" & PGName  as ID "
+                    ls_LookupSql = "SELECT PGID AS ProjectID, PGID & "" |. "" & PGName  as ID "
                 End If
-                imgsplit_str = imgsplit_str & " FROM ProjectGroup WHERE IsInActive = 0;"
+                ls_LookupSql = ls_LookupSql & " FROM ProjectGroup WHERE IsInActive = 0;"
                 ReqTxtBox = 9
                 ReqObj = 0
 
             ElseIf Me.ddViewBy.SelectedIndex = 6 Then
                 ' It is select View by posted by ID
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  EmployeeID AS ProjectID, EmployeeID + ' |. ' + coalesce(EmpFName,'')  as ID "
+                    ls_LookupSql = "SELECT  EmployeeID AS ProjectID, EmployeeID + ' |. ' + coalesce(EmpFName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT EmployeeID AS ProjectID, EmployeeID & "" |. "" & EmpFName  as ID "
+                    ls_LookupSql = "SELECT EmployeeID AS ProjectID, EmployeeID & "" |. "" & EmpFName  as ID "
                 End If
-                imgsplit_str = imgsplit_str & " FROM Employee WHERE Status = 'Active' AND IsSub=-1;"
+                ls_LookupSql = ls_LookupSql & " FROM Employee WHERE Status = 'Active' AND IsSub=-1;"
                 ReqTxtBox = 1
                 ReqObj = 2
 
             ElseIf Me.ddViewBy.SelectedIndex = 7 Then
                 ' It is select View by Vendor group ID
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  EGID AS ProjectID, EGID + ' |. ' + coalesce(EGName,'')  as ID "
+                    ls_LookupSql = "SELECT  EGID AS ProjectID, EGID + ' |. ' + coalesce(EGName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT EGID AS ProjectID, EGID & "" |. "" & EGName  as ID "
+                    ls_LookupSql = "SELECT EGID AS ProjectID, EGID & "" |. "" & EGName  as ID "
                 End If
-                imgsplit_str = imgsplit_str & " From EmployeeGroup WHERE IsInActive = 0 AND IsVendorGroup=-1;"
+                ls_LookupSql = ls_LookupSql & " From EmployeeGroup WHERE IsInActive = 0 AND IsVendorGroup=-1;"
                 ReqTxtBox = 26
                 ReqObj = 0
 
             ElseIf Me.ddViewBy.SelectedIndex = 8 Then
                 ' It is select View by Project Control
                 If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                    imgsplit_str = "SELECT  ProjectID, ProjectID + ' |. ' + coalesce(ProjectName,'')  as ID "
+                    ls_LookupSql = "SELECT  ProjectID, ProjectID + ' |. ' + coalesce(ProjectName,'')  as ID "
                 Else
-                    imgsplit_str = "SELECT ProjectID, ProjectID & "" |. "" & ProjectName  as ID "
+                    ls_LookupSql = "SELECT ProjectID, ProjectID & "" |. "" & ProjectName  as ID "
                 End If
-                imgsplit_str += " FROM Project "
+                ls_LookupSql += " FROM Project "
                 If Session.Item("giProject_SkipEmployeeControl") = False And Session.Item("gb_SecurityOn") = True And Session.Item("gs_UserID").ToUpper <> "SUPERVISOR" Then
-                    imgsplit_str += " INNER JOIN (SELECT ControlID FROM EmployeeControl " &
+                    ls_LookupSql += " INNER JOIN (SELECT ControlID FROM EmployeeControl " &
                                     "WHERE  ControlType = 1 AND EmployeeControl.EmployeeID = '" & Replace(CStr(Session.Item("gs_UserID")), "'", "''") & "') EC "
-                    imgsplit_str += " ON Project.ProjectID = EC.ControlID "
+                    ls_LookupSql += " ON Project.ProjectID = EC.ControlID "
                 End If
 
-                imgsplit_str += " WHERE (( ProjectStatus <> 'Main') And (ProjectStatus <> 'Inactive')) "
+                ls_LookupSql += " WHERE (( ProjectStatus <> 'Main') And (ProjectStatus <> 'Inactive')) "
 
                 cnAR = CType(Session.Item("cnGlobal"), OleDbConnection)
                 Dim projids As String
@@ -168,10 +168,10 @@ Partial Public Class ProjectJournal
                 End If
                 projids = fp_QuoteIdList(projids)
                 If projids <> "" Then
-                    imgsplit_str += " AND ProjectID IN(" & projids & ") "
+                    ls_LookupSql += " AND ProjectID IN(" & projids & ") "
                 End If
 
-                imgsplit_str += " ORDER BY ProjectID;"
+                ls_LookupSql += " ORDER BY ProjectID;"
                 ReqTxtBox = 1
                 ReqObj = 1
             End If
@@ -183,7 +183,7 @@ Partial Public Class ProjectJournal
 
             ' If an error occurs before this point, the session table keeps whatever it held from
             ' an earlier request.
-            Dim MyDtTable As DataTable = gf_GetDataTable(cnAR, imgsplit_str, 1, 10, CInt(Session.Item("MaximumRecords")), True)
+            Dim MyDtTable As DataTable = gf_GetDataTable(cnAR, ls_LookupSql, 1, 10, CInt(Session.Item("MaximumRecords")), True)
 
             Session.Item("ProjectJournalTableAjax") = MyDtTable
 
@@ -191,20 +191,20 @@ Partial Public Class ProjectJournal
             ' This second query does not depend on the view-by choice. It always returns the
             ' projects the user may see, with the same control and filter rules as above.
             If UCase(Session.Item("gs_DataProvider")) = "SQL" Then
-                imgsplit_str = "SELECT  ProjectID, ProjectID + ' |. ' + coalesce(ProjectName,'')  as ID "
+                ls_LookupSql = "SELECT  ProjectID, ProjectID + ' |. ' + coalesce(ProjectName,'')  as ID "
             Else
-                imgsplit_str = "SELECT ProjectID, ProjectID & "" |. "" & ProjectName  as ID "
+                ls_LookupSql = "SELECT ProjectID, ProjectID & "" |. "" & ProjectName  as ID "
             End If
 
-            imgsplit_str = imgsplit_str & " FROM Project "
+            ls_LookupSql = ls_LookupSql & " FROM Project "
 
             If Session.Item("giProject_SkipEmployeeControl") = False And Session.Item("gb_SecurityOn") = True And Session.Item("gs_UserID").ToUpper <> "SUPERVISOR" Then
-                imgsplit_str += " INNER JOIN (SELECT ControlID FROM EmployeeControl " &
+                ls_LookupSql += " INNER JOIN (SELECT ControlID FROM EmployeeControl " &
                                 "WHERE  ControlType = 1 AND EmployeeControl.EmployeeID = '" & Replace(CStr(Session.Item("gs_UserID")), "'", "''") & "') EC "
-                imgsplit_str += " ON Project.ProjectID = EC.ControlID "
+                ls_LookupSql += " ON Project.ProjectID = EC.ControlID "
             End If
 
-            imgsplit_str += " WHERE (( ProjectStatus <> 'Main') And (ProjectStatus <> 'Inactive')) "
+            ls_LookupSql += " WHERE (( ProjectStatus <> 'Main') And (ProjectStatus <> 'Inactive')) "
 
             cnAR = CType(Session.Item("cnGlobal"), OleDbConnection)
             Dim newProjIds As String
@@ -214,17 +214,17 @@ Partial Public Class ProjectJournal
             End If
             newProjIds = fp_QuoteIdList(newProjIds)
             If newProjIds <> "" Then
-                imgsplit_str += " AND ProjectID IN(" & newProjIds & ") "
+                ls_LookupSql += " AND ProjectID IN(" & newProjIds & ") "
             End If
 
-            imgsplit_str += " ORDER BY ProjectID;"
+            ls_LookupSql += " ORDER BY ProjectID;"
 
             'New Projects
             lstNewProjID.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=1&ReqObj=1&reqtextbxName=txtProjID&flts=True&SkipEmployeeControl=" & Session.Item("giProject_SkipEmployeeControl") & "&ShowActiveClientsOnly=yes','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();document.getElementById('Hidden2').value=1;")
 
             Dim cnProj As OleDbConnection = CType(Session.Item("CnGlobal"), OleDbConnection)
 
-            MyDtTable = gf_GetDataTable(cnProj, imgsplit_str, 1, 10, CInt(Session.Item("MaximumRecords")), True)
+            MyDtTable = gf_GetDataTable(cnProj, ls_LookupSql, 1, 10, CInt(Session.Item("MaximumRecords")), True)
 
             Session.Item("NewProjectJournalTableAjax") = MyDtTable
 

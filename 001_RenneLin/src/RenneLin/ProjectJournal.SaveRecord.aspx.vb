@@ -46,10 +46,10 @@ Partial Public Class ProjectJournal
             End If
 
             'Save the Display Settings only if the user has selected any active checkbox checked for journal,employee,Journal category.
-            If Not target = "" Then 'Added for Task 2069
+            If Not target = "" Then
                 Call fp_SaveDisplaySettings()
             End If
-            '2014.09.04 ITA-2184, need clear link to file text
+            ' Clear the link-to-file tooltips.
             cmdLinkFile.ToolTip = ""
             lnkLinkFile.ToolTip = ""
         Catch ex As Exception
@@ -105,7 +105,7 @@ Partial Public Class ProjectJournal
         txtProjID.Attributes.Add("onkeyup", "javascript:if(this.value.indexOf('[')>=0)this.value='';GetItems(this,event,'NewProjectJournalTableAjax',true)")
         txtProjID.Attributes.Add("autocomplete", "off")
         txtProjID.Attributes.Add("onblur", "javascript:hideListbox('lstMatch','txtProjID')")
-        'Task 2121, task 2227 Add new Journal Category
+        'Add new Journal Category
         cmdAddJournalCategory.Attributes.Add("onclick", "Javascript:window.location='ProjectJournalCategory.aspx';return false;")
         lnkAddJournalCategory.Attributes.Add("href", "Javascript:window.location='ProjectJournalCategory.aspx';")
 
