@@ -475,7 +475,7 @@ Namespace RenneLin
                 grdReviewer.DataBind()
 
                 'Page load is taking for ever to load the time when the review grid is full 
-                'Used to resolve performance issue, Ticket #6515
+                'Used to resolve performance issue
                 fp_BindSubmitImages()
                 fp_BindTypeImages()
                 fp_Bind_VendorBillImage()
