@@ -372,7 +372,7 @@ Partial Public Class TC1_AJAX
                 End If
 
                 '!!!!!!!!DELETE TIME ENTRY!!!!!!!
-                Dim ls_MemoSQLStr As String = ""
+                Dim ls_VendorBillSQLStr As String = ""
                 Dim l_TEID As Guid
                 ' A TEID that does not parse as a Guid is counted as not deleted instead of being
                 ' put into the query.
@@ -383,15 +383,15 @@ Partial Public Class TC1_AJAX
                 ' The "D" format has no braces, so they are added here. SQL takes the braced Guid
                 ' as a quoted string; the other provider takes it unquoted.
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    ls_MemoSQLStr = "SELECT VendorBillID FROM TimeEntry WHERE TEID =  '{" & l_TEID.ToString("D") & "}'  "
+                    ls_VendorBillSQLStr = "SELECT VendorBillID FROM TimeEntry WHERE TEID =  '{" & l_TEID.ToString("D") & "}'  "
                 Else
-                    ls_MemoSQLStr = "SELECT VendorBillID FROM TimeEntry WHERE TEID = {" & l_TEID.ToString("D") & "}  "
+                    ls_VendorBillSQLStr = "SELECT VendorBillID FROM TimeEntry WHERE TEID = {" & l_TEID.ToString("D") & "}  "
                 End If
-                Dim Obj_VerifyBillConnection As String = gf_ExecuteQueryScalar(ls_MemoSQLStr, Session("cnGlobal"))
+                Dim ls_VendorBillID As String = gf_ExecuteQueryScalar(ls_VendorBillSQLStr, Session("cnGlobal"))
 
                 ' Any vendor bill ID on the entry blocks deletion, whatever the user's
                 ' permissions.
-                If Obj_VerifyBillConnection <> "" Then
+                If ls_VendorBillID <> "" Then
                     lb_Close = True
                     GoTo NextRecord
                 End If

@@ -80,7 +80,7 @@ Partial Public Class TC1_AJAX
             '------------------------------------------------------------------
 
             ' GET VAC, SICK, HOL, COMP activity codes
-            Dim tempActivity As String = CStr(txtActivity.Text)
+            Dim tempActivity As String = txtActivity.Text
             Session("gs_DefaultGENVAC") = gf_GetSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "ACTIVITY_VAC", "GEN:VAC", False, "")
             Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "ACTIVITY_SICK", "GEN:SICK", False, "")
             Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "ACTIVITY_HOL", "GEN:HOL", False, "")
