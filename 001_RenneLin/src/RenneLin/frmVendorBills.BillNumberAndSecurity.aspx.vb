@@ -27,7 +27,7 @@ Partial Public Class frmVendorBills
         Dim lasUserSecurity(23) As Byte   'Contains the security settings in binary & ASCII
         Dim liRowCount As Short
         Dim lsTemp As String
-        Dim liStart As Short '<4.2.3>
+        Dim liStart As Short
         ' Both rights default to granted. The SUPERVISOR account and the security-off case keep
         ' these defaults.
         Session("giAllowToApproveTEs") = True
@@ -39,10 +39,10 @@ Partial Public Class frmVendorBills
             Next
 
             'Get security settings for current user
-            lsTemp = gf_GetSecuritySettings(8, UID, Session("cnGlobal"), True)  '<3.0.1> Remove server.mappath() param
+            lsTemp = gf_GetSecuritySettings(8, UID, Session("cnGlobal"), True)
             ' Empty fields become 1 (granted). One Replace pass does not rescan its own output, so
             ' a run of empty fields needs another pass: "0|||1" becomes "0|1||1", then "0|1|1|1".
-            lsTemp = lsTemp.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")          '<3.0.22>
+            lsTemp = lsTemp.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
             ' When the string starts with a pipe, this drops the first and the last character, so
             ' "|1|0|" becomes "1|0".
             If Microsoft.VisualBasic.Left(lsTemp, 1) = "|" Then
@@ -50,16 +50,16 @@ Partial Public Class frmVendorBills
             End If
 
             'Remove the vertical dashes and convert string to binary array
-            For liRowCount = 0 To Len(Trim(lsTemp)) - 1 Step 2      '<4.2.3>
+            For liRowCount = 0 To Len(Trim(lsTemp)) - 1 Step 2
                 ' The slot is set to 1 first, so a field that is not a digit stays granted. Fields
                 ' past index 23 fail here and are skipped.
                 Try
-                    lasUserSecurity(liStart) = "1"                          '<4.2.3> Security column
+                    lasUserSecurity(liStart) = "1"                          ' Security column
                 Catch
                 End Try
 
                 Try
-                    lasUserSecurity(liStart) = CByte(lsTemp.Substring(liRowCount, 1))  '<4.2.3>
+                    lasUserSecurity(liStart) = CByte(lsTemp.Substring(liRowCount, 1))
                 Catch
                 End Try
 
@@ -96,25 +96,25 @@ Partial Public Class frmVendorBills
                 lasUserSecurity(liRowCount) = "1"
             Next
             'Get security settings for current user
-            lsTemp = gf_GetSecuritySettings(10, UID, Session("cnGlobal"), True)  '<3.0.1> Remove server.mappath() param
+            lsTemp = gf_GetSecuritySettings(10, UID, Session("cnGlobal"), True)
             ' Same parsing as the timesheet rights, for category 10. There is no leading-pipe
             ' strip here, so the field characters must already sit at even offsets.
-            lsTemp = lsTemp.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")          '<3.0.22>
+            lsTemp = lsTemp.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
             'Remove the vertical dashes and convert string to binary array
-            Dim liStart As Short '<4.2.3>
-            For liRowCount = 0 To Len(Trim(lsTemp)) - 1 Step 2      '<4.2.3>
+            Dim liStart As Short
+            For liRowCount = 0 To Len(Trim(lsTemp)) - 1 Step 2
                 Try
-                    lasUserSecurity(liStart) = "1"                          '<4.2.3> Security column
+                    lasUserSecurity(liStart) = "1"                          ' Security column
                 Catch ex As Exception
                 End Try
 
                 Try
-                    lasUserSecurity(liStart) = CByte(lsTemp.Substring(liRowCount, 1))  '<4.2.3>
+                    lasUserSecurity(liStart) = CByte(lsTemp.Substring(liRowCount, 1))
                 Catch ex As Exception
                 End Try
 
-                liStart = liStart + 1   '<4.2.3>
+                liStart = liStart + 1
             Next
             If Session("gb_SecurityOn") = True Then
                 If lasUserSecurity(6) = 0 Then
@@ -263,7 +263,7 @@ Partial Public Class frmVendorBills
     ''' <summary>
     ''' Empty input gives "{1000}". If any exception occurs, the result is Nothing.
     ''' </summary>
-    Friend Function ff_AddCurlyBrackets(ByVal pLastInvNum As String, Optional ByVal lbUpdate As Boolean = True)     '2486
+    Friend Function ff_AddCurlyBrackets(ByVal pLastInvNum As String, Optional ByVal lbUpdate As Boolean = True)
 
         Dim lrJL As DataRow
         Try

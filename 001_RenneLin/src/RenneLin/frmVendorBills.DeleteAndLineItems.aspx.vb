@@ -190,7 +190,7 @@ Partial Public Class frmVendorBills
             fp_ClearControls()
             txtBillNo.Text = ""
             Dim _sSQL As String = ""
-            Dim GbillNo As DataTable = Nothing
+            Dim dtBillNumbers As DataTable = Nothing
 
 
             Try
@@ -202,12 +202,12 @@ Partial Public Class frmVendorBills
                 End Select
                 _sSQL = _sSQL & " FROM VendorBill  "
                 _sSQL = _sSQL & " ORDER BY BillNumber;"
-                GbillNo = gf_GetDataTable(Session("cnGlobal"), _sSQL, 1, 10, 1000, True)
-                Session("VendorBillsID") = GbillNo
+                dtBillNumbers = gf_GetDataTable(Session("cnGlobal"), _sSQL, 1, 10, 1000, True)
+                Session("VendorBillsID") = dtBillNumbers
             Catch ex As Exception
 
             End Try
-            If GbillNo.Rows.Count > 0 Then
+            If dtBillNumbers.Rows.Count > 0 Then
                 LnkBtnViewVB.Text = "View Previous Bills"
                 LnkBtnViewVB_Click(Nothing, Nothing)
             Else

@@ -338,12 +338,12 @@ Partial Public Class frmVendorBills
     End Sub
     Protected Sub fp_VBDetails(ByVal sBillNo As String)
         Dim sqlCommand As String = "SELECT * FROM VendorBill WHERE BillNumber = ?;"
-        Dim cmdPerson As New OleDbCommand(sqlCommand, Session("CnGlobal"))
+        Dim cmdVendorBill As New OleDbCommand(sqlCommand, Session("CnGlobal"))
         ' OLE DB binds parameters by position, so this value fills the single "?" whatever its
         ' name.
-        cmdPerson.Parameters.AddWithValue("@BillNumber", txtBillNo.Text)
+        cmdVendorBill.Parameters.AddWithValue("@BillNumber", txtBillNo.Text)
         Try
-            Dim myReader As OleDbDataReader = cmdPerson.ExecuteReader()
+            Dim myReader As OleDbDataReader = cmdVendorBill.ExecuteReader()
             ' If no bill matches, the loop body never runs. The controls then keep their previous
             ' values and edit state.
             While myReader.Read()

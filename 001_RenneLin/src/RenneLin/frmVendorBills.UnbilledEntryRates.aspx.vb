@@ -185,7 +185,7 @@ Partial Public Class frmVendorBills
         Dim qSFS As String
 
         Dim selectCommand As OleDbCommand
-        Dim supResults As OleDbDataReader
+        Dim rateReader As OleDbDataReader
 
         Try
             qSFS = " SELECT Project.FSID FROM Project INNER JOIN FeeSchedule "
@@ -212,23 +212,23 @@ Partial Public Class frmVendorBills
                 qSFS = qSFS & "EmployeeGroupDetail.EmployeeID = '" & Replace(Trim(sEmployeeID), "'", "''") & "')));"
 
                 selectCommand = New OleDbCommand(qSFS, Session("cnGlobal"))
-                supResults = selectCommand.ExecuteReader()
+                rateReader = selectCommand.ExecuteReader()
 
                 ' Only the first matching row is used. With no ORDER BY, which row comes first
                 ' when several match is up to the database.
-                While supResults.Read()
-                    billRate = supResults.Item("FSBillRate")
-                    CostRate = supResults.Item("FSCostRate")
+                While rateReader.Read()
+                    billRate = rateReader.Item("FSBillRate")
+                    CostRate = rateReader.Item("FSCostRate")
                     Return True
                 End While
             End If
             qSFS = "Select AC_CostRate, AC_BillRate from Activity where ActivityID='" & Replace(ActivityId, "'", "''") & "'"
             selectCommand = New OleDbCommand(qSFS, Session("cnGlobal"))
-            supResults = selectCommand.ExecuteReader()
+            rateReader = selectCommand.ExecuteReader()
             ' If several Activity rows match, the last one read wins.
-            While supResults.Read()
-                billRate = supResults.Item("AC_BillRate")
-                CostRate = supResults.Item("AC_CostRate")
+            While rateReader.Read()
+                billRate = rateReader.Item("AC_BillRate")
+                CostRate = rateReader.Item("AC_CostRate")
 
             End While
             Return False
@@ -248,7 +248,7 @@ Partial Public Class frmVendorBills
         Dim qSFS As String
 
         Dim selectCommand As OleDbCommand
-        Dim supResults As OleDbDataReader
+        Dim rateReader As OleDbDataReader
 
         Try
             qSFS = " SELECT Project.FSExpID FROM Project INNER JOIN FeeScheduleExp "
@@ -272,29 +272,29 @@ Partial Public Class frmVendorBills
                 qSFS = qSFS & "EmployeeGroupDetail.EmployeeID = '" & Replace(Trim(sEmployeeID), "'", "''") & "')));"
 
                 selectCommand = New OleDbCommand(qSFS, Session("cnGlobal"))
-                supResults = selectCommand.ExecuteReader()
+                rateReader = selectCommand.ExecuteReader()
 
                 ' First matching detail row only, as in the service lookup.
-                While supResults.Read()
-                    billRate = supResults.Item("Amount")
-                    CostRate = supResults.Item("ExpCost")
-                    MU = supResults.Item("FSExpMarkup")
-                    TAx1 = IIf(IsDBNull(supResults.Item("Tax1_Rate")), 0, supResults.Item("Tax1_Rate"))
-                    tax2 = IIf(IsDBNull(supResults.Item("Tax2_Rate")), 0, supResults.Item("Tax2_Rate"))
-                    tax3 = IIf(IsDBNull(supResults.Item("Tax3_Rate")), 0, supResults.Item("Tax3_Rate"))
-                    Reimbur = supResults.Item("Reimbursable")
+                While rateReader.Read()
+                    billRate = rateReader.Item("Amount")
+                    CostRate = rateReader.Item("ExpCost")
+                    MU = rateReader.Item("FSExpMarkup")
+                    TAx1 = IIf(IsDBNull(rateReader.Item("Tax1_Rate")), 0, rateReader.Item("Tax1_Rate"))
+                    tax2 = IIf(IsDBNull(rateReader.Item("Tax2_Rate")), 0, rateReader.Item("Tax2_Rate"))
+                    tax3 = IIf(IsDBNull(rateReader.Item("Tax3_Rate")), 0, rateReader.Item("Tax3_Rate"))
+                    Reimbur = rateReader.Item("Reimbursable")
                     Return True
                 End While
             End If
             qSFS = "Select ExpCost, ExpMarkup, Tax1_Rate, Tax2_Rate, Tax3_Rate from Expense where ExpID='" & Replace(ExpenseId, "'", "''") & "'"
             selectCommand = New OleDbCommand(qSFS, Session("cnGlobal"))
-            supResults = selectCommand.ExecuteReader()
-            While supResults.Read()
-                CostRate = supResults.Item("ExpCost")
-                MU = supResults.Item("ExpMarkup")
-                TAx1 = IIf(IsDBNull(supResults.Item("Tax1_Rate")), 0, supResults.Item("Tax1_Rate"))
-                tax2 = IIf(IsDBNull(supResults.Item("Tax2_Rate")), 0, supResults.Item("Tax2_Rate"))
-                tax3 = IIf(IsDBNull(supResults.Item("Tax3_Rate")), 0, supResults.Item("Tax3_Rate"))
+            rateReader = selectCommand.ExecuteReader()
+            While rateReader.Read()
+                CostRate = rateReader.Item("ExpCost")
+                MU = rateReader.Item("ExpMarkup")
+                TAx1 = IIf(IsDBNull(rateReader.Item("Tax1_Rate")), 0, rateReader.Item("Tax1_Rate"))
+                tax2 = IIf(IsDBNull(rateReader.Item("Tax2_Rate")), 0, rateReader.Item("Tax2_Rate"))
+                tax3 = IIf(IsDBNull(rateReader.Item("Tax3_Rate")), 0, rateReader.Item("Tax3_Rate"))
             End While
 
             Return False
