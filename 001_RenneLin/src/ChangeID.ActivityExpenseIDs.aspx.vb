@@ -15,7 +15,7 @@ Partial Public Class ChangeID
             'If not doing a merge let's just update the table.
             If chkMerge.Checked = False Then
 
-                Dim fs_Act As String = CStr(txtNewID.Text.Trim)
+                Dim fs_Act As String = txtNewID.Text.Trim
                 Dim fi_Act As Integer = fs_Act.Length     ' Full Length of Tested Text
                 Dim fi_Pos As Integer = InStr(1, fs_Act, ":")   ' Position of the : in the full length (it doesn't always have to be in the middle).
                 Dim fs_Left As String                    ' To the Left of the :
@@ -24,8 +24,8 @@ Partial Public Class ChangeID
                 ' If a colon (:) is not found in the string or is the last character, into ActivityID only.
                 'Below adds "" to the Null output in Access so combining in SQL returns result instead of Null.
                 If fi_Pos <> 0 And fi_Pos <> fi_Act Then
-                    fs_Left = CStr(Left(fs_Act, fi_Pos - 1) & "")
-                    fs_Right = CStr(Right(fs_Act, fi_Act - fi_Pos) & "")
+                    fs_Left = Left(fs_Act, fi_Pos - 1) & ""
+                    fs_Right = Right(fs_Act, fi_Act - fi_Pos) & ""
 
                     If fs_Left.Length > 15 Then
                         Alert.Show("Text to the left of the colon cannot be more than 15 characters")
@@ -44,8 +44,8 @@ Partial Public Class ChangeID
                     End If
                     'OR if a colon (:) is found and is the last character, put data into ActivityCode only and put BLANK into AcitivitySub to overwrite any info there.
                 ElseIf fi_Pos <> 0 And fi_Pos = fi_Act Then
-                    fs_Left = CStr(Left(fs_Act, fi_Pos - 1))
-                    fs_Right = CStr(Right(fs_Act, fi_Act - fi_Pos))
+                    fs_Left = Left(fs_Act, fi_Pos - 1)
+                    fs_Right = Right(fs_Act, fi_Act - fi_Pos)
                     If Len(fs_Left) > 15 Then
                         Alert.Show("Text to the left of the colon cannot be more than 15 letters")
                         txtNewID.Focus()
@@ -169,7 +169,7 @@ Partial Public Class ChangeID
             'If not doing a merge let's just update the table.
             If chkMerge.Checked = False Then
 
-                Dim fs_Exp As String = CStr(txtNewID.Text.Trim)
+                Dim fs_Exp As String = txtNewID.Text.Trim
                 Dim fi_Exp As Integer = fs_Exp.Length     ' Full Length of Tested Text
                 Dim fi_Pos As Integer = InStr(1, fs_Exp, ":")   ' Position of the : in the full length (it doesn't always have to be in the middle).
                 Dim fs_Left As String                    ' To the Left of the :

@@ -125,14 +125,14 @@ Partial Public Class ChangeID
             If chkMerge.Checked = False Then
                 ls_ID = txtNewID.Text.Trim
                 Dim ll_Len As Integer = ls_ID.Length
-                Dim ll_Comma As Integer
+                Dim ll_Colon As Integer
                 Dim ls_ProjectPhase As String
                 Dim ls_ProjectCode As String
 
-                ll_Comma = InStr(1, ls_ID, ":")
-                If (ll_Comma <> 0 And ll_Comma <> ll_Len) Then
-                    ls_ProjectCode = Left(ls_ID, ll_Comma - 1) & ""
-                    ls_ProjectPhase = Right(ls_ID, ll_Len - ll_Comma) & ""
+                ll_Colon = InStr(1, ls_ID, ":")
+                If (ll_Colon <> 0 And ll_Colon <> ll_Len) Then
+                    ls_ProjectCode = Left(ls_ID, ll_Colon - 1) & ""
+                    ls_ProjectPhase = Right(ls_ID, ll_Len - ll_Colon) & ""
                     If ls_ProjectCode.Length > 54 Then
                         Alert.Show(("Text to the left of the colon cannot be more than 54 characters"))
                         txtNewID.Focus()
@@ -151,9 +151,9 @@ Partial Public Class ChangeID
                     gf_ExecuteQuery(ldcn_Global, ls_SQL)
 
                 End If
-                If (ll_Comma <> 0 And ll_Comma = ll_Len) Then
-                    ls_ProjectCode = Left(ls_ID, ll_Comma - 1)
-                    ls_ProjectPhase = Right(ls_ID, ll_Len - ll_Comma)
+                If (ll_Colon <> 0 And ll_Colon = ll_Len) Then
+                    ls_ProjectCode = Left(ls_ID, ll_Colon - 1)
+                    ls_ProjectPhase = Right(ls_ID, ll_Len - ll_Colon)
                     If (Len(ls_ProjectCode) > 54) Then
                         Alert.Show(("Text to the left of the colon cannot be more than 54 letter"))
                         txtNewID.Focus()

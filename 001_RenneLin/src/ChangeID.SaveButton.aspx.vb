@@ -134,27 +134,27 @@ Partial Class ChangeID
             SelectIDtoChange.SelectedValue = "Activity" Or _
             SelectIDtoChange.SelectedValue = "Expense" Then
                 Dim strTemp As String = txtNewID.Text.Trim
-                Dim iCnt As Integer
-                Dim iCharCnt As Integer
-                iCnt = InStr(1, strTemp, ":")
+                Dim iColonPos As Integer
+                Dim iMaxCharsAfterColon As Integer
+                iColonPos = InStr(1, strTemp, ":")
                 If SelectIDtoChange.SelectedValue = "Project" Then
-                    iCharCnt = 10
+                    iMaxCharsAfterColon = 10
                 Else
-                    iCharCnt = 15
+                    iMaxCharsAfterColon = 15
                 End If
-                If strTemp.Substring(iCnt).Trim.Length > iCharCnt And iCnt <> 0 Then
-                    Alert.Show("Number of characters after colon can not be more than " & iCharCnt & " characters...!")
+                If strTemp.Substring(iColonPos).Trim.Length > iMaxCharsAfterColon And iColonPos <> 0 Then
+                    Alert.Show("Number of characters after colon can not be more than " & iMaxCharsAfterColon & " characters...!")
                     txtNewID.Focus()
                     Exit Sub
                 End If
-                If iCnt > 0 Then
-                    If iCnt = 1 Then
+                If iColonPos > 0 Then
+                    If iColonPos = 1 Then
                         Alert.Show("You cannot enter a colon at the begining")
                         txtNewID.Focus()
                         Exit Sub
                     End If
-                    iCnt = InStr(iCnt + 1, strTemp, ":")
-                    If iCnt > 0 Then
+                    iColonPos = InStr(iColonPos + 1, strTemp, ":")
+                    If iColonPos > 0 Then
                         Alert.Show("You can only use colon once, to separate Project code and phase")
                         txtNewID.Focus()
                         Exit Sub
