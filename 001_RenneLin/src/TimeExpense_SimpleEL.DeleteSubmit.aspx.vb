@@ -48,7 +48,7 @@ Partial Class TimeExpense_SimpleEL
                 End If
             End If
             'Ok...
-            '#issue 1144 -- delete vendor bill-expense
+            ' An expense on a vendor bill cannot be deleted.
             Dim VendorBillID As String
             Dim str As String
             If UCase(Session("gs_DataProvider")) = "SQL" Then
@@ -450,7 +450,7 @@ Partial Class TimeExpense_SimpleEL
         obj_GetDataTable.ProjectFieldNames = "ProjectID + ' |. ' + ProjectName"
         Session("ELSTProjectTableAJAX") = obj_GetDataTable.GetDataTable(BQENUMS.DORVEDOR_TableName.Projects, BQENUMS.DORVEDOR_Status.Active, BQENUMS.DORVEDOR_CallingPage.TimeCardPage, "")
         Session("ExpenseTableAJAX") = obj_GetDataTable.GetDataTable(BQENUMS.DORVEDOR_TableName.Expenses, BQENUMS.DORVEDOR_Status.Active, BQENUMS.DORVEDOR_CallingPage.TimeCardPage, "")
-        'save setting for save value  #0040427
+        'save setting for save value
         fp_SaveDisplaySettings()
 
         ' Only a real text change refreshes the grid.
