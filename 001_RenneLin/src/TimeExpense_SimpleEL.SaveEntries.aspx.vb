@@ -12,12 +12,12 @@ Partial Class TimeExpense_SimpleEL
         Dim fsErrorMessage As String = ""
 
         Dim fiDatePart As DateInterval = DateInterval.Day
-        Dim fdtmDate1 As DateTime = CDate(pELEntrydate)
+        Dim fdtmEntryDate As DateTime = CDate(pELEntrydate)
 
-        Dim fdtmDate11 As DateTime = Now
+        Dim fdtmNow As DateTime = Now
         ' Positive means the entry is in the past, negative in the future. Comparing against
         ' today's short date string drops the time, so the count is in calendar days.
-        Dim NumDays1 As Integer = DateDiff(fiDatePart, fdtmDate1, CDate(fdtmDate11.ToShortDateString))
+        Dim NumDaysSinceEntry As Integer = DateDiff(fiDatePart, fdtmEntryDate, CDate(fdtmNow.ToShortDateString))
 
         Dim fiNumDaysOLDER_EXP As Integer
         Dim fiNumDaysGREATER_EXP As Integer
@@ -27,10 +27,10 @@ Partial Class TimeExpense_SimpleEL
             fiNumDaysOLDER_EXP = Session("DATE_ENT_OLDER_EXP")
             fiNumDaysGREATER_EXP = Session("DATE_ENT_GREATER_EXP")
 
-            Select Case NumDays1
+            Select Case NumDaysSinceEntry
                 Case 0  '---- Ok 
                 Case Is > 0
-                    If NumDays1 <= fiNumDaysOLDER_EXP Then
+                    If NumDaysSinceEntry <= fiNumDaysOLDER_EXP Then
                         '---- Ok 
                     Else
                         Dim ls_OlderMessage As String = "Your security settings restrict you from recording a expense entry \n"
@@ -41,7 +41,7 @@ Partial Class TimeExpense_SimpleEL
                 Case Is < 0
                     ' Turns a future offset into a positive count, e.g. -2 becomes 2, to compare
                     ' against the advance limit.
-                    If 0 - NumDays1 <= fiNumDaysGREATER_EXP Then
+                    If 0 - NumDaysSinceEntry <= fiNumDaysGREATER_EXP Then
                         '---- Ok 
                     Else
                         Dim ls_GreaterMessage As String = "Your security settings restrict you from recording a expense entry \n"
