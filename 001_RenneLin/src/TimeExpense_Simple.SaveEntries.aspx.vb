@@ -148,7 +148,7 @@ Partial Public Class TimeExpense_SimpleTE
     Private Function ff_AdjustDateBeyondSystemSettings(ByVal pELEntrydate As String) As Boolean
 
         Dim lsErrMsg As String = ""
-        Dim liDateDiffIntervalID As DateInterval = 4
+        Dim liDateDiffIntervalID As DateInterval = DateInterval.Day
         Dim ldEntryDate As Date = CDate(pELEntrydate)
         Dim ldTodayDate As Date = Now()
 

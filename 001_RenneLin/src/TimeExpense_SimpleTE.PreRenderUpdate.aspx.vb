@@ -150,19 +150,19 @@ Partial Public Class TimeExpense_SimpleTE
             rtnMessage = " Zero hour Time Entry is not allowed."
         Else
 
-            Dim intervalType As DateInterval = 4
-            ' DateDiff interval 4 is DateInterval.Day, so the result is today minus the entry date
+            Dim intervalType As DateInterval = DateInterval.Day
+            ' The DateDiff result is today minus the entry date
             ' in whole days: an entry three days old gives 3, and one two days ahead gives -2.
-            Dim number As Integer = DateDiff(intervalType, CType(dateValue, Date), CType(Now.ToShortDateString(), Date))
+            Dim daysSinceEntry As Integer = DateDiff(intervalType, CType(dateValue, Date), CType(Now.ToShortDateString(), Date))
             ' Users allowed to adjust dates beyond the system settings skip both range checks.
             If Session("giTEAdjustDateBeyondSystemSettings") = False Then
                 Dim security_days_prior As Integer = CType(Session("DATE_ENT_OLDER"), Integer)
                 Dim security_days_after As Integer = CType(Session("DATE_ENT_GREATER"), Integer)
-                Select Case number
+                Select Case daysSinceEntry
                     ' An entry dated today is always within range.
                     Case 0 'Date Entered
                     Case Is > 0
-                        If number <= security_days_prior Then
+                        If daysSinceEntry <= security_days_prior Then
                             'do nothing, date is ok
                         Else
                             'date prior to allowed date
@@ -174,7 +174,7 @@ Partial Public Class TimeExpense_SimpleTE
                     Case Is < 0
                         ' Negating the future difference gives days ahead: -5 becomes 5, which is
                         ' checked against DATE_ENT_GREATER.
-                        If (0 - number) <= security_days_after Then
+                        If (0 - daysSinceEntry) <= security_days_after Then
                             'do nothing, date is ok
                         Else
                             Dim strmsg As String = "Your security settings restrict you from recording a time entry \n"
