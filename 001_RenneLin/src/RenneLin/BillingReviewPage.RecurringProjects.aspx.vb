@@ -21,7 +21,7 @@ Partial Public Class BillingReviewPage
         Dim lrowNew As DataRow
         Dim tempDataAdapter As OleDb.OleDbDataAdapter
         Dim Cnt As Integer
-        Dim itemp, WeeksSinceLastInv, MonthsSinceLastInv As Short
+        Dim itemp, DaysSinceLastInv, MonthsSinceLastInv As Short
         Dim iRecurrRow As Integer
         Dim linecnt, icounter As Short
         Dim Temp_Command As OleDb.OleDbCommand = New OleDb.OleDbCommand
@@ -29,7 +29,7 @@ Partial Public Class BillingReviewPage
         Dim Rule_DataReader As OleDb.OleDbDataReader
         Dim bSkipThisOne As Boolean = False
         Dim sRecurrFreq As String = ""
-        Dim iMaxRetainageEntryTerm As Short
+        Dim YearsSinceLastInv As Short
         Dim sProjID As String = ""
         Dim sProjName As String = ""
         Dim sBillSelect As String = ""
@@ -404,29 +404,29 @@ Partial Public Class BillingReviewPage
                         For iRecurrRow = 0 To tempDataSet.Tables("Reccurring").Rows.Count - 1
                             lrow = tempDataSet.Tables("Reccurring").Rows(iRecurrRow)
                             If Not IsDBNull(lrow("TDate")) Then
-                                WeeksSinceLastInv = DateDiff(DateInterval.Day, lrow("TDate"), Now)
+                                DaysSinceLastInv = DateDiff(DateInterval.Day, lrow("TDate"), Now)
                                 MonthsSinceLastInv = DateDiff(DateInterval.Month, lrow("TDate"), Now)
-                                iMaxRetainageEntryTerm = DateDiff(DateInterval.Year, lrow("TDate"), Now)
+                                YearsSinceLastInv = DateDiff(DateInterval.Year, lrow("TDate"), Now)
                             End If
                             Select Case sRecurrFreq
                                 Case "Weekly"
-                                    If WeeksSinceLastInv < 7 Then
+                                    If DaysSinceLastInv < 7 Then
                                         bSkipThisOne = True
                                         GoTo NextProject
-                                    ElseIf WeeksSinceLastInv > 14 Then
+                                    ElseIf DaysSinceLastInv > 14 Then
                                         '  Must have multiple weeks between last Invoice date and start date of this filter
-                                        fs_AmtNextDue(itemp) = Int(WeeksSinceLastInv / 7) * CDec(fs_AmtNextDue(itemp))
+                                        fs_AmtNextDue(itemp) = Int(DaysSinceLastInv / 7) * CDec(fs_AmtNextDue(itemp))
                                     End If
                                 Case "Biweekly"
-                                    If WeeksSinceLastInv < 14 Then
+                                    If DaysSinceLastInv < 14 Then
                                         bSkipThisOne = True
                                         GoTo NextProject
-                                    ElseIf WeeksSinceLastInv > 28 Then
+                                    ElseIf DaysSinceLastInv > 28 Then
                                         '  Must have multiple biweeklies between last Invoice date and start date of this filter
-                                        fs_AmtNextDue(itemp) = Int(WeeksSinceLastInv / 14) * CDec(fs_AmtNextDue(itemp))
+                                        fs_AmtNextDue(itemp) = Int(DaysSinceLastInv / 14) * CDec(fs_AmtNextDue(itemp))
                                     End If
                                 Case "Semimonthly"
-                                    If WeeksSinceLastInv < 15 Then
+                                    If DaysSinceLastInv < 15 Then
                                         bSkipThisOne = True
                                         GoTo NextProject
                                     ElseIf MonthsSinceLastInv >= 1 Then
