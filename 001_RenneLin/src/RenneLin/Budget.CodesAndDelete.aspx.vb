@@ -220,7 +220,6 @@ Partial Public Class Budget
                     txtTax1.Text = dreader("Tax1_Rate") & ""
                     txtTax2.Text = dreader("Tax2_Rate") & ""
                     txtTax3.Text = dreader("Tax3_Rate") & ""
-                    'WS Catch-All Issues-276 - 20081129 
                     txtBudget_ItemMemo.Text = ControlHoursChecker.CRTF2Text(dreader("Exp_Memo") & "")
                 End While
                 ' The reader must be closed before the fee schedule query reuses the shared
@@ -502,9 +501,8 @@ Partial Public Class Budget
             GridExpense.SelectedIndex = -1
             fp_FillExpenseGrid()
             fp_SelectBudgetDetails()
-            'Bug_1660 : During the deletion of budget,project's budget should be changed to null(Ticket #20130305-029)
+            ' When a budget is deleted, the projects using it are left with no budget.
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "Update Project set BudgetID=NULL WHERE BudgetID='" & budgId.Replace("'", "''") & "'")
-            'end bug no 1660
             Dim iFileCount As Integer = 0
 
             'check the file linking n throw msg
