@@ -389,16 +389,16 @@ Partial Public Class BillingReviewPage
     '----------------------------------------------------------------------------------------------------
     Protected Sub txtRetainer_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         '----------------------------------------------------------------------------------------------------
-        Dim li_Pos As String
-        Dim li_RetainerAmount As Integer
+        Dim ls_Pos As String
+        Dim li_RowIndex As Integer
         'get the id of the calling control
-        li_Pos = sender.clientid
-        li_Pos = li_Pos.Replace("gridBR_ctl", "")
-        li_Pos = li_Pos.Replace("_txtRetainer", "")
-        li_RetainerAmount = CInt(li_Pos)
-        li_RetainerAmount = li_RetainerAmount - 2
+        ls_Pos = sender.clientid
+        ls_Pos = ls_Pos.Replace("gridBR_ctl", "")
+        ls_Pos = ls_Pos.Replace("_txtRetainer", "")
+        li_RowIndex = CInt(ls_Pos)
+        li_RowIndex = li_RowIndex - 2
 
-        fp_UpdateRowTotals(li_RetainerAmount, "Retainer")
+        fp_UpdateRowTotals(li_RowIndex, "Retainer")
 
     End Sub
 
@@ -406,63 +406,63 @@ Partial Public Class BillingReviewPage
     Protected Sub txtAmtNextDue_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         '----------------------------------------------------------------------------------------------------
 
-        Dim intPos As String
-        Dim li_RetainerAmount As Integer
+        Dim ls_Pos As String
+        Dim li_RowIndex As Integer
         'get the id of the calling control
-        intPos = sender.clientid
-        intPos = intPos.Replace("gridBR_ctl", "")
-        intPos = intPos.Replace("_txtAmtNextDue", "")
-        li_RetainerAmount = CInt(intPos)
-        li_RetainerAmount = li_RetainerAmount - 2
-        fp_UpdateRowTotals(li_RetainerAmount, "AmtNextDue")
+        ls_Pos = sender.clientid
+        ls_Pos = ls_Pos.Replace("gridBR_ctl", "")
+        ls_Pos = ls_Pos.Replace("_txtAmtNextDue", "")
+        li_RowIndex = CInt(ls_Pos)
+        li_RowIndex = li_RowIndex - 2
+        fp_UpdateRowTotals(li_RowIndex, "AmtNextDue")
 
     End Sub
 
     '----------------------------------------------------------------------------------------------------
     Protected Sub txtPercentComplete_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         '----------------------------------------------------------------------------------------------------
-        Dim intPos As String
-        Dim li_RetainerAmount As Integer
+        Dim ls_Pos As String
+        Dim li_RowIndex As Integer
         'get the id of the calling control
-        intPos = sender.clientid
-        intPos = intPos.Replace("gridBR_ctl", "")
-        intPos = intPos.Replace("_txtPercentComplete", "")
-        li_RetainerAmount = CInt(intPos)
-        li_RetainerAmount = li_RetainerAmount - 2
+        ls_Pos = sender.clientid
+        ls_Pos = ls_Pos.Replace("gridBR_ctl", "")
+        ls_Pos = ls_Pos.Replace("_txtPercentComplete", "")
+        li_RowIndex = CInt(ls_Pos)
+        li_RowIndex = li_RowIndex - 2
 
-        If CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).Text = "" Then
+        If CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).Text = "" Then
             Alert.Show("Percent complete value is required. Please enter the necessary data.")
-            CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).Focus()
-            If Not ViewState(CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).ClientID) = Nothing Then
-                CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).Text = ViewState(CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).ClientID)
+            CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).Focus()
+            If Not ViewState(CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).ClientID) = Nothing Then
+                CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).Text = ViewState(CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).ClientID)
             Else
-                CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).Text = "0"
-                ViewState(CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).ClientID) = "0"
+                CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).Text = "0"
+                ViewState(CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).ClientID) = "0"
             End If
 
         Else
 
-            ViewState(CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).ClientID) = CType(gridBR.Rows(li_RetainerAmount).FindControl("txtPercentComplete"), TextBox).Text
+            ViewState(CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).ClientID) = CType(gridBR.Rows(li_RowIndex).FindControl("txtPercentComplete"), TextBox).Text
 
         End If
         ViewState("fb_PercentageChanged") = True
-        fp_UpdateRowTotals(li_RetainerAmount, "PercentComplete")
+        fp_UpdateRowTotals(li_RowIndex, "PercentComplete")
 
-        fp_UpdateRowTotals(li_RetainerAmount, "AmtNextDue")
+        fp_UpdateRowTotals(li_RowIndex, "AmtNextDue")
     End Sub
 
     '----------------------------------------------------------------------------------------------------
     Protected Sub txtDiscount_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         '----------------------------------------------------------------------------------------------------
-        Dim intPos As String
-        Dim li_RetainerAmount As Integer
+        Dim ls_Pos As String
+        Dim li_RowIndex As Integer
         'get the id of the calling control
-        intPos = sender.clientid
-        intPos = intPos.Replace("gridBR_ctl", "")
-        intPos = intPos.Replace("_txtDiscount", "")
-        li_RetainerAmount = CInt(intPos)
-        li_RetainerAmount = li_RetainerAmount - 2
-        fp_UpdateRowTotals(li_RetainerAmount, "Discount")
+        ls_Pos = sender.clientid
+        ls_Pos = ls_Pos.Replace("gridBR_ctl", "")
+        ls_Pos = ls_Pos.Replace("_txtDiscount", "")
+        li_RowIndex = CInt(ls_Pos)
+        li_RowIndex = li_RowIndex - 2
+        fp_UpdateRowTotals(li_RowIndex, "Discount")
     End Sub
 
     '----------------------------------------------------------------------------------------------------

@@ -99,30 +99,27 @@ Partial Public Class BillingReviewPage
             Case "LAST MONTH"
                 vDateFrom = DateAdd(DateInterval.Month, -1, Now).ToString
                 vDateTo = DateAdd(DateInterval.Month, -1, Now).ToString
-                Dim vMonth As Integer = Val(DatePart(DateInterval.Day, vDateFrom)) - 1
-                vDateFrom = DateAdd(DateInterval.Day, -1 * vMonth, vDateFrom)
+                Dim vDay As Integer = Val(DatePart(DateInterval.Day, vDateFrom)) - 1
+                vDateFrom = DateAdd(DateInterval.Day, -1 * vDay, vDateFrom)
                 vDateTo = DateAdd(DateInterval.Month, 1, vDateFrom)
                 vDateTo = DateAdd(DateInterval.Day, -1, vDateTo)
             Case "AS OF LAST MONTH"
                 ' Runs from the fixed early start to the last day of last month.
                 vDateFrom = gf_ConvertDateToString("1", "1", "1980")
                 vDateTo = DateAdd(DateInterval.Month, -1, Now).ToString
-                Dim vMonth As Integer = Val(DatePart(DateInterval.Day, vDateTo)) - 1
-                vDateTo = DateAdd(DateInterval.Day, -1 * vMonth, vDateTo)
+                Dim vDay As Integer = Val(DatePart(DateInterval.Day, vDateTo)) - 1
+                vDateTo = DateAdd(DateInterval.Day, -1 * vDay, vDateTo)
                 vDateTo = DateAdd(DateInterval.Month, 1, vDateTo)
                 vDateTo = DateAdd(DateInterval.Day, -1, vDateTo)
             Case "THIS YEAR TO DATE"
-                Dim iIfElapsed As Integer, iIfFirstDayOfYear As Integer
-                iIfElapsed = DateInterval.Day
-                iIfFirstDayOfYear = 0
                 ' Moving back DayOfYear - 1 days lands on 1 January of the current year.
-                vDateFrom = DateAdd(CType(iIfElapsed, DateInterval), iIfFirstDayOfYear - Today.DayOfYear + 1, Today)
+                vDateFrom = DateAdd(DateInterval.Day, 1 - Today.DayOfYear, Today)
                 vDateTo = Now.ToShortDateString
             Case "LAST 2 MONTHS"
                 vDateFrom = DateAdd(DateInterval.Month, -1, Now).ToString
                 vDateTo = DateAdd(DateInterval.Month, -1, Now).ToString
-                Dim vMonth As Integer = Val(DatePart(DateInterval.Day, vDateFrom)) - 1
-                vDateFrom = DateAdd(DateInterval.Day, -1 * vMonth, vDateFrom)
+                Dim vDay As Integer = Val(DatePart(DateInterval.Day, vDateFrom)) - 1
+                vDateFrom = DateAdd(DateInterval.Day, -1 * vDay, vDateFrom)
                 vDateTo = DateAdd(DateInterval.Month, 1, vDateFrom)
                 vDateTo = DateAdd(DateInterval.Day, -1, vDateTo)
                 ' Moves the start back one more month, so on 17 May the range is 1 March to 30
@@ -131,8 +128,8 @@ Partial Public Class BillingReviewPage
             Case "LAST 3 MONTHS"
                 vDateFrom = DateAdd(DateInterval.Month, -1, Now).ToString
                 vDateTo = DateAdd(DateInterval.Month, -1, Now).ToString
-                Dim vMonth As Integer = Val(DatePart(DateInterval.Day, vDateFrom)) - 1
-                vDateFrom = DateAdd(DateInterval.Day, -1 * vMonth, vDateFrom)
+                Dim vDay As Integer = Val(DatePart(DateInterval.Day, vDateFrom)) - 1
+                vDateFrom = DateAdd(DateInterval.Day, -1 * vDay, vDateFrom)
                 vDateTo = DateAdd(DateInterval.Month, 1, vDateFrom)
                 vDateTo = DateAdd(DateInterval.Day, -1, vDateTo)
                 ' Moves the start back two more months, so on 17 May the range is 1 February to 30
