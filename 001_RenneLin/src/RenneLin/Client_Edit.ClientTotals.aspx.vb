@@ -274,8 +274,7 @@ Partial Class Client_Edit
         'Execute query
         srsTime = objCmd.ExecuteReader
 
-        Dim sInvMon As String = ""
-        Dim dInvMth As Double = 0
+        Dim sPayAmtSum As String = ""
         Dim TotalBilledToClt As Double = 0
         TotalLaborBilled = 0
 
@@ -284,23 +283,23 @@ Partial Class Client_Edit
             ' A row whose invoice number is blank or "0" adds nothing to the billed totals.
             If ((sInvNo.Trim <> "")) And (sInvNo <> "0") Then
                 TotalBilledToClt = TotalBilledToClt + Convert.ToDouble(IIf(IsDBNull(srsTime("TransactionInvBillAmt")), 0, srsTime("TransactionInvBillAmt")))
-                Dim srice, sExp As Double
+                Dim dServiceTax, dExpenseTax As Double
                 If IsDBNull(srsTime("TransactionInvBillAmt")) Then
                     TotalLaborBilled += 0
                 Else
                     If IsDBNull(srsTime("MainServiceTaxAmt")) Then
-                        srice = 0
+                        dServiceTax = 0
                     Else
-                        srice = srsTime("MainServiceTaxAmt")
+                        dServiceTax = srsTime("MainServiceTaxAmt")
                     End If
                     If IsDBNull(srsTime("MainExpenseTaxAmt")) Then
-                        sExp = 0
+                        dExpenseTax = 0
                     Else
-                        sExp = srsTime("MainExpenseTaxAmt")
+                        dExpenseTax = srsTime("MainExpenseTaxAmt")
                     End If
                     ' Pre-tax amount is the invoice amount less the main service and expense
                     ' taxes. For example, 1100 - (80 + 20) = 1000.
-                    TotalLaborBilled += Convert.ToDouble(srsTime("TransactionInvBillAmt") - (srice + sExp))
+                    TotalLaborBilled += Convert.ToDouble(srsTime("TransactionInvBillAmt") - (dServiceTax + dExpenseTax))
                 End If
             End If
 
@@ -434,9 +433,9 @@ Partial Class Client_Edit
         End Select
 
         ' An empty result is read as 0 before the implicit conversion to Decimal.
-        sInvMon = ControlHoursChecker.gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
-        If sInvMon = "" Then sInvMon = "0"
-        PreTaxInvUsed = sInvMon
+        sPayAmtSum = ControlHoursChecker.gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
+        If sPayAmtSum = "" Then sPayAmtSum = "0"
+        PreTaxInvUsed = sPayAmtSum
 
         ' Totals needed
         Dim LaborSessions As Double = NETCOSTSUM + XTRACOSTSUM

@@ -469,17 +469,17 @@ Partial Public Class Client_Edit
         'Delete the Client record if no Project is associated with it
         '-----------------------------------------------------------------------
         Dim ts_Clear As Short = 0
-        Dim tsSql As OleDbCommand = Nothing
+        Dim tsCmd As OleDbCommand = Nothing
         Dim tlRetCount As Short
 
         Try
             ' OLE DB binds "?" placeholders by position, not by name. The one parameter added here
             ' fills the one placeholder.
-            tsSql = New OleDbCommand("SELECT Count(*) FROM Project WHERE ClientID = ?;", CType(Session("cnGlobal"), OleDbConnection))
-            tsSql.Parameters.AddWithValue("@ClientID", Trim(Session("cClientID")))
+            tsCmd = New OleDbCommand("SELECT Count(*) FROM Project WHERE ClientID = ?;", CType(Session("cnGlobal"), OleDbConnection))
+            tsCmd.Parameters.AddWithValue("@ClientID", Trim(Session("cClientID")))
             ' The count goes into a Short. A count above 32767 cannot convert, so the Catch
             ' swallows the error and no delete or alert happens.
-            tlRetCount = tsSql.ExecuteScalar
+            tlRetCount = tsCmd.ExecuteScalar
             If tlRetCount > 0 Then
                 ' Every alert on this page registers under the same type and key "Alert Message".
                 ' ASP.NET emits only the first block registered with a given type and key per
@@ -506,8 +506,8 @@ Partial Public Class Client_Edit
         Catch ex As Exception
 
         Finally
-            tsSql.Dispose()
-            tsSql = Nothing
+            tsCmd.Dispose()
+            tsCmd = Nothing
             ts_Clear = 0
             tlRetCount = 0
 

@@ -11,7 +11,7 @@ Partial Class Client_Edit
     Private Sub fp_FillClientManager()
         Try
             Dim lsSQL As String
-            Dim lcnNorthwind As OleDbConnection
+            Dim lcnGlobal As OleDbConnection
 
             ' SQL Server needs + and coalesce because one NULL part would make the whole string
             ' NULL. The Access branch uses &, which treats Null as empty, so no coalesce is needed
@@ -48,8 +48,8 @@ Partial Class Client_Edit
 
             Dim dtEmpList As DataTable
 
-            lcnNorthwind = CType(Session("CnGlobal"), OleDbConnection)
-            dtEmpList = gf_GetDataTable(lcnNorthwind, lsSQL, 1, 10, Session("MaximumRecords"), True)
+            lcnGlobal = CType(Session("CnGlobal"), OleDbConnection)
+            dtEmpList = gf_GetDataTable(lcnGlobal, lsSQL, 1, 10, Session("MaximumRecords"), True)
             Session("cEmployeeTableAjax") = dtEmpList
 
         Catch ex As Exception
