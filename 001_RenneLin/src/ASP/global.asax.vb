@@ -79,11 +79,14 @@ Public Class global_asax
 
             End If
 
-            ' Any failure above skips this close, since the catch swallows it.
+            ' Any failure above skips this close; the Finally block closes the connection then.
             CType(Session("cnGlobal"), OleDbConnection).Close()
             Session("cnGlobal") = Nothing
         Catch ex As Exception
             'Don't throw error on session end
+        Finally
+            Dim cnGlobal As OleDbConnection = TryCast(Session("cnGlobal"), OleDbConnection)
+            If cnGlobal IsNot Nothing Then cnGlobal.Close()
         End Try
 
         ' Runs whether or not the cleanup succeeded.
