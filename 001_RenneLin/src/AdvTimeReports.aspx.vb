@@ -395,6 +395,7 @@ Partial Public Class MoreReports
         Dim lcmd_profile As OleDbCommand
         Dim lstr_value As String
         lcmd_profile = New OleDbCommand
+        Try
         lcmd_profile.Connection = Session("cnGlobal")
 
         Select Case pLabelName
@@ -554,6 +555,9 @@ Partial Public Class MoreReports
                 End If
 
         End Select
+        Finally
+            lcmd_profile.Dispose()
+        End Try
 
     End Sub
 
