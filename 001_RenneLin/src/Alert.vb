@@ -22,14 +22,14 @@ Public Class Alert
 
 
     ''' <summary>
-    ''' Puts a backslash before an apostrophe that follows a character and is followed by a
-    ''' non-apostrophe, e.g. "it's ok" becomes "it\'s ok", so the text stays inside the
+    ''' Puts a backslash before an apostrophe that follows a character or starts the text and is
+    ''' followed by a non-apostrophe or ends the text, e.g. "it's ok" becomes "it\'s ok", so the text stays inside the
     ''' single-quoted alert string.
     ''' </summary>
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
 
         ' Define the regular expression to select non-escaped apostrophes.
-        Dim exp As New Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')[^\']")
+        Dim exp As New Regex("(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')(?=[^\']|$)")
 
         ' Select all matching apostrophes.
         Dim match As MatchCollection = exp.Matches(pStringWithQuotes)
