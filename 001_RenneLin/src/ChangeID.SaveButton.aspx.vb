@@ -308,9 +308,9 @@ Partial Class ChangeID
                     sChangeIDText &= "'" & sNewID.Replace("'", "''") & "',"
                     sChangeIDText &= "'" & Replace(CStr(Session("gs_UserID")), "'", "''") & "',"
                     If UCase(Session("gs_DataProvider")) = "SQL" Then
-                        sChangeIDText &= "'" & TimeZone.CurrentTimeZone.ToUniversalTime(Now) & "');"
+                        sChangeIDText &= "'" & TimeZone.CurrentTimeZone.ToUniversalTime(Now).ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "');"
                     Else
-                        sChangeIDText &= "#" & TimeZone.CurrentTimeZone.ToUniversalTime(Now) & "#);"
+                        sChangeIDText &= "#" & TimeZone.CurrentTimeZone.ToUniversalTime(Now).ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "#);"
                     End If
 
                     gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), sChangeIDText)
