@@ -39,7 +39,7 @@ Partial Public Class ChangeID
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace("^" & ls_OldID & ls_Link, "^" & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace(ls_Link & ls_OldID & ls_Link, ls_Link & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = Microsoft.VisualBasic.LSet(lDRow_Temp.Item("qFrom").ToString, Len(lDRow_Temp.Item("qFrom").ToString) - 1)
-                lDRow_Temp.Item("qTo") = lDRow_Temp.Item("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lDRow_Temp.Item("qTo").ToString = ls_OldID Then lDRow_Temp.Item("qTo") = ls_NewID
             Next
             ldg_Query.Update(lds_Query.Tables("Query"))
             lds_Query.Tables("Query").Clear()
@@ -60,7 +60,7 @@ Partial Public Class ChangeID
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace("^" & ls_OldID & ls_Link, "^" & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace(ls_Link & ls_OldID & ls_Link, ls_Link & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = Microsoft.VisualBasic.LSet(lDRow_Temp.Item("qFrom").ToString, Len(lDRow_Temp.Item("qFrom").ToString) - 1)
-                lDRow_Temp.Item("qTo") = lDRow_Temp.Item("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lDRow_Temp.Item("qTo").ToString = ls_OldID Then lDRow_Temp.Item("qTo") = ls_NewID
 
             Next
 
@@ -84,7 +84,7 @@ Partial Public Class ChangeID
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace("^" & ls_OldID & ls_Link, "^" & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace(ls_Link & ls_OldID & ls_Link, ls_Link & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = Microsoft.VisualBasic.LSet(lDRow_Temp.Item("qFrom").ToString, Len(lDRow_Temp.Item("qFrom").ToString) - 1)
-                lDRow_Temp.Item("qTo") = lDRow_Temp.Item("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lDRow_Temp.Item("qTo").ToString = ls_OldID Then lDRow_Temp.Item("qTo") = ls_NewID
 
             Next
             ldg_Query.Update(lds_Query.Tables("Query"))
@@ -107,13 +107,13 @@ Partial Public Class ChangeID
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace("^" & ls_OldID & ls_Link, "^" & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = lDRow_Temp.Item("qFrom").ToString.Replace(ls_Link & ls_OldID & ls_Link, ls_Link & ls_NewID & ls_Link)
                 lDRow_Temp.Item("qFrom") = Microsoft.VisualBasic.LSet(lDRow_Temp.Item("qFrom").ToString, Len(lDRow_Temp.Item("qFrom").ToString) - 1)
-                lDRow_Temp.Item("qTo") = lDRow_Temp.Item("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lDRow_Temp.Item("qTo").ToString = ls_OldID Then lDRow_Temp.Item("qTo") = ls_NewID
 
             Next
             ldg_Query.Update(lds_Query.Tables("Query"))
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Sub fp_UpdateProjectID()
