@@ -52,7 +52,7 @@ Partial Public Class ChangeID
                         Case "SQL"
                             ls_Sql = "SELECT  ActivityID AS ProjectID, ActivityID + ' |. ' + coalesce(ActivityDescription,'')  as ID "
                         Case Else
-                            ls_Sql = "SELECT ActivityID AS ProjectID, ActivityID & "" |. "" & ActivityID  as ID "
+                            ls_Sql = "SELECT ActivityID AS ProjectID, ActivityID & "" |. "" & ActivityDescription  as ID "
                     End Select
                     ls_Sql = ls_Sql & " FROM Activity WHERE IsInActive = 0;"
                     lnTextCtrlTypeLen = 3
