@@ -89,7 +89,7 @@ Partial Class CustomLabel
 
         Catch ex As Exception
         Finally
-            If drrUserDefinedMasks.IsClosed = False Then drrUserDefinedMasks.Close()
+            If drrUserDefinedMasks IsNot Nothing AndAlso drrUserDefinedMasks.IsClosed = False Then drrUserDefinedMasks.Close()
             If (Not rsUserDefinedMasks Is Nothing) Then
                 rsUserDefinedMasks.Dispose()
             End If
@@ -121,7 +121,7 @@ Partial Class CustomLabel
                     If st_text.ToUpper.StartsWith("CUSTOM") Then
                         st_text = st_text.Replace("Custom", "Other")
                     End If
-                    Dim arrFound() As DataRow = rsTemp.Select("cTableName = '" & cnode.Text.Trim & "' And cFieldName ='" & st_text.Trim & "'")
+                    Dim arrFound() As DataRow = rsTemp.Select("cTableName = '" & cnode.Text.Trim.Replace("'", "''") & "' And cFieldName ='" & st_text.Trim.Replace("'", "''") & "'")
                     If arrFound.Length > 0 Then
                         child.ImageUrl = "Check.gif"
                         strActPos = arrFound(0).Item(0).ToString & "||" & arrFound(0).Item(1).ToString & "||" & arrFound(0).Item(3).ToString
@@ -130,15 +130,20 @@ Partial Class CustomLabel
                         child.ImageUrl = ""
                     End If
                     st_ParentText = st_ParentText & "||" & child.Text
-                    child.NavigateUrl = "javascript:fillCustomLabels('" & strActPos & "','" & st_ParentText & "','" & trvCustomLabel.ClientID & "')"
+                    child.NavigateUrl = "javascript:fillCustomLabels('" & fp_jsEncode(strActPos) & "','" & fp_jsEncode(st_ParentText) & "','" & trvCustomLabel.ClientID & "')"
                     child.ToolTip = child.Text
                 Next j
                 cnode.NavigateUrl = "javascript:clearControls('" & cnode.Text & "',this)"
             Next i
         Catch ex As Exception
+            lblMsg.Text = "Unable to load custom labels."
         Finally
         End Try
     End Sub
+
+    Private Function fp_jsEncode(ByVal s As String) As String
+        Return System.Web.HttpUtility.JavaScriptStringEncode(s).Replace("%", "\u0025")
+    End Function
 
     Private Sub fp_ImlementSecurities()
         If Session("giCL_AllowRead") = False Then Me.MaintainScrollPositionOnPostBack = False : Response.Write(ControlHoursChecker.gs_SecurityPermissionMessage) : Response.End()
@@ -290,6 +295,7 @@ Partial Class CustomLabel
             fp_saveCustomLabel = True
             WriteToEventLogFile(Session("gs_UserID").ToString, "Settings", "Modify", "Custom Label")
         Catch ex As Exception
+            lblMsg.Text = "Unable to save custom label."
         End Try
     End Function
 
@@ -512,8 +518,7 @@ Partial Class CustomLabel
     End Sub
 
     Protected Sub cmdDelete_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDelete.Click
-        fp_deleteCustomLabel()
-        lblMsg.Text = "Data Deleted Successfully"
+        If fp_deleteCustomLabel() = True Then lblMsg.Text = "Data Deleted Successfully"
         getCustomLabelStatus()
         fillPreDefinedMasks()
     End Sub
@@ -566,14 +571,15 @@ Partial Class CustomLabel
             cnGlobal = Session("cnGlobal")
             gf_ExecuteQuery(cnGlobal, strSql)
             fp_updateCustomSession(stTableName.Trim, stFieldName.Trim, "")
+            fp_deleteCustomLabel = True
             WriteToEventLogFile(Session("gs_UserID").ToString, "Settings", "Delete", "Custom Label")
         Catch ex As Exception
+            lblMsg.Text = "Unable to delete custom label."
         End Try
     End Function
 
     Protected Sub lnkDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkDelete.Click
-        fp_deleteCustomLabel()
-        lblMsg.Text = "Data Deleted Successfully"
+        If fp_deleteCustomLabel() = True Then lblMsg.Text = "Data Deleted Successfully"
         getCustomLabelStatus()
         fillPreDefinedMasks()
     End Sub
