@@ -77,7 +77,7 @@ Partial Public Class Mobile_Default
         If Txt_Userid.Text.Trim = "" Then
             lblStatus.Text = "Status: Please enter a valid User ID."
 
-        ElseIf Txt_Userid.Text.ToUpper = "SUPERVISOR" Then
+        ElseIf Txt_Userid.Text.Trim.ToUpper = "SUPERVISOR" Then
             lblStatus.Text = "Status: Supervisor is not allowed to login. Enter a valid Wed Suite User ID."
 
         Else
@@ -136,9 +136,10 @@ Partial Public Class Mobile_Default
             End If
 
             lblStatus.Visible = True
-            ' This replaces any message set above: the company name wins, otherwise the version
+            ' A message set above is kept. Otherwise the company name wins, otherwise the version
             ' history text.
-            If ls_CompanyName <> "" Then
+            If lblStatus.Text <> "" Then
+            ElseIf ls_CompanyName <> "" Then
                 lblStatus.Text = ls_CompanyName
             Else
                 lblStatus.Text = ls_VersionHistory
@@ -162,7 +163,7 @@ Partial Public Class Mobile_Default
         Dim objConn As OleDb.OleDbConnection = Session("cnGlobal")
         If objConn IsNot Nothing Then
             If objConn.State = ConnectionState.Open Then
-                If Err.Number <> 0 Then objConn.Close()
+                objConn.Close()
             End If
         End If
 
@@ -366,10 +367,13 @@ Partial Public Class Mobile_Default
                 aryELsec(k) = "1"
             Next
 
-            ' Unlike the timesheet parse, no leading separator is stripped here. Offsets are read
-            ' from the string as returned.
+            ' As in the timesheet parse, a leading separator is stripped before offsets are read.
             ls_SecuritySettings = gf_GetSecuritySettings(CByte(10), CStr(UID), Session("cnGlobal"), True)
             ls_SecuritySettings = ls_SecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+
+            If Left(ls_SecuritySettings, 1) = "|" Then
+                ls_SecuritySettings = Mid(ls_SecuritySettings, 2, (ls_SecuritySettings.Length - 2))
+            End If
 
             j = 0
             For k = 0 To Len(Trim(ls_SecuritySettings)) - 1 Step 2
@@ -390,7 +394,7 @@ Partial Public Class Mobile_Default
                 If aryELsec(2) = 0 Then Session("giELAllowDelete") = False
                 If aryELsec(3) = 0 Then Session("giELAllowAddNew") = False
                 If aryELsec(4) = 0 Then Session("giELReadAllEmpData") = False
-                If aryELsec(5) = 0 Then Session("giELPostWhenEmpIsMgr") = False
+                If aryELsec(5) = 0 Then Session("giELPostWhenEmpIsMgr") = False Else Session("giELPostWhenEmpIsMgr") = True
                 'By default its false, the user set it true in Security Group
                 If aryELsec(6) = 0 Then Session("giELAllowPost") = False
                 If aryELsec(7) = 0 Then Session("giELAccesBillCol") = False
