@@ -61,7 +61,7 @@ Public Class ServerEngines_ExpEngine
         m_InputDataString = Request.QueryString("ids")
 
 
-        If m_InputDataString.Trim = String.Empty Then
+        If m_InputDataString Is Nothing OrElse m_InputDataString.Trim = String.Empty Then
             Exit Sub
         Else
             ' Quotes are doubled because the filter below puts the text inside '...'; "D'Or"
@@ -70,6 +70,9 @@ Public Class ServerEngines_ExpEngine
             ' Brackets would start an escape group in the LIKE pattern, so they are dropped.
             m_InputDataString = m_InputDataString.Replace("[", "")
             m_InputDataString = m_InputDataString.Replace("]", "")
+            ' Wildcard characters typed by the user are matched literally.
+            m_InputDataString = m_InputDataString.Replace("*", "[*]")
+            m_InputDataString = m_InputDataString.Replace("%", "[%]")
         End If
 
         ' "[ ]" survives the blank check but is empty once brackets are gone; then no JSON is
