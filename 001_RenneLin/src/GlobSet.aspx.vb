@@ -40,12 +40,13 @@ Partial Class GlobalSettings
             ichkAutoCompleteProject.Checked = Session("AutoCompleted")
         End If
 
-        ' When nothing is cached, only the session is filled. The text box keeps its markup value
-        ' on this request and shows the cached value on a later load.
+        ' When nothing is cached, the stored value is read, cached in the session and shown in the
+        ' text box.
         If Not (Session("MaximumRecords") Is Nothing) Then
             itxtMaxRecords.Text = CStr(Session("MaximumRecords"))
         Else
             Session("MaximumRecords") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", "0", False, "")
+            itxtMaxRecords.Text = CStr(Session("MaximumRecords"))
         End If
 
         If Not (Session("LastInvNum") Is Nothing) Then
@@ -61,11 +62,13 @@ Partial Class GlobalSettings
         itxtDateEntOlderexp.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEXPLOG_ELDATELIMIT", "365", False, "")
         itxtDateEntGreaterexp.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEXPLOG_ELDATELIMITFORWARD", "365", False, "")
 
-        ' This block runs only when a value is already cached. It then replaces that value with a
-        ' fresh database read. When nothing is cached, both the checkbox and the session are left
-        ' as they are.
+        ' When a value is already cached, it is replaced with a fresh database read. When nothing
+        ' is cached, the setting is read and cached. In both cases the checkbox shows the result.
         If Not (Session("UseProjectCtrl") Is Nothing) Then
 
+            Session("UseProjectCtrl") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "USE_PROJECT_CONTROL", "0", False, ""))
+            ichkUseProjectCtrl.Checked = CBool(Session("UseProjectCtrl"))
+        Else
             Session("UseProjectCtrl") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "USE_PROJECT_CONTROL", "0", False, ""))
             ichkUseProjectCtrl.Checked = CBool(Session("UseProjectCtrl"))
         End If
