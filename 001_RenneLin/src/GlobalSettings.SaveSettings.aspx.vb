@@ -91,7 +91,10 @@ Partial Public Class GlobalSettings
 
         ' Val reads leading digits and stops at the first character it cannot use: "1500abc" gives
         ' 1500, and "abc" gives 0.
-        Dim l_max_records As Integer = Val(itxtMaxRecords.Text)
+        Dim l_max_value As Double = Val(itxtMaxRecords.Text)
+        ' A value outside the Integer range is treated as zero.
+        If l_max_value > Integer.MaxValue OrElse l_max_value < Integer.MinValue Then l_max_value = 0
+        Dim l_max_records As Integer = l_max_value
         ' Zero, including non-numeric input, becomes 1000.
         If l_max_records = 0 Then l_max_records = 1000
         ControlHoursChecker.gf_WriteSettings(Session("cnGlobal"), "MAX_RECORDS", l_max_records, False, "")
@@ -330,7 +333,7 @@ Partial Public Class GlobalSettings
         End If
         ' The culture is written to web.config only when it differs from the current culture and
         ' the section is not locked. Saving web.config makes ASP.NET restart the application,
-        ' which drops in-process session state. Any error here is ignored so the remaining
+        ' which drops in-process session state. Any error here shows an alert, and the remaining
         ' settings still get saved.
         If ddCulture.SelectedValue <> System.Globalization.CultureInfo.CurrentCulture.Name Then
             Try
@@ -343,6 +346,7 @@ Partial Public Class GlobalSettings
                     End If
                 End If
             Catch ex As Exception
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalSettings), "Culture Alert Message", "<script language=Javascript> alert('The culture setting could not be saved.'); </script>")
             End Try
         End If
         ControlHoursChecker.gf_WriteSettings(Session("cnGlobal"), "REPORTS_FIXEDINV", txtDIFixed.Text, False, "")
