@@ -16,7 +16,7 @@ Partial Public Class GlobalSettings
 
     ''' <summary>
     ''' Binds all four leave-type lists to the same active activities, ordered by ActivityID. Any
-    ''' failure is swallowed and leaves the lists empty.
+    ''' failure leaves the lists empty and shows an alert.
     ''' </summary>
     Sub fp_populateActivity()
         Try
@@ -54,7 +54,7 @@ Partial Public Class GlobalSettings
             ddCompTime.DataSource = rsTemp
             ddCompTime.DataBind()
         Catch ex As Exception
-            'Do Nothing
+            Alert.Show("Activity codes could not be loaded.")
         Finally
 
         End Try
@@ -158,8 +158,8 @@ Partial Public Class GlobalSettings
         Return str.ToUpper()
     End Function
     ''' <summary>
-    ''' Returns a status text that may contain &lt;br&gt; for display. An empty pToAddress, or an
-    ''' exception outside the inner Try blocks, makes it return Nothing.
+    ''' Returns a status text that may contain &lt;br&gt; for display. An empty pToAddress makes it
+    ''' return Nothing; an exception outside the inner Try blocks returns the failure text.
     ''' </summary>
     Friend Function fp_SendEmail(ByVal pToAddress As String, ByVal pCCAddress As String, ByVal pFromAddress As String, ByVal pSubject As String, ByVal pMessage As String, ByVal conn As OleDbConnection) As String
         Dim objMail As New System.Net.Mail.SmtpClient
@@ -190,7 +190,7 @@ Partial Public Class GlobalSettings
                 strSMTPUseAuth = True
             End If
             ' After the step above this text is never empty. Text that CBool cannot convert
-            ' throws, and the outer Catch then returns Nothing.
+            ' throws, and the outer Catch then returns the failure text.
             If strSMTPUseAuth <> "" Then
                 If (CBool(strSMTPUseAuth) = True) Then
                     sSQL = "SMTPOUTGOINGMAILSERVER"
@@ -319,6 +319,9 @@ Partial Public Class GlobalSettings
                 Return strSearch
             End Try
         Catch ex As Exception
+            strSearch = "Test Connection Failed <br>"
+            strSearch = strSearch + "Check SMTP Settings and try again."
+            Return strSearch
         End Try
     End Function
 
