@@ -350,6 +350,8 @@ Public Class Groups
                 Session("CGNAME") = mydatareader(1) & ""
                 If Not IsDBNull(mydatareader("IsInActive")) Then
                     Session("CGIsInActive") = (CBool(mydatareader("IsInActive")) & "")
+                Else
+                    Session("CGIsInActive") = False
                 End If
             End While
             mydatareader.Close()
@@ -424,7 +426,7 @@ Public Class Groups
                 Case "Client"
                     fp_saveRecord("SELECT * FROM ClientGroup WHERE 1 = 2 ;", "SELECT Count(*) FROM ClientGroup WHERE CGID=?;")
                 Case "Employee"
-                    fp_saveRecord("SELECT * FROM EmployeeGroup WHERE 1 = 2 ;", "SELECT Count(*) FROM EmployeeGroup WHERE EGID=? and IsVendorGroup=0;")
+                    fp_saveRecord("SELECT * FROM EmployeeGroup WHERE 1 = 2 ;", "SELECT Count(*) FROM EmployeeGroup WHERE EGID=?;")
                 Case "Vendor"
                     fp_saveRecord("SELECT * FROM EmployeeGroup WHERE 1 = 2 ;", "SELECT Count(*) FROM EmployeeGroup WHERE EGID=? AND IsVendorGroup=-1;")
                 Case "Project"
@@ -534,6 +536,7 @@ Public Class Groups
             ControlHoursChecker.WriteToEventLogFile(Session("gs_UserID").ToString(), Request.QueryString("VWBY") + " Group", "New", txtGrpID.Text.Trim)
             fp_NewGroups()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language=Javascript> alert('Unable to save the record.'); </script>")
         End Try
 
     End Sub
@@ -546,6 +549,8 @@ Public Class Groups
             Next
             myCmd.ExecuteNonQuery()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language=Javascript> alert('Unable to update the record.'); </script>")
+            Throw
         Finally
 
         End Try
@@ -674,7 +679,7 @@ Public Class Groups
         End If
 
         Try
-            If GID <> "ALL" Then
+            If GID <> "ALL" And GID <> "ALL V" Then
                 i = ControlHoursChecker.gf_DeleteRecord(GID, Gkey, TableName, CStr(Session("gs_DataProvider")), CType(Session("cnGlobal"), OleDbConnection))
 
                 If i = 0 Then
