@@ -10,10 +10,11 @@ Public Class JS
     Dim sb As New System.Text.StringBuilder
 
     str = RemoveSingleQuotes(pMessage)
+    str = str.Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n")
 
     sb.Append("<INPUT type=hidden value='0' name='" + hiddenField_name + "'>")
     sb.Append("<script language=javascript>")
-    sb.Append(" if(confirm( """ + pMessage + """ ))")
+    sb.Append(" if(confirm( """ + str + """ ))")
     sb.Append(" { ")
     sb.Append("document.forms[0]." + hiddenField_name + ".value='1';document.forms[0].submit(); }")
     sb.Append(" else { ")
