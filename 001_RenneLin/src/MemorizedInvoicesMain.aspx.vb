@@ -179,7 +179,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 fp_FillGrid()
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
         End Try
 
     End Sub
@@ -460,6 +460,8 @@ Partial Class Billing_MemorizedInvoicesMain
             strSQLQuery = strSQLQuery + "RecurringName = '" & fp_SqlText(txtName.Text.Trim) & "', "
             If txtDescription.Text <> "" Then
                 strSQLQuery = strSQLQuery + "Description = '" & fp_SqlText(txtDescription.Text.Trim) & "', "
+            Else
+                strSQLQuery = strSQLQuery + "Description = '', "
             End If
             strSQLQuery = strSQLQuery + "Frequency = '" & fp_SqlText(ddFrequency.SelectedValue) & "', "
             strTempDate = gf_ConvertDateToString(ddStartDay.SelectedItem.Text, ddStartMonth.SelectedItem.Text, ddStartYear.SelectedItem.Text)
@@ -492,6 +494,7 @@ Partial Class Billing_MemorizedInvoicesMain
 
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
 
@@ -637,7 +640,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 strSQLQuery1 = strSQLQuery1 + "RecurringID, "
                 strSQLQuery2 = strSQLQuery2 + "{guid {" & id & "}} , "
                 strSQLQuery1 = strSQLQuery1 + "TransactionID, "
-                strSQLQuery2 = strSQLQuery2 + "{guid {" & fp_SqlText(Request.QueryString("TransactionID")) & "}} , "
+                strSQLQuery2 = strSQLQuery2 + "{guid {" & New Guid(Request.QueryString("TransactionID")).ToString & "}} , "
                 strSQLQuery1 = strSQLQuery1 + "LastUpdated "
                 strSQLQuery2 = strSQLQuery2 + "#" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#"
             Else
@@ -654,6 +657,7 @@ Partial Class Billing_MemorizedInvoicesMain
             cmdSave.Enabled = False
             lnkSave.Enabled = False
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
 
@@ -676,6 +680,7 @@ Partial Class Billing_MemorizedInvoicesMain
 
             Session("MemoInvoiceTableAjax") = tmpdt
         Catch Ex As Exception
+            gp_ExceptionHandler(Ex)
         Finally
         End Try
     End Sub
