@@ -245,6 +245,7 @@ Partial Public Class Message_MessageCompose
         Dim sMessageTo As New StringBuilder
         Dim sSQL As String = ""
         Dim bIsGroup As Boolean = False
+        If Session("giMS_AllowSend") = False Then Return False
         If txtMessage.Text.Trim = "" Then
             Response.Write("<script language=javascript>alert('Cannot send a blank message');</script>")
             Return False
@@ -386,6 +387,7 @@ Partial Public Class Message_MessageCompose
 
             ViewState("Temp_MessageID") = Nothing
             daTable.Update(objTable)
+            txtMessage.Text = ""
             If bIsGroup Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Message_MessageCompose), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Message sent successfully.'); </script>")
             End If
@@ -393,12 +395,12 @@ Partial Public Class Message_MessageCompose
             Return True
 
         Catch ex As Exception
-
+            Response.Write("<script language=javascript>alert('The message could not be sent.');</script>")
+            Return False
         Finally
             daTable.Dispose()
             objTable.Dispose()
             dcBuilder.Dispose()
-            txtMessage.Text = ""
             fp_FillDropDown()
         End Try
 
