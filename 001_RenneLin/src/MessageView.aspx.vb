@@ -40,7 +40,7 @@ Partial Class Message_MessageView
     End Sub
 
     Protected Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDelete.Click
-        If Request("MessageID") <> Nothing Then
+        If Request("MessageID") <> Nothing AndAlso fp_IsOwnMessage(Request("MessageID")) Then
             Dim lcnGlobal As OleDbConnection
             lcnGlobal = Session("cnGlobal")
             gf_ExecuteQuery(lcnGlobal, "DELETE FROM MessageTable WHERE MessageID IN('" & Request("MessageID").Replace("'", "''") & "')")
@@ -49,20 +49,21 @@ Partial Class Message_MessageView
         End If
     End Sub
     Private Sub fp_getMessage()
-        Dim dtrTemp As OleDbDataReader
+        Dim dtrTemp As OleDbDataReader = Nothing
         Dim dtcTemp As OleDbCommand
         Dim fs_Temp As String = ""
         Dim ls_Temp As Object
         Dim lg_MessageId As Guid
+        Dim ls_UserId As String = Replace(CStr(Session("gs_UserID")), "'", "''")
 
         Try
             If Not Guid.TryParse(fs_MessageId, lg_MessageId) Then
                 Exit Sub
             End If
             If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
-                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = '{" & fs_MessageId & "}')"
+                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = '{" & fs_MessageId & "}') AND (MessageTo = '" & ls_UserId & "' OR MessageFrom = '" & ls_UserId & "')"
             Else
-                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = {guid {" & fs_MessageId & "}})"
+                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = {guid {" & fs_MessageId & "}}) AND (MessageTo = '" & ls_UserId & "' OR MessageFrom = '" & ls_UserId & "')"
             End If
             dtcTemp = New OleDbCommand(fs_Temp, HttpContext.Current.Session("cnGlobal"))
             dtrTemp = dtcTemp.ExecuteReader()
@@ -92,7 +93,7 @@ Partial Class Message_MessageView
 
             End If
             dtcTemp.Dispose()
-            If Session("gs_UserID").ToString.ToUpper = dtrTemp("MessageTo").ToString.ToUpper Then
+            If dtrTemp.HasRows AndAlso Session("gs_UserID").ToString.ToUpper = dtrTemp("MessageTo").ToString.ToUpper Then
                 If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
                     fs_Temp = "UPDATE MessageTable SET MessageReaded = -1 WHERE MessageID ='{" & fs_MessageId & "}'"
                 Else
@@ -105,7 +106,9 @@ Partial Class Message_MessageView
             lnkInbox.Text = "Inbox" & IIf(ls_Temp = "" Or ls_Temp = 0, "", " (" & ls_Temp & ")")
 
         Catch ex As Exception
+            Throw
         Finally
+            If dtrTemp IsNot Nothing Then dtrTemp.Close()
         End Try
 
     End Sub
@@ -182,8 +185,13 @@ Partial Class Message_MessageView
         End If
     End Sub
 
+    Private Function fp_IsOwnMessage(ByVal ls_MessageId As String) As Boolean
+        Dim ls_UserId As String = Replace(CStr(Session("gs_UserID")), "'", "''")
+        Return CInt(gf_ExecuteQueryScalar("SELECT count(*) FROM MessageTable WHERE MessageID IN('" & ls_MessageId.Replace("'", "''") & "') AND (MessageTo = '" & ls_UserId & "' OR MessageFrom = '" & ls_UserId & "');", Session("cnGlobal"))) > 0
+    End Function
+
     Protected Sub lnkDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkDelete.Click
-        If Request("MessageID") <> Nothing Then
+        If Request("MessageID") <> Nothing AndAlso fp_IsOwnMessage(Request("MessageID")) Then
             Dim lcnGlobal As OleDbConnection
             lcnGlobal = Session("cnGlobal")
             gf_ExecuteQuery(lcnGlobal, "DELETE FROM MessageTable WHERE MessageID IN('" & Request("MessageID").Replace("'", "''") & "')")
