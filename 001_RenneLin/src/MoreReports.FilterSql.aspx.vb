@@ -284,9 +284,7 @@ Partial Public Class MoreReports
                         ls_SQLString = ls_SQLString & "FROM Expense ORDER BY ExpID;"
                     End If
 
-                Case "Exp Log Flag 1"
-
-                Case Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag1")
+                Case "Exp Log Flag 1", Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag1")
 
                     li_CustomValues = -1
                     li_IsNumericValue = -1
