@@ -76,7 +76,7 @@ Partial Class PTO_PTOEmail
                                              Session("cnGlobal"))
 
         If lpstrMailFrom = "" Then lpstrMailFrom = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "smtpOutGoingEmailAdd", "", False, "")
-        Dim lpstrSendMail As String = ControlHoursChecker.gf_SendEmail(txtTo.Text, "", lpstrMailFrom, "Approver:- " & Request.QueryString("to").Replace("$$", "&") & " has a Personal Time off request waiting for approval", txtAreaBody.Value)
+        Dim lpstrSendMail As String = ControlHoursChecker.gf_SendEmail(txtTo.Text, "", lpstrMailFrom, "Approver:- " & If(Request.QueryString("to"), String.Empty).Replace("$$", "&") & " has a Personal Time off request waiting for approval", txtAreaBody.Value)
         Me.Page.ClientScript.RegisterClientScriptBlock(GetType(PTO_PTOEmail), "Alert Message", "<script language=Javascript>  LogoutNavigator(true); </script>")
     End Sub
 
