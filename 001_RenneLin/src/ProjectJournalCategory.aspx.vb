@@ -79,6 +79,7 @@ Partial Class Project_ProjectJournalCategory
             End If
             fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, ViewState("OrderBy"))
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
 
@@ -185,6 +186,7 @@ Partial Class Project_ProjectJournalCategory
             fp_FillGridJournal(e.NewPageIndex, ViewState("OrderBy"))
             gridJournalCategory.SelectedIndex = -1
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
 
@@ -327,8 +329,8 @@ Partial Class Project_ProjectJournalCategory
         End If
 
         If Session("giPJG_AllowUpdate") = False Then
-            cmdNew.Enabled = False
-            lnkNew.Enabled = False
+            cmdNew.Enabled = Session("giPJG_AllowAdd")
+            lnkNew.Enabled = Session("giPJG_AllowAdd")
             gridJournalCategory.Columns(5).Visible = False
         End If
 
