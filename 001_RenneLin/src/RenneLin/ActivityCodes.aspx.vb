@@ -113,16 +113,16 @@ Public Class ActivityCodes
 
             DDIncAccntID.Items.Clear()
             DDIncAccntID.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, CInt(Session("MaximumRecords")), True)
-            DDIncAccntID.DataBind()
             DDIncAccntID.DataValueField = "ID"
             DDIncAccntID.DataTextField = "ActName"
+            DDIncAccntID.DataBind()
             DDIncAccntID.Items.Add("")
             DDIncAccntID.SelectedValue = ""
             '--- Account ID
             DDExpnseAccntID.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 0, 10, CInt(Session("MaximumRecords")), True)
-            DDExpnseAccntID.DataBind()
             DDExpnseAccntID.DataValueField = "ID"
             DDExpnseAccntID.DataTextField = "ActName"
+            DDExpnseAccntID.DataBind()
             DDExpnseAccntID.Items.Add("")
             DDExpnseAccntID.SelectedValue = ""
 
@@ -427,7 +427,9 @@ Public Class ActivityCodes
             'Do not write a message to Event log File or display a message to the user.
             'Simply assign default custom labels
         Finally
-            oActivityCodesReader.Close()
+            If oActivityCodesReader IsNot Nothing Then
+                oActivityCodesReader.Close()
+            End If
             oActivityCodesReader = Nothing
             objActivityCodesCommand.Dispose()
             objActivityCodesCommand = Nothing
@@ -1140,8 +1142,8 @@ Public Class ActivityCodes
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Activity", "Modify", txtactcode.Text)
             txtBufferState.Value = "0"
         Catch
-            'Do not write a message to Event log File or display a message to the user. 
-
+            'Do not write a message to Event log File.
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Error! Ocurred while updating data.'); </script>")
         Finally
             'Do not close the connection as it is opened when Application session starts 
             'and globally used for Audit trail purposes 
@@ -1170,6 +1172,10 @@ Public Class ActivityCodes
     Private Sub fp_DelRecord()
         Dim strSQL As String = String.Empty
         Dim iD As Short = 0
+        If Session("giAC_AllowDelete") = False Then
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Alert Message", "<script language=Javascript> alert('You do not have permission to delete records.'); </script>")
+            Exit Sub
+        End If
         If gridActivity.SelectedIndex < 0 Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Alert Message", "<script language=Javascript> alert('Select a record to delete.'); </script>")
             Exit Sub
@@ -1315,8 +1321,11 @@ Public Class ActivityCodes
                 Session("fs_sSQL_AC") += "INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE  ControlType = 2 AND EmployeeControl.EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') EC "
                 Session("fs_sSQL_AC") += "ON Activity.ActivityID = EC.ControlID "
             End If
+            If Session("ActivityStatus") = 0 Then
+                Session("fs_sSQL_AC") += " WHERE IsInActive=" & Session("ActivityStatus") & " "
+            End If
             Session("fs_sSQL_AC") += Session("fs_OrderBy_AC") & ";"
-            dstemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_sSQL_AC"), CShort(gridActivity.CurrentPageIndex), CShort(ddRows.SelectedValue), CInt(Session("MaximumRecords_AC")), False)
+            dstemp = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("fs_sSQL_AC"), CShort(gridActivity.CurrentPageIndex), CShort(ddRows.SelectedValue), CInt(Session("MaximumRecords")), False)
             gridActivity.DataSource = dstemp
             gridActivity.DataBind()
             Session("fs_LastSortField_AC") = e.SortExpression.ToString
@@ -1395,6 +1404,7 @@ Public Class ActivityCodes
             Else
                 'Text box was left empty..the entire data is sorted based on AccID
                 BindGrid("ORDER BY ActivityID;")
+                strWhereCriteria = " WHERE 1=1 "
 
             End If
 
