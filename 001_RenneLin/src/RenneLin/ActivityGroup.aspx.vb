@@ -56,7 +56,8 @@ Partial Class ActivityGroup
                     fp_DisplaySelectedGroupValues()
                 End If
             Catch ex As Exception
-
+                lblNoGroup.Visible = True
+                lblNoGroup.Text = ex.Message
             End Try
         End If
 
@@ -174,16 +175,20 @@ Partial Class ActivityGroup
         Dim sSql As String = "SELECT ActivityID, ActivityCode, ActivitySub, ActivityDescription FROM Activity WHERE ActivityID = ?;"
         Dim cmd As New OleDbCommand(sSql, cnLocal)
         cmd.Parameters.AddWithValue("@ActivityID", pID)
+        lblActCode.Text = String.Empty
+        lblActSub.Text = String.Empty
+        txtActivityDesc.Text = String.Empty
         Dim dtrName As OleDbDataReader = cmd.ExecuteReader
+        Try
         While dtrName.Read
 
-            If dtrName.Item("ActivityCode") <> "" Then
+            If Not IsDBNull(dtrName.Item("ActivityCode")) AndAlso dtrName.Item("ActivityCode") <> "" Then
                 lblActCode.Text = dtrName.Item("ActivityCode")
             End If
             If Not IsDBNull(dtrName.Item("ActivitySub")) Then
                 lblActSub.Text = dtrName.Item("ActivitySub")
             End If
-            If dtrName.Item("ActivityDescription") <> "" Then
+            If Not IsDBNull(dtrName.Item("ActivityDescription")) AndAlso dtrName.Item("ActivityDescription") <> "" Then
                 txtActivityDesc.Text = dtrName.Item("ActivityDescription")
             End If
             For r As Int16 = 0 To MaxRowIndex
@@ -203,7 +208,9 @@ Partial Class ActivityGroup
 
             Next
         End While
-        dtrName.Close()
+        Finally
+            dtrName.Close()
+        End Try
         fp_RefreshGrid(pID)
     End Sub
 
@@ -350,7 +357,8 @@ Partial Class ActivityGroup
                 Next
             End If
         Catch ex As Exception
-
+            lblNoGroup.Visible = True
+            lblNoGroup.Text = "Unable to save " & Session("Activity_CustomLabel") & " Group(s): " & ex.Message
         End Try
     End Sub
 
