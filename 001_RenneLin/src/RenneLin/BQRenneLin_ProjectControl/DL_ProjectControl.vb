@@ -120,6 +120,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             End If
 
         Catch ex_delpci As Exception
+            Throw
         Finally
             s = Nothing
             oledbCmd.CommandText = vbNullString
@@ -132,6 +133,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             oledbCmd.CommandText = str_Query.ToString()
             oledbCmd.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
         Finally
             str_Query = Nothing
             oledbCmd.CommandText = vbNullString
@@ -199,6 +201,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             oledbCmd.CommandType = System.Data.CommandType.Text
             oledbCmd.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
         Finally
             str_Query = Nothing
             oledbCmd.CommandText = vbNullString
@@ -235,6 +238,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             obj = oledbCmd.ExecuteScalar()
 
         Catch ex As Exception
+            Throw
         Finally
             str_Query = Nothing
         End Try
@@ -270,6 +274,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             obj = oledbCmd.ExecuteScalar()
 
         Catch ex As Exception
+            Throw
         Finally
             str_QueryDel = Nothing
         End Try
@@ -316,7 +321,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
 
         Dim itucatuDataset As New DataSet()
         Dim itucatuDataTable As New DataTable()
-        Dim startRow As Int16 = (pCurrentPage * pPageSize)
+        Dim startRow As Integer = (CInt(pCurrentPage) * pPageSize)
 
         Try
             If GetAllRows Then
@@ -357,6 +362,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             obj = oledbCmd.ExecuteScalar()
 
         Catch ex As Exception
+            Throw
         Finally
             str_QueryDel = Nothing
             oledbCmd.Parameters.Clear()
@@ -369,7 +375,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
         If pIdList Is Nothing Then
             pIdList = String.Empty
         End If
-        Dim ids() As String = Regex.Split(pIdList, "'\s*,\s*'")
+        Dim ids() As String = Regex.Split(Regex.Replace(pIdList.Trim(), "^'|'$", ""), "'\s*,\s*'")
         Dim markers As New StringBuilder
         For i As Integer = 0 To ids.Length - 1
             If i > 0 Then
