@@ -75,8 +75,8 @@ Public Class ProjectControl_Clone
         ' If the group is empty, this returns 0 and Clone stops before touching any target. The
         ' item array is not reallocated in that case.
         If li_num <= 0 Then Exit Function
-        ' The array is sized from the count before the reader runs, so the read loop fills
-        ' positions 0 through li_num - 1.
+        ' The array is sized from the count before the reader runs, and is trimmed to the
+        ' stored rows after the read loop.
         ReDim m_ProjectGroupItems(li_num - 1)
 
         li_count = 0
@@ -90,16 +90,16 @@ Public Class ProjectControl_Clone
 
         Try
             Do While objReader.Read()
-                ' Rows for the source project (_ProjectID) are not stored. li_count still
-                ' advances, so every row read keeps its own position in the array.
+                ' Rows for the source project (_ProjectID) are not stored, and li_count
+                ' advances only for stored rows.
                 If objReader("ProjectID") <> _ProjectID Then
                     m_ProjectGroupItems(li_count) = objReader("ProjectID")
+                    li_count += 1
                 End If
-
-                li_count += 1
             Loop
 
-            lb_result = li_num
+            ReDim Preserve m_ProjectGroupItems(li_count - 1)
+            lb_result = li_count
         Catch ex As Exception
 
         Finally
@@ -276,7 +276,7 @@ Public Class ProjectControl_Clone
 
             lb_result = True
         Catch ex As Exception
-
+            Throw
         Finally
             If objReader IsNot Nothing Then
                 objReader.Close()
@@ -497,11 +497,11 @@ Public Class ProjectControl_Clone
         Dim li_num As Integer = ProjectHasProjectControlItems()
         Dim li_TotalItems As Integer
 
-        If li_num > 0 Then
+        If li_num >= 0 Then
             'Delete all project items for the group
             Dim li_Current As Integer
-            ' The overwrite delete sits inside the employees branch, so existing items on the
-            ' targets are removed only when the source has employee items (type 1).
+            ' The overwrite delete sits inside the employees branch, which always runs, so
+            ' existing items on the targets are removed even without source employee items (type 1).
             If lb_IsOverwrite Then
                 For li_Current = 0 To m_ProjectGroupItems.Length - 1
                     Me.DeletePCGroupItem(m_ProjectGroupItems(li_Current))
