@@ -108,7 +108,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
         ''' </summary>
         Private Function GetBudgetEmployees() As String()
             Dim arrEmployees As String()
-            m_Query = "SELECT Count(EmployeeID) FROM Employee WHERE Status = 'Active' AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID =?)) OR (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID =?))"
+            m_Query = "SELECT Count(EmployeeID) FROM Employee WHERE Status = 'Active' AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID =?)) OR (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID =?)))"
             MyBase.oledbCmd.CommandText = m_Query
             ' Four ? markers, one per subquery.
             AddBudgetIDParameters(m_BudgetID, 4)
@@ -124,7 +124,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
             End If
             ' VB array bounds are inclusive, so a count of 3 gives slots 0 to 2.
             ReDim arrEmployees(m_RecordCount - 1)
-            m_Query = "SELECT EmployeeID FROM Employee WHERE Status = 'Active' AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID =?)) OR (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID =?))"
+            m_Query = "SELECT EmployeeID FROM Employee WHERE Status = 'Active' AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID =?)) OR (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID =?)) OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID =?)))"
             MyBase.oledbCmd.CommandText = m_Query
             AddBudgetIDParameters(m_BudgetID, 4)
 
@@ -159,9 +159,9 @@ Namespace RenneLin.BQRenneLin_ProjectControl
         ''' </summary>
         Private Function GetBudgetActivities() As String(,)
             Dim arrActivities As String(,)
-            m_Query = "SELECT Count(ActivityID) FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND " & _
+            m_Query = "SELECT Count(ActivityID) FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND (" & _
                     "  (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID =?)) " & _
-                      "OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID =?))"
+                      "OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID =?)))"
             MyBase.oledbCmd.CommandText = m_Query
             AddBudgetIDParameters(m_BudgetID, 2)
             m_RecordCount = MyBase.oledbCmd.ExecuteScalar
@@ -177,9 +177,9 @@ Namespace RenneLin.BQRenneLin_ProjectControl
             ' An upper bound of 1 in the second dimension gives two columns per row, so 4
             ' activities make a 4 by 2 array.
             ReDim arrActivities(m_RecordCount - 1, 1)
-            m_Query = "SELECT ActivityID,ActivityBillable FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND " & _
+            m_Query = "SELECT ActivityID,ActivityBillable FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND (" & _
                     " (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID =?)) " & _
-                      "OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID =?))"
+                      "OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID =?)))"
             MyBase.oledbCmd.CommandText = m_Query
             AddBudgetIDParameters(m_BudgetID, 2)
 
@@ -216,7 +216,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
         ''' </summary>
         Private Function GetBudgetExpenses() As String(,)
             Dim arrExpenses As String(,)
-            m_Query = " SELECT Count(ExpID) FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND (ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID =?))"
+            m_Query = " SELECT Count(ExpID) FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND ((ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID =?)))"
             MyBase.oledbCmd.CommandText = m_Query
             AddBudgetIDParameters(m_BudgetID, 2)
             m_RecordCount = MyBase.oledbCmd.ExecuteScalar
@@ -230,7 +230,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
                 Return Nothing
             End If
             ReDim arrExpenses(m_RecordCount - 1, 1)
-            m_Query = " SELECT ExpID, ExpDescription, ExpBillable FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND (ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID =?))"
+            m_Query = " SELECT ExpID, ExpDescription, ExpBillable FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND ((ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID WHERE BudgetExpense.BudgetID =?)))"
             MyBase.oledbCmd.CommandText = m_Query
             AddBudgetIDParameters(m_BudgetID, 2)
 
@@ -349,6 +349,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
         ''' </summary>
         Private Sub fp_getBudgetedHrsToEmpProjData(ByVal strprojectID As String, ByVal lsBudgetID As String)
 
+            Dim objReader As OleDb.OleDbDataReader = Nothing
             Try
                 Dim pbEmpGroup As Boolean = False
                 Dim pbEmpActivity As Boolean = False
@@ -383,7 +384,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
                 ' Two ? markers, one on each side of the UNION, both bound to lsBudgetID.
                 AddBudgetIDParameters(lsBudgetID, 2)
 
-                Dim objReader As OleDb.OleDbDataReader = oledbCmd.ExecuteReader
+                objReader = oledbCmd.ExecuteReader
                 While objReader.Read
 
                     ' DBNull.ToString gives an empty string, so lines with no EmployeeID land in
@@ -430,6 +431,9 @@ Namespace RenneLin.BQRenneLin_ProjectControl
             Catch ex As Exception
 
             Finally
+                If Not objReader Is Nothing Then
+                    objReader.Close()
+                End If
                 oledbCmd.Parameters.Clear()
             End Try
 
