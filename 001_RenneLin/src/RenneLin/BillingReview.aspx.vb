@@ -311,12 +311,12 @@ Partial Public Class BillingReviewPage
                     Convert.ToDouble(CType(strServiceTaxAmt, Decimal)) - Convert.ToDouble(CType(strFixedFeeAmt, Decimal))) / Convert.ToDouble(CType(strServiceAmt, Decimal) - CType(strFixedFeeAmt, Decimal)))
                 End If
 
-                ' The service net is split by the ratio, and the fixed fee is added back only
-                ' after the split, so the fixed fee carries no service tax. For example, a net of
-                ' 1,055 with ratio 1.055 gives service 1,000 and tax 55; with a fixed fee of 100,
-                ' ServiceAmt becomes 1,100.
-                strServiceAmt = CType(strServiceNet, Decimal) / CType(strPercentRemain, Decimal)
-                strServiceTaxAmt = (CType(strServiceNet, Decimal) - CType(strServiceAmt, Decimal))
+                ' The service net less the fixed fee is split by the ratio, and the fixed fee is
+                ' added back only after the split, so the fixed fee carries no service tax. For
+                ' example, a net of 1,155 with a fixed fee of 100 and ratio 1.055 gives service
+                ' 1,000 and tax 55, and ServiceAmt becomes 1,100.
+                strServiceAmt = (CType(strServiceNet, Decimal) - CType(strFixedFeeAmt, Decimal)) / CType(strPercentRemain, Decimal)
+                strServiceTaxAmt = (CType(strServiceNet, Decimal) - CType(strFixedFeeAmt, Decimal) - CType(strServiceAmt, Decimal))
 
                 strServiceAmt = CType(strServiceAmt, Decimal) + CType(strFixedFeeAmt, Decimal)
 
