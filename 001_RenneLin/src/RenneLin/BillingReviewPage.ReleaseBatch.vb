@@ -19,7 +19,7 @@ Partial Public Class BillingReviewPage
         '/// Revert records Loaded to records shipped.
         Dim ls_SQL As String = ""
 
-        ' Any failure skips the remaining updates and is not rethrown to the caller.
+        ' Any failure skips the remaining updates and is rethrown to the caller.
         Try '//++
 
             '/// Set Time
@@ -70,6 +70,7 @@ Partial Public Class BillingReviewPage
             ' USER ERROR TRAPPING.
 
             '//-- </RenneLinGenerated>
+            Throw
         End Try
 
     End Sub
