@@ -175,7 +175,8 @@ L_Exit:
     End Sub
 
     ''' <summary>
-    ''' Recomputes main service tax from the project's current rate.
+    ''' Recomputes main service tax from the project's current rate, rounded to cents, and puts it
+    ''' in place of the old one in AmtNextDue.
     ''' </summary>
     Friend Sub fp_CalculateFinalMST(ByVal i As Integer)
 
@@ -195,11 +196,12 @@ L_Exit:
         Else
             dblFinalMST = CType(fs_ServiceAmt(i), Double) * CType(ls_strMST, Decimal) / 100
         End If
+        dblFinalMST = Double.Parse(FormatCurrency(dblFinalMST, 2), Globalization.NumberStyles.Currency)
 
         Try
-        Catch ex As Exception
             fs_AmtNextDue(i) = CType(fs_AmtNextDue(i), Double) - CType(fs_MainServiceTaxAmt(i), Double) + dblFinalMST
             fs_MainServiceTaxAmt(i) = dblFinalMST
+        Catch ex As Exception
         End Try
 
     End Sub
