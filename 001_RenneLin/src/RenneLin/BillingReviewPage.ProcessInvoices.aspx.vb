@@ -22,10 +22,12 @@ Namespace RenneLin
 
         ''' <summary>
         ''' Works out one row's amount due for percent-complete billing and rewrites that row's
-        ''' entries in the parallel arrays. Any exception is caught and ignored, so array entries
-        ''' written before a failure keep their new values.
+        ''' entries in the parallel arrays. Any exception is caught and ignored, and array entries
+        ''' written before a failure are put back to their loaded values.
         ''' </summary>
         Private Sub PrintAmtPercent(ByVal i As Integer)
+            Dim blnSaved As Boolean = False
+            Dim strOldAmtNextDue, strOldMainExpTax, strOldMainSvcTax, strOldSvcAmt, strOldSvcTax, strOldRatio As String
             Try
 
                 Dim dblPercentComplete As Double
@@ -46,6 +48,13 @@ Namespace RenneLin
                 ' Only a positive amount due changes anything. A zero or negative amount leaves
                 ' the row untouched.
                 If decAmtLastBilled > 0 Then
+                    strOldAmtNextDue = fs_AmtNextDue(i)
+                    strOldMainExpTax = fs_MainExpenseTaxAmt(i)
+                    strOldMainSvcTax = fs_MainServiceTaxAmt(i)
+                    strOldSvcAmt = fs_ServiceAmt(i)
+                    strOldSvcTax = fs_ServiceTaxAmt(i)
+                    strOldRatio = ServiceRatios(i)
+                    blnSaved = True
 
                     Dim decServiceAmt As Decimal
                     Dim decBIllAmt As Decimal
@@ -147,7 +156,14 @@ Namespace RenneLin
                 End If
 
             Catch ex As Exception
-
+                If blnSaved Then
+                    fs_AmtNextDue(i) = strOldAmtNextDue
+                    fs_MainExpenseTaxAmt(i) = strOldMainExpTax
+                    fs_MainServiceTaxAmt(i) = strOldMainSvcTax
+                    fs_ServiceAmt(i) = strOldSvcAmt
+                    fs_ServiceTaxAmt(i) = strOldSvcTax
+                    ServiceRatios(i) = strOldRatio
+                End If
             Finally
 
             End Try
