@@ -173,9 +173,9 @@ LookForMore:
                             lsSql = lsSql & " WHERE BSDCounter = '" & Replace(fs_BSDCounter(liCounter).ToString, "'", "''") & "';"
                             Dim da As New OleDbDataAdapter(lsSql, CType(Session("cnGlobal"), OleDbConnection))
                             Dim cb As New OleDbCommandBuilder(da)
-                            ' Fill appends to the same BillSched table on every loop pass. The
-                            ' last row is therefore the one just read, and the row count covers
-                            ' every schedule row read so far in this call.
+                            ' The BillSched table is cleared before each fill, so it holds only
+                            ' the rows read for this grid row.
+                            dsBillSched.Clear()
                             da.Fill(dsBillSched, "BillSched")
                             lrsBillSched = dsBillSched.Tables("BillSched")
                             If lrsBillSched.Rows.Count = 0 Then
@@ -343,6 +343,7 @@ LookForMore:
 
                             If Err.Number <> 0 Then
                                 On Error GoTo PROC_ERR
+                                .Rows.Remove(lrowTransaction)
                                 GoTo NoUpdate
                             Else
                                 On Error GoTo PROC_ERR
@@ -495,7 +496,7 @@ LookForMore:
                         'update billing schedule
                         '****************************************************************
                         If fs_BillSched(liCounter) Then
-                            ' When no schedule rows have been read during this call, the detail
+                            ' When no schedule row was read for this grid row, the detail
                             ' update is skipped.
                             If dsBillSched.Tables("BillSched").Rows.Count = 0 Then GoTo NoUpdateMyFriend
 
