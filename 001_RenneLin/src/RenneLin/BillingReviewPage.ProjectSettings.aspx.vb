@@ -267,10 +267,11 @@ Partial Public Class BillingReviewPage
             '----------------------------------------------------------
 
         Catch ex As Exception
+            Throw
         Finally
             ' Clean up the temp table...
             ds.Dispose()
-            cmdSched.Dispose()
+            If cmdSched IsNot Nothing Then cmdSched.Dispose()
             cmd.Dispose()
         End Try
     End Sub
