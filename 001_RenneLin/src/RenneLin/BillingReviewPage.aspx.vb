@@ -265,7 +265,7 @@ Partial Public Class BillingReviewPage
             If Session("AllowCreateDraftInv_BR") = False Then
                 cmdProcessDraft.Enabled = False
                 lnkProcessDraft.Enabled = False
-            Else
+            ElseIf Session("AllowToBill_BR") <> False Then
                 cmdProcessDraft.Enabled = True
                 lnkProcessDraft.Enabled = True
             End If
