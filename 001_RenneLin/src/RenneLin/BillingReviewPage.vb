@@ -866,7 +866,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("PTE").Rows.Count > 0 Then
-                    rows = dsData.Tables("PTE").Select("ProjectID = '" & strProjId & "'")
+                    rows = dsData.Tables("PTE").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                     If rows.Length > 0 Then
                         'Time Entry Amount
                         blnPostedTEorEL = True
@@ -897,12 +897,12 @@ Partial Public Class BillingReviewPage
 
                         If Not IsDBNull(rows(0).Item("AvgofWUD")) Then
                             If rows(0).Item("AvgofWUD") <> 1 Then
-                                fs_USEDWUD(iRowsPT) = "-1"
+                                fs_USEDWUD(iAllowCount) = "-1"
                             Else
-                                fs_USEDWUD(iRowsPT) = "0"
+                                fs_USEDWUD(iAllowCount) = "0"
                             End If
                         Else
-                            fs_USEDWUD(iRowsPT) = "0"
+                            fs_USEDWUD(iAllowCount) = "0"
                         End If
 
                         If Not IsDBNull(rows(0).Item("ExtraAmount")) Then
@@ -922,7 +922,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("PEL").Rows.Count Then
-                    rows = dsData.Tables("PEL").Select("ProjectID = '" & strProjId & "'")
+                    rows = dsData.Tables("PEL").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                     If rows.Length > 0 Then
                         'Expense Log Amount
                         If Not blnPostedTEorEL Then
@@ -960,7 +960,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("VTE").Rows.Count > 0 Then
-                    rows = dsData.Tables("VTE").Select("ProjectID = '" & strProjId & "'")
+                    rows = dsData.Tables("VTE").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                     If rows.Length > 0 Then
                         'Vendor Time Entry Amount
 
@@ -981,7 +981,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("VEL").Rows.Count Then
-                    rows = dsData.Tables("VEL").Select("ProjectID = '" & strProjId & "'")
+                    rows = dsData.Tables("VEL").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                     If rows.Length > 0 Then
                         'Vendor Expense Log Amount
                         If Not IsDBNull(rows(0).Item("VenExp")) Then
@@ -1111,7 +1111,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Paid
                 If dsData.Tables("Pay").Rows.Count Then
-                    rows = dsData.Tables("Pay").Select("ProjectID = '" & strProjId & "'")
+                    rows = dsData.Tables("Pay").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("RetPayAmt")) Then
                             fs_RetPaid(iAllowCount) = rows(0).Item("RetPayAmt")
@@ -1125,7 +1125,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Applied
                 If dsData.Tables("Transac").Rows.Count Then
-                    rows = dsData.Tables("Transac").Select("ProjectID = '" & strProjId & "'")
+                    rows = dsData.Tables("Transac").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("RetAmtApplied")) Then
                             fs_RetApply(iAllowCount) = rows(0).Item("RetAmtApplied")
@@ -1393,7 +1393,11 @@ Partial Public Class BillingReviewPage
                             fs_BillSched(iAllowCount) = True
                             'Adjust Client Retainer to check if there is sufficient balance in case the retainer changed.
 
-                            fs_ClientRetAvail(iAllowCount) = fs_ClientRetAvail(iAllowCount) - fd_ClientRetainerMinus
+                            Dim decSameClientMinus As Decimal = 0
+                            For iPrev As Integer = 0 To iAllowCount - 1
+                                If fs_ClientID(iPrev) = fs_ClientID(iAllowCount) AndAlso fs_ClientRetApplied(iPrev) <> "" Then decSameClientMinus += CDec(fs_ClientRetApplied(iPrev))
+                            Next
+                            fs_ClientRetAvail(iAllowCount) = fs_ClientRetAvail(iAllowCount) - decSameClientMinus
                             If Convert.ToDecimal(fs_bsRetainer(iIdx2)) > Convert.ToDecimal(fs_RetAvail(iAllowCount)) + Convert.ToDecimal(fs_ClientRetAvail(iAllowCount)) Then
                                 fs_Retainer(iAllowCount) = (Convert.ToDecimal(fs_RetAvail(iAllowCount)) + Convert.ToDecimal(fs_ClientRetAvail(iAllowCount))).ToString
                                 fs_AmtNextDue(iAllowCount) = Convert.ToString(Convert.ToDecimal(fs_BillSchedAmount(iIdx2)) + (Convert.ToDecimal(fs_bsRetainer(iIdx2)) - Convert.ToDecimal(fs_Retainer(iAllowCount))))
@@ -1498,7 +1502,7 @@ Partial Public Class BillingReviewPage
                     strSQL = "SELECT FixedFee FROM Project WHERE ProjectID = '" & Strings.Replace(fs_ProjID(iAllowCount), "'", "''") & "'"
                     fs_ProjectFixedFee(iAllowCount) = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                     If dsData.Tables("PTran").Rows.Count Then
-                        rows = dsData.Tables("PTran").Select("ProjID = '" & strProjId & "'")
+                        rows = dsData.Tables("PTran").Select("ProjID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                         If rows.Length > 0 Then
                             If Not IsDBNull(rows(0).Item("FixedFeeToDate")) Then
                                 fs_fixedFeeToDate(iAllowCount) = rows(0).Item("FixedFeeToDate")
@@ -1519,7 +1523,7 @@ Partial Public Class BillingReviewPage
                 fs_MaxRetainageAmt(iAllowCount) = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
 
                 If dsData.Tables("PTran").Rows.Count Then
-                    rows = dsData.Tables("PTran").Select("ProjID = '" & strProjId & "'")
+                    rows = dsData.Tables("PTran").Select("ProjID = '" & Strings.Replace(strProjId, "'", "''") & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("RetainageAmountToDate")) Then
                             fs_retainageTillDate(iAllowCount) = rows(0).Item("RetainageAmountToDate")
