@@ -216,6 +216,7 @@ Partial Public Class Budget
                     fp_ExpenseCode()
                 End If
             Catch ex As Exception
+                Throw
             Finally
                 If Not cmd Is Nothing Then
                     cmd.Dispose()
@@ -261,6 +262,7 @@ Partial Public Class Budget
                     fp_ExpenseCode()
                 End If
             Catch ex As Exception
+                Throw
             Finally
                 If Not cmd Is Nothing Then
                     cmd.Dispose()
