@@ -301,7 +301,7 @@ Partial Public Class Budget
             End While
         Catch lEx As Exception
         Finally
-            lrdrCustomLabel.Close()
+            If lrdrCustomLabel IsNot Nothing Then lrdrCustomLabel.Close()
             lrdrCustomLabel = Nothing
             lcmdCustomLabel.Dispose()
             lcmdCustomLabel = Nothing
@@ -338,7 +338,7 @@ Partial Public Class Budget
             End While
         Catch lEx As Exception
         Finally
-            lrdrCustomLabel.Close()
+            If lrdrCustomLabel IsNot Nothing Then lrdrCustomLabel.Close()
             lrdrCustomLabel = Nothing
             lcmdCustomLabel.Dispose()
             lcmdCustomLabel = Nothing
