@@ -75,10 +75,11 @@ Partial Public Class Budget
                 Loop
             End If
             ' dr is set to Nothing after closing so the Finally block does not close it a second
-            ' time. Any exception is swallowed, so the boxes may be left partly filled.
+            ' time. Any exception is passed to the caller, and the boxes may be left partly filled.
             dr.Close()
             dr = Nothing
         Catch ex As Exception
+            Throw
         Finally
             If dr IsNot Nothing Then
                 dr.Close()
@@ -113,8 +114,8 @@ Partial Public Class Budget
         End If
     End Sub
     ''' <summary>
-    ''' If the query fails, the error is swallowed and BudgetEmployeeTableAJAX keeps its earlier
-    ''' value.
+    ''' If the query fails, the error is passed to the caller and BudgetEmployeeTableAJAX keeps its
+    ''' earlier value.
     ''' </summary>
     Private Sub fp_FillEmpCombo()
         ' Fills the employee combos
@@ -138,13 +139,14 @@ Partial Public Class Budget
             Session("BudgetEmployeeTableAJAX") = _dataTable
 
         Catch ex As Exception
+            Throw
         End Try
 
 
     End Sub
     ''' <summary>
-    ''' Every step overwrites the shared sSql and _dataTable fields. One Catch swallows all errors,
-    ''' so a failure silently leaves the later combos unfilled.
+    ''' Every step overwrites the shared sSql and _dataTable fields. A failure leaves the later
+    ''' combos unfilled and the error is passed to the caller.
     ''' </summary>
     Private Sub fp_FillCombos()
         '  Fill the combos in the page
@@ -287,6 +289,7 @@ Partial Public Class Budget
             ddXGID.DataBind()
 
         Catch ex As Exception
+            Throw
         End Try
 
 
@@ -311,6 +314,7 @@ Partial Public Class Budget
             budgetCombo.DataBind()
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
