@@ -305,6 +305,7 @@ Partial Public Class Budget
             Session("BudgetMode") = ""
 
         Catch eEx As System.Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert message", "<script language = javascript> alert('The line could not be saved. Select a row and check the values entered.');</script>")
         Finally
             ' cmd is a page field reused by both branches, so it is disposed and cleared here.
             ' This also runs when an Exit Sub inside the Try leaves early.
