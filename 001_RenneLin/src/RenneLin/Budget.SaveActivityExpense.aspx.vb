@@ -119,7 +119,9 @@ Namespace RenneLin
 
                             End Try
                         Catch Exp As Exception
-
+                            strMsg = "Unable to save the " & Session("Activity_CustomLabel") & ". Check the values entered."
+                            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert message", "<script language = javascript> alert('" & strMsg & "');</script>")
+                            Exit Sub
                         Finally
                             If Not cmd Is Nothing Then
                                 cmd.Dispose()
@@ -213,7 +215,9 @@ Namespace RenneLin
 
 
                         Catch Exp As Exception
-
+                            strMsg = "Unable to save the " & Session("EC_CustomLabel") & ". Check the values entered."
+                            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert message", "<script language = javascript> alert('" & strMsg & "');</script>")
+                            Exit Sub
                         Finally
                             If Not cmd Is Nothing Then
                                 cmd.Dispose()
