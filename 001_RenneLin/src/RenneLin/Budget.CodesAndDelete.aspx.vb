@@ -67,8 +67,8 @@ Partial Public Class Budget
                     ' Description, taxes and memo are always taken from it.
                     If chkGetRatesFromActivity.Checked = True Then
                         txtHrs.Text = dreader("AC_MinHours") & ""
-                        dblRate = dreader("AC_BillRate") & ""
-                        dblCost = dreader("AC_CostRate") & ""
+                        If Not IsDBNull(dreader("AC_BillRate")) Then dblRate = dreader("AC_BillRate")
+                        If Not IsDBNull(dreader("AC_CostRate")) Then dblCost = dreader("AC_CostRate")
                     End If
 
                     txtTax1.Text = dreader("Tax1_Rate") & ""
@@ -530,7 +530,7 @@ Partial Public Class Budget
         ' The script type and key match in both branches, and ASP.NET emits only the first block
         ' registered under one type and key per request.
         If Not ddBudgetId.SelectedValue = "" Then
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language=Javascript>var Nwnd= window.open('../Budget/ConvertBudgettoEstimate.aspx?Budgetid=" & ddBudgetId.SelectedValue & "','CreateNewEstimateFromBudget','status=0,top=300,left=250,toolbar=0,height=230,scrollbars=0,resizable=0, width=400');Nwnd.focus(); </script>")
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language=Javascript>var Nwnd= window.open('../Budget/ConvertBudgettoEstimate.aspx?Budgetid=" & System.Web.HttpUtility.JavaScriptStringEncode(Uri.EscapeDataString(ddBudgetId.SelectedValue)) & "','CreateNewEstimateFromBudget','status=0,top=300,left=250,toolbar=0,height=230,scrollbars=0,resizable=0, width=400');Nwnd.focus(); </script>")
         Else
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language=Javascript>alert('No budget to convert'); </script>")
         End If
@@ -541,7 +541,7 @@ Partial Public Class Budget
     ''' </summary>
     Private Sub lnkCreateEst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkCreateEst.Click
         If Not ddBudgetId.SelectedValue = "" Then
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language=Javascript> var Nwnd=window.open('../Budget/ConvertBudgettoEstimate.aspx?Budgetid=" & ddBudgetId.SelectedValue & "','CreateNewEstimateFromBudget','status=0,top=300,left=250,toolbar=0,height=230,scrollbars=0,resizable=0, width=400');Nwnd.focus();</script>")
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language=Javascript> var Nwnd=window.open('../Budget/ConvertBudgettoEstimate.aspx?Budgetid=" & System.Web.HttpUtility.JavaScriptStringEncode(Uri.EscapeDataString(ddBudgetId.SelectedValue)) & "','CreateNewEstimateFromBudget','status=0,top=300,left=250,toolbar=0,height=230,scrollbars=0,resizable=0, width=400');Nwnd.focus();</script>")
         Else
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language=Javascript>alert('No budget to convert'); </script>")
         End If
