@@ -199,6 +199,7 @@ Partial Public Class Budget
             txtMiscAmt.Text = Format(txtMiscAmt.Text, "currency")
             HideShowCombos()
         Catch ex As Exception
+            Throw
         Finally
             If Not dreader Is Nothing Then
                 dreader.Close()
@@ -307,9 +308,10 @@ Partial Public Class Budget
                     dtGrid = Session("ServiceTb")
                     For i As Integer = 0 To gridService.Items.Count - 1
                         ' The grid row is matched back to its cached data row by the BAID in the
-                        ' first cell. If there is no match, rows(0) throws, and the Catch stops
-                        ' filling the remaining rows.
+                        ' first cell. If there is no match, the row is skipped and the remaining
+                        ' rows are still filled.
                         Dim rows() As Data.DataRow = dtGrid.Select("BAID='" & gridService.Items(i).Cells(0).Text & "'")
+                        If rows.Length = 0 Then Continue For
                         Tax1 = IIf(IsDBNull(rows(0).Item("BATax1_Rate")), 0, rows(0).Item("BATax1_Rate"))
                         Tax2 = IIf(IsDBNull(rows(0).Item("BATax2_Rate")), 0, rows(0).Item("BATax2_Rate"))
                         Tax3 = IIf(IsDBNull(rows(0).Item("BATax3_Rate")), 0, rows(0).Item("BATax3_Rate"))
@@ -328,12 +330,16 @@ Partial Public Class Budget
                     dtGrid = Session("ExpenseTb")
                     For i As Integer = 0 To GridExpense.Items.Count - 1
                         Dim rows() As Data.DataRow = dtGrid.Select("BEID='" & GridExpense.Items(i).Cells(0).Text & "'")
+                        If rows.Length = 0 Then Continue For
+                        Tax1 = IIf(IsDBNull(rows(0).Item("BETax1_Rate")), 0, rows(0).Item("BETax1_Rate"))
+                        Tax2 = IIf(IsDBNull(rows(0).Item("BETax2_Rate")), 0, rows(0).Item("BETax2_Rate"))
+                        Tax3 = IIf(IsDBNull(rows(0).Item("BETax3_Rate")), 0, rows(0).Item("BETax3_Rate"))
                         Dim amount As Double = 0.0
                         amount = (rows(0).Item("BEUnits")) * (rows(0).Item("BEAmt"))
                         ' Markup is applied before the taxes, so the taxes apply to the marked-up
                         ' amount, as in the expense total.
-                        If (rows(0).Item("BEMarkup")) <> 0 Then amount += amount * (rows(0).Item("BEMarkup") / 100)
-                        amount = amount + amount * (rows(0).Item("BETax1_Rate") / 100) + (amount * (rows(0).Item("BETax2_Rate") / 100) + amount * (rows(0).Item("BETax3_Rate") / 100))
+                        If Not IsDBNull(rows(0).Item("BEMarkup")) AndAlso (rows(0).Item("BEMarkup")) <> 0 Then amount += amount * (rows(0).Item("BEMarkup") / 100)
+                        amount = amount + amount * (Tax1 / 100) + (amount * (Tax2 / 100) + amount * (Tax3 / 100))
                         fp_SetTemplateCellValue("GridExpense", i, "txtAmountExp", amount)
                     Next
             End Select
@@ -394,10 +400,10 @@ Partial Public Class Budget
             While dreader.Read
                 Units = dreader("BEUnits") & ""
                 Amt = dreader("BEAmt") & ""
-                Markup = dreader("BEMarkup") & ""
-                Tax1 = dreader("BETax1_Rate") & ""
-                Tax2 = dreader("BETax2_Rate") & ""
-                Tax3 = dreader("BETax3_Rate") & ""
+                Markup = IIf(IsDBNull(dreader("BEMarkup")), 0, dreader("BEMarkup") & "")
+                Tax1 = IIf(IsDBNull(dreader("BETax1_Rate")), 0, dreader("BETax1_Rate") & "")
+                Tax2 = IIf(IsDBNull(dreader("BETax2_Rate")), 0, dreader("BETax2_Rate") & "")
+                Tax3 = IIf(IsDBNull(dreader("BETax3_Rate")), 0, dreader("BETax3_Rate") & "")
                 ' Markup and the taxes are Doubles, so these checks always pass and every rate is
                 ' recomputed for each row.
                 If IsDBNull(Markup) = False Then
