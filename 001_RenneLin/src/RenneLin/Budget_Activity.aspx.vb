@@ -63,7 +63,7 @@ Partial Public Class Budget
             cmd.Parameters.AddWithValue("@BudgetID", ddBudgetId.SelectedValue)
             cmd.ExecuteNonQuery()
         Catch Excep As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -126,14 +126,14 @@ Partial Public Class Budget
         fp_FillServiceGrid()
 
         ' Uses the custom caption from ViewState when one is stored. Otherwise it keeps the
-        ' label's current text. The colon is then appended.
-        Lbl1Other1.Text = IIf(IsNothing(ViewState("BudgetActivity_CustomLabel_Other1")), Lbl1Other1.Text, ViewState("BudgetActivity_CustomLabel_Other1"))
+        ' label's current text without its trailing colon. The colon is then appended.
+        Lbl1Other1.Text = IIf(IsNothing(ViewState("BudgetActivity_CustomLabel_Other1")), Lbl1Other1.Text.TrimEnd(":"c), ViewState("BudgetActivity_CustomLabel_Other1"))
         Lbl1Other1.Text &= ":"
 
-        Lbl1Other2.Text = IIf(IsNothing(ViewState("BudgetActivity_CustomLabel_Other2")), Lbl1Other2.Text, ViewState("BudgetActivity_CustomLabel_Other2"))
+        Lbl1Other2.Text = IIf(IsNothing(ViewState("BudgetActivity_CustomLabel_Other2")), Lbl1Other2.Text.TrimEnd(":"c), ViewState("BudgetActivity_CustomLabel_Other2"))
         Lbl1Other2.Text &= ":"
 
-        Lbl1Other3.Text = IIf(IsNothing(ViewState("BudgetActivity_CustomLabel_Other3")), Lbl1Other3.Text, ViewState("BudgetActivity_CustomLabel_Other3"))
+        Lbl1Other3.Text = IIf(IsNothing(ViewState("BudgetActivity_CustomLabel_Other3")), Lbl1Other3.Text.TrimEnd(":"c), ViewState("BudgetActivity_CustomLabel_Other3"))
         Lbl1Other3.Text &= ":"
 
     End Sub
