@@ -213,7 +213,7 @@ Partial Class ChangeID
                     ' Every placeholder receives the same user ID, so the order of the clauses
                     ' does not change which value binds where.
                     If ViewState.Item("giEmployee_SkipEmployeeControl") <> False Then
-                        fs_SQL += " OR EmpManager = ?"
+                        fs_SQL += " OR (EmpManager = ? AND (IsSub IS NULL OR IsSub = 0))"
                     End If
 
                     fs_SQL += " ORDER BY EmployeeID;"
@@ -235,6 +235,7 @@ Partial Class ChangeID
                         Alert.Show("There are no " & Session.Item("gs_Employee_CusLabels_0") & " records on file")
                         Exit Sub
                     Else
+                        txtNewID.MaxLength = f_dsCommon.Tables("Emp").Columns("EmployeeID").MaxLength
                         CmbMergeID.Text = ""
                     End If
                 Catch ex As Exception
