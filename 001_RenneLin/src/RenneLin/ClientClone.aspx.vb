@@ -146,7 +146,7 @@ Public Class ClientClone
                         " WHERE ClientID=?;"
 
                 Dim lcClientCommand As New OleDb.OleDbDataAdapter(lsSqlString, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-                lcClientCommand.SelectCommand.Parameters.AddWithValue("@ClientID", txtcClientID.Text)
+                lcClientCommand.SelectCommand.Parameters.AddWithValue("@ClientID", txtcClientID.Text.Trim)
                 Dim ldtClientTable As New DataTable
                 Dim lcCB As New OleDb.OleDbCommandBuilder(lcClientCommand)
 
@@ -156,7 +156,7 @@ Public Class ClientClone
 
                 dtrow = ldtClientTable.NewRow
                 dtrow.ItemArray = ldtClientTable.Rows(0).ItemArray
-                dtrow.Item("ClientID") = txtCloneID.Text
+                dtrow.Item("ClientID") = txtCloneID.Text.Trim
 
                 dtrow.Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
 
@@ -170,8 +170,10 @@ Public Class ClientClone
                 Session("NewCCloneID") = CStr(txtCloneID.Text.Trim)
                 gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), txtCloneID.Text.Trim, "Client", Session("gs_DataProvider"), "")
             End If
-        Catch ex As Exception
+        Catch ex As IndexOutOfRangeException
             Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> alert('Status: Record used for Cloning is not available in the BillQuick Database. It may be deleted by another user.') </script>")
+        Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> alert('Status: Unable to create the clone record. " & ex.Message.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, " ").Replace(vbLf, " ").Replace("<", " ") & "') </script>")
         Finally
             txtCloneID.Text = ""
         End Try
@@ -188,6 +190,7 @@ Public Class ClientClone
                 Return True
             End If
         Catch ex As Exception
+            Throw
         Finally
             lcCommand.Dispose()
         End Try
