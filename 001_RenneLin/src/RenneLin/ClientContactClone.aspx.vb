@@ -125,6 +125,7 @@ Partial Public Class ClientContactClone
                 Return False
             End If
         Catch Excep As Exception
+            Throw
 
         Finally
             cmdDuplicate.Dispose()
