@@ -227,6 +227,8 @@ Partial Public Class Client_Edit
             Session("cProjectTableAjax") = lds_DsProjName
 
         Catch ex As Exception
+            Session("cProjectTableAjax") = Nothing
+            System.Diagnostics.Trace.TraceError("fp_FillProjectID: " & ex.ToString())
 
         Finally
 
