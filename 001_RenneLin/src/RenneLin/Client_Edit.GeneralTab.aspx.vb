@@ -157,6 +157,8 @@ Partial Class Client_Edit
                 liRecordsCount = CType(lcmdCommand.ExecuteScalar, Integer)
             End If
         Catch
+            ' When the count cannot be read, the confirm is still attached.
+            liRecordsCount = 1
         Finally
             lcmdCommand.Dispose()
         End Try
@@ -169,8 +171,8 @@ Partial Class Client_Edit
                 ' With active linked projects, choosing the status at index 1 always asks for
                 ' confirmation. The OK or Cancel answer is written to Hidden1 for the server.
                 ' Reordering the status list changes which status triggers this prompt.
-                cmdUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Session.Item("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
-                lnkUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Session.Item("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
+                cmdUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
+                lnkUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
             Else
                 ' With no active linked projects, the prompt only matters when auto add is on and
                 ' a project code was typed. That is why txtProjCode must also be non-empty.
