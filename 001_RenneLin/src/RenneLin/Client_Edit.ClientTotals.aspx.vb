@@ -509,9 +509,8 @@ Partial Class Client_Edit
 
         lblTotalBilled.Text = Format(CDec(MainServices) + CDec(MainExpenses), "Currency")
 
-        ' This reads lblNetAmtBilled and lblRetainerAvail back from their text, so both must be
-        ' set above this line.
-        lblTotAmtBilled.Text = Format((CDec(lblNetAmtBilled.Text) + (CDec(PaidRetainerAmt) - CDec(lblRetainerAvail.Text))) - PreTaxInvUsed, "Currency")
+        ' This reads lblNetAmtBilled back from its text, so it must be set above this line.
+        lblTotAmtBilled.Text = Format(CDec(lblNetAmtBilled.Text), "Currency")
 
         ' Copy fields to hidden session fields.
         Call fp_CopySessionVariables()
@@ -525,6 +524,7 @@ ProcError:
             Resume Next
         End If
         On Error Resume Next
+        If srsTime IsNot Nothing Then srsTime.Close()
         objCmd = Nothing
         Exit Sub
 
