@@ -96,8 +96,8 @@ Partial Public Class Client_Edit
             Dim strGetCurrencyCountry As String = String.Empty
             Dim strNotes As String = String.Empty
 
-            ' Every failure in the load is swallowed. The form keeps whatever was filled before
-            ' the error.
+            ' Every failure ends the load and the user is shown a message. The form keeps
+            ' whatever was filled before the error.
             Try
                 ' An empty pID loads nothing and leaves the form unchanged.
                 If pID <> "" Then
@@ -243,8 +243,8 @@ Partial Public Class Client_Edit
                         End If
                         cmd = New OleDbCommand(strSQL, Session("cnGlobal"))
                         ' The dropdown is matched by term name, not by ID. If no row is found or
-                        ' the name is NULL, this line throws, and the empty catch ends the load
-                        ' quietly.
+                        ' the name is NULL, this line throws, and the catch ends the load and
+                        ' shows a message.
                         strGetName = cmd.ExecuteScalar
                         ddClientTerm.SelectedValue = strGetName.ToString
 
@@ -267,7 +267,7 @@ Partial Public Class Client_Edit
                     End If
                 End If
             Catch ex As Exception
-
+                ClientScript.RegisterStartupScript(Me.GetType(), "ClientLoadError", "alert('The client could not be loaded completely.');", True)
             Finally
                 ' Closes the reader when an exception left it open.
                 If Not (dr Is Nothing) Then
