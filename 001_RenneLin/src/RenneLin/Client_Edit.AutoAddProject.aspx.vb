@@ -16,7 +16,7 @@ Partial Public Class Client_Edit
     ''' <summary>
     ''' Adds one project row for the client being saved. If a source project was chosen and found,
     ''' its columns are copied. Otherwise the row is filled with defaults. A taken ID gets a new
-    ''' phase suffix before the insert. Any failure after the row is started ends the sub silently.
+    ''' phase suffix before the insert. Any failure after the row is started is passed to the caller.
     ''' </summary>
     Private Sub fp_AutoAddNewProject()
         '********************************************************************************************
@@ -326,7 +326,7 @@ Partial Public Class Client_Edit
             DestDS.Tables("DESTProject").Rows.Add(NewDR)
             ' Inserts the single added row through the builder's INSERT command.
             objDestDA.Update(DestDS.Tables("DESTProject"))
-            ControlHoursChecker.gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), Trim(txtProjCode.Text) & ":" & Session("ProjPhase"), "Project", CStr(Session("gs_DataProvider")), "")
+            ControlHoursChecker.gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), Trim(strProjID), "Project", CStr(Session("gs_DataProvider")), "")
 
             '*********** ***********
             If ObjectValue = -1 Then
@@ -337,13 +337,13 @@ Partial Public Class Client_Edit
                 strMsg = "While automatically adding a new  " & HttpUtility.JavaScriptStringEncode(Convert.ToString(Session("gs_Project_CusLabels_0"))) & " for the " & HttpUtility.JavaScriptStringEncode(Convert.ToString(Session("Client_CustomLabel"))) & ", BillQuick detected\n"
                 strMsg = strMsg & " that the Project ID you provided already exists. BillQuick has assigned a new\n"
                 strMsg = strMsg + (" " & HttpUtility.JavaScriptStringEncode(Convert.ToString(Session("gs_Project_CusLabels_0"))) & " ID " & HttpUtility.JavaScriptStringEncode(strProjID) & " to avoid duplicate IDs.")
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> alert('" + strMsg + "'); </script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "New ID Message", "<script language=Javascript> alert('" + strMsg + "'); </script>")
             End If
             '*************
 
         Catch dbException As Exception
-            ' Any error during build or save ends the sub with no message. Finally still runs.
-            Exit Sub
+            ' Any error during build or save is passed to the caller. Finally still runs.
+            Throw
         Finally
             DestDS.Dispose()
             DestDS = Nothing
@@ -365,7 +365,7 @@ Partial Public Class Client_Edit
 
     ''' <summary>
     ''' Sets every project of the client to InActive, but only when the status list says InActive
-    ''' and hdnField is exactly "true". Errors are swallowed.
+    ''' and hdnField is exactly "true". Errors are passed to the caller.
     ''' </summary>
     Private Sub fp_UpdateInactiveClientProjects(ByVal hdnField As String)
 
@@ -406,6 +406,7 @@ Partial Public Class Client_Edit
                 End If
             End If
         Catch dbException As Exception
+            Throw
         End Try
     End Sub
 
