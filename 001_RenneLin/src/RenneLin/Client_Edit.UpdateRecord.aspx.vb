@@ -40,7 +40,8 @@ Partial Public Class Client_Edit
 
 
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> alert('Error! Ocurred while Updating data.' ); </script>")
+            Exit Sub
         End Try
 
         Try
@@ -82,6 +83,7 @@ Partial Public Class Client_Edit
 
             Session("Clie_TermName") = ddClientTerm.SelectedValue.ToString
             Session("Clie_CurrencyCountry") = ddClientCurrency.SelectedValue.ToString
+            Session("Clie_TermID") = DBNull.Value
 
             Dim cmdTemp As OleDbCommand = Nothing
             If (Session("Clie_TermName")) <> "" Then
@@ -95,6 +97,7 @@ Partial Public Class Client_Edit
                     Session("Clie_TermID") = tempTermID.ToString
 
                 Catch
+                    Throw
                 Finally
                     cmdTemp.Dispose()
                     cmdTemp = Nothing
@@ -112,6 +115,7 @@ Partial Public Class Client_Edit
                     Session("Clie_CurrencyID") = tempCurrencyID.ToString
 
                 Catch
+                    Throw
                 Finally
                     cmdTemp.Dispose()
                     cmdTemp = Nothing
@@ -148,7 +152,7 @@ Partial Public Class Client_Edit
             sCmd = sCmd & "Joint_Invoice = " & CShort(chkJointInvoice.Checked) & ", "
             sCmd = sCmd & "Email_Invoice = " & CShort(chkEmailInvoice.Checked) & ", "
 
-            If txtMsgOnInvoice.Text.Length > 255 Then txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 254)
+            If txtMsgOnInvoice.Text.Length > 255 Then txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 255)
             sCmd += gf_AppendSQLUpdateString("MessageOnInvoice", gf_CleanString(txtMsgOnInvoice.Text.Replace("'", "")), "String", "JET") & ""
             sCmd += " WHERE ClientID = '" & Session("cClientID") & "';"
 
