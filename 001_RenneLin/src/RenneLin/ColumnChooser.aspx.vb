@@ -8,7 +8,14 @@ Namespace RenneLin
 ''' </summary>
 Public Class ColumnChooser : Inherits System.Web.UI.Page : Implements System.Web.SessionState.IRequiresSessionState
 
-    Private Shared dt As New System.Data.DataTable
+    Private Property dt() As System.Data.DataTable
+        Get
+            Return CType(Session("CC_HideShowCols"), System.Data.DataTable)
+        End Get
+        Set(ByVal value As System.Data.DataTable)
+            Session("CC_HideShowCols") = value
+        End Set
+    End Property
 
     Protected Sub lnkReturn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkReturn.Click
         Try
