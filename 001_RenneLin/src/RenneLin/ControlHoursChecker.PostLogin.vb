@@ -299,7 +299,11 @@ Namespace RenneLin
                             Web.HttpContext.Current.Session("gs_UserID") = ""
                             Web.HttpContext.Current.Session("gs_UserPassword") = ""
                         End If
+                    Else
+                        gf_DoPostLoginWork = sErr
                     End If
+                Else
+                    gf_DoPostLoginWork = sErr
                 End If
             End If
         End Function
