@@ -72,7 +72,7 @@ Partial Public Module ControlHoursChecker
                     strDesc = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("gs_saPWD").ToString, "*****")
                 End If
                 If HttpContext.Current.Session("Password") <> "" Then
-                    strDesc = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
+                    strDesc = If(strDesc <> "", strDesc, HttpContext.Current.Session("gs_ConnectString").ToString).Replace(HttpContext.Current.Session("Password").ToString, "*****")
                 End If
 
             Else
@@ -127,6 +127,7 @@ Partial Public Module ControlHoursChecker
                     Try
                         'Connection string changed
                         cnGlobal.Open()
+                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Dispose()
                         HttpContext.Current.Session("cnGlobal") = cnGlobal
                     Catch oleEx As OleDbException
                         strMessage = "Web Suite encountered problem when trying to open your database.<BR><BR>"
