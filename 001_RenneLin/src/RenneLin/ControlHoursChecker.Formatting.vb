@@ -454,7 +454,7 @@ Partial Public Module ControlHoursChecker
                 Else
                     ' The result has two decimals, no grouping and no leading zero. In a culture
                     ' using ".", 1234.567 gives "1234.57" and 0.5 gives ".50".
-                    strValue = FormatNumber(CDec(strValue), 2, TriState.False, TriState.False, TriState.False)
+                    strValue = gf_ConvertNumToUSDecimal(FormatNumber(CDec(gf_ConvertUSNumToGlobalDecimal(strValue)), 2, TriState.False, TriState.False, TriState.False))
                 End If
             Case "date"
                 'changing also all timestamps to UTC time when passed to backend
@@ -520,7 +520,7 @@ ResultLine:
                 If strValue = "" Then
                     strValue = "NULL"
                 Else
-                    strValue = FormatNumber(CDec(strValue), 2, TriState.False, TriState.False, TriState.False)
+                    strValue = gf_ConvertNumToUSDecimal(FormatNumber(CDec(gf_ConvertUSNumToGlobalDecimal(strValue)), 2, TriState.False, TriState.False, TriState.False))
                 End If
             Case "date", "date2"
                 If strValue = "" Then
