@@ -346,13 +346,13 @@ Partial Public Module ControlHoursChecker
             Dim s As String
             ' In VB "\n" is a literal backslash-n, which the JavaScript string literal turns into
             ' a line break.
-            s = ex.Message.ToString & "\n\n" & ex.TargetSite.ToString
+            s = HttpUtility.JavaScriptStringEncode(ex.Message.ToString) & "\n\n" & HttpUtility.JavaScriptStringEncode(ex.TargetSite.ToString)
             ' Single quotes are stripped so the message cannot end the alert's quoted string
             ' early.
             s = s.Replace("'", "")
             Dim sTrace As String = ex.StackTrace.ToString
             Dim aScript() As String = sTrace.Split("\")
-            s += "\n " & aScript(aScript.Length - 1)
+            s += "\n " & HttpUtility.JavaScriptStringEncode(aScript(aScript.Length - 1))
             HttpContext.Current.Response.Write("<script language=javascript> alert('" & s & "'); </script>")
         End If
 
