@@ -144,6 +144,7 @@ Partial Public Module ControlHoursChecker
             End If 'Security On
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 #End Region
@@ -269,6 +270,7 @@ Partial Public Module ControlHoursChecker
             drOther.Close()
             drOther = Nothing
         Catch ex As Exception
+            Throw
         Finally
             If Not drOther Is Nothing Then
                 drOther.Close()
@@ -306,7 +308,7 @@ Partial Public Module ControlHoursChecker
 
         strsql = "SELECT ProjectControlOff FROM Project WHERE ProjectID='" & Replace(pProjectID, "'", "''") & "';"
         iControlSetting = gf_ExecuteQueryScalar(strsql, HttpContext.Current.Session("cnGlobal"))
-        If iControlSetting = "" Or IsDBNull(iControlSetting) Then iControlSetting = 0
+        If iControlSetting Is Nothing OrElse IsDBNull(iControlSetting) OrElse iControlSetting.ToString = "" Then iControlSetting = 0
 
         Try
             Return CInt(iControlSetting)
