@@ -216,7 +216,7 @@ Namespace RenneLin
                 lSQLStmt = lSQLStmt & "'" & MakeUSDATE(pDateAsOf, False) & "',"
                 lSQLStmt = lSQLStmt & "'" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "',"
             Else
-                lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(MakeUSDATE(Now, False), "Date", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
+                lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True), "Date", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
                 lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(MakeUSDATE(lNextDate, False), "Date", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
                 lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(MakeUSDATE(pDateAsOf, False), "Date", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
                 lSQLStmt = lSQLStmt & gf_AppendSQLInsertString(MakeUSDATE(pDateAsOf, False), "Date", UCase(HttpContext.Current.Session("gs_DataProvider"))) & ","
