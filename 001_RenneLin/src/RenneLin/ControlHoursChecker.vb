@@ -445,7 +445,7 @@ Partial Public Module ControlHoursChecker
                         "FROM (ExpenseLog INNER JOIN EmployeeGroupDetail ON ExpenseLog.EmployeeID = EmployeeGroupDetail.EmployeeID) "
                         SQLText &= "INNER JOIN ExpenseGroupDetail ON ExpenseLog.ExpID = ExpenseGroupDetail.ExpID "
                         SQLText &= "WHERE ((EmployeeGroupDetail.EGID='" & strEGID.Replace("'", "''") & "') "
-                        SQLText &= "AND ((ExpenseGroupDetail.XGID='" & strXGXGID.Replace("'", "''") & "') "
+                        SQLText &= "AND (ExpenseGroupDetail.XGID='" & strXGXGID.Replace("'", "''") & "') "
                         If UCase(HttpContext.Current.Session.Item("gs_DataProvider")) = "SQL" Then
                             SQLText = SQLText & "AND (ExpenseLog.ELDate >= '" & MakeUSDATE(CDate(strmStartDate), False) & "') "
                             SQLText = SQLText & "AND (ExpenseLog.ELDate <= '" & MakeUSDATE(CDate(strmEndDate), False) & "') "
