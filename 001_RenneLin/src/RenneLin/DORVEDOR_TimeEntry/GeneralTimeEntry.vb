@@ -11,10 +11,11 @@ Namespace RenneLin.DORVEDOR_TimeEntry
 
 Public Class GeneralTimeEntry
     ''' <summary>
-    ''' This is Shared, so every constructor call replaces the connection for all callers. An
+    ''' This is kept per thread, so a constructor call replaces the connection only for callers on
+    ''' the same thread. An
     ''' instance must be created before ReqFieldValidator runs.
     ''' </summary>
-    Shared _connection As OleDbConnection = Nothing
+    <ThreadStatic()> Shared _connection As OleDbConnection = Nothing
 
     Public Sub New(connection As OleDbConnection)
         _connection = connection
