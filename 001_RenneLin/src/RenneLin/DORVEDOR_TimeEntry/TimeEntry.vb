@@ -1144,16 +1144,17 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                     ' StopatCtrlHrs = True matches a stored -1. Without it the entry is still
                     ' saved and only a warning is set.
                     If _ProjectTable.Rows(0)("StopatCtrlHrs") = True Then
-                        _ReturnMessage = "By recording this time you have exceeded the control hours (" & objControlHours & ") by (" & objLoggedHours + _TEHours - objControlHours & "). Time entry will not be saved beyond the assigned hours. Please contact your supervisor. "
+                        _ReturnMessage = "By recording this time you have exceeded the control hours (" & objControlHours & ") by (" & dblCalcLogTime + _TEHours - objControlHours & "). Time entry will not be saved beyond the assigned hours. Please contact your supervisor. "
                         Return False
                     Else
 
-                        _ReturnMessage = "By recording this time you have exceeded the control hours (" & objControlHours & ") by (" & objLoggedHours + _TEHours - objControlHours & ")"
+                        _ReturnMessage = "By recording this time you have exceeded the control hours (" & objControlHours & ") by (" & dblCalcLogTime + _TEHours - objControlHours & ")"
                     End If
 
 
                 End If
             End If
+            _dt_TE.Clear()
             If _databaseType = DORVEDOR_DataBaseType.MSAccess Then
                 ' Loads the entry into _dt_TE and rebuilds the adapter on this SELECT, so its
                 ' generated UPDATE targets the same row. Only MSAccess and SQL are handled. Other
@@ -1287,8 +1288,12 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             End Try
 
             lo_DataRow("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())
-            lo_DataRow("ShowMemoOnInvoice") = _ShowMemoOnInvoice
-            lo_DataRow("ShowMemoOnJournal") = _ShowMemoOnJournal
+            If _ShowMemoOnInvoice <> 99 Then
+                lo_DataRow("ShowMemoOnInvoice") = _ShowMemoOnInvoice
+            End If
+            If _ShowMemoOnJournal <> 99 Then
+                lo_DataRow("ShowMemoOnJournal") = _ShowMemoOnJournal
+            End If
 
             lo_DataRow("Other1") = _Other1
             lo_DataRow("Other2") = _Other2
@@ -1328,9 +1333,12 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             ' Every journal row linked to this entry is deleted, and at most one is written back,
             ' so an edited memo leaves no older copy. These statements run before the row update
             ' below and stay in place even if that update fails.
-            Dim ls_SQL As String = "DELETE FROM ProjectJournal WHERE LinkID='"
-            ls_SQL = ls_SQL & SqlText(_TEID)
-            ls_SQL = ls_SQL & "';"
+            Dim ls_SQL As String = "DELETE FROM ProjectJournal WHERE LinkID="
+            If _databaseType = DORVEDOR_DataBaseType.MSAccess Then
+                ls_SQL = ls_SQL & "{guid {" & SqlGuid(_TEID) & "}};"
+            Else
+                ls_SQL = ls_SQL & "'{" & SqlText(_TEID) & "}';"
+            End If
             gf_ExecuteQuery(_Connection, ls_SQL)
             ' A journal row is written back only when there is a memo and ShowMemoOnJournal is
             ' non-zero. The unset value 99 counts as non-zero.
@@ -1354,8 +1362,12 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                 End If
 
                 ls_SQL = ls_SQL & SqlText(_EmployeeID) & "','"
-                ls_SQL = ls_SQL & SqlText(_TEMemo) & "',-1,7,'"
-                ls_SQL = ls_SQL & SqlText(_TEID) & "',"
+                ls_SQL = ls_SQL & SqlText(_TEMemo) & "',-1,7,"
+                If _databaseType = DORVEDOR_DataBaseType.MSAccess Then
+                    ls_SQL = ls_SQL & " {guid {" & SqlGuid(_TEID) & "}},"
+                Else
+                    ls_SQL = ls_SQL & "'{" & SqlText(_TEID) & "}',"
+                End If
                 If _databaseType = DORVEDOR_DataBaseType.SQL Then
                     ls_SQL = ls_SQL & "'" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "' )"
                 Else
@@ -1608,7 +1620,11 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                     _InsertedGUIDArray = _InsertedGUIDArray + "," + ls_TempGUID
                 End If
 
-                SaveRecord(ls_TempGUID)
+                ' A billable part that rounds to zero hours may be refused as a zero-hour entry; the
+                ' non-billable row below then takes all the hours.
+                If Not SaveRecord(ls_TempGUID) AndAlso DORVEDOR_TimeEntry.GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr) <> 0 Then
+                    Return False
+                End If
 
                 'Comp Time button same entry that they enter starttime and stoptime is divided into 2 different timeentry
                 '1 for comp time of 3 hours 2 for billing entry of 5 hours ,now comp time is billed
@@ -1631,7 +1647,9 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                         _InsertedGUIDArray = _InsertedGUIDArray + "," + ls_TempGUID
                     End If
 
-                    SaveRecord(ls_TempGUID)
+                    If Not SaveRecord(ls_TempGUID) Then
+                        Return False
+                    End If
                     _ReturnMessage = "You have exceeded the contract amount. Web Suite will adjust the hours to fit within the contract and if applicable a Non-Billable time entry will be added for the remaining time. " + _ReturnMessage
 
                 End If
@@ -1689,7 +1707,9 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                         End Try
 
                         _TEHours = _TEHours - _calCompTimeOtime.ExtraHours
-                        SaveRecord(ls_TempGUID)
+                        If Not SaveRecord(ls_TempGUID) Then
+                            Return False
+                        End If
                         _StartTime = _StopTime
                         _StopTime = dblStopTime
                     End If
@@ -2010,7 +2030,7 @@ Namespace RenneLin.DORVEDOR_TimeEntry
 
             End Try
 
-            _ApprovedBy = IIf(IsDBNull(datarow("ApprovedBy")), 0, datarow("ApprovedBy"))
+            _ApprovedBy = IIf(IsDBNull(datarow("ApprovedBy")), "", datarow("ApprovedBy"))
             If Not IsDBNull(datarow("ApprovalStatus")) Then
                 _ApprovalStatus = CInt(datarow("ApprovalStatus"))
             Else
