@@ -81,16 +81,16 @@ Partial Public Class ServerEnginesRpt_getProjects
 
             '-- If user has auto complete null; then set a cap of 30 results
             Try
-                ' The limit is checked after the row is written, so with no session value rows 0
-                ' through 30 are sent, 31 entries in all.
+                ' The limit is checked after the row is written, so the loop stops after index
+                ' NOOFAJAXRECORDS (29 with no session value): 30 entries with the default 29.
                 If Not Session("NOOFAJAXRECORDS") Is Nothing Then
                     ' If the session value cannot be compared as a number, the exception is
                     ' swallowed and the loop goes on with no cap.
-                    If iloop > Session("NOOFAJAXRECORDS") Then
+                    If iloop >= Session("NOOFAJAXRECORDS") Then
                         Exit For
                     End If
                 Else
-                    If iloop > 29 Then
+                    If iloop >= 29 Then
                         Exit For
                     End If
                 End If
