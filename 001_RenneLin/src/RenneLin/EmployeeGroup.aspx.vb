@@ -249,12 +249,16 @@ Partial Class EmployeeGroup
             l_Cmd.Parameters.AddWithValue("?", sEmpid)
             rs = l_Cmd.ExecuteReader
             While rs.Read
-                If (rs("EmpFName")) <> "" Then
+                If IsDBNull(rs("EmpFName")) = False AndAlso rs("EmpFName") <> "" Then
                     txtEmpName.Text = rs("EmpFName")
+                Else
+                    txtEmpName.Text = ""
                 End If
 
                 If IsDBNull((rs("EmpManager"))) = False Then
                     txtEmpManager.Text = rs("EmpManager")
+                Else
+                    txtEmpManager.Text = ""
                 End If
 
 
@@ -276,12 +280,15 @@ Partial Class EmployeeGroup
                 Next k
             End While
         Catch ex As Exception
-
+            txtEmpName.Text = ""
+            txtEmpManager.Text = ""
+            lblNoGroup.Visible = True
+            lblNoGroup.Text = "Unable to load the selected record."
         Finally
-            rs.Close()
+            If rs IsNot Nothing Then rs.Close()
             rs = Nothing
             sSQL = Nothing
-            l_Cmd.Dispose()
+            If l_Cmd IsNot Nothing Then l_Cmd.Dispose()
             l_Cmd = Nothing
             k = Nothing
             numrows = Nothing
@@ -346,9 +353,9 @@ Partial Class EmployeeGroup
         Catch ex As Exception
 
         Finally
-            rs.Close()
+            If rs IsNot Nothing Then rs.Close()
             rs = Nothing
-            l_Cmd.Dispose()
+            If l_Cmd IsNot Nothing Then l_Cmd.Dispose()
             l_Cmd = Nothing
             sSQL = Nothing
             CbSelect = Nothing
@@ -371,6 +378,7 @@ Partial Class EmployeeGroup
         Dim eguid As System.Guid
 
         sEmpid = txtEmpGrp.Text
+        If Not ff_MayEditEmployee(sEmpid) Then Exit Sub
 
         Try
             'GetChecked, Non-Checked
@@ -419,7 +427,7 @@ Partial Class EmployeeGroup
             If arrLength > 1 Then
 
                 For i = 0 To arrLength - 2
-                    If ff_ChechDupe(sEmpid, StringArr(i)) = False Then
+                    If StringArr(i) <> "" AndAlso ff_ChechDupe(sEmpid, StringArr(i)) = False Then
                         eguid = System.Guid.NewGuid
                         sAllSQL = "INSERT INTO EmployeeGroupDetail(EGDetailID, EmployeeID, EGID,LastUpdated) " & _
                         "VALUES('" & eguid.ToString & "' , ?,?," & sDATE & ");"
@@ -432,7 +440,7 @@ Partial Class EmployeeGroup
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         Finally
             l_Cmd = Nothing
             RowsCount = Nothing
@@ -457,6 +465,16 @@ Partial Class EmployeeGroup
             Return False
         End If
     End Function
+    Private Function ff_MayEditEmployee(ByVal pEmpID As String) As Boolean
+        ' The employees the Employee list offers: all with the read/update-all right, otherwise the
+        ' user and, with the whom-I-manage right, the employees the user manages.
+        If Session("AllowReadUpdateDeleteAll_Emp") = True OrElse UCase(pEmpID) = UCase(Session("gs_UserID") & "") Then Return True
+        If Session("AllowReadUpdate_Emp_whomIManage") = False Then Return False
+        Dim l_Cmd1 As OleDbCommand = New OleDbCommand("SELECT Count(*) FROM Employee WHERE EmployeeID=? AND EmpManager=?", Session("cnGlobal"))
+        l_Cmd1.Parameters.AddWithValue("?", pEmpID)
+        l_Cmd1.Parameters.AddWithValue("?", Session("gs_UserID") & "")
+        Return l_Cmd1.ExecuteScalar > 0
+    End Function
     Private Sub cmdClearAll_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdClearAll.Click
         fp_clearAll()
     End Sub
@@ -467,6 +485,15 @@ Partial Class EmployeeGroup
 
         Dim gobjds As DataTable = New DataTable
         Dim SQL As String
+        Dim sEmpid As String = txtEmpGrp.Text
+        If Not ff_MayEditEmployee(sEmpid) Then Exit Sub
+        ' The ALL group stays: its box is always ticked and cannot be cleared.
+        l_Cmd = New OleDbCommand("DELETE FROM EmployeeGroupDetail WHERE EmployeeID = ? AND EGID <> ?;", Session("cnGlobal"))
+        l_Cmd.Parameters.AddWithValue("?", sEmpid)
+        l_Cmd.Parameters.AddWithValue("?", "ALL")
+        l_Cmd.ExecuteNonQuery()
+        l_Cmd.Dispose()
+        l_Cmd = Nothing
         SQL = "SELECT EGID,EGName FROM EmployeeGroup where IsVendorGroup=0 AND IsInActive <>-1  ORDER BY EGID;"
 
         gobjds = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), SQL, 0, 100, Session("MaximumRecords"))
@@ -500,6 +527,7 @@ Partial Class EmployeeGroup
     End Sub
     Private Sub gridGroup_PageIndexChanged(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridGroup.PageIndexChanged
         gridGroup.CurrentPageIndex = e.NewPageIndex
+        fp_GridRecords()
         fp_LoadGroups(True, gridGroup.CurrentPageIndex)
     End Sub
     Private Sub gridGroup_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridGroup.SortCommand
