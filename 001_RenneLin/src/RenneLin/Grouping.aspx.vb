@@ -835,7 +835,7 @@ Partial Class Grouping
             End If
 
         Catch ex As Exception
-
+            Throw
         Finally
             lcmdCheckID.Dispose()
         End Try
@@ -893,6 +893,7 @@ Partial Class Grouping
             ls_fields = String.Empty
 
             dr(0) = txtGrpID.Text.Trim
+            dr(fs_GID) = txtGrpID.Text.Trim
             dr(1) = txtGrpName.Text.Trim
 
             If chkInActive.Checked = True Then
@@ -921,7 +922,7 @@ Partial Class Grouping
 
             Call fp_NewGroups()
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Grouping), "Alert Message", "<script language=Javascript> alert('The group could not be saved.'); </script>")
         End Try
     End Sub
 
@@ -937,7 +938,7 @@ Partial Class Grouping
             objCommand.ExecuteNonQuery()
 
         Catch ex As Exception
-
+            Throw
 
         Finally
 
@@ -1252,7 +1253,7 @@ Partial Class Grouping
             For li_ctr = 0 To li_Selected - 1
 
                 drd = lds_GroupedDetailsDelete.Select(fs_field1 & "='" & _
-                                                         ls_Items(li_ctr).Trim & "'")
+                                                         HttpUtility.HtmlDecode(ls_Items(li_ctr)).Trim.Replace("'", "''") & "'")
                 drd(0).Delete()
             Next
 
@@ -1521,7 +1522,7 @@ Partial Class Grouping
             WriteToEventLogFile(Session("gs_UserID").ToString, Request.QueryString("VWBY") & " Group", "Modify", txtGrpID.Text.Trim)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Grouping), "Alert Message", "<script language=Javascript> alert('The group could not be saved.'); </script>")
         End Try
 
     End Sub
