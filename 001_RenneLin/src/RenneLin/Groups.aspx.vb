@@ -9,6 +9,7 @@ Partial Public Class Groups
     Dim fs_GID As String
     Dim fs_guidID As String
     Dim fs_ID As String
+    Dim fb_SaveFailed As Boolean
 #Region "Page Load"
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Session("ID") <> Session.SessionID Then
@@ -92,6 +93,7 @@ Partial Public Class Groups
             ddBasedOnPrevGrps.DataSource = dt
             ddBasedOnPrevGrps.DataBind()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert List", "<script language=Javascript> alert('Group list could not be loaded.' ); </script>")
         Finally
 
         End Try
@@ -278,7 +280,9 @@ Partial Public Class Groups
     Protected Sub cmdOk_Click(sender As Object, e As ImageClickEventArgs) Handles cmdOk.Click
         If txtGrpID.Text.Trim <> "" Then
             fp_ChkAndSaveRec()
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            If Not fb_SaveFailed Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            End If
         ElseIf txtGrpID.Text.Trim = "" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language=Javascript> alert('Blank GroupID can not be saved.' ); </script>")
         End If
@@ -319,6 +323,7 @@ Partial Public Class Groups
 
             Else
                 If ff_IsDuplicateID(SQLCount) Then
+                    fb_SaveFailed = True
                     txtGrpID.Text = ""
                     txtGrpID.Focus()
                     Exit Sub
@@ -360,6 +365,8 @@ Partial Public Class Groups
                 Call fp_NewGroups()
             End If
         Catch ex As Exception
+            fb_SaveFailed = True
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language=Javascript> alert('Group could not be saved.' ); </script>")
             Session("New GrpCreated") = "False"
             Session("CGID") = ""
             Session("CGNAME") = ""
@@ -384,6 +391,7 @@ Partial Public Class Groups
                 Return False
             End If
         Catch Ex As Exception
+            Throw
         Finally
             cmCount.Dispose()
         End Try
@@ -422,7 +430,9 @@ Partial Public Class Groups
     Protected Sub lnkOk_Click(sender As Object, e As EventArgs) Handles lnkOk.Click
         If txtGrpID.Text.Trim <> "" Then
             fp_ChkAndSaveRec()
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            If Not fb_SaveFailed Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            End If
         ElseIf txtGrpID.Text.Trim = "" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language=Javascript> alert('Blank GroupID can not be saved.' ); </script>")
         End If
