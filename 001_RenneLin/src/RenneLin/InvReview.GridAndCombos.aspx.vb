@@ -21,9 +21,9 @@ Partial Public Class InvReview
             ddToMonth.SelectedValue = Month(Now)
             ddToDay.SelectedValue = Day(Now)
             ddToYear.SelectedValue = Year(Now)
-            ddLFMonth.SelectedIndex = Month(Now)
-            ddLFDay.SelectedIndex = Day(Now)
-            ddLFYear.SelectedIndex = Year(Now)
+            ddLFMonth.SelectedValue = Month(Now)
+            ddLFDay.SelectedValue = Day(Now)
+            ddLFYear.SelectedValue = Year(Now)
             ddRows.SelectedIndex = 0
             chkFilters.Checked = False
             fp_FillInvoiceCombos(chkDraftInv.Checked)
@@ -70,9 +70,9 @@ Partial Public Class InvReview
                 ddToMonth.SelectedValue = Month(Now)
                 ddToDay.SelectedValue = Day(Now)
                 ddToYear.SelectedValue = Year(Now)
-                ddLFMonth.SelectedIndex = Month(Now)
-                ddLFDay.SelectedIndex = Day(Now)
-                ddLFYear.SelectedIndex = Year(Now)
+                ddLFMonth.SelectedValue = Month(Now)
+                ddLFDay.SelectedValue = Day(Now)
+                ddLFYear.SelectedValue = Year(Now)
                 ddRows.SelectedIndex = 0
                 chkFilters.Checked = False
                 fp_FillInvoiceCombos(chkDraftInv.Checked)
