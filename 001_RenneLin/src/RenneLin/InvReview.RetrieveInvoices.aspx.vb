@@ -623,9 +623,8 @@ Partial Public Class InvReview
                 End If
 
             Loop
-            ' From here on, for the rest of the call, errors resume at the next statement. A
-            ' failure during the archive pass therefore no longer jumps to L0.
-            On Error Resume Next
+            ' Errors during binding and the archive pass still jump to L0.
+            On Error GoTo L0
             If Not lrdProject Is Nothing Then
                 If Not lrdProject.IsClosed Then
                     lrdProject.Close()
@@ -661,8 +660,7 @@ Partial Public Class InvReview
 
         ' Stops here so the normal path does not fall into the error handler.
         Exit Sub
-' On error the reader is closed but the grid is not rebound, so it keeps whatever it showed
-' before.
+' On error the reader is closed, the grid is emptied and the user is told the listing failed.
 L0:
         If Not lrdProject Is Nothing Then
             If Not lrdProject.IsClosed Then
@@ -671,6 +669,14 @@ L0:
         End If
         lrdProject = Nothing
         lrsProject = Nothing
+        Dim ldtIRErr As DataTable = CType(Session("dtIR"), DataTable)
+        If Not ldtIRErr Is Nothing Then
+            ldtIRErr.Rows.Clear()
+            gridIR.CurrentPageIndex = 0
+            gridIR.SelectedIndex = -1
+            ControlHoursChecker.BindGrid(gridIR, ldtIRErr)
+        End If
+        Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Retrieve Error Message", "<script language=Javascript> alert('The invoices could not be retrieved. Please try again.'); </script>")
     End Sub
 
 #End Region
