@@ -41,7 +41,9 @@ Partial Public Class InvReview
 
                 CType(gridIR.Items(inCounter).FindControl("lstProjJournal"), LinkButton).Attributes("href") = "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" & gridIR.Items(inCounter).Cells(4).Text & "&jLinkID=" & ls_InvNo & "&JType=2','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=930,height=260,scrollbars=0,resizable=0');Nwnd.focus();"
                 If (sel(0)("TransactionInvSendBill") & "") = "B" Then
-                    gridIR.Items(inCounter).ForeColor = gColor_BilledGridRowTextColor
+                    If Not CType(gridIR.Items(inCounter).FindControl("chkIsVoid"), CheckBox).Checked Then
+                        gridIR.Items(inCounter).ForeColor = gColor_BilledGridRowTextColor
+                    End If
                     If Session("AllowEditingOfPostedInvoice") = False Then
                         CType(gridIR.Items(inCounter).FindControl("lstProjJournal"), LinkButton).Enabled = False
                         CType(gridIR.Items(inCounter).FindControl("lstProjJournal"), LinkButton).Attributes.Remove("href")
@@ -335,7 +337,10 @@ Partial Public Class InvReview
             If CType(gridIR.SelectedItem.FindControl("chkIsVoid"), CheckBox).Checked = False Then
                 ' The copy must run before the DELETE below, which uses the same filter. In the
                 ' other order there would be nothing left to archive.
-                ff_CopyInvoice(sFilter)
+                If Not ff_CopyInvoice(sFilter) Then
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('The invoice could not be archived and was not reversed.'); </script>")
+                    Return reversed
+                End If
                 If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
                     gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "UPDATE TransactionArchive SET LastUpdated='" & gf_ConvertDateToISOFormat(Date.UtcNow) & "' WHERE TransactionInvNum = '" & ff_SqlText(InvNum.Trim) & "';")
                 Else
@@ -488,7 +493,10 @@ L0:
 
             inv_con = Session("cnGlobal")
 
-            gf_ExecuteQuery(inv_con, ls_sql)
+            ' gf_ExecuteQuery swallows errors, so the copy runs on its own command and a failure
+            ' reaches the Catch below.
+            Dim inv_cmd As New OleDb.OleDbCommand(ls_sql, inv_con)
+            inv_cmd.ExecuteNonQuery()
             lb_success = True
         Catch ex As Exception
             lb_success = False
@@ -525,7 +533,7 @@ L0:
         Dim stat As String = sel(0)("TransactionInvSendBill") & ""
         InvoiceNo = sel(0)("Inv#") & ""
         Dim tID As String = sel(0)("TransactionID") & ""
-        Dim jointInv As Boolean = sel(0)("TransactionJointInv") & ""
+        Dim jointInv As Boolean = If((sel(0)("TransactionJointInv") & "").Trim = "", False, CBool(sel(0)("TransactionJointInv") & ""))
 
         Dim flagPosted As Boolean = False
 
@@ -546,8 +554,13 @@ L0:
                 If jointInv = lb_temp Then
                     sFilter = " WHERE (TransactionTable.TransactionInvNum = '" & ff_SqlText(InvoiceNo.Trim) & "' "
                     ' For a joint invoice, only unpaid lines (PayID null or empty) are flagged.
-                    sFilter += " AND (TransactionTable.PayID is Null or TransactionTable.PayID ='')" _
-                    + ")"
+                    If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
+                        sFilter += " AND (TransactionTable.PayID is Null or CONVERT(VARCHAR(40),TransactionTable.PayID) ='')" _
+                        + ")"
+                    Else
+                        sFilter += " AND (TransactionTable.PayID is Null or TransactionTable.PayID ='')" _
+                        + ")"
+                    End If
                 End If
             End If
 
