@@ -294,6 +294,7 @@ Namespace RenneLin
 
                 ' The original width decides the zero padding. When the number outgrows it, for
                 ' example 9999 to 10000, no zeros are added.
+                If sNum.Trim = "" Then sNum = "0"
                 Dim lNumLength As Integer = sNum.Length
                 ' The loop keeps incrementing until neither form of the number exists in
                 ' TransactionTable.
@@ -349,7 +350,7 @@ Namespace RenneLin
         ''' not blank, the number has changed, the invoice is unposted, and no payments exist. Then
         ''' the draft brackets are added, uniqueness is checked, the database is updated, and the
         ''' cached row is updated. Each rejection puts the old number back in the text box.
-        ''' Exceptions are swallowed.
+        ''' An exception shows an error message.
         ''' </summary>
         Private Sub fp_UpdateInvNo()
             Dim dtTemp As DataTable
@@ -465,6 +466,7 @@ Namespace RenneLin
                 Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('Invoice number was changed successfully!'); </script>")
 
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('An error occurred while changing the invoice number. Please check the invoice number and try again.'); </script>")
             Finally
                 dtTemp.Dispose()
                 drTemp = Nothing
