@@ -48,7 +48,7 @@ Partial Public Class InvReview
             sValue = sValue & "," & CInt(Me.chkLateFee.Checked)
 
             'phase II
-            sValue = sValue & ff_GetSettingsPattern(chkPM, lbPM)
+            sValue = sValue & "," & ff_GetSettingsPattern(chkPM, lbPM)
 
             cn = Session("cnGlobal")
             ' The settings are saved under the upper-cased user ID, so users are matched
