@@ -158,14 +158,17 @@ Partial Public Class InvReview
   End Sub
   Private Sub gridIR_PageIndexChanged(ByVal source As System.Object, _
     ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridIR.PageIndexChanged
-    ' Any failure in this handler is skipped and the remaining steps still run.
-    On Error Resume Next
-    gridIR.CurrentPageIndex = e.NewPageIndex
-    gridIR.SelectedIndex = -1
-    BindGrid(gridIR, CType(Session("dtIR"), DataTable))
-    fp_FillInvNoGridColumn()
-    gridIR.SelectedIndex = -1
-    fp_ApplyColorCode()
+    ' Any failure in this handler stops the remaining steps and is shown to the user.
+    Try
+      gridIR.CurrentPageIndex = e.NewPageIndex
+      gridIR.SelectedIndex = -1
+      BindGrid(gridIR, CType(Session("dtIR"), DataTable))
+      fp_FillInvNoGridColumn()
+      gridIR.SelectedIndex = -1
+      fp_ApplyColorCode()
+    Catch ex As Exception
+      Alert.Show(ex.Message.ToString())
+    End Try
   End Sub
   Private Sub gridIR_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridIR.ItemDataBound
     Dim lsTemplateFolder As String = ""
@@ -348,13 +351,15 @@ Partial Public Class InvReview
       gridIR.DataBind()
 
       ' The field is stored only after the bind, while the direction is stored before it;
-      ' exceptions are caught and not reported.
+      ' exceptions are caught and shown to the user.
       Session("IR_LastSortField") = e.SortExpression.ToString
       fp_FillInvNoGridColumn()
       fp_ApplyColorCode()
     Catch ex As Exception
+      Session("IR_LastSortField") = String.Empty
+      Alert.Show(ex.Message.ToString())
     Finally
-      dv.Dispose()
+      If dv IsNot Nothing Then dv.Dispose()
     End Try
   End Sub
   Private Sub lnkProjFilter_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkProjFilter.Click
