@@ -305,17 +305,17 @@ Partial Public Class InvReview
                         ' rows that have no PayID.
                         lsSQL = "UPDATE TransactionTable SET ApprovalStatus=2 ,  ApprovedBy='" & Session("gs_UserID").ToString.Trim.Replace("'", "''") & "' WHERE TransactionInvNum= '" & CType(gridIR.Items(lngCtr).FindControl("txtInvoiceNo"), TextBox).Text.Replace("'", "''") & "' AND (PayID IS NULL);"
                         gf_ExecuteQueryScalar(lsSQL, Session("cnGlobal"))
-                        WriteToEventLogFile(Session("gs_UserID").ToString(), "Invoice Review", "Modify", txtInvNo.Text.Trim)
+                        WriteToEventLogFile(Session("gs_UserID").ToString(), "Invoice Review", "Modify", CType(gridIR.Items(lngCtr).FindControl("txtInvoiceNo"), TextBox).Text.Trim)
                     End If
                 Else
                     Continue For
                 End If
             Next
-            ' This message is also shown when no row was checked. Any exception skips it silently,
-            ' because the Catch below is empty.
+            ' This message is also shown when no row was checked. Any exception skips it, and the
+            ' Catch below shows an error message instead.
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('Invoices approved successfully.'); </script>")
         Catch ex As Exception
-
+            Alert.Show("The invoices could not all be approved. Please try again.")
         End Try
     End Sub
 
@@ -376,7 +376,9 @@ Partial Public Class InvReview
             End If
             Response.Redirect("..\TimeExpense\SubmitForm.aspx?pIR=InvoiceReview")
         Catch ex As Exception
-
+            If Not TypeOf ex Is System.Threading.ThreadAbortException Then
+                Alert.Show("The selected invoices could not be submitted. Please try again.")
+            End If
         End Try
     End Sub
 
@@ -429,12 +431,12 @@ Partial Public Class InvReview
 
     ''' <summary>
     ''' PreRender runs after the event handlers, so the late-fee link's final state is decided here.
-    ''' It is disabled when draft invoices are shown, and otherwise it follows the late-fee
+    ''' It is disabled when draft or late-fee invoices are shown, and otherwise it follows the late-fee
     ''' permission.
     ''' </summary>
     Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         'Added to set LateFeeButton enabled or Not Enabled, depending upon the Draft Invoices Checkbox
-        If chkDraftInv.Checked = True Then
+        If chkDraftInv.Checked = True Or chkShowLateFeeInv.Checked = True Then
             lnkCalLateFee.Enabled = False
         Else
             lnkCalLateFee.Enabled = Session("AllowCreateLateFeeInvoices_IR")
@@ -444,8 +446,12 @@ Partial Public Class InvReview
     Protected Sub cmdMemorize_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdMemorize.Click
         Dim dataString As String
         Dim KeyString As String
-        ' This needs a selected row, because SelectedIndex -1 throws. Cell 6 supplies the bill
-        ' amount, and the IDs come from session values set elsewhere.
+        If gridIR.SelectedIndex < 0 Then
+            Alert.Show("Please select a row from the grid.")
+            Exit Sub
+        End If
+        ' The check above makes sure a row is selected. Cell 6 supplies the bill amount, and the
+        ' IDs come from session values set elsewhere.
         KeyString = "TransactionID=" & Session("IR_TransID") & "&TransactionInvNum=" & Session("IR_InvNum") & "&TransactionInvBillAmt=" & gridIR.Items(gridIR.SelectedIndex).Cells(6).Text & "&CalledFrom=IR"
         dataString = "MemorizedInvoicesMain.aspx?" & KeyString
         Response.Redirect(dataString)
@@ -454,6 +460,10 @@ Partial Public Class InvReview
     Protected Sub lnkMemorize_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkMemorize.Click
         Dim dataString As String
         Dim KeyString As String
+        If gridIR.SelectedIndex < 0 Then
+            Alert.Show("Please select a row from the grid.")
+            Exit Sub
+        End If
         KeyString = "TransactionID=" & Session("IR_TransID") & "&TransactionInvNum=" & Session("IR_InvNum") & "&TransactionInvBillAmt=" & gridIR.Items(gridIR.SelectedIndex).Cells(6).Text & "&CalledFrom=IR"
         dataString = "MemorizedInvoicesMain.aspx?" & KeyString
         Response.Redirect(dataString)
