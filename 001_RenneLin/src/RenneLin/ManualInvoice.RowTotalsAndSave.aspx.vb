@@ -257,7 +257,7 @@ Partial Public Class ManualInvoice
             End If
 
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "RowSaveError", "<script language=Javascript> alert('The line could not be saved. Please check its units, rate and amount.') </script>")
         End Try
 
     End Sub
