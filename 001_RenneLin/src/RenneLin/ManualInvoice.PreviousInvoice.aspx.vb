@@ -265,6 +265,7 @@ Partial Public Class ManualInvoice
 
         Catch ex As Exception
             'possible issue when gs_ClosingDate has no value in db
+            Throw
         Finally
         End Try
 
@@ -374,6 +375,7 @@ Partial Public Class ManualInvoice
             End With
 
         Catch Ex As Exception
+            Throw
         Finally
             cmd.Dispose()
         End Try
