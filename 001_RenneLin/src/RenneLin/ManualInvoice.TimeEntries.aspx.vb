@@ -45,7 +45,7 @@ Partial Public Class ManualInvoice
                 .ExecuteNonQuery()
             End With
         Catch ex As Exception
-            Exit Sub
+            Throw
         Finally
             cmdExpUpdate.Dispose()
         End Try
@@ -100,8 +100,13 @@ Partial Public Class ManualInvoice
                 lsSQL = lsSQL & " ORDER BY TEDate;"
             Else
                 lsSQL = "SELECT MAX(TEDate) as pTEDate, TEBill as pTEBill, SUM(TEHours*WUD) as pTEHours, MAX(TEDescription) as pTEDescription,ActivityID as pActivityID, "
-                lsSQL = lsSQL & "(SUM(TEBillRate*TEHours)/SUM(TEHours)) as pTEBillRate, (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) as pTETax1, "
-                lsSQL = lsSQL & "(SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) as pTETax2, (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) as pTETax3, 1 as pWUD, "
+                If Session("gs_DataProvider").ToString().Trim().ToUpper() = "SQL" Then
+                    lsSQL = lsSQL & "(SUM(TEBillRate*TEHours)/SUM(TEHours)) as pTEBillRate, (SUM(TETax1*TEHours*TEBillRate)/NULLIF(SUM(TEHours*TEBillRate),0)) as pTETax1, "
+                    lsSQL = lsSQL & "(SUM(TETax2*TEHours*TEBillRate)/NULLIF(SUM(TEHours*TEBillRate),0)) as pTETax2, (SUM(TETax3*TEHours*TEBillRate)/NULLIF(SUM(TEHours*TEBillRate),0)) as pTETax3, 1 as pWUD, "
+                Else
+                    lsSQL = lsSQL & "(SUM(TEBillRate*TEHours)/SUM(TEHours)) as pTEBillRate, IIF(SUM(TEHours*TEBillRate)=0,Null,SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) as pTETax1, "
+                    lsSQL = lsSQL & "IIF(SUM(TEHours*TEBillRate)=0,Null,SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) as pTETax2, IIF(SUM(TEHours*TEBillRate)=0,Null,SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) as pTETax3, 1 as pWUD, "
+                End If
                 lsSQL = lsSQL & " SUM((TEHours*TEBillRate*(1+("
                 If Session("gs_DataProvider").ToString().Trim().ToUpper() = "SQL" Then
                     lsSQL = lsSQL & "COALESCE(TETax1, 0) + COALESCE(TETax2, 0) + COALESCE(TETax3, 0)"
@@ -215,7 +220,8 @@ Partial Public Class ManualInvoice
                     ldAmount = ldAmount * lo_Data.Item("pWUD")
                     Dim ldTax1 As Double
                     Dim ldTax1Amt As Double
-                    If Me.chkGroupbyItem.Checked = True Then
+                    ' A group with no amount (zero rate) gets no tax, as below.
+                    If Me.chkGroupbyItem.Checked = True And ldAmount <> 0 Then
                         ldTax1 = ((lo_Data.Item("pChargeAmount") - ldAmount) / ldAmount) * 100
 
                     Else
