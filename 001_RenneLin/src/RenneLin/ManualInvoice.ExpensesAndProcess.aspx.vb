@@ -48,11 +48,11 @@ Partial Public Class ManualInvoice
                 sql = sql & " ORDER BY ELDate;"
             Else
                 ' Grouped mode returns one row per ExpID and billable flag. pELCost is a
-                ' markup-weighted average cost: 2 units at 10 with 0% markup plus 1 unit at 20
-                ' with 100% markup gives (20 + 40) / (2 + 2) = 15. pELMarkup and the three tax
+                ' unit-weighted average cost: 2 units at 10 plus 1 unit at 20 gives
+                ' (20 + 20) / (2 + 1) = 13.33. pELMarkup and the three tax
                 ' columns are weighted by cost times units.
                 sql = "SELECT MAX(ELDate) as pELDate,MAX(ELDescription) as pELDescription, ExpID as pExpID,SUM(ELUnits) as pELUnits, "
-                sql = sql & "(SUM(ELCost*ELUnits*(1+ELMarkup/100))/(SUM(ELUnits*(1+ELMarkup/100)))) as pELCost, (SUM(ELCost*ELUnits*ELMarkup)/SUM(ELCost*ELUnits)) as pELMarkup, SUM(ELChgAmt) as pELChgAmt, "
+                sql = sql & "(SUM(ELCost*ELUnits)/SUM(ELUnits)) as pELCost, (SUM(ELCost*ELUnits*ELMarkup)/SUM(ELCost*ELUnits)) as pELMarkup, SUM(ELChgAmt) as pELChgAmt, "
                 sql = sql & "ELBillable as pELBillable, (SUM(ELCost*ELTax1*ELUnits)/SUM(ELCost*ELUnits)) as pELTax1, (SUM(ELCost*ELTax2*ELUnits)/SUM(ELCost*ELUnits)) as pELTax2, (SUM(ELCost*ELTax3*ELUnits)/SUM(ELCost*ELUnits)) as pELTax3, AVG(WUD) as pWUD "
                 sql = sql & "FROM ExpenseLog WHERE ELBilled='L' AND ProjectID= ? AND ELPosted=-1  AND (ELDate BETWEEN "
                 Select Case Session.Item("gs_DataProvider").ToString.ToUpper
@@ -225,10 +225,11 @@ Partial Public Class ManualInvoice
                 li_RowCount = li_RowCount + 1
             End While
             ' fi_RowNum and fi_LastRowNum move forward only after the reader is fully read. Any
-            ' exception is swallowed by the empty Catch.
+            ' exception is passed on to the caller.
             fi_RowNum = li_RowCount
             fi_LastRowNum = fi_RowNum
         Catch ex As Exception
+            Throw
         Finally
             If Not ds Is Nothing Then ds.Close()
             If Not dsCommand Is Nothing Then dsCommand.Dispose()
@@ -310,6 +311,7 @@ Partial Public Class ManualInvoice
             lnkRefresh.Enabled = True
             mskMisc.Focus()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "ErrMessage", "<script language=Javascript> alert('The invoice data could not be loaded completely. Please try again.') </script>")
         Finally
             ' The buttons are re-enabled here as well, so an early Exit Sub or an error cannot
             ' leave them disabled.
@@ -332,8 +334,8 @@ Partial Public Class ManualInvoice
             ' here.
             If fi_CurrTEProcessed = -1 Then
             Else
-                fi_CurrTEProcessed = -1
                 fp_CurrTEProcessedForL("", "")
+                fi_CurrTEProcessed = -1
             End If
             If Not Session.Item("BR_TEDProjectID") Is Nothing Then
                 Session("ReturnURL") = "ManualInvoice.aspx"
@@ -464,11 +466,13 @@ L0:
         End If
         fp_AddNewInv()
         Dim sql As String
+        Dim lb_Logged As Boolean = False
         If fb_DeleteJournalEntries Then
             ' Quotes in the invoice number are doubled before it is placed in the SQL text.
             sql = "UPDATE ProjectJournal SET LinkID='" & txtInv.Text.Replace("'", "''") & "' WHERE LinkID='ManInv{}'"
             If gf_ExecuteQuery(Session("cnGlobal"), sql) > 0 Then
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Manual Invoice", "Bill", txtProjectID.Text)
+                lb_Logged = True
             End If
         End If
         ff_process = True
@@ -485,7 +489,9 @@ L0:
             End If
         End If
         Try
-            WriteToEventLogFile(Session("gs_UserID").ToString, "Manual Invoice", "Bill", txtProjectID.Text)
+            If Not lb_Logged Then
+                WriteToEventLogFile(Session("gs_UserID").ToString, "Manual Invoice", "Bill", txtProjectID.Text)
+            End If
         Catch ex As Exception
         End Try
     End Function
