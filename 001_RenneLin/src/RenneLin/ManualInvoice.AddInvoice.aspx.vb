@@ -28,7 +28,7 @@ Partial Public Class ManualInvoice
         Try
             TransactionDate = gf_ConvertDateToString(ddday.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue)
         Catch ex As Exception
-
+            Throw
         End Try
 
         '   End international date code
@@ -209,9 +209,9 @@ Partial Public Class ManualInvoice
 
             '***************************************************************
             ' Add Term and Currency fields based on Project value
-            Dim selRow As DataRow() = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Me.txtProjectID.Text.Trim & "'")
+            Dim selRow As DataRow() = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Replace(Me.txtProjectID.Text.Trim, "'", "''") & "'")
 
-            If Me.txtProjectID.Text.Trim <> "" Then
+            If Me.txtProjectID.Text.Trim <> "" AndAlso selRow.Length > 0 Then
                 If Not IsDBNull(selRow(0).Item("TermID")) Then
                     fg_TermID = selRow(0)("TermID")
                 Else
@@ -358,7 +358,7 @@ Partial Public Class ManualInvoice
             fp_CalcInvTotals(lg_tmpID, ls_projectID, dstManualWork.Tables("TransactionTable"))
 
         Catch ex As Exception
-
+            Throw
         Finally
 
             cmdTmp.Dispose()
