@@ -116,7 +116,7 @@ Partial Public Class ManualInvoice
 
             ' Looks the project up in the cached "MInvdtProject" table, which must already be in
             ' session.
-            Dim drArrProj As DataRow() = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Trim(txtProjectID.Text) & "'")
+            Dim drArrProj As DataRow() = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Trim(txtProjectID.Text).Replace("'", "''") & "'")
             txtExemptItemTax.Text = "0"
             If drArrProj.Length > 0 Then
                 Call fp_GetClientInfo(Trim(CType(drArrProj(0).Item("ClientID"), String)), "")
@@ -416,6 +416,8 @@ Partial Public Class ManualInvoice
             lo_Command.Parameters.AddWithValue("@TransactionInvNum", Trim(txtInv.Text))
             lo_Command.ExecuteNonQuery()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "PrintFlagError", "<script language=Javascript> alert('The invoice was saved but could not be marked as printed, so it was not printed.') </script>")
+            Throw
         Finally
             lo_Command.Dispose()
         End Try
