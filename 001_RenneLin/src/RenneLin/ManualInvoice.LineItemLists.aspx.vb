@@ -25,29 +25,45 @@ Partial Public Class ManualInvoice
 
 #Region " Class Specific Declarations "
     'Arrays to hold the individual line items that will be added to the datatable when we are doing a save
-    Private Shared fs_MIDescription As New ArrayList
-    Private Shared InvoiceAmounts As New ArrayList
-    Private Shared fs_MITotalAmt As New ArrayList
-    Private Shared InvoiceTaxRates As New ArrayList
+    Private fs_MIDescription As New ArrayList
+    Private InvoiceAmounts As New ArrayList
+    Private fs_MITotalAmt As New ArrayList
+    Private InvoiceTaxRates As New ArrayList
 
-    Private Shared fs_PercentComplete As New ArrayList
+    Private fs_PercentComplete As New ArrayList
 
 
     'Two arrays used only on save to store tax Amount and TaxAmt+Amount for Tax Payable account
-    Private Shared InvoiceTaxAmounts As New ArrayList
-    Private Shared InvoiceTotals As New ArrayList
+    Private InvoiceTaxAmounts As New ArrayList
+    Private InvoiceTotals As New ArrayList
     'Array that holds the current PercentComplete Total that will go to the assigned arraylist field
-    Private Shared fd_MIPercentCompleteToTal As New ArrayList
+    Private fd_MIPercentCompleteToTal As New ArrayList
 
-    Private Shared fs_ItemID As New ArrayList
-    Private Shared fs_ItemType As New ArrayList
-    Private Shared fd_Units As New ArrayList
-    Private Shared fd_Rate As New ArrayList
-    Private Shared fb_ExpFlag As New ArrayList
-    Private Shared fb_Memo As New ArrayList
-    Private Shared fi_CurrentPRA As Double = 0
-    Private Shared fi_CurrentCRA As Double = 0
-    Private Shared fb_IsTEELEdited As Boolean = False
+    Private fs_ItemID As New ArrayList
+    Private fs_ItemType As New ArrayList
+    Private fd_Units As New ArrayList
+    Private fd_Rate As New ArrayList
+    Private fb_ExpFlag As New ArrayList
+    Private fb_Memo As New ArrayList
+    Private fi_CurrentPRA As Double = 0
+    Private fi_CurrentCRA As Double = 0
+    Private fb_IsTEELEdited As Boolean = False
+
+    'The lists and values above belong to this user's invoice in work: the session keeps them from one request of the page to the next
+    Private Sub fp_LoadLineItemLists() Handles Me.Init
+        Dim lo_Saved() As Object = Session("MInvLineItems")
+        If lo_Saved Is Nothing Then Exit Sub
+        fs_MIDescription = lo_Saved(0) : InvoiceAmounts = lo_Saved(1) : fs_MITotalAmt = lo_Saved(2) : InvoiceTaxRates = lo_Saved(3) : fs_PercentComplete = lo_Saved(4)
+        InvoiceTaxAmounts = lo_Saved(5) : InvoiceTotals = lo_Saved(6) : fd_MIPercentCompleteToTal = lo_Saved(7) : fs_ItemID = lo_Saved(8) : fs_ItemType = lo_Saved(9)
+        fd_Units = lo_Saved(10) : fd_Rate = lo_Saved(11) : fb_ExpFlag = lo_Saved(12) : fb_Memo = lo_Saved(13)
+        fi_CurrentPRA = lo_Saved(14) : fi_CurrentCRA = lo_Saved(15) : fb_IsTEELEdited = lo_Saved(16)
+    End Sub
+
+    Private Sub fp_SaveLineItemLists() Handles Me.Unload
+        Session("MInvLineItems") = New Object() {fs_MIDescription, InvoiceAmounts, fs_MITotalAmt, InvoiceTaxRates, fs_PercentComplete, _
+            InvoiceTaxAmounts, InvoiceTotals, fd_MIPercentCompleteToTal, fs_ItemID, fs_ItemType, fd_Units, fd_Rate, fb_ExpFlag, fb_Memo, _
+            fi_CurrentPRA, fi_CurrentCRA, fb_IsTEELEdited}
+    End Sub
 
     Private Sub fp_SaveDisplaySettings()
         'Grab the selected values and save them to the database.
@@ -158,6 +174,7 @@ Partial Public Class ManualInvoice
                 Session.Item("MInvdtBudget") = dtBudget
 
             Catch ex As Exception
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "BudgetLoadError", "<script language=Javascript> alert('The budget list could not be loaded. Please try again.') </script>")
             Finally
 
             End Try
@@ -268,6 +285,7 @@ Partial Public Class ManualInvoice
                 Dim bRetVal As Boolean = True
                 Session.Item("MInvdtProject") = dtProject
             Catch ex As Exception
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "ProjectLoadError", "<script language=Javascript> alert('The project list could not be loaded. Please try again.') </script>")
             Finally
             End Try
         End If
