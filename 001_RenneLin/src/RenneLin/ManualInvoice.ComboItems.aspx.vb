@@ -281,8 +281,8 @@ Partial Public Class ManualInvoice
 #Region "fp_ImplementSecurity"
     ''' <summary>
     ''' Does nothing when security is off. The ReadOnly values for mskRetainer and mskDisc are
-    ''' reassigned further down, so their final state depends only on ApplyRetainer_BR and
-    ''' ApplyDiscount_BR.
+    ''' reassigned further down, so each is editable only with AllowUpdate_BR plus its own
+    ''' ApplyRetainer_BR or ApplyDiscount_BR right.
     ''' </summary>
     Private Sub fp_ImplementSecurity()
         If Session("gb_SecurityOn") = False Then Exit Sub
@@ -312,8 +312,8 @@ Partial Public Class ManualInvoice
             Me.cmdPrint.Enabled = Session("AllowPrint_BR") And Session("AllowPrintProc_BR")
             Me.lnkPrint.Enabled = Me.cmdPrint.Enabled
         End If
-        Me.mskRetainer.ReadOnly = Not Session("ApplyRetainer_BR")
-        Me.mskDisc.ReadOnly = Not Session("ApplyDiscount_BR")
+        Me.mskRetainer.ReadOnly = Not (Session("AllowUpdate_BR") And Session("ApplyRetainer_BR"))
+        Me.mskDisc.ReadOnly = Not (Session("AllowUpdate_BR") And Session("ApplyDiscount_BR"))
         If Session("AllowBillOtherMgrs_BR") = False Then
 
         End If
@@ -333,9 +333,8 @@ Partial Public Class ManualInvoice
             Try
                 Dim lsSql As String
 
-                ' AND binds tighter than OR. Rows with a NULL status are therefore listed whatever
-                ' isEstimate holds.
-                lsSql = "SELECT BudgetID,BudgetGroupDesc FROM Budget WHERE (status IS NULL OR status = 'Active' AND isEstimate = -1) ORDER BY BudgetID;"
+                ' Only estimates are listed. A NULL status counts the same as 'Active'.
+                lsSql = "SELECT BudgetID,BudgetGroupDesc FROM Budget WHERE (status IS NULL OR status = 'Active') AND isEstimate = -1 ORDER BY BudgetID;"
                 With cmdData
                     .Connection = Session("cnGlobal")
                     .CommandType = CommandType.Text
