@@ -79,7 +79,7 @@ Partial Public Class ManualInvoice
         Dim i As Integer = 0
         Dim douAmount As Double = 0
         Dim douAmountTot As Double = 0
-        Do While odrX.Read
+        Do While odrX IsNot Nothing AndAlso odrX.Read
             douAmount = 0
             douAmountTot = 0
             Dim blankRow As DataRow
@@ -141,9 +141,11 @@ Partial Public Class ManualInvoice
             If odrX.Item("PercentComplete") & "" <> "" Then
                 row3("PercentComplete") = (CDbl(odrX.Item("PercentComplete") & ""))
             End If
-            Dim TaxRate As Double
+            Dim TaxRate As Double = 0
             ' The three activity tax rates are summed into one percent.
-            TaxRate = CDbl(odrX.Item("BATax1_Rate")) + CDbl(odrX.Item("BATax2_Rate")) + CDbl(odrX.Item("BATax3_Rate"))
+            If Not IsDBNull(odrX.Item("BATax1_Rate")) Then TaxRate = TaxRate + CDbl(odrX.Item("BATax1_Rate"))
+            If Not IsDBNull(odrX.Item("BATax2_Rate")) Then TaxRate = TaxRate + CDbl(odrX.Item("BATax2_Rate"))
+            If Not IsDBNull(odrX.Item("BATax3_Rate")) Then TaxRate = TaxRate + CDbl(odrX.Item("BATax3_Rate"))
             InvoiceTaxRates(i) = TaxRate
             row3("Taxpercent") = TaxRate
 
@@ -187,7 +189,7 @@ Partial Public Class ManualInvoice
         Dim douTaxAmount As Double
         Dim douAmountWTax As Double
 
-        Do While odrX2.Read
+        Do While odrX2 IsNot Nothing AndAlso odrX2.Read
             douAmount = 0
             douTaxRate = 0
             douTaxAmount = 0
@@ -239,9 +241,8 @@ Partial Public Class ManualInvoice
                     ' The item and additional taxes are folded back into one effective rate. With
                     ' douAmount 100, item rate 10 and additional tax 5: if excluded, the tax is 10
                     ' + 5 = 15 and the rate is 15. Otherwise the tax is 10 + 110 * 5% = 15.5 and
-                    ' the rate is 15.5. A zero douAmount makes this Double division give NaN or
-                    ' Infinity rather than an error.
-                    douTaxRate = douTaxAmount / douAmount * 100
+                    ' the rate is 15.5. A zero douAmount leaves the summed item rate in place.
+                    If douAmount <> 0 Then douTaxRate = douTaxAmount / douAmount * 100
                     ' This replaces the total from the previous branch. Percent complete now
                     ' applies to the marked-up amount plus all tax, so at 50% it is (100 + 15.5) *
                     ' 0.5 = 57.75.
@@ -299,7 +300,7 @@ Partial Public Class ManualInvoice
                     End If
 
                     douTaxAmount = douTaxAmount + douTempTax
-                    douTaxRate = douTaxAmount / douAmount * 100
+                    If douAmount <> 0 Then douTaxRate = douTaxAmount / douAmount * 100
                     douAmountWTax = douAmount + douTaxAmount
                     'End of Apply Add Exp Tax
 
@@ -319,6 +320,8 @@ Partial Public Class ManualInvoice
                 End If
 
             End If
+            fs_ItemID(i) = odrX2.Item("ExpID") & ""
+            fs_ItemType(i) = "0"
             fb_ExpFlag(i) = True
             fb_Memo(i) = ""
             Dim row4 As DataRow = myTable.NewRow
