@@ -46,7 +46,7 @@ Partial Public Class ManualInvoice
         myTable = Session("MInvmyTable")
         myTable.Clear()                                                                                   'Purpose: Clear Table
         Dim iRow As Integer = 0
-        While SrdrActivity.Read()
+        While SrdrActivity IsNot Nothing AndAlso SrdrActivity.Read()
             Dim dMIAmt As Double = 0
             Dim dMITotalAmt As Double = 0
             Dim LrowColumn As DataRow = myTable.NewRow                                                        'Purpose: Set New Row into table
@@ -126,7 +126,7 @@ Partial Public Class ManualInvoice
         Dim SrdrExpence As OleDbDataReader
         SrdrExpence = sCmd.ExecuteReader()
         Dim iExpRow As Integer = 0
-        While SrdrExpence.Read()
+        While SrdrExpence IsNot Nothing AndAlso SrdrExpence.Read()
             Dim dMIAmt As Double = 0
             Dim dTaxRate As Double = 0
             Dim dTaxAmt As Double = 0
