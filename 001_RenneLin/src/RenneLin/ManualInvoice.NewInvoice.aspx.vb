@@ -175,6 +175,7 @@ Partial Public Class ManualInvoice
 
         fs_MIDescription.Add("")
         InvoiceAmounts.Add("")
+        fs_MITotalAmt.Add("")
         fs_PercentComplete.Add("")
         InvoiceTaxRates.Add(0)
         InvoiceTaxAmounts.Add(0)
@@ -275,10 +276,11 @@ Partial Public Class ManualInvoice
                 lsClientInfo = strClientName & lsClientInfo
 
 
-                lblClient.Text = lsClientInfo.Replace("&", "&&")
+                lblClient.Text = lsClientInfo
             End While
 
         Catch ex As Exception
+            lblClient.Text = ""
 
         Finally
             ' The reader is closed even when reading fails.
@@ -488,6 +490,11 @@ Partial Public Class ManualInvoice
             Catch ex As Exception
 
             End Try
+        End If
+
+        If Session("MInvdtInvoice") Is Nothing Then
+            ddPrevInvoice.Items.Clear()
+            Exit Sub
         End If
 
         Dim dv As DataView = CType(Session("MInvdtInvoice"), DataTable).DefaultView
