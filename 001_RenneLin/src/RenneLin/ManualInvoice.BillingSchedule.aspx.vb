@@ -31,7 +31,7 @@ Partial Public Class ManualInvoice
         If lObj_PayID.Read Then
             ls_temp = "Invoice #:" & InvNum.Trim & " can not be edited because there are payments "
             ls_temp += "associated with this invoice."
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('" & ls_temp & "'); </script>")
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_temp) & "'); </script>")
             lObj_PayID.Close()
             lObj_PayID = Nothing
             lObj_command = Nothing
@@ -270,6 +270,7 @@ L0:
             Call fs_getSelProjectDetail()
             fp_PopulateManualInvoiceGrid(0, False)
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ex.Message) & "'); </script>")
         Finally
             MyRow = Nothing
         End Try
