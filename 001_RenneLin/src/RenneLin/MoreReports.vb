@@ -42,6 +42,7 @@ Partial Public Class MoreReports
             End If
 
         Catch
+            Throw
         End Try
     End Sub
 
