@@ -73,7 +73,7 @@ Public Class NamedSecuritySettingsPage
             lo_adp.Fill(lo_dt)
         Catch Exception As System.Exception
 
-            Return Nothing
+            Throw
         Finally
             lo_adp.Dispose()
             lo_dt.Dispose()
@@ -145,7 +145,7 @@ Public Class NamedSecuritySettingsPage
         If l_user.ToString.ToUpper = "SUPERVISOR" Then
             Me.MaintainScrollPositionOnPostBack = False
             Page.ClientScript.RegisterClientScriptBlock(GetType(NamedSecuritySettingsPage), "Alert Message", "<script language=Javascript> alert('Cannot Change Security for SUPERVISOR.'); </script>")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(NamedSecuritySettingsPage), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NamedSecuritySettingsPage), "Logout Message", "<script language=Javascript> LogoutNavigator(); </script>")
             Exit Sub
         End If
 
@@ -206,9 +206,11 @@ Public Class NamedSecuritySettingsPage
             objCMd.Parameters.AddWithValue("@EmployeeID", l_user)
             objCMd.ExecuteNonQuery()
         Catch ex As Exception
-
+            Me.MaintainScrollPositionOnPostBack = False
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NamedSecuritySettingsPage), "Load Error", "<script language=Javascript> alert('Unable to load the Security Template.'); </script>")
+            Exit Sub
         Finally
-
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
         End Try
         Me.MaintainScrollPositionOnPostBack = False
         Page.ClientScript.RegisterClientScriptBlock(GetType(NamedSecuritySettingsPage), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
@@ -289,7 +291,7 @@ Public Class NamedSecuritySettingsPage
                     objCMd.ExecuteNonQuery()
 
                 Catch ex As Exception
-
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(NamedSecuritySettingsPage), "Delete Error", "<script language=Javascript> alert('Unable to delete the Security Template.'); </script>")
                 Finally
                     objAdp = Nothing
                     objDt.Dispose()
@@ -325,11 +327,11 @@ Public Class NamedSecuritySettingsPage
             lo_dt.Rows.InsertAt(l_row_item, 0)
 
             cmdTemplate.DataSource = lo_dt
-            cmdTemplate.DataBind()
             cmdTemplate.DataTextField = "myText"
             cmdTemplate.DataValueField = "myText"
+            cmdTemplate.DataBind()
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NamedSecuritySettingsPage), "Combo Error", "<script language=Javascript> alert('Unable to load the Security Templates.'); </script>")
         End Try
 
         Try
