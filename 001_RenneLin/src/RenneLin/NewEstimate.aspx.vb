@@ -96,7 +96,7 @@ Public Class NewEstimate
             Page.ClientScript.RegisterClientScriptBlock(GetType(NewEstimate), "Alert Message", "<script language=Javascript> alert('Status: Please enter valid " & Session("Estimate_CustomLabel") & " ID.') </script>")
             Exit Sub
         End If
-        If ff_DuplicatebudgetID(txtID.Text) Then Exit Sub
+        If ff_DuplicatebudgetID(txtID.Text.Trim) Then Exit Sub
         ' EmployeeID is copied from the estimate picked in ddBasedOn even when chkBasedOn is
         ' unchecked. IsEstimate -1 and Status 'Active' match the filter in fp_fillCombo, so the
         ' new estimate can be picked later.
@@ -122,6 +122,7 @@ Public Class NewEstimate
             Page.ClientScript.RegisterClientScriptBlock(GetType(NewEstimate), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
             Session("NewEstimateID") = txtID.Text.Trim
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NewEstimate), "Alert Message", "<script language=Javascript> alert('Status: Unable to create the new " & Session("Estimate_CustomLabel") & ". Please try again.') </script>")
         Finally
             cmd.Dispose()
             cmd = Nothing
@@ -161,7 +162,8 @@ Public Class NewEstimate
                 Return False
             End If
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NewEstimate), "Alert Message", "<script language=Javascript> alert('Status: Unable to check the " & Session("Estimate_CustomLabel") & " ID. Please try again.') </script>")
+            Return True
         Finally
             cmd.Dispose()
             cmd = Nothing
