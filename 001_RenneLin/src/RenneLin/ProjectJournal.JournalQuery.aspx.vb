@@ -173,7 +173,7 @@ Partial Class ProjectJournal
         ElseIf ddViewBy.SelectedIndex = 3 Or ddViewBy.SelectedIndex = 7 Then
             ls_query = ls_query & "EmployeeID IN(SELECT EmployeeID FROM EmployeeGroupDetail WHERE EGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
         ElseIf ddViewBy.SelectedIndex = 4 Then
-            ls_query = ls_query & "ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'"
+            ls_query = ls_query & "(ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'"
             If chkShowChildProjectNotes.Checked Then
                 ls_query = ls_query & " OR  ProjectID IN( "
                 ' Child notes reach only three levels below the project: this line adds
@@ -184,11 +184,11 @@ Partial Class ProjectJournal
                 ls_query = ls_query & " OR  ParentProjectID IN (SELECT ProjectID  FROM Project" & _
                 " WHERE project.[ParentProjectID]='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
                 ls_query = ls_query & " OR  ParentProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
-                ' Closes the IN(SELECT ProjectID FROM Project opened at the start of the query.
-                ls_query = ls_query & ")"
+                ' Closes the ProjectID group and the IN(SELECT ProjectID FROM Project opened at the start of the query.
+                ls_query = ls_query & "))"
 
             Else
-                ls_query = ls_query & ") "
+                ls_query = ls_query & ")) "
             End If
         ElseIf ddViewBy.SelectedIndex = 5 Then
             ls_query = ls_query & "ProjectID IN(SELECT ProjectID FROM ProjectGroupDetail WHERE PGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
@@ -314,6 +314,7 @@ Partial Class ProjectJournal
         Dim rdoDetailRet As OleDbDataReader
         cmdDetailRetrieve = New OleDbCommand(strsql, CType(Session("CnGlobal"), OleDb.OleDbConnection))
         rdoDetailRet = cmdDetailRetrieve.ExecuteReader
+        Try
         If rdoDetailRet.HasRows Then
             rdoDetailRet.Read()
             ' Only the first matching row is used. Appending "" turns a DBNull note into an empty
@@ -346,6 +347,9 @@ Partial Class ProjectJournal
 
             rdoDetailRet.Close()
         End If
+        Finally
+            rdoDetailRet.Close()
+        End Try
 
     End Sub
     Private Sub fp_GetProjectJournalSecurity(ByVal UID As String)
