@@ -134,7 +134,7 @@ Partial Public Class ProjectJournal
 
             lstrQuery &= ";"
 
-            Dim MyCommand6 As New OleDb.OleDbCommand(lstrQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            Using MyCommand6 As New OleDb.OleDbCommand(lstrQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             For Each lstrParam As String In lstrParams
                 MyCommand6.Parameters.AddWithValue("?", lstrParam)
             Next
@@ -144,7 +144,7 @@ Partial Public Class ProjectJournal
                 li_count = 1
             End If
 
-            MyCommand6.Dispose()
+            End Using
 
             grdProjectJournal.VirtualItemCount = li_count
             grdProjectJournal.Visible = True
@@ -180,6 +180,7 @@ Partial Public Class ProjectJournal
             grdProjectJournal.DataBind()
 
         Catch ex As Exception
+            Alert.Show("Error occured while trying to load data")
         Finally
             lstrCommand = Nothing
             lstrQuery = Nothing
@@ -255,6 +256,10 @@ Partial Public Class ProjectJournal
             fb_isNewUpdate = False
 
         Catch ex As Exception
+            cmdDelete.Enabled = False
+            lnkDelete.Enabled = False
+            cmdSave.Enabled = False
+            lnkSave.Enabled = False
         End Try
     End Sub
     Function fp_setSelectedIndex(ByVal grdpagesize As Integer, ByVal CliID As String) As Integer
