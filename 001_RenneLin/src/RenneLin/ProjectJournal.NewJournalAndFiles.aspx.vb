@@ -66,8 +66,9 @@ Partial Public Class ProjectJournal
         Catch ex As Exception
 
             ' Both outcomes register under the key "Alert Message". Any error from the save is
-            ' reported only in the browser status bar.
+            ' reported in the browser status bar and in an alert.
             Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Error occured while trying to save data';</script>")
+            Alert.Show("Error occured while trying to save data")
 
         End Try
 
@@ -106,6 +107,7 @@ Partial Public Class ProjectJournal
         Catch ex As Exception
 
             Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Error occured while trying to save data';</script>")
+            Alert.Show("Error occured while trying to save data")
 
         End Try
 
