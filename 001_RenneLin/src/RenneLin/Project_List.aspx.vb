@@ -696,9 +696,10 @@ Public Class Project
                 gridProject.SelectedIndex = -1
             End If
 
+            pProject = Session("ProjectID").ToString
             Call Me.fp_CancelCP()
             Try
-                Call WriteToEventLogFile(Session("gs_UserID").ToString, "Project", "Delete", (Session("ProjectID").ToString.Trim) & " ")
+                Call WriteToEventLogFile(Session("gs_UserID").ToString, "Project", "Delete", (pProject.Trim) & " ")
             Catch Exc As Exception
             End Try
         Catch Exc As Exception
@@ -778,9 +779,9 @@ Public Class Project
                 ' Reset our virtual itemcount
                 gridProject.VirtualItemCount = tmpValue
                 ' Add Active where condition
-                If txtFind.Text <> "" And chkShowActive.Checked = False Then
+                If txtFind.Text <> "" And chkShowActive.Checked = False And Session("AllowReadUpdateDeleteAll_Proj") = True Then
                     Session("fs_ProjectWhere") = " WHERE (" & Session("ProjectSortField") & " Like '%" & txtFind.Text.Replace("'", "''") & "%') "
-                ElseIf chkShowActive.Checked = True Then
+                ElseIf chkShowActive.Checked = True Or Session("AllowReadUpdateDeleteAll_Proj") = False Then
                     Session("fs_ProjectWhere") = " AND (" & Session("ProjectSortField") & " Like '%" & txtFind.Text.Replace("'", "''") & "%') "
 
                 Else
