@@ -123,7 +123,7 @@ Partial Public Class EmployeeClone
             End If
 
         Catch ex As Exception
-            'do nothing
+            Throw
         Finally
             lscmd.Dispose()
             lscmd = Nothing
@@ -208,7 +208,7 @@ Partial Public Class EmployeeClone
         imgList.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=1&ReqObj=0&CRul=True&reqtextbxName=txtEmpClone&flts=False','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0')")
         txtCloneID.Attributes.Add("onblur", "javascript:CleanString(this)")
         txtCloneID.Attributes.Add("onkeypress", "javascript:return AlphaNumericMemoOnly(event)")
-        txtCloneID.Attributes.Add("onblur", "javascript:gf_HideListBox('lstMatch',this.id,'EmployeeClone.aspx',' |. ')")
+        txtCloneID.Attributes.Add("onblur", "javascript:CleanString(this);gf_HideListBox('lstMatch',this.id,'EmployeeClone.aspx',' |. ')")
 
         'Adding Control Attributes from the javascript file
         cmbCancel.Attributes.Add("onclick", "javascript:window.close()")
@@ -227,7 +227,7 @@ Partial Public Class EmployeeClone
 
         For IntModuleID = 0 To 46
             strSecuritySettings = gf_getDefaultSecuritySettings(DoEncrypt(ls_EmpID), "H", IntModuleID)
-            Call ff_setSecuritySettings(IntModuleID, ls_EmpID, strSecuritySettings, strMsg)
+            If ff_setSecuritySettings(IntModuleID, ls_EmpID, strSecuritySettings, strMsg) <> 0 Then Throw New Exception(strMsg)
         Next
 
     End Sub
@@ -313,8 +313,9 @@ Partial Public Class EmployeeClone
                             strNewCustom = DoEncrypt(txtCloneID.Text) + strOldCustom
                         End If
                         StrSql = "Insert into SecurityTable(ModuleID,EmployeeID,Settings) values(0,'" & Replace(txtCloneID.Text, "'", "''") & "','" & Replace(strNewCustom, "'", "''") & "')"
-                        gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), StrSql)
+                        If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), StrSql) = -1 Then Throw New Exception("Security settings not saved")
                     Catch ex As Exception
+                        Throw
                     End Try
                 Case Else
                     Dim strSecuritySettings As String = String.Empty
@@ -363,8 +364,9 @@ Partial Public Class EmployeeClone
                             Call ff_setSecuritySettings(dtable.Rows(i)(0), EmpID, strSecuritySettings, strMsg)
                         Next
                     Catch ex As Exception
+                        Throw
                     Finally
-                        da.Dispose()
+                        If da IsNot Nothing Then da.Dispose()
                         da = Nothing
                         dtable.Dispose()
                         dtable = Nothing
@@ -372,6 +374,8 @@ Partial Public Class EmployeeClone
                         cmd = Nothing
                     End Try
             End Select
+        Else
+            Call fp_AssignSecurityDefaults(txtCloneID.Text.Trim)
         End If
     End Sub
 
