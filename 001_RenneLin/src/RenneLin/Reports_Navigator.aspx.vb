@@ -89,8 +89,8 @@ Partial Class ReportsNavigator
 
         Try
 
-            ' Everything is allowed by default. If security is off, the user is SUPERVISOR (any
-            ' case), or an exception is thrown, these values stay as set.
+            ' Everything is allowed by default. If security is off or the user is SUPERVISOR (any
+            ' case), these values stay as set. If an exception is thrown, all four are denied.
             Session("AllowToUse_MoreReport") = True
             Session("AllowUpdate_MoreReport") = True
             Session("AllowDelete_MoreReport") = True
@@ -147,7 +147,10 @@ Partial Class ReportsNavigator
 
 
         Catch ex As Exception
-
+            Session("AllowToUse_MoreReport") = False
+            Session("AllowUpdate_MoreReport") = False
+            Session("AllowDelete_MoreReport") = False
+            Session("AllowAddNew_MoreReport") = False
         End Try
 
     End Sub
