@@ -408,7 +408,7 @@ Namespace RenneLin
 
                 ElseIf Session("TEAllowRead") = False Then
                     ' With time entries unreadable, ticking "time only" gives no query at all.
-                    If Chck_ShowTEntryOnly.Checked = False Then
+                    If Chck_ShowTEntryOnly.Checked = False And Session("ELAllowRead") = True Then
                         ls_sql = ff_getELQuery()
                     End If
                 ElseIf Session("ELAllowRead") = False Then
@@ -482,6 +482,7 @@ Namespace RenneLin
                 fp_Bind_LinkFileImage()
 
             Catch ex As Exception
+                Throw
             Finally
 
             End Try
