@@ -104,7 +104,7 @@ Partial Public Class Reviewer
                     End If
                 Case Session("gs_Employee_CusLabels_0") & " Groups"
                     If (cmbFrom.Text = "") Or (cmbTo.Text = "") Then
-                        tempquery = "SELECT EmployeeID  FROM Employee"
+                        tempquery = "SELECT EmployeeID  FROM Employee where isSub=0"
                     Else
                         ' The group combo text starts with the group ID, followed by " |. ". Only
                         ' the ID is compared, so "G01 |. Sales" gives "G01". DISTINCT drops
