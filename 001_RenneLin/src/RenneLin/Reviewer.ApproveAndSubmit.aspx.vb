@@ -39,9 +39,9 @@ Partial Public Class Reviewer
             Dim li_GridCount As Integer = 0
 
             For li_LoopCount As Integer = li_GridCount To grdReviewer.Items.Count - 1
-                ' The own-entry rule reads the time-entry flag for both time and expense rows.
+                ' The own-entry rule reads the time-entry flag for time rows only.
                 ' Cells(2) is compared without regard to case with the user ID.
-                If Session("gi_TEAllowApproveOwnTime") = False And grdReviewer.Items(li_LoopCount).Cells(2).Text.ToUpper = Session("gs_UserID").ToString.ToUpper Then
+                If Session("gi_TEAllowApproveOwnTime") = False And grdReviewer.Items(li_LoopCount).Cells(2).Text.ToUpper = Session("gs_UserID").ToString.ToUpper AndAlso TypeOf grdReviewer.Items(li_LoopCount).FindControl("LBLType") Is System.Web.UI.WebControls.Label AndAlso CType(grdReviewer.Items(li_LoopCount).FindControl("LBLType"), System.Web.UI.WebControls.Label).Text.Trim = "Time" Then
                     Continue For
                 End If
                 Dim objCheckBox1 As CheckBox = CType(grdReviewer.Items(li_LoopCount).FindControl("chkApproved"), CheckBox)
@@ -159,14 +159,24 @@ Partial Public Class Reviewer
                 ls_RejectExpenseEntrySQL = Mid(ls_RejectExpenseEntrySQL, 1, ls_RejectExpenseEntrySQL.LastIndexOf(",")) & " )"
             End If
 
-            ' These are four separate calls. If one fails, the ones before it stay applied, and
-            ' the exception is swallowed below.
-            ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_ApproveTimeEntrySQL)
-            ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_RejectTimeEntrySQL)
-            ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_ApproveExpenseEntrySQL)
-            ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_RejectExpenseEntrySQL)
+            ' These are four separate calls. gf_ExecuteQuery returns -1 when a statement fails; the
+            ' first failure stops the rest, the ones before it stay applied, and the user is
+            ' alerted below.
+            If Not String.IsNullOrEmpty(ls_ApproveTimeEntrySQL) Then
+                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_ApproveTimeEntrySQL) = -1 Then Throw New Exception("Update failed")
+            End If
+            If Not String.IsNullOrEmpty(ls_RejectTimeEntrySQL) Then
+                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_RejectTimeEntrySQL) = -1 Then Throw New Exception("Update failed")
+            End If
+            If Not String.IsNullOrEmpty(ls_ApproveExpenseEntrySQL) Then
+                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_ApproveExpenseEntrySQL) = -1 Then Throw New Exception("Update failed")
+            End If
+            If Not String.IsNullOrEmpty(ls_RejectExpenseEntrySQL) Then
+                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_RejectExpenseEntrySQL) = -1 Then Throw New Exception("Update failed")
+            End If
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Reviewer), "Approve Error", "<script language=Javascript> alert('The approval could not be completed for all selected records.'); </script>")
         End Try
         ' Runs outside the Try, so the grid reloads on the current page even when an update
         ' failed.
