@@ -10,13 +10,13 @@ Partial Public Class ServiceFeeSchedule
     Inherits System.Web.UI.Page
 
     Dim con As New OleDb.OleDbConnection
-    Private Shared b_AllowRead As Boolean
-    Private Shared b_AllowUpdate As Boolean
-    Private Shared b_AllowDeleteSFS As Boolean
-    Private Shared b_AllowDeleteSFS_Row As Boolean
-    Private Shared b_AllowAddNew As Boolean
-    Private Shared b_AllowPrint As Boolean
-    Private Shared b_AllowAssign As Boolean
+    Private b_AllowRead As Boolean
+    Private b_AllowUpdate As Boolean
+    Private b_AllowDeleteSFS As Boolean
+    Private b_AllowDeleteSFS_Row As Boolean
+    Private b_AllowAddNew As Boolean
+    Private b_AllowPrint As Boolean
+    Private b_AllowAssign As Boolean
     Protected UserResponse As String
     Dim strLastUpdated As String = ""
 
@@ -688,7 +688,7 @@ Partial Public Class ServiceFeeSchedule
         Else
             Session("SFS_LastSortOrder") = "ASC"
         End If
-        Session("SFS_LastSortField") = Replace(CurSortFld, Right(CurSortFld, 4), "").Trim
+        Session("SFS_LastSortField") = If(Right(CurSortFld, 4) = "DESC" OrElse Right(CurSortFld, 4).Trim = "ASC", Replace(CurSortFld, Right(CurSortFld, 4), ""), CurSortFld).Trim
 
         'by default, every new column defaults to ASC
         If Session("SFS_LastSortField") = e.SortExpression.ToString Then
@@ -1999,9 +1999,9 @@ Partial Public Class ServiceFeeSchedule
                 If ff_CheckInActiveScheduleID() = False Then
                     cmdAssign.Enabled = CBool(ViewState("SFS_Assign"))
                     LnkAssign.Enabled = CBool(ViewState("SFS_Assign"))
-                    cmdAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & FSID.SelectedItem.Text & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                    cmdAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(FSID.SelectedItem.Text)) & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
                     If cmdAssign.Enabled = True Then
-                        LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & FSID.SelectedItem.Text & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                        LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(FSID.SelectedItem.Text)) & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
                     End If
 
                     cmdAssign.ToolTip = "Assign Service Fee Schedule"
