@@ -443,4 +443,16 @@ Public Class ProjectsTests
         b.PostBack("lnkNewJournalSave", "", Fields("txtNewJournalNote", "Bill checked"))
         Assert.Equal("Bill checked", Scalar("SELECT group_concat(Notes) FROM ProjectJournal WHERE LinkID='PJV1' AND jType=9"))
     End Sub
+
+    <Fact>
+    Public Sub ChangeIDKeepsASavedQueryRangeEndThatOnlyStartsWithTheOldID()
+        Dim b = Login()
+        Site.Query("DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('PJQ1:', 'Audited', 'Active'), ('PJQ1:2', 'Audited two', 'Active')")
+        Site.Query("INSERT INTO Query (QueryID, IsLegacy, Q3Field, Q3From, Q3To, Q4Field, Q4From, Q4To) VALUES ('PJQ', 0, '{Project.ProjectID}', 'PJQ0:', 'PJQ1:2', '{Project.ProjectID}', 'PJQ0:', 'PJQ1:')")
+        b.Get("ChangeID.aspx")
+        b.PostBack("SelectIDtoChange$5", "", Fields("SelectIDtoChange", "Project"))
+        b.PostBack("lnkSave", "", Fields("txtOldID", "PJQ1:", "txtNewID", "PJQ7:"))
+        Assert.Equal("PJQ1:2|PJQ7:", Scalar("SELECT Q3To || '|' || Q4To FROM Query WHERE QueryID='PJQ'"))
+    End Sub
 End Class
