@@ -191,6 +191,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             End If
 
         Catch ex_delpci As Exception
+            Throw
         Finally
             s = Nothing
             oledbCmd.CommandText = vbNullString
@@ -310,6 +311,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             obj = oledbCmd.ExecuteScalar()
 
         Catch ex As Exception
+            Throw
         Finally
             str_QueryDel = Nothing
         End Try
@@ -406,6 +408,7 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
             obj = oledbCmd.ExecuteScalar()
 
         Catch ex As Exception
+            Throw
         Finally
             str_QueryDel = Nothing
             oledbCmd.Parameters.Clear()
