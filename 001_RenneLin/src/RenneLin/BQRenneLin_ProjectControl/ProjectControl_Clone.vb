@@ -215,7 +215,7 @@ Public Class ProjectControl_Clone
 
             lb_result = True
         Catch ex As Exception
-
+            Throw
         Finally
             If objReader IsNot Nothing Then
                 objReader.Close()
@@ -320,7 +320,7 @@ Public Class ProjectControl_Clone
 
             lb_result = True
         Catch ex As Exception
-
+            Throw
         Finally
             If objReader IsNot Nothing Then
                 objReader.Close()
@@ -362,7 +362,7 @@ Public Class ProjectControl_Clone
 
             lb_result = True
         Catch ex As Exception
-
+            Throw
         Finally
             If objReader IsNot Nothing Then
                 objReader.Close()
@@ -405,7 +405,7 @@ Public Class ProjectControl_Clone
 
             lb_result = True
         Catch ex As Exception
-
+            Throw
         Finally
             If objReader IsNot Nothing Then
                 objReader.Close()
@@ -448,7 +448,7 @@ Public Class ProjectControl_Clone
 
             lb_result = True
         Catch ex As Exception
-
+            Throw
         Finally
             If objReader IsNot Nothing Then
                 objReader.Close()
