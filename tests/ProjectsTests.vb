@@ -454,5 +454,13 @@ Public Class ProjectsTests
         b.PostBack("SelectIDtoChange$5", "", Fields("SelectIDtoChange", "Project"))
         b.PostBack("lnkSave", "", Fields("txtOldID", "PJQ1:", "txtNewID", "PJQ7:"))
         Assert.Equal("PJQ1:2|PJQ7:", Scalar("SELECT Q3To || '|' || Q4To FROM Query WHERE QueryID='PJQ'"))
+    ' A user who may add journal categories but not edit them (module 48: add allowed, update denied) still gets the New link.
+    <Fact>
+    Public Sub JournalCategoryNewStaysOpenToAUserWhoMayAddButNotEdit()
+        Session.LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('PJSEC', 'Adder', 'Active');" & Session.SecurityRows("PJSEC") &
+            ";INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('PJSEC', 48, '1|1|0|1|')")
+        Dim b = Session.LoginWithSecurityOn(Site, "PJSEC")
+        b.Get("Project/ProjectJournalCategory.aspx")
+        Assert.Matches("<a id=""lnkNew""[^>]*href", b.Html)
     End Sub
 End Class
