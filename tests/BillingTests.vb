@@ -493,4 +493,18 @@ Public Class BillingTests
         b.PostBack("txtBillNo", "", Fields("txtBillNo", "BLVB2"))
         Assert.DoesNotContain("First memo", b.Html)
     End Sub
+
+    ' A memorized invoice whose description is cleared in its edit panel is stored with no description.
+    <Fact>
+    Public Sub MemorizedInvoiceUpdateClearsTheDescription()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO RecurringSchedules (RecurringID, RecurringName, Description, Frequency, StartDate, RecurOption, RecurValue, AlertType, EmployeeID, TransactionOption, NextInvNo, RecMemo, isInActive, UseMemoOnInvoice, BQTableID, ProcessCounter, TransactionID) " &
+            "VALUES ('{BBBBBBBB-5555-0000-0000-000000000001}', 'BL described', 'Old note', 'Monthly', '2099-03-01 00:00:00', 1, 0, 1, 'SUPERVISOR', '1', char(254) || char(254), '', -1, 0, 1, 0, '{BBBBBBBB-4444-0000-0000-000000000001}')")
+        b.Get("Billing/MemorizedInvoicesMain.aspx")
+        Dim edit = Regex.Match(b.Html, "name=""(gridMI\$ctl\d+\$)imgEdit""(?:(?!</tr>).)*BL described|BL described(?:(?!</tr>).)*name=""(gridMI\$ctl\d+\$)imgEdit""", RegexOptions.Singleline)
+        b.Post(Fields(edit.Groups(1).Value & edit.Groups(2).Value & "imgEdit.x", "1", edit.Groups(1).Value & edit.Groups(2).Value & "imgEdit.y", "1"))
+        Assert.Equal("Old note", Box(b, "txtDescription"))
+        b.PostBack("lnkUpdate", "", Fields("txtDescription", ""))
+        Assert.Equal("", Q("SELECT Description FROM RecurringSchedules WHERE RecurringName = 'BL described'")(0)(0).ToString())
+    End Sub
 End Class
