@@ -1140,7 +1140,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Applied for Client level
                 If dsData.Tables("Transac2").Rows.Count Then
-                    rows = dsData.Tables("Transac2").Select("ClientID = '" & strClientID & "'")
+                    rows = dsData.Tables("Transac2").Select("ClientID = '" & Strings.Replace(strClientID, "'", "''") & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("ClientRetAmtApplied")) Then
                             fs_ClientRetApplied(iAllowCount) = rows(0).Item("ClientRetAmtApplied")
@@ -1155,7 +1155,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Available for Client level
                 If dsData.Tables("ClientRetPaid").Rows.Count Then
-                    rows = dsData.Tables("ClientRetPaid").Select("MaxOfClientID = '" & strClientID & "'")
+                    rows = dsData.Tables("ClientRetPaid").Select("MaxOfClientID = '" & Strings.Replace(strClientID, "'", "''") & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("ClientRetPayAmt")) Then
                             fs_ClientRetAvail(iAllowCount) = rows(0).Item("ClientRetPayAmt") - CDec(fs_ClientRetApplied(iAllowCount))
