@@ -507,4 +507,21 @@ Public Class BillingTests
         b.PostBack("lnkUpdate", "", Fields("txtDescription", ""))
         Assert.Equal("", Q("SELECT Description FROM RecurringSchedules WHERE RecurringName = 'BL described'")(0)(0).ToString())
     End Sub
+    ' Cost + Fixed Fee: 2 hours at 100 on a contract of 1,000 with a fixed fee of 100 carry a fee of 20 (220 due); an
+    ' amount due entered as 330 is billed as 330 of service, the fee counted once.
+    <Fact>
+    Public Sub BillingReviewAmountDueEditKeepsTheFixedFeeOnce()
+        Login()
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC15', 'Client 15', 'Active')")
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, FixedFee, ClientID, EmployeeID) VALUES ('BLP19', 'Nineteen', 'Active', 'Cost + Fixed Fee', 1000, 100, 'BLC15', 'BLE1')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) VALUES " &
+                   "('{BBBBBBBB-0000-0000-0000-000000000019}', 'BLE1', 'BLP19', 'GEN:COMP', '2025-03-19 00:00:00', 2, 2, 100, -1, -1, 1, 'N', '2025-03-19 00:00:00')")
+        Dim b = Review("BLC15")
+        Assert.Equal("220", Box(b, "gridBR$ctl02$txtAmtNextDue"))
+        b.PostBack("gridBR$ctl02$txtAmtNextDue", "", Fields("gridBR$ctl02$txtAmtNextDue", "330"))
+        b.PostBack("lnkProcess", "", Fields("gridBR$ctl02$chkBill", "on"))
+        Dim r = Q("SELECT TransactionInvBillAmt * 1, ServiceAmt * 1, FixedFee * 1 FROM TransactionTable WHERE ProjectID = 'BLP19'")(0)
+        Assert.Equal({"330", "330", "20"}, r.ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
 End Class
