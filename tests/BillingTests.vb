@@ -524,4 +524,15 @@ Public Class BillingTests
         Assert.Equal({"330", "330", "20"}, r.ItemArray.Select(Function(v) v.ToString()))
     End Sub
 
+    ' A project ID with an apostrophe is listed with its approved work.
+    <Fact>
+    Public Sub BillingReviewListsAProjectWhoseIDHasAnApostrophe()
+        Login()
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('BLC16', 'Client 16', 'Active')")
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID) VALUES ('BLP20''S', 'O''Neil', 'Active', 'Hourly', 0, 'BLC16', 'BLE1')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) VALUES " &
+                   "('{BBBBBBBB-0000-0000-0000-000000000020}', 'BLE1', 'BLP20''S', 'GEN:COMP', '2025-03-20 00:00:00', 3, 3, 100, -1, -1, 1, 'N', '2025-03-20 00:00:00')")
+        Dim b = Review("BLC16")
+        Assert.Equal("300", Box(b, "gridBR$ctl02$txtAmtNextDue"))
+    End Sub
 End Class
