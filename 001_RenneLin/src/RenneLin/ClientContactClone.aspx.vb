@@ -86,7 +86,7 @@ Partial Public Class ClientContactClone
                 "WHERE CliConID=?;"
 
             Dim adapter = New OleDbDataAdapter(ls_SQL, CType(Session("cnGlobal"), OleDbConnection))
-            adapter.SelectCommand.Parameters.AddWithValue("?", txtcClientConID.Text)
+            adapter.SelectCommand.Parameters.AddWithValue("?", txtcClientConID.Text.Trim)
             Dim pk_table = New DataTable
             Dim pk_builder = New OleDbCommandBuilder(adapter)
             Dim pk_row As DataRow
@@ -95,7 +95,7 @@ Partial Public Class ClientContactClone
             pk_row = pk_table.NewRow()
             pk_row.ItemArray = pk_table.Rows(0).ItemArray
             pk_row.Item("ClientID") = Session("mClientID")
-            pk_row.Item("CliConID") = txtCloneID.Text
+            pk_row.Item("CliConID") = txtCloneID.Text.Trim
             pk_row.Item("CliConMain") = 0
             pk_row.Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
             pk_table.Rows.Add(pk_row)
