@@ -176,8 +176,8 @@ Partial Class Client_Edit
             Else
                 ' With no active linked projects, the prompt only matters when auto add is on and
                 ' a project code was typed. That is why txtProjCode must also be non-empty.
-                cmdUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Session.Item("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
-                lnkUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Session.Item("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
+                cmdUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
+                lnkUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
             End If
         Else
             cmdUpdate.Attributes.Remove("onclick")
@@ -186,8 +186,8 @@ Partial Class Client_Edit
         If chkAutoAdd.Checked Then
             ' Save writes its answer to Hidden2 and Update writes to Hidden1, so the two results
             ' stay separate.
-            cmdSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & Session.Item("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
-            lnkSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & Session.Item("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
+            cmdSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
+            lnkSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
         Else
             cmdSave.Attributes.Remove("onclick")
             lnkSave.Attributes.Remove("onclick")
