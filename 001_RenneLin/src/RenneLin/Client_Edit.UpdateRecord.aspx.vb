@@ -84,6 +84,7 @@ Partial Public Class Client_Edit
             Session("Clie_TermName") = ddClientTerm.SelectedValue.ToString
             Session("Clie_CurrencyCountry") = ddClientCurrency.SelectedValue.ToString
             Session("Clie_TermID") = DBNull.Value
+            Session("Clie_CurrencyID") = DBNull.Value
 
             Dim cmdTemp As OleDbCommand = Nothing
             If (Session("Clie_TermName")) <> "" Then
