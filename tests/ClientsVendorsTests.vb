@@ -380,4 +380,15 @@ Public Class ClientsVendorsTests
             Assert.Contains("WebiReports/Report_View.aspx", b.Html)
         Next
     End Sub
+
+    <Fact>
+    Public Sub ClientAutoAddedProjectUnderATakenIDJoinsTheAllGroup()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO Project (ProjectID, ProjectCode, ClientID, ProjectStatus) VALUES ('T11J:', 'T11J', 'T11A', 'Active')")
+        b.Get("Client/Client_Edit.aspx")
+        b.PostBack("chkAutoAdd", "", Fields("chkAutoAdd", "on", "txtCliID", "T11J", "txtCliCo", "Jay Co"))
+        ClickImage(b, "cmdSave", "chkAutoAdd", "on", "txtProjCode", "T11J", "txtcClientManager", "SUPERVISOR")
+        Assert.Equal("T11J", Value("SELECT ClientID FROM Project WHERE ProjectID='T11J:1'"))
+        Assert.Equal("1", Value("SELECT COUNT(*) FROM ProjectGroupDetail WHERE ProjectID='T11J:1' AND PGID='ALL'"))
+    End Sub
 End Class
