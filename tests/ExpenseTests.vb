@@ -202,6 +202,25 @@ Public Class ExpenseTests
         s.Get("Message/MessageView.aspx?MessageID=" & id)
         Assert.Contains("Timesheets due", s.Html)
     End Sub
+
+    <Fact>
+    Public Sub ExpenseLogCountsUnitsLoggedUnderAGroupAllocation()
+        ' EL9 is in employee group EGX and MEAL in expense group XGX; the project stops at the 3 units allocated to both groups
+        Dim b = Login("EL9")
+        For Each statement In {
+            "INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID, StopatCtrlExp) VALUES ('PCX', 'Allocated', 'Active', 'BOSS', -1)",
+            "INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES ('{7E000000-0000-4000-8000-0000000A0901}', 'EGX', 'EL9')",
+            "INSERT INTO ExpenseGroupDetail (XGDetailID, XGID, ExpID) VALUES ('{7E000000-0000-4000-8000-0000000A0902}', 'XGX', 'MEAL')",
+            "INSERT INTO EmployeeProjectData (LineID, EmployeeID, ProjectID, ID, Units, IsExpense, IsEmployeeGroup, IsItemGroup) VALUES ('{7E000000-0000-4000-8000-0000000A0903}', 'EGX', 'PCX', 'XGX', 3, -1, -1, -1)",
+            "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost) VALUES ('{7E000000-0000-4000-8000-0000000A0904}', 'EL9', 'PCX', 'MEAL', '2025-01-06', 2, 25)"}
+            Site.Query(statement)
+        Next
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL9"))
+        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "PCX", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2"))
+        Assert.Contains("exceeded the assigned 3 units by 1 units", b.Html)
+        Assert.Equal({"2"}, Rows("SELECT ELUnits FROM ExpenseLog WHERE EmployeeID = 'EL9'"))
+    End Sub
 End Class
 
 ''' <summary>A local mail sink (Python's DebuggingServer) on a free port; the tests read what it printed.</summary>
