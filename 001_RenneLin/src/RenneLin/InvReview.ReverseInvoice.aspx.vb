@@ -469,7 +469,7 @@ Partial Public Class InvReview
         reversed = True
         ' The log says "Voided" only when the link text is exactly "Void". The success alert, by
         ' contrast, treats any text other than "Reverse" as a void.
-        WriteToEventLogFile(CStr(Session("gs_UserID")), "Invoice Review", IIf(lnkReverse.Text = "Void", "Voided", "Reverse"), txtInvNo.Text.Trim)
+        WriteToEventLogFile(CStr(Session("gs_UserID")), "Invoice Review", IIf(lnkReverse.Text = "Void", "Voided", "Reverse"), InvNum.Trim)
         wrkCmd = Nothing
         Return reversed
 L0:
