@@ -534,5 +534,13 @@ Public Class BillingTests
                    "('{BBBBBBBB-0000-0000-0000-000000000020}', 'BLE1', 'BLP20''S', 'GEN:COMP', '2025-03-20 00:00:00', 3, 3, 100, -1, -1, 1, 'N', '2025-03-20 00:00:00')")
         Dim b = Review("BLC16")
         Assert.Equal("300", Box(b, "gridBR$ctl02$txtAmtNextDue"))
+    <Fact>
+    Public Sub InvoiceReviewMemorizeAfterSortingAsksForARow()
+        Dim b = Login()
+        Dim number = ManualInvoice(b, "BLP8", "1", "40", "0")
+        ' Sorting the grid clears the selection while Memorize stays shown.
+        Invoice(b, number).PostBack("gridIR$ctl01$ctl00")
+        b.PostBack("lnkMemorize")
+        Assert.Contains("Please select a row from the grid.", b.Html)
     End Sub
 End Class
