@@ -542,5 +542,18 @@ Public Class BillingTests
         Invoice(b, number).PostBack("gridIR$ctl01$ctl00")
         b.PostBack("lnkMemorize")
         Assert.Contains("Please select a row from the grid.", b.Html)
+    ' Time grouped by item: an item billed at rate 0 is listed at 0 and the other items still load.
+    <Fact>
+    Public Sub ManualInvoiceGroupsTimeWithAZeroRateItem()
+        Dim b = Login()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ProjectConAmt, ClientID, EmployeeID) VALUES ('BLP21','Twenty-one','Active','Hourly',0,'BLC6','BLE1')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TEBill, TEPosted, WUD, TEBillStatus, CreatedOn) VALUES " &
+                   "('{BBBBBBBB-0000-0000-0000-000000000021}', 'BLE1', 'BLP21', 'GEN:COMP', '2025-03-10 00:00:00', 2, 2, 0, -1, -1, 1, 'N', '2025-03-10 00:00:00'), " &
+                   "('{BBBBBBBB-0000-0000-0000-000000000022}', 'BLE1', 'BLP21', 'GEN:DRAW', '2025-03-11 00:00:00', 3, 3, 100, -1, -1, 1, 'N', '2025-03-11 00:00:00')")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP21"))
+        b.PostBack("lnkRefreshTE", "", Fields("chkGroupbyItem", "on", "ddTEMonthFrom", "3", "ddTEDayFrom", "1", "ddTEYearFrom", "2025", "ddTEMonthTo", "3", "ddTEDayTo", "31", "ddTEYearTo", "2025"))
+        Assert.Contains("GEN:COMP", b.Html)
+        Assert.Equal("$300.00", Box(b, "lblTotal"))
     End Sub
 End Class
