@@ -137,9 +137,8 @@ Partial Public Class ManualInvoice
         If Session.Item("MInvdtBudget") Is Nothing Then
             Try
 
-                ' AND binds tighter than OR, so rows with a NULL status are listed whatever their
-                ' isEstimate value. Only Active rows must also have isEstimate = 0.
-                sCmdText = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active' and isEstimate = 0) ORDER BY BudgetID;"
+                ' Only budgets that are not estimates are listed. A NULL status counts the same as 'Active'.
+                sCmdText = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active') and isEstimate = 0 ORDER BY BudgetID;"
 
                 With cmd
                     .Connection = Session.Item("cnGlobal")
