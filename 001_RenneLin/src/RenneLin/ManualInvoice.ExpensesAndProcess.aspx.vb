@@ -153,7 +153,7 @@ Partial Public Class ManualInvoice
                     ld_Amt = ds.Item("pElcost") * ds.Item("pELUnits")
                     ld_Amt = ld_Amt * ds.Item("pWUD")
                     If Not IsDBNull(ds.Item("pELMarkup")) Then ld_Amt = ld_Amt * (1 + (ds.Item("pELMarkup") / 100))
-                    If chkGroupbyItem.Checked Then
+                    If chkGroupbyItem.Checked And ld_Amt <> 0 Then
                         ' In grouped mode the tax percentage is worked back from the charged
                         ' amount rather than summed. For example, ChgAmt 121 over an amount of 110
                         ' gives (121 - 110) / 110 * 100 = 10%.
