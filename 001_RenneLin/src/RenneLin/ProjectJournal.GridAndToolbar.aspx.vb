@@ -81,7 +81,7 @@ Partial Public Class ProjectJournal
                 lstrQuery &= "EmployeeID IN(SELECT EmployeeID FROM EmployeeGroupDetail WHERE EGID=?)) "
                 lstrParams.Add(txtProjectID.Text.Trim)
             ElseIf ddViewBy.SelectedIndex = 4 Then
-                lstrQuery &= "ProjectID=? "
+                lstrQuery &= "(ProjectID=? "
                 lstrParams.Add(txtProjectID.Text.Trim)
                 If chkShowChildProjectNotes.Checked = True Then
                     lstrQuery &= " OR  ProjectID IN( "
@@ -93,9 +93,9 @@ Partial Public Class ProjectJournal
                     lstrParams.Add(txtProjectID.Text.Trim)
                     lstrQuery &= " OR  ParentProjectID=?) "
                     lstrParams.Add(txtProjectID.Text.Trim)
-                    lstrQuery &= ")"
+                    lstrQuery &= "))"
                 Else
-                    lstrQuery &= ") "
+                    lstrQuery &= ")) "
                 End If
             ElseIf ddViewBy.SelectedIndex = 5 Then
                 lstrQuery &= "ProjectID IN(SELECT ProjectID FROM ProjectGroupDetail WHERE PGID=?)) "
