@@ -361,7 +361,7 @@ Partial Public Class EmployeeClone
                                 End If
 
                             End If
-                            Call ff_setSecuritySettings(dtable.Rows(i)(0), EmpID, strSecuritySettings, strMsg)
+                            If ff_setSecuritySettings(dtable.Rows(i)(0), EmpID, strSecuritySettings, strMsg) <> 0 Then Throw New Exception(strMsg)
                         Next
                     Catch ex As Exception
                         Throw
