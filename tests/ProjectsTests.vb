@@ -462,5 +462,12 @@ Public Class ProjectsTests
         Dim b = Session.LoginWithSecurityOn(Site, "PJSEC")
         b.Get("Project/ProjectJournalCategory.aspx")
         Assert.Matches("<a id=""lnkNew""[^>]*href", b.Html)
+    Public Sub JournalChildNotesLeaveOutClosedChildProjects()
+        Dim b = OpenJournal("PJJ1:")
+        Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectIsPhase, ParentProjectID) VALUES ('PJJ4:', 'Open child', 'Active', 0, 'PJJ1:'), ('PJJ5:', 'Closed child', 'Closed', 0, 'PJJ1:')")
+        Site.Query("INSERT OR IGNORE INTO ProjectJournal (JournalID, ProjectID, JDate, EmployeeID, Notes, Status, jType, LinkID) VALUES ('{7E000000-0000-4000-8000-0000000D0010}', 'PJJ4:', '2026-01-10', 'PJE1', 'Open child note', -1, 4, ''), ('{7E000000-0000-4000-8000-0000000D0011}', 'PJJ5:', '2026-01-10', 'PJE1', 'Closed child note', -1, 4, '')")
+        b.Post(Fields("__EVENTTARGET", "chkShowChildProjectNotes", "chkShowChildProjectNotes", "on"))
+        Assert.Contains(">Open child note<", b.Html)
+        Assert.DoesNotContain(">Closed child note<", b.Html)
     End Sub
 End Class
