@@ -413,4 +413,15 @@ Public Class MastersListsTests
             Assert.InRange(b.Html.IndexOf(shown(0)), 0, b.Html.IndexOf(shown(1)))
         Next
     End Sub
+
+    <Fact>
+    Public Sub EmployeeCloneOfAnEmployeeWithoutNamedSecurityGetsTheDefaultSecurity()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('MLN', 'Nia', 'None', 'Active', 0)")
+        b.Get("Employee/Employee.aspx")
+        b.Get("Employee/EmployeeClone.aspx")
+        b.PostBack("lnkSave", "", Fields("txtEmpClone", "MLN", "txtCloneID", "MLN2"))
+        Assert.Equal("Nia", Value("SELECT EmpFName FROM Employee WHERE EmployeeID = 'MLN2'"))
+        Assert.Equal("47", Value("SELECT count(*) FROM SecurityTable WHERE EmployeeID = 'MLN2'"))
+    End Sub
 End Class
