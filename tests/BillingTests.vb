@@ -534,6 +534,8 @@ Public Class BillingTests
                    "('{BBBBBBBB-0000-0000-0000-000000000020}', 'BLE1', 'BLP20''S', 'GEN:COMP', '2025-03-20 00:00:00', 3, 3, 100, -1, -1, 1, 'N', '2025-03-20 00:00:00')")
         Dim b = Review("BLC16")
         Assert.Equal("300", Box(b, "gridBR$ctl02$txtAmtNextDue"))
+    End Sub
+
     <Fact>
     Public Sub InvoiceReviewMemorizeAfterSortingAsksForARow()
         Dim b = Login()
@@ -542,6 +544,8 @@ Public Class BillingTests
         Invoice(b, number).PostBack("gridIR$ctl01$ctl00")
         b.PostBack("lnkMemorize")
         Assert.Contains("Please select a row from the grid.", b.Html)
+    End Sub
+
     ' Time grouped by item: an item billed at rate 0 is listed at 0 and the other items still load.
     <Fact>
     Public Sub ManualInvoiceGroupsTimeWithAZeroRateItem()

@@ -454,6 +454,8 @@ Public Class ProjectsTests
         b.PostBack("SelectIDtoChange$5", "", Fields("SelectIDtoChange", "Project"))
         b.PostBack("lnkSave", "", Fields("txtOldID", "PJQ1:", "txtNewID", "PJQ7:"))
         Assert.Equal("PJQ1:2|PJQ7:", Scalar("SELECT Q3To || '|' || Q4To FROM Query WHERE QueryID='PJQ'"))
+    End Sub
+
     ' A user who may add journal categories but not edit them (module 48: add allowed, update denied) still gets the New link.
     <Fact>
     Public Sub JournalCategoryNewStaysOpenToAUserWhoMayAddButNotEdit()
@@ -462,6 +464,9 @@ Public Class ProjectsTests
         Dim b = Session.LoginWithSecurityOn(Site, "PJSEC")
         b.Get("Project/ProjectJournalCategory.aspx")
         Assert.Matches("<a id=""lnkNew""[^>]*href", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub JournalChildNotesLeaveOutClosedChildProjects()
         Dim b = OpenJournal("PJJ1:")
         Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectIsPhase, ParentProjectID) VALUES ('PJJ4:', 'Open child', 'Active', 0, 'PJJ1:'), ('PJJ5:', 'Closed child', 'Closed', 0, 'PJJ1:')")
