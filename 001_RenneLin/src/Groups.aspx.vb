@@ -464,6 +464,7 @@ Public Class Groups
 
 
         Catch ex As Exception
+            Throw
         Finally
             myCmd.Dispose()
             myCmd = Nothing
