@@ -1179,7 +1179,7 @@ Partial Class Grouping
                 dr = lds_GroupedDetailsUpdate.NewRow()
                 dr(fs_guidID) = Guid.NewGuid
                 dr(fs_GID) = txtGrpID.Text.Trim
-                dr(fs_ID) = ls_Items(li_ctr).Trim
+                dr(fs_ID) = HttpUtility.HtmlDecode(ls_Items(li_ctr)).Trim
                 lds_GroupedDetailsUpdate.Rows.Add(dr)
 
             Next
