@@ -415,6 +415,28 @@ Public Class MastersListsTests
     End Sub
 
     <Fact>
+    Public Sub GroupsPageRefusesAnEmployeeGroupUnderAVendorGroupsID()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('MLVG', 'ML vendors', 0, -1)")
+        b.Get("Groups.aspx?VWBY=Employee")
+        ClickImage(b, "cmdSave", "txtGrpID", "MLVG", "txtGrpName", "Staff")
+        Assert.Equal("Group already exists.", Alert(b))
+    End Sub
+
+    <Fact>
+    Public Sub EmployeeGroupClearAllTakesTheEmployeeOutOfItsGroups()
+        Dim b = Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('MLK', 'Kim', 'Kent', 'Active', 0)")
+        Site.Query("INSERT OR IGNORE INTO EmployeeGroupDetail (EGDetailID, EmployeeID, EGID) VALUES ('{7E100000-0000-0000-0000-000000000005}', 'MLK', 'MLEG'), ('{7E100000-0000-0000-0000-000000000006}', 'MLK', 'ALL')")
+        b.Get("Employee/Employee.aspx")
+        Find(b, "MLK")
+        b.PostBack(RowLink(b, "MLK", "ctl00"))
+        b.Get("Employee/EmployeeGroup.aspx")
+        b.PostBack("lnkClearAll")
+        Assert.Equal("ALL", Value("SELECT group_concat(EGID) FROM EmployeeGroupDetail WHERE EmployeeID = 'MLK'"))
+    End Sub
+
+    <Fact>
     Public Sub EmployeeCloneOfAnEmployeeWithoutNamedSecurityGetsTheDefaultSecurity()
         Dim b = Login()
         Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('MLN', 'Nia', 'None', 'Active', 0)")
