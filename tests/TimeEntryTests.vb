@@ -277,4 +277,15 @@ Public Class TimeEntryTests
         Assert.Equal("[]", b.Get("ServerEnginesRpt/getProjects.aspx?ids=TEP&SnName=NoList").Trim())
         Assert.Equal("1/5/2026###1/9/2026", b.Get("Billing/GetDateUsingAJAX.aspx?value=CUSTOM&dateFrom=1/5/2026&dateTo=1/9/2026").Trim())
     End Sub
+
+    <Fact>
+    Public Sub SimpleTimeCardEditLeavesTheEntryUnapproved()
+        Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate, StandardDayHours, StandardHours) VALUES ('TEU', 'EmpU', 'Active', 100, 50, 8, 40)")
+        Dim b = OpenWeek("TEU")
+        b.PostBack("lnkSave", "", Fields(Row1 & "txtProjectID", "TEP2", Row1 & "txtActivityID", "TEA1", Row1 & "H1", "3"))
+        b.PostBack("lnkSave", "", Fields(Row1 & "H1", "4"))
+        Assert.Equal("4", Rows("EmployeeID='TEU'")(0)("aHours").ToString())
+        Assert.Equal("", Site.Query("SELECT ifnull(ApprovedBy, '') FROM TimeEntry WHERE EmployeeID='TEU'").Rows(0)(0).ToString())
+    End Sub
 End Class
