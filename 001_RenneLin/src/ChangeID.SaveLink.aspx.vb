@@ -312,12 +312,11 @@ Partial Public Class ChangeID
                     sHistorySQL = sHistorySQL & "'" & strNewID.Replace("'", "''") & "',"
                     sHistorySQL += "'" & Replace(CStr(Session("gs_UserID")), "'", "''") & "',"
                     ' SQL Server takes the date as a quoted string and Jet needs # delimiters. The
-                    ' time is stored in UTC. The Date-to-String conversion follows the current
-                    ' culture.
+                    ' time is stored in UTC, written in a culture-independent format.
                     If UCase(Session("gs_DataProvider")) = "SQL" Then
-                        sHistorySQL += "'" & TimeZone.CurrentTimeZone.ToUniversalTime(Now) & "');"
+                        sHistorySQL += "'" & TimeZone.CurrentTimeZone.ToUniversalTime(Now).ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "');"
                     Else
-                        sHistorySQL += "#" & TimeZone.CurrentTimeZone.ToUniversalTime(Now) & "#);"
+                        sHistorySQL += "#" & TimeZone.CurrentTimeZone.ToUniversalTime(Now).ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "#);"
                     End If
                     Dim cnGlobal As OleDb.OleDbConnection = HttpContext.Current.Session("cnGlobal")
                     ' A failure here is caught and ignored. The ID change above stays in place and
