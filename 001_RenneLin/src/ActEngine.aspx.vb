@@ -76,6 +76,9 @@ Public Class ServerEngines_ActEngine
             ' typed text literal.
             m_InputDataString = m_InputDataString.Replace("[", "")
             m_InputDataString = m_InputDataString.Replace("]", "")
+            ' Wildcard characters typed by the user are matched literally.
+            m_InputDataString = m_InputDataString.Replace("*", "[*]")
+            m_InputDataString = m_InputDataString.Replace("%", "[%]")
         End If
 
         ' Stripping can empty the text. "[]" passes the blank test above but ends with length 0,

@@ -69,6 +69,9 @@ Namespace RenneLin
                 ' typed text stays literal.
                 m_InputDataString = m_InputDataString.Replace("[", "")
                 m_InputDataString = m_InputDataString.Replace("]", "")
+                ' Wildcard characters typed by the user are matched literally.
+                m_InputDataString = m_InputDataString.Replace("*", "[*]")
+                m_InputDataString = m_InputDataString.Replace("%", "[%]")
             End If
 
             ' Bracket removal can leave nothing, e.g. "[[]]"; then the response body is empty.
