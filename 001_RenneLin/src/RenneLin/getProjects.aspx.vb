@@ -149,15 +149,15 @@ Namespace RenneLin
 
                     jsonwriter.WriteValue(s)
                     jsonwriter.WriteEndObject()
-                    ' The limit is tested after writing. Without NOOFAJAXRECORDS, indexes 0 to 30
-                    ' are written (31 entries); with N, up to N + 2. Any exception in the test is
-                    ' swallowed and the loop continues.
+                    ' The limit is tested after writing, so the loop stops after index
+                    ' NOOFAJAXRECORDS (29 with no session value): 30 entries with the default 29.
+                    ' Any exception in the test is swallowed and the loop continues.
                     Try
                         If Session("NOOFAJAXRECORDS") Is Nothing Then
-                            If i > 29 Then
+                            If i >= 29 Then
                                 Exit For
                             End If
-                        ElseIf i > Session("NOOFAJAXRECORDS") Then
+                        ElseIf i >= Session("NOOFAJAXRECORDS") Then
                             Exit For
                         End If
                     Catch ex As Exception
