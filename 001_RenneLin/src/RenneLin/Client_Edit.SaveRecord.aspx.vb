@@ -169,10 +169,9 @@ Partial Public Class Client_Edit
             'Send Email Invoice setting
             oDr("Email_Invoice") = CShort(chkEmailInvoice.Checked())
 
-            ' A 256-character message is cut to its first 254 characters. A message of exactly 255
-            ' is kept whole.
+            ' A longer message is cut to its first 255 characters.
             If txtMsgOnInvoice.Text.Length > 255 Then
-                txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 254)
+                txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 255)
             End If
 
             oDr("MessageOnInvoice") = gf_ValidateConstraints(gf_CleanString(txtMsgOnInvoice.Text), "String")
