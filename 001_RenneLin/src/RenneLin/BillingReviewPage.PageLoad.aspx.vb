@@ -43,8 +43,9 @@ Partial Public Class BillingReviewPage
         Dim ls_Filter As String = ""
         Dim lrows As New Dictionary(Of String, GridViewRow)
         For Each lrow As GridViewRow In gridBR.Rows
-            lrows(gp_GetCellText(lrow, "ProjectID")) = lrow
-            ls_Filter &= ",'" & Replace(gp_GetCellText(lrow, "ProjectID"), "'", "''") & "'"
+            Dim ls_ID As String = HttpUtility.HtmlDecode(gp_GetCellText(lrow, "ProjectID"))
+            lrows(ls_ID) = lrow
+            ls_Filter &= ",'" & Replace(ls_ID, "'", "''") & "'"
         Next
         If ls_Filter = "" Then Exit Sub
         ls_Filter = " (Project.ProjectID IN (" & ls_Filter.Substring(1) & ")) "
