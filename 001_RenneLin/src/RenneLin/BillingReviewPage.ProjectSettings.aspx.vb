@@ -334,7 +334,8 @@ Partial Public Class BillingReviewPage
 
                         If ldrSQL("UseCustomInvNum") = -1 Then
                             ls_prefix = ldrSQL("InvPrefix") & ""
-                            ls_num = ldrSQL("InvNum")
+                            ls_num = ldrSQL("InvNum") & ""
+                            If ls_num.Trim = "" Then ls_num = "0"
                             ls_postfix = ldrSQL("InvPostfix") & ""
                         End If
 

@@ -189,12 +189,14 @@ Partial Public Class ManualInvoice
             ' string.
             If drProject("UseCustomInvNum").ToString.Trim = "-1" Then
                 'Getcustom Inv No
+                Dim ls_CustNum As String = drProject("InvNum") & ""
+                If ls_CustNum.Trim = "" Then ls_CustNum = "0"
                 ls_InvNum = drProject("InvPrefix") & _
-                                            String.Concat("", (1 + Convert.ToInt64(drProject("InvNum"))).ToString) & _
+                                            String.Concat("", (1 + Convert.ToInt64(ls_CustNum)).ToString) & _
                                             "" + drProject("InvPostfix") & ""
                 ' Only the incremented number is kept here, and the project row's InvNum is not
                 ' updated by this method.
-                txtInv.Attributes("CustomInvoiceNumber") = (1 + Convert.ToInt64(drProject("InvNum"))).ToString
+                txtInv.Attributes("CustomInvoiceNumber") = (1 + Convert.ToInt64(ls_CustNum)).ToString
                 txtInv.Text = ls_InvNum.Trim
                 ' A custom number has no braces, so both forms are the same.
                 txtInv.Attributes("InvNoWithBraces") = txtInv.Text
