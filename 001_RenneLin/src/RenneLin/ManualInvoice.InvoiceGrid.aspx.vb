@@ -349,7 +349,7 @@ Partial Public Class ManualInvoice
             If txtProjectID.Text.Trim() <> "" Then
 
                 Dim myRows As DataRow()
-                myRows = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Trim(txtProjectID.Text) & "'")
+                myRows = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Trim(txtProjectID.Text).Replace("'", "''") & "'")
                 If myRows.Length > 0 Then
                     Dim strTotalretainer As String
                     strTotalretainer = gf_ExecuteQueryScalar("SELECT Sum(TransactionTable.RetainageAmount) FROM TransactionTable WHERE ProjectID='" & txtProjectID.Text.Trim().Replace("'", "''") & "'", Session("cnGlobal"))
