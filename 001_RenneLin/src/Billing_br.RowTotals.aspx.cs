@@ -431,10 +431,11 @@ public partial class Billing_br : System.Web.UI.Page
                         strAmtServiceExtraWPHCorrection = Conversions.ToString(((Convert.ToDouble(Conversions.ToDecimal(strAmtServiceBilled)) + Convert.ToDouble(Conversions.ToDecimal(strAmtServiceBilledTax)) - Convert.ToDouble(Conversions.ToDecimal(strAllocationFixedFeeAmt))) / Convert.ToDouble((Conversions.ToDecimal(strAmtServiceBilled) - Conversions.ToDecimal(strAllocationFixedFeeAmt)))));
                     }
 
-                    // Dividing by the ratio separates out service tax, and the fixed fee is added
-                    // back after the tax split, so the tax is never charged on it.
-                    strAmtServiceBilled = Convert.ToString((Conversions.ToDecimal(strAmtBagel) / Conversions.ToDecimal(strAmtServiceExtraWPHCorrection)));
-                    strAmtServiceBilledTax = Convert.ToString((Conversions.ToDecimal(strAmtBagel) - Conversions.ToDecimal(strAmtServiceBilled)));
+                    // The amount less the fixed fee is divided by the ratio to separate out service
+                    // tax, and the fixed fee is added back after the tax split, so the tax is never
+                    // charged on it.
+                    strAmtServiceBilled = Convert.ToString(((Conversions.ToDecimal(strAmtBagel) - Conversions.ToDecimal(strAllocationFixedFeeAmt)) / Conversions.ToDecimal(strAmtServiceExtraWPHCorrection)));
+                    strAmtServiceBilledTax = Convert.ToString((Conversions.ToDecimal(strAmtBagel) - Conversions.ToDecimal(strAllocationFixedFeeAmt) - Conversions.ToDecimal(strAmtServiceBilled)));
                     strAmtServiceBilled = Convert.ToString((Conversions.ToDecimal(strAmtServiceBilled) + Conversions.ToDecimal(strAllocationFixedFeeAmt)));
 
                     grid = gridBR;

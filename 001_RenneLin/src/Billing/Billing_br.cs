@@ -262,7 +262,7 @@ namespace Billing
 				ProjectData.ClearProjectError();
 			} finally {
 				rstProjSettings.Dispose();
-				adpData.Dispose();
+				if (adpData != null) adpData.Dispose();
 				cmdProjSettings.Dispose();
 			}
 		}
