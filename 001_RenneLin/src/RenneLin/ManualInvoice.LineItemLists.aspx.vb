@@ -49,7 +49,7 @@ Partial Public Class ManualInvoice
     Private fi_CurrentCRA As Double = 0
     Private fb_IsTEELEdited As Boolean = False
 
-    'The lists and values above belong to this user's invoice in work: the session keeps them from one request of the page to the next
+    'The lists and values above, and the page's fields from bToggle to fs_GotFocusAmt, belong to this user's invoice in work: the session keeps them from one request of the page to the next
     Private Sub fp_LoadLineItemLists() Handles Me.Init
         Dim lo_Saved() As Object = Session("MInvLineItems")
         If lo_Saved Is Nothing Then Exit Sub
@@ -57,12 +57,20 @@ Partial Public Class ManualInvoice
         InvoiceTaxAmounts = lo_Saved(5) : InvoiceTotals = lo_Saved(6) : fd_MIPercentCompleteToTal = lo_Saved(7) : fs_ItemID = lo_Saved(8) : fs_ItemType = lo_Saved(9)
         fd_Units = lo_Saved(10) : fd_Rate = lo_Saved(11) : fb_ExpFlag = lo_Saved(12) : fb_Memo = lo_Saved(13)
         fi_CurrentPRA = lo_Saved(14) : fi_CurrentCRA = lo_Saved(15) : fb_IsTEELEdited = lo_Saved(16)
+        bToggle = lo_Saved(17) : f_dtLastRefreshed = lo_Saved(18) : fg_TermID = lo_Saved(19) : fg_CurID = lo_Saved(20) : fg_CurrTransID = lo_Saved(21)
+        fi_RowNum = lo_Saved(22) : fi_LastRowNum = lo_Saved(23) : fs_CurrTaxAmt = lo_Saved(24) : fs_CurrTotal = lo_Saved(25) : fi_CurrTEProcessed = lo_Saved(26)
+        fi_CurrExpProcessed = lo_Saved(27) : fi_CurrBSProcessed = lo_Saved(28) : fs_CurrClientID = lo_Saved(29) : fs_CurrCliConID = lo_Saved(30) : fb_IsInvByEstimate = lo_Saved(31)
+        fb_IsInvByBudget = lo_Saved(32) : fb_TEDetailsClicked = lo_Saved(33) : fb_ELDetailsClicked = lo_Saved(34) : li_RetAvail = lo_Saved(35) : fb_DeleteJournalEntries = lo_Saved(36)
+        fb_WarningDisplayed = lo_Saved(37) : fs_GotFocusText = lo_Saved(38) : fs_GotFocusAmt = lo_Saved(39)
     End Sub
 
     Private Sub fp_SaveLineItemLists() Handles Me.Unload
         Session("MInvLineItems") = New Object() {fs_MIDescription, InvoiceAmounts, fs_MITotalAmt, InvoiceTaxRates, fs_PercentComplete, _
             InvoiceTaxAmounts, InvoiceTotals, fd_MIPercentCompleteToTal, fs_ItemID, fs_ItemType, fd_Units, fd_Rate, fb_ExpFlag, fb_Memo, _
-            fi_CurrentPRA, fi_CurrentCRA, fb_IsTEELEdited}
+            fi_CurrentPRA, fi_CurrentCRA, fb_IsTEELEdited, _
+            bToggle, f_dtLastRefreshed, fg_TermID, fg_CurID, fg_CurrTransID, fi_RowNum, fi_LastRowNum, fs_CurrTaxAmt, _
+            fs_CurrTotal, fi_CurrTEProcessed, fi_CurrExpProcessed, fi_CurrBSProcessed, fs_CurrClientID, fs_CurrCliConID, fb_IsInvByEstimate, fb_IsInvByBudget, _
+            fb_TEDetailsClicked, fb_ELDetailsClicked, li_RetAvail, fb_DeleteJournalEntries, fb_WarningDisplayed, fs_GotFocusText, fs_GotFocusAmt}
     End Sub
 
     Private Sub fp_SaveDisplaySettings()

@@ -37,48 +37,45 @@ Namespace RenneLin
         Dim dtitems As DataTable = New DataTable
         Private dtBS As DataTable = New DataTable
         ''' <summary>
-        ''' Each Private Shared field from here down holds one value for the whole application
-        ''' domain, not one per user or page. Every session and every concurrent request reads and
-        ''' overwrites the same copy, and the value outlives the request that set it. The page's
-        ''' IRequiresSessionState gives it session access, but these fields are not stored in
-        ''' session.
+        ''' The fields from here down to fs_GotFocusAmt belong to this user's invoice in work: the
+        ''' session keeps them from one request of the page to the next, with the line-item lists.
         ''' </summary>
-        Private Shared bToggle As Boolean
+        Private bToggle As Boolean
         Private Const MAXROWS As Integer = 200
         ''' <summary>
-        ''' Until first set, this Shared DateTime is DateTime.MinValue and the Guid fields below are
-        ''' Guid.Empty. After that they keep whatever value the last request wrote.
+        ''' Until first set, this DateTime is DateTime.MinValue and the Guid fields below are
+        ''' Guid.Empty. After that they keep whatever value the user's last request wrote.
         ''' </summary>
-        Private Shared f_dtLastRefreshed As DateTime
-        Private Shared fg_TermID As Guid
-        Private Shared fg_CurID As Guid
-        Private Shared fg_CurrTransID As Guid
-        Private Shared fi_RowNum As Integer
-        Private Shared fi_LastRowNum As Integer
+        Private f_dtLastRefreshed As DateTime
+        Private fg_TermID As Guid
+        Private fg_CurID As Guid
+        Private fg_CurrTransID As Guid
+        Private fi_RowNum As Integer
+        Private fi_LastRowNum As Integer
         ''' <summary>
         ''' The current tax amount and total are kept as text. They must be parsed before any
         ''' arithmetic, and non-numeric text fails conversion.
         ''' </summary>
-        Private Shared fs_CurrTaxAmt As String
-        Private Shared fs_CurrTotal As String
-        Private Shared fi_CurrTEProcessed As Integer
-        Private Shared fi_CurrExpProcessed As Integer
-        Private Shared fi_CurrBSProcessed As Integer
-        Private Shared fs_CurrClientID As String
-        Private Shared fs_CurrCliConID As String
-        Private Shared fb_IsInvByEstimate As Boolean
-        Private Shared fb_IsInvByBudget As Boolean
-        Private Shared fb_TEDetailsClicked As Boolean
-        Private Shared fb_ELDetailsClicked As Boolean
+        Private fs_CurrTaxAmt As String
+        Private fs_CurrTotal As String
+        Private fi_CurrTEProcessed As Integer
+        Private fi_CurrExpProcessed As Integer
+        Private fi_CurrBSProcessed As Integer
+        Private fs_CurrClientID As String
+        Private fs_CurrCliConID As String
+        Private fb_IsInvByEstimate As Boolean
+        Private fb_IsInvByBudget As Boolean
+        Private fb_TEDetailsClicked As Boolean
+        Private fb_ELDetailsClicked As Boolean
         ''' <summary>
-        ''' Shared Double, so it keeps its last value across requests and users, while the Decimal
-        ''' fixed-fee fields below reset to zero on each request.
+        ''' Kept across the user's requests, while the Decimal fixed-fee fields below reset to zero
+        ''' on each request.
         ''' </summary>
-        Private Shared li_RetAvail As Double
-        Private Shared fb_DeleteJournalEntries As Boolean
-        Private Shared fb_WarningDisplayed As Boolean
-        Private Shared fs_GotFocusText As String
-        Private Shared fs_GotFocusAmt As String
+        Private li_RetAvail As Double
+        Private fb_DeleteJournalEntries As Boolean
+        Private fb_WarningDisplayed As Boolean
+        Private fs_GotFocusText As String
+        Private fs_GotFocusAmt As String
         Private fb_flag As Boolean
         Private sortField As String = String.Empty
         Private f_dsProject As New DataSet
@@ -246,7 +243,7 @@ Namespace RenneLin
 
         ''' <summary>
         ''' Instance field initializers, such as the New DataTable, DataSet and adapter fields, run
-        ''' as part of this constructor on every request. Shared fields are not reset here.
+        ''' as part of this constructor on every request.
         ''' </summary>
         Public Sub New()
         End Sub
