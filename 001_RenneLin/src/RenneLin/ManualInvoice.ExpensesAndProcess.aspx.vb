@@ -50,10 +50,11 @@ Partial Public Class ManualInvoice
                 ' Grouped mode returns one row per ExpID and billable flag. pELCost is a
                 ' unit-weighted average cost: 2 units at 10 plus 1 unit at 20 gives
                 ' (20 + 20) / (2 + 1) = 13.33. pELMarkup and the three tax
-                ' columns are weighted by cost times units.
+                ' columns are weighted by cost times units; they are Null where the cost is 0.
+                Dim ls_CostSum As String = If(Session.Item("gs_DataProvider").ToString.ToUpper = "SQL", "NULLIF(SUM(ELCost*ELUnits),0)", "IIF(SUM(ELCost*ELUnits)=0,Null,SUM(ELCost*ELUnits))")
                 sql = "SELECT MAX(ELDate) as pELDate,MAX(ELDescription) as pELDescription, ExpID as pExpID,SUM(ELUnits) as pELUnits, "
-                sql = sql & "(SUM(ELCost*ELUnits)/SUM(ELUnits)) as pELCost, (SUM(ELCost*ELUnits*ELMarkup)/SUM(ELCost*ELUnits)) as pELMarkup, SUM(ELChgAmt) as pELChgAmt, "
-                sql = sql & "ELBillable as pELBillable, (SUM(ELCost*ELTax1*ELUnits)/SUM(ELCost*ELUnits)) as pELTax1, (SUM(ELCost*ELTax2*ELUnits)/SUM(ELCost*ELUnits)) as pELTax2, (SUM(ELCost*ELTax3*ELUnits)/SUM(ELCost*ELUnits)) as pELTax3, AVG(WUD) as pWUD "
+                sql = sql & "(SUM(ELCost*ELUnits)/SUM(ELUnits)) as pELCost, (SUM(ELCost*ELUnits*ELMarkup)/" & ls_CostSum & ") as pELMarkup, SUM(ELChgAmt) as pELChgAmt, "
+                sql = sql & "ELBillable as pELBillable, (SUM(ELCost*ELTax1*ELUnits)/" & ls_CostSum & ") as pELTax1, (SUM(ELCost*ELTax2*ELUnits)/" & ls_CostSum & ") as pELTax2, (SUM(ELCost*ELTax3*ELUnits)/" & ls_CostSum & ") as pELTax3, AVG(WUD) as pWUD "
                 sql = sql & "FROM ExpenseLog WHERE ELBilled='L' AND ProjectID= ? AND ELPosted=-1  AND (ELDate BETWEEN "
                 Select Case Session.Item("gs_DataProvider").ToString.ToUpper
                     Case "SQL"
