@@ -62,16 +62,9 @@ Partial Class GlobalSettings
         itxtDateEntOlderexp.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEXPLOG_ELDATELIMIT", "365", False, "")
         itxtDateEntGreaterexp.Text = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMEXPLOG_ELDATELIMITFORWARD", "365", False, "")
 
-        ' When a value is already cached, it is replaced with a fresh database read. When nothing
-        ' is cached, the setting is read and cached. In both cases the checkbox shows the result.
-        If Not (Session("UseProjectCtrl") Is Nothing) Then
-
-            Session("UseProjectCtrl") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "USE_PROJECT_CONTROL", "0", False, ""))
-            ichkUseProjectCtrl.Checked = CBool(Session("UseProjectCtrl"))
-        Else
-            Session("UseProjectCtrl") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "USE_PROJECT_CONTROL", "0", False, ""))
-            ichkUseProjectCtrl.Checked = CBool(Session("UseProjectCtrl"))
-        End If
+        ' The setting is always read fresh, cached in the session and shown in the checkbox.
+        Session("UseProjectCtrl") = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "USE_PROJECT_CONTROL", "0", False, ""))
+        ichkUseProjectCtrl.Checked = CBool(Session("UseProjectCtrl"))
         If Not Session("AllowNegTE") Is Nothing Then
             If Session("AllowNegTE") = True Then
                 ichkAllowNegTE.Checked = True
