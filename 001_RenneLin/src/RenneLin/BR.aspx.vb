@@ -108,7 +108,6 @@ Partial Class BillingReviewPage
     ''' OverflowException.
     ''' </summary>
     Dim fi_Rows As Int16
-    Dim fd_ClientRetainerMinus As Decimal
 
     Dim fb_pretaxdiscount As Boolean
 

@@ -857,8 +857,9 @@ Partial Public Class BillingReviewPage
             For intIdx As Integer = 0 To dsData.Tables("PTran").Rows.Count - 1
                 Dim rows() As Data.DataRow
                 Dim blnPostedTEorEL As Boolean = False
-                strProjId = dsData.Tables("PTran").Rows(intIdx).Item("ProjID") & ""
-                strClientID = dsData.Tables("PTran").Rows(intIdx).Item("ClientID") & ""
+                ' Both IDs are used only inside quoted filter and SQL text below, so their quotes are doubled here.
+                strProjId = Strings.Replace(dsData.Tables("PTran").Rows(intIdx).Item("ProjID") & "", "'", "''")
+                strClientID = Strings.Replace(dsData.Tables("PTran").Rows(intIdx).Item("ClientID") & "", "'", "''")
                 If Not IsDBNull(dsData.Tables("PTran").Rows(intIdx).Item("SelectionFlag")) Then
                     iSelectionFlag = dsData.Tables("PTran").Rows(intIdx).Item("SelectionFlag") & ""
                 Else
@@ -866,7 +867,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("PTE").Rows.Count > 0 Then
-                    rows = dsData.Tables("PTE").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                    rows = dsData.Tables("PTE").Select("ProjectID = '" & strProjId & "'")
                     If rows.Length > 0 Then
                         'Time Entry Amount
                         blnPostedTEorEL = True
@@ -922,7 +923,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("PEL").Rows.Count Then
-                    rows = dsData.Tables("PEL").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                    rows = dsData.Tables("PEL").Select("ProjectID = '" & strProjId & "'")
                     If rows.Length > 0 Then
                         'Expense Log Amount
                         If Not blnPostedTEorEL Then
@@ -960,7 +961,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("VTE").Rows.Count > 0 Then
-                    rows = dsData.Tables("VTE").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                    rows = dsData.Tables("VTE").Select("ProjectID = '" & strProjId & "'")
                     If rows.Length > 0 Then
                         'Vendor Time Entry Amount
 
@@ -981,7 +982,7 @@ Partial Public Class BillingReviewPage
                 End If
 
                 If dsData.Tables("VEL").Rows.Count Then
-                    rows = dsData.Tables("VEL").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                    rows = dsData.Tables("VEL").Select("ProjectID = '" & strProjId & "'")
                     If rows.Length > 0 Then
                         'Vendor Expense Log Amount
                         If Not IsDBNull(rows(0).Item("VenExp")) Then
@@ -1002,14 +1003,14 @@ Partial Public Class BillingReviewPage
                 'Check to see if there are any billing schedule
                 strSQL = "SELECT COUNT(*) FROM BillingScheduleDetail "
                 strSQL &= "WHERE ((BSDStatus Is Null) OR (BSDStatus ='N') OR (BSDStatus ='L')) AND "
-                strSQL = strSQL & "(ProjectID='" & Strings.Replace(strProjId, "'", "''") & "')"
+                strSQL = strSQL & "(ProjectID='" & strProjId & "')"
                 Dim strTemp As String
 
                 strTemp = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                 If strTemp <> "" And strTemp <> "0" Then
                     strSQL = "SELECT Count(*) FROM BillingScheduleDetail "
                     strSQL &= "WHERE ((BSDStatus Is Null) OR (BSDStatus ='N') OR (BSDStatus ='L')) AND "
-                    strSQL = strSQL & "(ProjectID='" & Strings.Replace(strProjId, "'", "''") & "') AND "
+                    strSQL = strSQL & "(ProjectID='" & strProjId & "') AND "
 
                     Select Case UCase(Session("gs_DataProvider"))
                         Case "SQL"
@@ -1111,7 +1112,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Paid
                 If dsData.Tables("Pay").Rows.Count Then
-                    rows = dsData.Tables("Pay").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                    rows = dsData.Tables("Pay").Select("ProjectID = '" & strProjId & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("RetPayAmt")) Then
                             fs_RetPaid(iAllowCount) = rows(0).Item("RetPayAmt")
@@ -1125,7 +1126,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Applied
                 If dsData.Tables("Transac").Rows.Count Then
-                    rows = dsData.Tables("Transac").Select("ProjectID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                    rows = dsData.Tables("Transac").Select("ProjectID = '" & strProjId & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("RetAmtApplied")) Then
                             fs_RetApply(iAllowCount) = rows(0).Item("RetAmtApplied")
@@ -1140,7 +1141,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Applied for Client level
                 If dsData.Tables("Transac2").Rows.Count Then
-                    rows = dsData.Tables("Transac2").Select("ClientID = '" & Strings.Replace(strClientID, "'", "''") & "'")
+                    rows = dsData.Tables("Transac2").Select("ClientID = '" & strClientID & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("ClientRetAmtApplied")) Then
                             fs_ClientRetApplied(iAllowCount) = rows(0).Item("ClientRetAmtApplied")
@@ -1155,7 +1156,7 @@ Partial Public Class BillingReviewPage
 
                 'Retainer Available for Client level
                 If dsData.Tables("ClientRetPaid").Rows.Count Then
-                    rows = dsData.Tables("ClientRetPaid").Select("MaxOfClientID = '" & Strings.Replace(strClientID, "'", "''") & "'")
+                    rows = dsData.Tables("ClientRetPaid").Select("MaxOfClientID = '" & strClientID & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("ClientRetPayAmt")) Then
                             fs_ClientRetAvail(iAllowCount) = rows(0).Item("ClientRetPayAmt") - CDec(fs_ClientRetApplied(iAllowCount))
@@ -1404,7 +1405,6 @@ Partial Public Class BillingReviewPage
                             Else
                                 fs_Retainer(iAllowCount) = fs_bsRetainer(iIdx2)
                                 fs_ClientRetApplied(iAllowCount) = fs_Retainer(iAllowCount)
-                                fd_ClientRetainerMinus = fd_ClientRetainerMinus + fs_ClientRetApplied(iAllowCount)
                                 fs_AmtNextDue(iAllowCount) = fs_BillSchedAmount(iIdx2)
                             End If
                             'end adjustment
@@ -1502,7 +1502,7 @@ Partial Public Class BillingReviewPage
                     strSQL = "SELECT FixedFee FROM Project WHERE ProjectID = '" & Strings.Replace(fs_ProjID(iAllowCount), "'", "''") & "'"
                     fs_ProjectFixedFee(iAllowCount) = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                     If dsData.Tables("PTran").Rows.Count Then
-                        rows = dsData.Tables("PTran").Select("ProjID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                        rows = dsData.Tables("PTran").Select("ProjID = '" & strProjId & "'")
                         If rows.Length > 0 Then
                             If Not IsDBNull(rows(0).Item("FixedFeeToDate")) Then
                                 fs_fixedFeeToDate(iAllowCount) = rows(0).Item("FixedFeeToDate")
@@ -1523,7 +1523,7 @@ Partial Public Class BillingReviewPage
                 fs_MaxRetainageAmt(iAllowCount) = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
 
                 If dsData.Tables("PTran").Rows.Count Then
-                    rows = dsData.Tables("PTran").Select("ProjID = '" & Strings.Replace(strProjId, "'", "''") & "'")
+                    rows = dsData.Tables("PTran").Select("ProjID = '" & strProjId & "'")
                     If rows.Length > 0 Then
                         If Not IsDBNull(rows(0).Item("RetainageAmountToDate")) Then
                             fs_retainageTillDate(iAllowCount) = rows(0).Item("RetainageAmountToDate")
