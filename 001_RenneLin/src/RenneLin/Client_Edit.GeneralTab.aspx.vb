@@ -162,6 +162,9 @@ Partial Class Client_Edit
         Finally
             lcmdCommand.Dispose()
         End Try
+        ' The custom labels go inside the quoted confirm text below.
+        Dim ls_ProjLabel As String = HttpUtility.JavaScriptStringEncode(Session.Item("gs_Project_CusLabels_0") & "")
+        Dim ls_ClientLabel As String = HttpUtility.JavaScriptStringEncode(Session("Client_CustomLabel") & "")
         ' The confirm handler is attached only when there is something to inactivate. That means
         ' either active projects exist for this client or auto add will create one.
         If liRecordsCount > 0 Or chkAutoAdd.Checked Then
@@ -171,13 +174,13 @@ Partial Class Client_Edit
                 ' With active linked projects, choosing the status at index 1 always asks for
                 ' confirmation. The OK or Cancel answer is written to Hidden1 for the server.
                 ' Reordering the status list changes which status triggers this prompt.
-                cmdUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
-                lnkUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
+                cmdUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & ls_ProjLabel & "(s) Linked To This " & ls_ClientLabel & "');")
+                lnkUpdate.Attributes.Add("onclick", "javascript:if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & ls_ProjLabel & "(s) Linked To This " & ls_ClientLabel & "');")
             Else
                 ' With no active linked projects, the prompt only matters when auto add is on and
                 ' a project code was typed. That is why txtProjCode must also be non-empty.
-                cmdUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
-                lnkUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
+                cmdUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & ls_ProjLabel & "(s) Linked To This " & ls_ClientLabel & "');")
+                lnkUpdate.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " & ls_ProjLabel & "(s) Linked To This " & ls_ClientLabel & "');")
             End If
         Else
             cmdUpdate.Attributes.Remove("onclick")
@@ -186,8 +189,8 @@ Partial Class Client_Edit
         If chkAutoAdd.Checked Then
             ' Save writes its answer to Hidden2 and Update writes to Hidden1, so the two results
             ' stay separate.
-            cmdSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
-            lnkSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & Replace(Session.Item("gs_Project_CusLabels_0") & "", "'", "\'") & "(s) Linked To This " & Replace(Session("Client_CustomLabel") & "", "'", "\'") & "');")
+            cmdSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & ls_ProjLabel & "(s) Linked To This " & ls_ClientLabel & "');")
+            lnkSave.Attributes.Add("onclick", "javascript:if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden2').value=confirm('Click OK To Inactivate The " & ls_ProjLabel & "(s) Linked To This " & ls_ClientLabel & "');")
         Else
             cmdSave.Attributes.Remove("onclick")
             lnkSave.Attributes.Remove("onclick")
