@@ -173,7 +173,7 @@ Public Class ClientClone
         Catch ex As IndexOutOfRangeException
             Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> alert('Status: Record used for Cloning is not available in the BillQuick Database. It may be deleted by another user.') </script>")
         Catch ex As Exception
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> alert('Status: Unable to create the clone record. " & ex.Message.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, " ").Replace(vbLf, " ").Replace("<", " ") & "') </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> alert('Status: Unable to create the clone record. " & HttpUtility.JavaScriptStringEncode(ex.Message) & "') </script>")
         Finally
             txtCloneID.Text = ""
         End Try
