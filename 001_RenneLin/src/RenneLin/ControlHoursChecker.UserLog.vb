@@ -347,9 +347,6 @@ Partial Public Module ControlHoursChecker
             ' In VB "\n" is a literal backslash-n, which the JavaScript string literal turns into
             ' a line break.
             s = HttpUtility.JavaScriptStringEncode(ex.Message.ToString) & "\n\n" & HttpUtility.JavaScriptStringEncode(ex.TargetSite.ToString)
-            ' Single quotes are stripped so the message cannot end the alert's quoted string
-            ' early.
-            s = s.Replace("'", "")
             Dim sTrace As String = ex.StackTrace.ToString
             Dim aScript() As String = sTrace.Split("\")
             s += "\n " & HttpUtility.JavaScriptStringEncode(aScript(aScript.Length - 1))
