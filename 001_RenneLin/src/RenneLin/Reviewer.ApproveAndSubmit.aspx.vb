@@ -162,18 +162,9 @@ Partial Public Class Reviewer
             ' These are four separate calls. gf_ExecuteQuery returns -1 when a statement fails; the
             ' first failure stops the rest, the ones before it stay applied, and the user is
             ' alerted below.
-            If Not String.IsNullOrEmpty(ls_ApproveTimeEntrySQL) Then
-                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_ApproveTimeEntrySQL) = -1 Then Throw New Exception("Update failed")
-            End If
-            If Not String.IsNullOrEmpty(ls_RejectTimeEntrySQL) Then
-                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_RejectTimeEntrySQL) = -1 Then Throw New Exception("Update failed")
-            End If
-            If Not String.IsNullOrEmpty(ls_ApproveExpenseEntrySQL) Then
-                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_ApproveExpenseEntrySQL) = -1 Then Throw New Exception("Update failed")
-            End If
-            If Not String.IsNullOrEmpty(ls_RejectExpenseEntrySQL) Then
-                If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_RejectExpenseEntrySQL) = -1 Then Throw New Exception("Update failed")
-            End If
+            For Each ls_UpdateSQL As String In New String() {ls_ApproveTimeEntrySQL, ls_RejectTimeEntrySQL, ls_ApproveExpenseEntrySQL, ls_RejectExpenseEntrySQL}
+                If Not String.IsNullOrEmpty(ls_UpdateSQL) AndAlso ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_UpdateSQL) = -1 Then Throw New Exception("Update failed")
+            Next
 
         Catch ex As Exception
             Page.ClientScript.RegisterClientScriptBlock(GetType(Reviewer), "Approve Error", "<script language=Javascript> alert('The approval could not be completed for all selected records.'); </script>")
