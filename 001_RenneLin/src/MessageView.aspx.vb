@@ -54,18 +54,19 @@ Partial Class Message_MessageView
         Dim fs_Temp As String = ""
         Dim ls_Temp As Object
         Dim lg_MessageId As Guid
-        Dim ls_UserId As String = Replace(CStr(Session("gs_UserID")), "'", "''")
 
         Try
             If Not Guid.TryParse(fs_MessageId, lg_MessageId) Then
                 Exit Sub
             End If
             If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
-                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = '{" & fs_MessageId & "}') AND (MessageTo = '" & ls_UserId & "' OR MessageFrom = '" & ls_UserId & "')"
+                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = '{" & fs_MessageId & "}') AND (MessageTo = ? OR MessageFrom = ?)"
             Else
-                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = {guid {" & fs_MessageId & "}}) AND (MessageTo = '" & ls_UserId & "' OR MessageFrom = '" & ls_UserId & "')"
+                fs_Temp = "SELECT * FROM MessageTable WHERE (MessageID = {guid {" & fs_MessageId & "}}) AND (MessageTo = ? OR MessageFrom = ?)"
             End If
             dtcTemp = New OleDbCommand(fs_Temp, HttpContext.Current.Session("cnGlobal"))
+            dtcTemp.Parameters.AddWithValue("?", CStr(Session("gs_UserID")))
+            dtcTemp.Parameters.AddWithValue("?", CStr(Session("gs_UserID")))
             dtrTemp = dtcTemp.ExecuteReader()
 
             If dtrTemp.HasRows Then
@@ -186,8 +187,12 @@ Partial Class Message_MessageView
     End Sub
 
     Private Function fp_IsOwnMessage(ByVal ls_MessageId As String) As Boolean
-        Dim ls_UserId As String = Replace(CStr(Session("gs_UserID")), "'", "''")
-        Return CInt(gf_ExecuteQueryScalar("SELECT count(*) FROM MessageTable WHERE MessageID IN('" & ls_MessageId.Replace("'", "''") & "') AND (MessageTo = '" & ls_UserId & "' OR MessageFrom = '" & ls_UserId & "');", Session("cnGlobal"))) > 0
+        Using lo_Cmd As New OleDbCommand("SELECT count(*) FROM MessageTable WHERE MessageID = ? AND (MessageTo = ? OR MessageFrom = ?);", Session("cnGlobal"))
+            lo_Cmd.Parameters.AddWithValue("?", ls_MessageId)
+            lo_Cmd.Parameters.AddWithValue("?", CStr(Session("gs_UserID")))
+            lo_Cmd.Parameters.AddWithValue("?", CStr(Session("gs_UserID")))
+            Return CInt(lo_Cmd.ExecuteScalar()) > 0
+        End Using
     End Function
 
     Protected Sub lnkDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkDelete.Click
