@@ -560,4 +560,14 @@ Public Class BillingTests
         Assert.Contains("GEN:COMP", b.Html)
         Assert.Equal("$300.00", Box(b, "lblTotal"))
     End Sub
+
+    ' SUPERVISOR, the last name of the submit page's list, is the invoice's approver.
+    <Fact>
+    Public Sub InvoiceReviewSubmitsTheInvoiceToTheSupervisorPicked()
+        Dim b = Login()
+        Dim number = ManualInvoice(b, "BLP8", "1", "30", "0")
+        Invoice(b, number).PostBack("lnkSubmit", "", Fields("gridIR$ctl02$chkSelected", "on"))
+        b.PostBack("lnkOK", "", Fields("Submit", "rbSubmitTo", "cmbEmp", "SUPERVISOR"))
+        Assert.Equal({"1", "SUPERVISOR"}, Q("SELECT ApprovalStatus, ApprovedBy FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
 End Class

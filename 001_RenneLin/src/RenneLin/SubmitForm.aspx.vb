@@ -840,6 +840,7 @@ Public Class SubmitForm
 
         Catch ex As Exception
             Dim ls_strCAption As String = ex.Message
+            Throw
         End Try
 
     End Sub
@@ -948,6 +949,8 @@ Public Class SubmitForm
             Dim l_strSubmitTo As String = Nothing
             If cmbEmp.SelectedItem.Text.IndexOf("|. ") > 0 Then
                 l_strSubmitTo = cmbEmp.SelectedItem.Text.Substring(0, cmbEmp.SelectedItem.Text.IndexOf("|. ")).Trim
+            ElseIf cmbEmp.SelectedItem.Text.ToUpper = "SUPERVISOR" Then
+                l_strSubmitTo = cmbEmp.SelectedItem.Text
             End If
 
             Dim strApprovedText As String = ""
@@ -1043,7 +1046,7 @@ Public Class SubmitForm
                                     lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", CType(conn, OleClient.OleDbConnection))
                                 End If
                                 If lsApprovedEmp.Trim = "" Or Session("gs_UserID").ToUpper = "SUPERVISOR" Then
-                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", CType(conn, OleClient.OleDbConnection))
+                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(rowOfInvNo(0)("ProjectID").ToString) & "';", CType(conn, OleClient.OleDbConnection))
                                 End If
                             End If
 
@@ -1121,6 +1124,7 @@ Public Class SubmitForm
             End If
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
@@ -1467,6 +1471,7 @@ Public Class SubmitForm
             End If
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
@@ -1535,7 +1540,7 @@ Public Class SubmitForm
                 '===============================================
                 If rbUnSubmit.Checked = True Then
 
-                    If l_strVBApprovalStatus = "" Or l_strVBApprovalStatus = 1 Then
+                    If l_strVBApprovalStatus = "" Or l_strVBApprovalStatus = "1" Then
 
                         istatuscode = 0
                         l_strVBNewApprovedBy = Session("gs_UserID")
@@ -1752,7 +1757,9 @@ Public Class SubmitForm
                                 objCDOMailCredentials.Password = DoDecrypt(l_SmtpOutgoingMailServer)
                             End If
 
-                            objSMTPMail.Credentials.GetCredential(l_SmtpOutgoingServer, CType(l_SmtpPortNo, Integer), "NTLM")
+                            If objCDOMailCredentials.UserName <> "" Then
+                                objSMTPMail.Credentials = objCDOMailCredentials
+                            End If
                         Case Else
                             'for authentication mechanism is basic (Clear text)
                             objSMTPMail.UseDefaultCredentials = False
@@ -1800,8 +1807,8 @@ Public Class SubmitForm
             Catch ex As Exception
                 Return ex.Message
             End Try
-        Catch
-
+        Catch ex As Exception
+            Return ex.Message
         End Try
     End Function
 
