@@ -47,19 +47,19 @@ Partial Public Class TC1_AJAX
         ls_SQL = "SELECT StandardHours FROM Employee WHERE EmployeeID = '" & ls_EmployeeID & "';"
         ls_StandardHours = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
         If ls_StandardHours = "" Then ls_StandardHours = "0"
-        lf_StandardHours = CInt(ls_StandardHours)
+        lf_StandardHours = CSng(ls_StandardHours)
 
         '----------------------------------------------------------------
         'The user wants to know if this was an over time record
         '----------------------------------------------------------------
-        If ls_AutoOTCheck Then
+        If ls_AutoOTCheck <> "" AndAlso CBool(ls_AutoOTCheck) Then
 
             '--------------------------------------------------------------------
             ' Get employee's Standard Day Hours
             ls_SQL = "SELECT StandardDayHours FROM Employee WHERE EmployeeID = '" & ls_EmployeeID & "';"
             ls_StandardHours = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
             If ls_StandardHours = "" Then ls_StandardHours = "0"
-            lf_StandardDayHours = CInt(ls_StandardHours)
+            lf_StandardDayHours = CSng(ls_StandardHours)
 
             '--------------------------------------------------------------------
             If lf_StandardDayHours > 0 Then
@@ -88,7 +88,7 @@ Partial Public Class TC1_AJAX
                 If lf_TotalHours > lf_StandardDayHours And (pActivityID <> Session("gs_DefaultGENVAC") And pActivityID <> Session("gs_DefaultGENSICK") And pActivityID <> Session("gs_DefaultGENHOL") And pActivityID <> Session("gs_DefaultGENCOMP")) Then
                     '--------------------------------------------------------------------
                     ' In day leave time added to this day put user over max hours
-                    If lf_TotalHours - pHours > lf_StandardDayHours Then
+                    If lf_TotalHours > lf_StandardDayHours Then
                         _overtimeFlag = True
                     End If
                 End If
@@ -182,6 +182,7 @@ Partial Public Class TC1_AJAX
             End If
 
             lr_Command.CommandText = ls_SQL
+            lf_TotalHours = 0
             If Not IsDBNull(lr_Command.ExecuteScalar) Then
                 lf_TotalHours = lr_Command.ExecuteScalar
             End If
