@@ -288,4 +288,31 @@ Public Class TimeEntryTests
         Assert.Equal("4", Rows("EmployeeID='TEU'")(0)("aHours").ToString())
         Assert.Equal("", Site.Query("SELECT ifnull(ApprovedBy, '') FROM TimeEntry WHERE EmployeeID='TEU'").Rows(0)(0).ToString())
     End Sub
+
+    <Fact>
+    Public Sub SheetViewSendsASubmitToNoneToTheSubmitForm()
+        ' TES submits to "0" (none) and is not shown the submit options (time card right 20 off).
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate, SubmitTo) VALUES ('TES', 'EmpS', 'Active', 100, 50, '0')")
+        Site.Query(Session.SecurityRows("TES", 8, 20))
+        OpenSheet("TES")
+        Dim b = Session.LoginWithSecurityOn(Site, "TES")
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.PostBack("lnkRefresh", "", Fields("txtEmpProj", "TES", "cmbPeriod", "Week", "ddMonth", "1", "ddDay", "12", "ddYear", "2026"))
+        b.PostBack("lnkSubmit", "", Fields("gridTE$ctl02$chkSelected", "on"))
+        Assert.EndsWith("TimeExpense/SubmitForm.aspx", b.Url)
+        Assert.Equal("0", Rows("EmployeeID='TES'")(0)("ApprovalStatus").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub SheetViewKeepsANewEntryWhoseSaveIsRefused()
+        Dim b = Login()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.PostBack("lnkRefresh", "", Fields("txtEmpProj", "TE8", "cmbPeriod", "Week", "ddMonth", "1", "ddDay", "12", "ddYear", "2026"))
+        b.PostBack("NewLink")
+        b.PostBack("lnkSave", "", Fields("txtEmpProj2", "TEP2", "ddMonth2", "1", "ddDay2", "14", "ddYear2", "2026", "txtaHours", "5"))
+        Assert.Contains("Please enter required fields.", b.Html)
+        Assert.Equal({"TEP2", "5"}, {Box(b, "txtEmpProj2"), Box(b, "txtaHours")})
+        Assert.Contains("<a id=""lnkSave"" href=", b.Html)
+    End Sub
 End Class

@@ -171,7 +171,7 @@ Partial Public Class TC1_AJAX
             l_str_ApproverType = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & l_str_ID.Replace("'", "''") & "';", Session("cnGlobal"))
 
 
-            If Not l_str_ApproverType = "" And Not l_str_ApproverType = "0" Then
+            If Not l_str_ApproverType = "" Then
                 Select Case l_str_ApproverType
                     Case "1"
 
@@ -417,12 +417,9 @@ Partial Public Class TC1_AJAX
 
     Private Sub fp_SaveClick()
         fp_Save()                  'call function to save
-        cmdSave.Enabled = False
-        lnkSave.Enabled = False
-        ' In add-new mode a successful save starts a fresh entry at once instead of leaving this
-        ' one open for update.
+        ' In add-new mode fp_Save has already started a fresh entry after a successful save,
+        ' instead of leaving this one open for update.
         If Session("RBAddNewModeTE") = True Then
-            fp_New(Nothing)
             Exit Sub
         End If
         ImgCover.Visible = True
@@ -551,10 +548,8 @@ Partial Public Class TC1_AJAX
             l_str_SearchSQL = l_str_SearchSQL & "FROM FeeScheduleDetail LEFT JOIN ActivityGroupDetail ON "
             l_str_SearchSQL = l_str_SearchSQL & "FeeScheduleDetail.AGID = ActivityGroupDetail.AGID "
             l_str_SearchSQL = l_str_SearchSQL & "WHERE (((FeeScheduleDetail.FSID)='" & pFSID.Replace("'", "''") & "'));"
-            ' The result replaces _timeEntryTable, the same page field ddRows_SelectedIndexChanged
-            ' binds to gridTE.
-            _timeEntryTable = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), l_str_SearchSQL)
-            l_dv_FeeSchedDetail = New DataView(_timeEntryTable)
+            ' The result is held only in this view and does not touch the page's tables.
+            l_dv_FeeSchedDetail = New DataView(gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), l_str_SearchSQL))
         End If
 
         ' Each empty argument adds no condition. With pEmpID "E1" and pActID "A2" the filter
@@ -572,6 +567,9 @@ Partial Public Class TC1_AJAX
         End If
         If pActivityGroup <> "" Then
             l_str_FSIDSearchString = l_str_FSIDSearchString & " AND AGID = '" & Trim(pActivityGroup) & "'"
+        End If
+        If l_dv_FeeSchedDetail Is Nothing Then
+            Return ""
         End If
         l_dv_FeeSchedDetail.RowFilter = l_str_FSIDSearchString
         If l_dv_FeeSchedDetail.Count > 0 Then
