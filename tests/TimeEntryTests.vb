@@ -315,4 +315,21 @@ Public Class TimeEntryTests
         Assert.Equal({"TEP2", "5"}, {Box(b, "txtEmpProj2"), Box(b, "txtaHours")})
         Assert.Contains("<a id=""lnkSave"" href=", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub SheetViewTakesABudgetOnlyProjectFromTheBudgetsGroupAlone()
+        ' TEPB takes time only from the employees of budget TEB, whose line is for group TEG: TEB1 alone.
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate) VALUES ('TEB1', 'EmpB1', 'Active', 100, 50), ('TEB2', 'EmpB2', 'Active', 100, 50)")
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, BudgetID, Use_EmpfromBudgetOnly) VALUES ('TEPB', 'TE Budget', 'Active', 'Hourly', 'TEB', -1)")
+        Site.Query("INSERT INTO BudgetActivity (BAID, BudgetID, EGID, ActivityID) VALUES ('7e000000-0000-0000-0000-0000000000b1', 'TEB', 'TEG', 'TEA1')")
+        Site.Query("INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES ('7e000000-0000-0000-0000-0000000000b2', 'TEG', 'TEB1')")
+        For Each employee In {"TEB1", "TEB2"}
+            Dim b = OpenSheet(employee)
+            b.PostBack("NewLink")
+            b.PostBack("lnkSave", "", Fields("txtEmpProj2", "TEPB", "txtActivity", "TEA1", "ddMonth2", "1", "ddDay2", "15", "ddYear2", "2026", "txtaHours", "2"))
+        Next
+        Assert.Equal(1, Rows("EmployeeID='TEB1' AND ProjectID='TEPB'").Count)
+        Assert.Equal(0, Rows("EmployeeID='TEB2' AND ProjectID='TEPB'").Count)
+    End Sub
 End Class

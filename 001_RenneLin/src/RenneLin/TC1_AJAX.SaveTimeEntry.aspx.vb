@@ -127,8 +127,10 @@ Partial Public Class TC1_AJAX
             Dim strBudgetID As String
             Dim lngProjectUseOnly As Int16
             If cmbViewBy.SelectedIndex = "0" Or cmbViewBy.SelectedIndex = "2" Then
-                strBudgetID = myTE.ProjectTable.Rows(0).Item("BudgetID") & ""   'NOTE: BudgetID for time entry is based on the project being recorded against
-                lngProjectUseOnly = myTE.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & ""
+                If Not myTE.ProjectTable Is Nothing AndAlso myTE.ProjectTable.Rows.Count > 0 Then
+                    strBudgetID = myTE.ProjectTable.Rows(0).Item("BudgetID") & ""   'NOTE: BudgetID for time entry is based on the project being recorded against
+                    If Not IsDBNull(myTE.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly")) Then lngProjectUseOnly = myTE.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & ""
+                End If
                 If lngProjectUseOnly = -1 And strBudgetID <> "" Then
                     Dim strSQL As String
                     strSQL = "SELECT EmployeeID FROM BudgetActivity WHERE "
@@ -144,10 +146,11 @@ Partial Public Class TC1_AJAX
                         '              - EmployeeGroupDetail>BudgetActivity>Budget
                         strSQL = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                         strSQL = strSQL + "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                        strSQL = strSQL + "((BudgetActivity.BudgetID = ?));"
+                        strSQL = strSQL + "((BudgetActivity.BudgetID = ?) AND (EmployeeGroupDetail.EmployeeID = ?));"
                         dbCmd.CommandText = strSQL  'NOTE: New SQL replacing only the sql command
                         dbCmd.Parameters.Clear()
                         dbCmd.Parameters.AddWithValue("@BudgetID", strBudgetID)
+                        dbCmd.Parameters.AddWithValue("@EmployeeID", myTE.EmployeeID & "")
                         dbReader = dbCmd.ExecuteReader()
                         If Not dbReader.Read Then
                             If Not dbReader.IsClosed() Then dbReader.Close()
@@ -201,7 +204,7 @@ Partial Public Class TC1_AJAX
                 If gf_GetSettings(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), "FRMTIMECARD_START_STOP_B_HOURS_ONLY", "-1", False, "") Then
                     'char with full hrs and plan minutes 5:30 = 5.5 not 5.5 is not 5 hrs 3 minutes
                     Dim tmpHrs As Double
-                    tmpHrs = Val(txtTEHours.Text)
+                    tmpHrs = CDbl(txtTEHours.Text.Trim)
                     If tmpHrs > 0 Then
                         myTE.StopTime = myTE.StartTime.AddHours(tmpHrs)
                     End If
