@@ -332,4 +332,15 @@ Public Class TimeEntryTests
         Assert.Equal(1, Rows("EmployeeID='TEB1' AND ProjectID='TEPB'").Count)
         Assert.Equal(0, Rows("EmployeeID='TEB2' AND ProjectID='TEPB'").Count)
     End Sub
+
+    <Fact>
+    Public Sub SheetViewRefusesAnUnknownActivityOnUpdate()
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate) VALUES ('TEV', 'EmpV', 'Active', 100, 50)")
+        Dim b = OpenSheet("TEV")
+        b.Post(Fields("gridTE$ctl02$imgEdit.x", "1", "gridTE$ctl02$imgEdit.y", "1"))
+        b.PostBack("lnkUpdate", "", Fields("txtActivity", "TEA9", "txtaHours", "6"))
+        Assert.Contains("The activity entered does not exist.", b.Html)
+        Assert.Equal({"TEA1", "5"}, Site.Query("SELECT ActivityID, aHours * 1 FROM TimeEntry WHERE EmployeeID='TEV'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
 End Class

@@ -11,7 +11,10 @@ Namespace RenneLin
             fp_GetCustomLabelAndTypes_CustomFields()
             Dim fs_Date As String
             fs_Date = gf_ConvertDateToString(Me.ddDay2.SelectedValue, Me.ddMonth2.SelectedValue, Me.ddYear2.SelectedValue)
-            If Not fp_ValidateActivity_CustomFields(New TextBox() {txtOther1, txtOther2, txtOther3}, New String() {Session("Other1TypeAct").ToString, Session("Other2TypeAct").ToString, Session("Other3TypeAct").ToString}) Then txtOther1.Focus()
+            If Not fp_ValidateActivity_CustomFields(New TextBox() {txtOther1, txtOther2, txtOther3}, New String() {Session("Other1TypeAct").ToString, Session("Other2TypeAct").ToString, Session("Other3TypeAct").ToString}) Then
+                txtOther1.Focus()
+                Return False
+            End If
 
             '--- Control the future and past dates that user is allowed to record ---
             Dim fi_Date_Check As Integer = 0
@@ -70,7 +73,6 @@ Namespace RenneLin
                 Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True
                 IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
             Else
-                Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
                 IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
             End If
             Dim fo_TE As DORVEDOR_TimeEntry.TimeEntry
@@ -100,6 +102,10 @@ Namespace RenneLin
                 fo_TE.ActivityTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Activity WHERE ActivityID='" & txtActivity.Text.Replace("'", "''") & "'", 0, 10, 10, False)
             Else
                 fo_TE.ActivityTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Activity WHERE ActivityID='" & txtActivity.Text.Replace("'", "''") & "'", 0, 10, 10, False)
+                If fo_TE.ActivityTable Is Nothing OrElse fo_TE.ActivityTable.Rows.Count = 0 Then
+                    Me.Page.ClientScript.RegisterStartupScript(GetType(TC1_AJAX), "Alert1Message", "<script language=Javascript>alert('The activity entered does not exist.') </script>")
+                    Return False
+                End If
                 If Not IsDBNull(fo_TE.ActivityTable.Rows(0).Item("Tax1_Rate")) Then
                     fo_TE.Tax1 = fo_TE.ActivityTable.Rows(0).Item("Tax1_Rate")
                 Else
@@ -161,7 +167,7 @@ Namespace RenneLin
             If txtTECostRate.Text <> "" Then
                 fo_TE.CostRate = txtTECostRate.Text
             End If
-            fo_TE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL")
+            fo_TE.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = IGNORE_OTRatesFor_COMP_VAC_SICK_HOL
             If txtaHours.Text <> "" Then
                 fo_TE.aHours = gf_ConvertUSNumToGlobalDecimal(txtaHours.Text)
             End If
