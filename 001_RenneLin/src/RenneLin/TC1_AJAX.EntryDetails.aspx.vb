@@ -83,7 +83,7 @@ Partial Public Class TC1_AJAX
 
             If Not IsDBNull(objTE.StopTime) Then
                 tmpDate = CDate(objTE.StopTime).ToString(kDateFormat, System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                tmpObj = ddStartTime.Items.FindByValue(tmpDate)
+                tmpObj = ddStopTime.Items.FindByValue(tmpDate)
                 If Not tmpObj Is Nothing Then
                     ddStopTime.SelectedValue = tmpObj.ToString
                 End If
