@@ -101,7 +101,7 @@ Imports RenneLin.ControlHoursChecker
                     ldt_CurrentDateEntry = ldt.Rows(IX)("TEDate") & ""
                     ldt_CurrentGroupFld = ldt.Rows(IX)("GrpFld") & ""
 
-                    If ldt_CurrentGroupFld = ldt_LastGroupFld And CDate(ldt_CurrentDateEntry) > CDate(ldt_LastDateEntry) Then
+                    If ldr_noddy_eb IsNot Nothing AndAlso Not IsDBNull(ldt.Rows(IX)("GrpFld")) AndAlso ldt_CurrentGroupFld = ldt_LastGroupFld And CDate(ldt_CurrentDateEntry) > CDate(ldt_LastDateEntry) Then
 
                         'Add to a yet to be confirmed existing row
                         ldr_noddy_eb("RowTotal") = CDec(ldr_noddy_eb("RowTotal")) + ldt.Rows(IX)("aHours")
@@ -220,7 +220,7 @@ Imports RenneLin.ControlHoursChecker
                                         If IsActivityIDValid(CType(ldr_noddy_eb("ActivityID"), String)) And _
                                             IsProjectIDValid(CType(ldr_noddy_eb("ProjectID"), String)) Then
 
-                                            Dim dr() As DataRow = dtNew.Select("ProjectID = '" & ldr_noddy_eb("ProjectID") & "' AND ActivityID = '" & ldr_noddy_eb("ActivityID") _
+                                            Dim dr() As DataRow = dtNew.Select("ProjectID = '" & CStr(ldr_noddy_eb("ProjectID")).Replace("'", "''") & "' AND ActivityID = '" & CStr(ldr_noddy_eb("ActivityID")).Replace("'", "''") _
                                                 & "' AND TEDescription = '" & gf_CleanString(CType(ldr_noddy_eb("TEDescription"), String)) & "'")
 
                                             If (dr.Length = 0) Then
@@ -232,7 +232,7 @@ Imports RenneLin.ControlHoursChecker
 
 
                                 Else
-                                    For IX = 1 To li_AutoFillRowCount
+                                    For IX = li_RecordCount + 1 To li_AutoFillRowCount
                                         ldrNewRow = dtNew.NewRow
                                         dtNew.Rows.Add(ldrNewRow)
                                         li_AutoFillRowCount = li_AutoFillRowCount - 1
