@@ -32,6 +32,10 @@ Namespace RenneLin
                 ' OleDb binds "?" markers by position, not by name, so the parameter name is
                 ' ignored and the order of AddWithValue calls must match the markers.
                 objOleDbCommand.Parameters.AddWithValue("@ActivityID", txtActivity.Text)
+                ' The 'Activity Code' field types are read before the reader takes the connection.
+                Dim strActType1 As String = fp_GetActivityFieldType("Other1", Session("Other1TypeAct") & "")
+                Dim strActType2 As String = fp_GetActivityFieldType("Other2", Session("Other2TypeAct") & "")
+                Dim strActType3 As String = fp_GetActivityFieldType("Other3", Session("Other3TypeAct") & "")
                 objOleDbDataReaderCustom = objOleDbCommand.ExecuteReader
                 If objOleDbDataReaderCustom.HasRows Then
                     ' If several rows match, the last row read wins. If none match, the three
@@ -48,32 +52,32 @@ Namespace RenneLin
                                 ' instead of failing the assignment.
                                 txtOther1.Text = objOleDbDataReaderCustom("Other1") & ""
                             Case "Numeric"
-                                txtOther1.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other1'", Session("cnGlobal")).ToString() = "Numeric"), objOleDbDataReaderCustom("Other1") & "", "")
+                                txtOther1.Text = IIf((strActType1 = "Numeric"), objOleDbDataReaderCustom("Other1") & "", "")
                             Case "Date"
-                                txtOther1.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other1'", Session("cnGlobal")).ToString() = "Date"), objOleDbDataReaderCustom("Other1") & "", "")
+                                txtOther1.Text = IIf((strActType1 = "Date"), objOleDbDataReaderCustom("Other1") & "", "")
                             Case "Currency"
-                                txtOther1.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other1'", Session("cnGlobal")).ToString() = "Currency"), objOleDbDataReaderCustom("Other1") & "", "")
+                                txtOther1.Text = IIf((strActType1 = "Currency"), objOleDbDataReaderCustom("Other1") & "", "")
                         End Select
                         Select Case Session("Other2TypeAct")
                             Case "String", ""
                                 txtOther2.Text = objOleDbDataReaderCustom("Other2") & ""
                             Case "Numeric"
-                                txtOther2.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other2'", Session("cnGlobal")).ToString() = "Numeric"), objOleDbDataReaderCustom("Other2") & "", "")
+                                txtOther2.Text = IIf((strActType2 = "Numeric"), objOleDbDataReaderCustom("Other2") & "", "")
                             Case "Date"
-                                txtOther2.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other2'", Session("cnGlobal")).ToString() = "Date"), objOleDbDataReaderCustom("Other2") & "", "")
+                                txtOther2.Text = IIf((strActType2 = "Date"), objOleDbDataReaderCustom("Other2") & "", "")
                             Case "Currency"
-                                txtOther2.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other2'", Session("cnGlobal")).ToString() = "Currency"), objOleDbDataReaderCustom("Other2") & "", "")
+                                txtOther2.Text = IIf((strActType2 = "Currency"), objOleDbDataReaderCustom("Other2") & "", "")
                         End Select
 
                         Select Case Session("Other3TypeAct")
                             Case "String", ""
                                 txtOther3.Text = objOleDbDataReaderCustom("Other3") & ""
                             Case "Numeric"
-                                txtOther3.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other3'", Session("cnGlobal")).ToString() = "Numeric"), objOleDbDataReaderCustom("Other3") & "", "")
+                                txtOther3.Text = IIf((strActType3 = "Numeric"), objOleDbDataReaderCustom("Other3") & "", "")
                             Case "Date"
-                                txtOther3.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other3'", Session("cnGlobal")).ToString() = "Date"), objOleDbDataReaderCustom("Other3") & "", "")
+                                txtOther3.Text = IIf((strActType3 = "Date"), objOleDbDataReaderCustom("Other3") & "", "")
                             Case "Currency"
-                                txtOther3.Text = IIf((gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='Other3'", Session("cnGlobal")).ToString() = "Currency"), objOleDbDataReaderCustom("Other3") & "", "")
+                                txtOther3.Text = IIf((strActType3 = "Currency"), objOleDbDataReaderCustom("Other3") & "", "")
                         End Select
 
                     End While
@@ -96,6 +100,14 @@ Namespace RenneLin
                 strSQL = Nothing
             End Try
         End Sub
+
+        'Returns the 'Activity Code' type of a custom field when the time entry type needs it.
+        Private Function fp_GetActivityFieldType(ByVal strFieldName As String, ByVal strTypeAct As String) As String
+            If strTypeAct = "Numeric" Or strTypeAct = "Date" Or strTypeAct = "Currency" Then
+                Return gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Activity Code' and cFieldName='" & strFieldName & "'", Session("cnGlobal")).ToString()
+            End If
+            Return ""
+        End Function
 
         'This function validates the values entered in the custom field columns and checks
         'whether the values entered matches with the data type.
@@ -516,10 +528,12 @@ Namespace RenneLin
             If grid.Items.Count <= 1 AndAlso (grid.CurrentPageIndex <= grid.PageCount And grid.CurrentPageIndex > 0) Then
                 grid.CurrentPageIndex = grid.CurrentPageIndex - 1
             End If
-            'Bind only when the datatable has rows
-            If pTable.Rows.Count <> 0 Then
-                grid.DataBind()
+            'Bind also when the datatable has no rows, so the grid is cleared
+            If pTable.Rows.Count = 0 Then
+                grid.CurrentPageIndex = 0
+                grid.SelectedIndex = -1
             End If
+            grid.DataBind()
         End Sub
 
         Protected Sub lnkNext_Click(sender As Object, e As System.EventArgs) Handles lnkNext.Click
