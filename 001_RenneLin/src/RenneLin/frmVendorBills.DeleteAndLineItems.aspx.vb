@@ -103,10 +103,10 @@ Partial Public Class frmVendorBills
 
 
         ' Make sure we only allow journal entries while you are in edit mode
-        lnklistProjJournal.Attributes.Add("onClick", "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" + gridVendorBills.SelectedItem.Cells(3).Text + "&jLinkID=" + txtBillNo.Text.Trim + "&JType=9','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=940,height=540,scrollbars=0,resizable=0');Nwnd.focus();")
+        lnklistProjJournal.Attributes.Add("onClick", "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" + gridVendorBills.SelectedItem.Cells(3).Text + "&jLinkID=" + System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(txtBillNo.Text.Trim)) + "&JType=9','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=940,height=540,scrollbars=0,resizable=0');Nwnd.focus();")
 
 
-        imgJournal.Attributes.Add("onClick", "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" + gridVendorBills.SelectedItem.Cells(3).Text + "&jLinkID=" + txtBillNo.Text.Trim + "&JType=9','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=940,height=540,scrollbars=0,resizable=0');Nwnd.focus();")
+        imgJournal.Attributes.Add("onClick", "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" + gridVendorBills.SelectedItem.Cells(3).Text + "&jLinkID=" + System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(txtBillNo.Text.Trim)) + "&JType=9','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=940,height=540,scrollbars=0,resizable=0');Nwnd.focus();")
         If Session("giVB_AllowUpdate") = False Then
             lnklistProjJournal.Enabled = False
             imgJournal.Enabled = False
@@ -186,6 +186,7 @@ Partial Public Class frmVendorBills
                                 "Alert Message", "<script language=Javascript> alert('Vendor Bill with date prior to the closing date cannot be deleted..'); </script>")
         Else
             fp_DeleteVb()
+            If Not _vbDeleted Then Exit Sub
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Delete", txtBillNo.Text)
             fp_ClearControls()
             txtBillNo.Text = ""
@@ -218,7 +219,10 @@ Partial Public Class frmVendorBills
 
     End Sub
 
+    Private _vbDeleted As Boolean
+
     Protected Sub fp_DeleteVb()
+        _vbDeleted = False
         Try
 
             Dim ls_SQL As String 'SQL statement for command object
@@ -301,6 +305,7 @@ Partial Public Class frmVendorBills
 
             End If
 
+            _vbDeleted = True
             Me.ViewState("VBNumberDeletd") = txtBillNo.Text
 
             gf_GetLinkFilesCount(FileAttachmentEntryType.VendorBill, Me.ViewState("VBNumberDeletd"), _linkCount)
@@ -310,7 +315,10 @@ Partial Public Class frmVendorBills
             End If
 
         Catch ex As Exception
-
+            If Not _vbDeleted Then
+                Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), _
+                        "Alert Message", "<script language=Javascript> alert('The Vendor Bill could not be deleted.'); </script>")
+            End If
         End Try
     End Sub
 
@@ -425,8 +433,9 @@ Partial Public Class frmVendorBills
                 WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Delete", txtBillNo.Text)
             End If
         Catch ex As Exception
-            '   do nothing
-
+            '   tell the user the line item was not deleted
+            Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), _
+                    "Alert Message", "<script language=Javascript> alert('The line item could not be deleted.'); </script>")
         End Try
     End Sub
 #End Region
