@@ -125,7 +125,7 @@ Public Class VendorClone
             End If
 
         Catch ex As Exception
-
+            Throw
         Finally
             myCmd.Dispose()
             myCmd = Nothing
@@ -166,7 +166,7 @@ Public Class VendorClone
             ' available" alert instead.
             drForm.ItemArray = dtForm.Rows(0).ItemArray
 
-            drForm.Item("EmployeeID") = txtCloneID.Text
+            drForm.Item("EmployeeID") = txtCloneID.Text.Trim()
             ' -1 matches the IsSub=-1 filter used to list vendors, so the copy shows up as one.
             drForm.Item("IsSub") = -1
             drForm.Item("BQUser") = False
@@ -191,7 +191,11 @@ Public Class VendorClone
             Session("NewECloneID") = txtCloneID.Text.Trim()
 
         Catch ex As Exception
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(VendorClone), "Alert Message", "<script language=Javascript> alert('Status: Record used for Cloning is not available in the VelroVio Database. It may be deleted by another user.') </script>")
+            If TypeOf ex Is IndexOutOfRangeException Then
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(VendorClone), "Alert Message", "<script language=Javascript> alert('Status: Record used for Cloning is not available in the VelroVio Database. It may be deleted by another user.') </script>")
+            Else
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(VendorClone), "Alert Message", "<script language=Javascript> alert('Status: The clone could not be created. Please try again.') </script>")
+            End If
         Finally
             ' The Finally runs on every path, including the Exit Sub after a failed check, so the
             ' ID box is always cleared after a save attempt.
