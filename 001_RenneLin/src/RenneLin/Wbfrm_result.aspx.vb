@@ -120,7 +120,9 @@ Partial Public Class Wbfrm_result
             gridResults.DataSource = dt
             gridResults.DataBind()
         Catch ex As Exception
-
+            lblMessage.InnerText = "The results could not be sorted. Please click on 'New Search' and try again."
+            lblMessage.Visible = True
+            lblMessage.Style.Add("display", "block")
         End Try
     End Sub
 #End Region
