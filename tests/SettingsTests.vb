@@ -312,7 +312,7 @@ Public Class SettingsTests
         b.PostBack("ddShowList", fields:=Fields("ddShowList", shows(1)))
         Assert.Contains("<td>WF1</td>", b.Html)
         Assert.DoesNotContain("<td>WF2</td>", b.Html)
-        For i = 1 To 3
+        For i = 1 To 2
             b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">Last Name<").Groups(1).Value)
         Next
         Dim names = Regex.Matches(b.Html, "</td><td>[^<]*</td><td>([^<&]+)</td><td>[^<]*</td>\s*</tr>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()

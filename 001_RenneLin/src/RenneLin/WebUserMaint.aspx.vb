@@ -245,6 +245,7 @@ Namespace RenneLin
                 End If
             Else
                 strSortOrder = e.SortExpression.ToString() & " ASC"
+                Session("UMLastSortOrder") = "ASC"
             End If
             ' fp_RefreshPage saves the sorted table in Session("EmpDT") itself, so the return
             ' value is not needed here.
@@ -589,7 +590,7 @@ Namespace RenneLin
             ElseIf ddShowList.SelectedIndex = 0 Then
                 'Modified 21-Oct-2006
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) " & lstrSortList
+                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' " & lstrSortList
                 Else
                     lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID=Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) " & lstrSortList
                 End If
