@@ -102,6 +102,7 @@ Partial Public Class WebiTimer
         'CODEGEN: This method call is required by the Web Form Designer
         'Do not modify it using the code editor.
         InitializeComponent()
+        Me.Page.RegisterRequiresViewStateEncryption()
     End Sub
 
 #Region " Protected Method Declarations "
@@ -114,7 +115,7 @@ Partial Public Class WebiTimer
     Friend WithEvents f_dsCommon As DataSet = New DataSet
     Friend WithEvents f_daCommon As OleDb.OleDbDataAdapter = New OleDb.OleDbDataAdapter
 #End Region
-    Public gs_DataProvider As String = Me.gs_DataProvider = "JET"
+    Public gs_DataProvider As String = "JET"
     Private fs_LastTotProjID As String = String.Empty
     Private fs_CurrProjName As String = String.Empty
     Private fs_CurrProjFS As String = String.Empty
@@ -456,7 +457,7 @@ Partial Public Class WebiTimer
         'If TE timer is to account for this we need to restrict the ability to change the billable attribute
 
         If Me.chkBillable.Enabled = False Then
-            If Not (TimeEntry.ActivityTable Is Nothing) Then
+            If Not (TimeEntry.ActivityTable Is Nothing) AndAlso TimeEntry.ActivityTable.Rows.Count > 0 Then
                 TimeEntry.Billable = CInt(TimeEntry.ActivityTable.Rows(0)("ActivityBillable"))
             End If
         Else
@@ -570,7 +571,10 @@ Partial Public Class WebiTimer
         varTemp = cmdQuery.ExecuteScalar
         LongCount = varTemp
         cmdQuery.Cancel()
+        Dim lex_Count As Exception = Err.GetException()
         Err.Clear()
+        On Error GoTo 0
+        If lex_Count IsNot Nothing Then Throw lex_Count
 
         pValue = gf_CleanString(pValue)
 
@@ -601,7 +605,8 @@ Partial Public Class WebiTimer
         Dim sTemp As String = String.Empty
         Dim lcnt As Integer
 
-        For lcnt = 1 To Len(Trim(sInput))
+        sInput = Trim(sInput)
+        For lcnt = 1 To Len(sInput)
             If Mid(sInput, lcnt, 1) = "'" Then
                 'For charater which should be allowed but has an reserved meaning in SQL.
                 sTemp &= "''"
