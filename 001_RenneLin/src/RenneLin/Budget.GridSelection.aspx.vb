@@ -112,7 +112,7 @@ Partial Public Class Budget
                 lnkUpdate.Enabled = CBool(Session("AllowUpdate_Budget"))
             End If
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Expense Load Message", "<script language=Javascript> alert('The selected expense row could not be loaded. Please check its values and try again.'); </script>")
         Finally
             ' The reader and command are fields shared by the handlers, so they are released and
             ' cleared here on every path.
@@ -247,7 +247,7 @@ Partial Public Class Budget
             End If
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Activity Load Message", "<script language=Javascript> alert('The selected activity row could not be loaded. Please check its values and try again.'); </script>")
             Exit Sub
         Finally
             If Not dreader Is Nothing Then
