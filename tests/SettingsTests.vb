@@ -524,6 +524,18 @@ Public Class SettingsTests
         html = b.Get("Billing/BR.aspx")
         Assert.Contains("<span id=""lblConType"">Contract type:</span>", html)
     End Sub
+
+    <Fact>
+    Public Sub Company_ReadOnlyUserChangesNoInvoiceMessage()
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('CRO', 'Reader', 'Active')")
+        Site.Query(Session.SecurityRows("CRO", 7, 1))
+        Site.Query("INSERT INTO Client (ClientID, MessageOnInvoice) VALUES ('MC3', 'own message')")
+        Dim b = Session.LoginWithSecurityOn(Site, "CRO")
+        b.Get("frmComp.aspx")
+        b.Click("btnYesToAll", Fields("txtMsgOnInvoice", "Changed"))
+        Assert.Equal("own message", Scalar("SELECT MessageOnInvoice FROM Client WHERE ClientID = 'MC3'"))
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>

@@ -103,7 +103,10 @@ Partial Public Class frmComp
                     bytes = l_datatableData.Rows(0).Item("CompanyLogo")
                     Dim ms As New System.IO.MemoryStream(bytes)
                     Dim bitmap As Image = Image.FromStream(ms)
-                    bitmap = ff_ShrinkLogoImage(Image.FromStream(ms), 96, 96)
+                    Dim l_imgSource As Image = bitmap
+                    bitmap = ff_ShrinkLogoImage(l_imgSource, 96, 96)
+                    l_imgSource.Dispose()
+                    bitmap.Dispose()
                     LogoPic.ImageAlign = Web.UI.WebControls.ImageAlign.Middle 'align
                     LogoPic.ImageUrl = "frmCompanyLogo.aspx" 'imageurl
                     cmdAdd.Enabled = False
@@ -122,6 +125,7 @@ Partial Public Class frmComp
         Catch ex As Exception
             Dim exp As Exception
             exp = ex
+            Alert.Show("Company details could not be loaded.")
         End Try
 
     End Sub
@@ -431,13 +435,16 @@ Partial Public Class frmComp
 
             If cmbStartMonth.SelectedValue = "MM" Or cmbStartDay.SelectedValue = "DD" Or cmbStartYear.SelectedValue = "YYYY" Then
                 l_sSql &= "CoFYBeginDate = NULL,"
+                l_dateTime = "NULL"
             Else
                 l_dateTime = gf_ConvertDateToString(cmbStartDay.SelectedValue, cmbStartMonth.SelectedValue, cmbStartYear.SelectedValue)
 
                 If UCase(Session.Item("gs_DataProvider")) = "JET" Then
                     l_sSql = l_sSql & "CoFYBeginDate = #" & MakeUSDATE(l_dateTime, False) & "#, "
+                    l_dateTime = "#" & MakeUSDATE(l_dateTime, False) & "#"
                 Else
                     l_sSql = l_sSql & "CoFYBeginDate = '" & MakeUSDATE(l_dateTime, False) & "',"
+                    l_dateTime = "'" & MakeUSDATE(l_dateTime, False) & "'"
                 End If
             End If
             If cmbDDMonth.SelectedValue = "MM" Or cmbDDDay.SelectedValue = "DD" Or cmbDDYear.SelectedValue = "YYYY" Then
@@ -447,10 +454,10 @@ Partial Public Class frmComp
 
                 l_dateDD = gf_ConvertDateToString(cmbDDDay.SelectedValue, cmbDDMonth.SelectedValue, cmbDDYear.SelectedValue)
                 If UCase(Session.Item("gs_DataProvider")) = "JET" Then
-                    l_dateDD = l_dateDD & " #" & MakeUSDATE(l_dateDD, False) & "#, "
+                    l_dateDD = "#" & MakeUSDATE(l_dateDD, False) & "#"
 
                 Else
-                    l_dateDD = l_dateDD & " '" & MakeUSDATE(l_dateDD, False) & "',"
+                    l_dateDD = "'" & MakeUSDATE(l_dateDD, False) & "'"
                 End If
             End If
 
@@ -485,9 +492,9 @@ Partial Public Class frmComp
                     fp_SqlText(txtMsgOnInvoice.Text.Trim) & "'," & _
                     l_sTaxService & "," & _
                     l_sTaxExpense & "," & _
+                    l_dateTime & "," & _
                     l_dateDD & "," & _
-                    l_dateDD & "," & _
-                    CDate(l_ddateClosing) & ","
+                    IIf(UCase(Session.Item("gs_DataProvider")) = "JET", "#" & MakeUSDATE(l_ddateClosing, False) & "#", "'" & MakeUSDATE(l_ddateClosing, False) & "'") & ","
 
             If UCase(Session.Item("gs_DataProvider")) = "JET" Then
                 l_sSql = l_sSql & " #" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#);"
@@ -509,6 +516,7 @@ Partial Public Class frmComp
         Catch ex As Exception
             Dim exp As Exception
             exp = ex
+            Alert.Show("Company details could not be saved.")
         End Try
 
     End Sub
@@ -598,7 +606,7 @@ Partial Public Class frmComp
                 l_sSql = "UPDATE Project SET MessageOnInvoice = '" & fp_SqlText(txtMsgOnInvoice.Text) & "';"
                 gf_ExecuteQuery(Session.Item("cnGlobal"), l_sSql)
             Catch ex As Exception
-
+                Alert.Show("Message on invoice could not be applied to all records.")
             End Try
 
         ElseIf HiddenField1.Value = "False" Then
@@ -620,6 +628,7 @@ Partial Public Class frmComp
     End Sub
 
     Protected Sub btnYesToAll_Click(sender As Object, e As System.EventArgs) Handles btnYesToAll.Click
+        If Session.Item("AllowUpdate_Company") = False Then Exit Sub
         Dim l_sSql As String = String.Empty
 
         Try
@@ -636,6 +645,7 @@ Partial Public Class frmComp
     End Sub
 
     Protected Sub btnYes_Click(sender As Object, e As System.EventArgs) Handles btnYes.Click
+        If Session.Item("AllowUpdate_Company") = False Then Exit Sub
         Dim l_sSql As String = String.Empty
 
         Try
@@ -667,7 +677,7 @@ Partial Public Class frmComp
         PanelAlert.Visible = False
         Panel2.Enabled = True
         pnlBottom.Enabled = True
-        fp_Save()
+        If Session.Item("AllowUpdate_Company") = True Then fp_Save()
 
     End Sub
 
@@ -755,7 +765,7 @@ Partial Public Class frmComp
     '-----------------------------------------------------------------------------------------------------------------
 
     Protected Sub cmdAddLogo_Click(sender As Object, e As System.EventArgs) Handles cmdAddLogo.Click
-        fp_AddLogo()
+        If Session.Item("AllowUpdate_Company") = True Then fp_AddLogo()
     End Sub
 
     '-----------------------------------------------------------------------------------------------------------------
@@ -833,6 +843,7 @@ Partial Public Class frmComp
                 Catch ex As Exception
                     Dim exp As Exception
                     exp = ex
+                    Alert.Show("The selected file could not be saved on the server.")
                 End Try
             End If
         End With
@@ -877,7 +888,9 @@ Partial Public Class frmComp
             End If
 
 
-            TheImg = ff_ShrinkLogoImage(TheImg, TheImg.HorizontalResolution + l_iDecreasedWidth, TheImg.VerticalResolution + l_iDecreasedHeight)
+            Dim l_imgSource As Image = TheImg
+            TheImg = ff_ShrinkLogoImage(l_imgSource, l_imgSource.HorizontalResolution + l_iDecreasedWidth, l_imgSource.VerticalResolution + l_iDecreasedHeight)
+            l_imgSource.Dispose()
 
             Dim ms As New System.IO.MemoryStream ' temporary storage for the image file
 
@@ -888,6 +901,7 @@ Partial Public Class frmComp
             Else
                 TheImg.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
+            TheImg.Dispose()
 
             Dim bytes As Byte() = ms.GetBuffer ' get the contents of memorystream as a byte array
             ms.Close() ' and close it
