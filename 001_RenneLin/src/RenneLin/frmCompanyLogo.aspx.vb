@@ -21,12 +21,18 @@ Partial Public Class frmCompanyLogo
                 Dim bImage As Byte() = CType(rsTemp.Rows(0).Item("CompanyLogo"), Byte())
                 Dim oStream As New System.IO.MemoryStream(bImage)
                 Dim oBitmap As System.Drawing.Image = System.Drawing.Image.FromStream(oStream)
-                oBitmap = ff_ShrinkLogoImage(System.Drawing.Image.FromStream(oStream), 96, 96)
+                oBitmap.Dispose()
+                Dim oSource As System.Drawing.Image = System.Drawing.Image.FromStream(oStream)
+                oBitmap = ff_ShrinkLogoImage(oSource, 96, 96)
+                oSource.Dispose()
+                oBitmap.Dispose()
                 Response.Buffer = True
+                Response.Clear()
                 ' The stored bytes go out as they are, under a JPEG content type.
                 Response.ContentType = "Image/JPEG"
                 Response.BinaryWrite(bImage)
                 oStream.Close()
+                Response.End()
             End If
         Catch ex As Exception
             'Do Nothing
