@@ -57,14 +57,15 @@ Partial Class Project_frmSkipEmployeeControlFor
 
                     Dim ArrAllOptions As String = chk.SkinID.ToString
                     Dim ArrOption As String() = ArrAllOptions.Split(","c)
-                    If Session("ProjIdSelecte") <> "" Or Not Session("ProjIdSelecte") Is Nothing Then
+                    If Session("ProjIdSelecte") <> "" And Not Session("ProjIdSelecte") Is Nothing Then
                         If obj.fp_SetSpecificSecurity(CType(Session("cnGlobal"), OleDbConnection), CShort(ArrOption(0)), CShort(ArrOption(1)), CShort(If(chk.Checked = True, 0, 1)), Session("ProjIdSelecte").ToString) = False Then
+                            ClientScript.RegisterStartupScript(Page.GetType, "SaveFailMessage", "<script language=Javascript>alert('Unable to save one or more settings.'); </script>")
                         End If
                     End If
                 End If
             Next
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Page.GetType, "SaveErrorMessage", "<script language=Javascript>alert('An error occurred while saving the settings. The settings were not saved.'); </script>")
         End Try
     End Sub
 
@@ -96,7 +97,9 @@ Partial Class Project_frmSkipEmployeeControlFor
                 End If
             Next
         Catch ex As Exception
-
+            cmdSave.Enabled = False
+            lnkSave.Enabled = False
+            ClientScript.RegisterStartupScript(Page.GetType, "LoadErrorMessage", "<script language=Javascript>alert('An error occurred while loading the settings.'); </script>")
         End Try
     End Sub
 
@@ -160,8 +163,14 @@ Partial Class Project_frmSkipEmployeeControlFor
                 End If
             End If
         Catch ex As Exception
-
+            Session("AllowRead_Sec") = False
+            Session("AllowUpdate_Sec") = False
         End Try
+        If Session("AllowRead_Sec") = False Then
+            MaintainScrollPositionOnPostBack = False
+            Response.Write(ControlHoursChecker.gs_SecurityPermissionMessage)
+            Response.End()
+        End If
     End Sub
 End Class
 End Namespace
