@@ -129,7 +129,7 @@ Partial Public Class frmVendorBills
             End If
             Return iBillable
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
@@ -359,7 +359,8 @@ Partial Public Class frmVendorBills
                     fp_fillItemReceivedFrmUnbilledTE(StrTEList)
                 End If
             Catch ex As Exception
-
+                Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The selected time or expense records could not be imported.'); </script>")
+                Exit Sub
             End Try
         End If
         pnlfrmTE.Visible = False
@@ -450,7 +451,9 @@ Partial Public Class frmVendorBills
                 chk.Checked = True
             End If
         Catch ex As Exception
-
+            grdFrmTE.DataSource = Nothing
+            grdFrmTE.DataBind()
+            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The unbilled time and expense records could not be loaded.'); </script>")
         End Try
     End Sub
 
