@@ -201,7 +201,22 @@ Partial Public Class frmVendorBills
                     Session("giVB_SkipEmployeeControl") = baStates(5) <> 0
                 End If
             End If
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
+            Session("giVB_AllowRead") = False
+            Session("giVB_AllowUpdate") = False
+            Session("giVB_AllowAddNew") = False
+            Session("giVB_AllowDelete") = False
+            Session("giVB_AllowPrint") = False
+            Session("giVB_AllowImport") = False
+            Session("giVB_AllowSubmit") = False
+            Session("giVB_AllowApprove") = False
+            Session("giVB_AllowEditApproved") = False
+            Session("giVB_SkipEmployeeControl") = False
+            cmdTD.Enabled = False
+            lnkTD.Enabled = False
+            Me.MaintainScrollPositionOnPostBack = False
+            Response.Write(gs_SecurityPermissionMessage)
+            Response.End()
         End Try
 
     End Function
