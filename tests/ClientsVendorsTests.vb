@@ -391,4 +391,19 @@ Public Class ClientsVendorsTests
         Assert.Equal("T11J", Value("SELECT ClientID FROM Project WHERE ProjectID='T11J:1'"))
         Assert.Equal("1", Value("SELECT COUNT(*) FROM ProjectGroupDetail WHERE ProjectID='T11J:1' AND PGID='ALL'"))
     End Sub
+
+    <Fact>
+    Public Sub VendorBillLineKeepsItsTimeWhenAUserWithoutUpdateRightTurnsItIntoAnExpense()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B6", "Guarded vendor")
+        NewBill(b, "T11B6", {"T11DES", "2", "S"})
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('T11NU', 'No update', 'Active')")
+        Site.Query(Session.SecurityRows("T11NU", 46, 1))
+        Dim u = Session.LoginWithSecurityOn(Site, "T11NU")
+        u.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=" & Value("SELECT VendorBillID FROM VendorBill WHERE VendorID='T11B6'").Trim("{"c, "}"c))
+        u.PostBack(RowLink(u, "gridVendorBills", "T11DES", "Select"))
+        u.PostBack("txtActivity", "", Fields("txtActivity", "T11MIL"))
+        ClickImage(u, "cmdSave", "txtUnits", "7")
+        Assert.Equal("1", Value("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID='T11B6' AND TEHours = 2"))
+    End Sub
 End Class

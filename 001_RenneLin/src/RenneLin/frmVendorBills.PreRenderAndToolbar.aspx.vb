@@ -458,13 +458,15 @@ Namespace RenneLin
                         End If
                         If lb_IsSelectedItemPaid = False Then
                             ls_Err = gf_ExecuteQuery(CType(Session("CnGlobal"), OleDbConnection), ls_Str)
-                            ' On a delete error, the grid bill GUID is cleared. Any exception is
-                            ' ignored and the line is still added below.
+                            ' On a delete error, the grid bill GUID is cleared. An exception stops
+                            ' the save before a line is added below.
                             If ls_Err <> "" Then
                                 Session("ls_GridVBGuid") = ""
                             End If
                         End If
                     Catch oExcept As Exception
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(RenneLin.frmVendorBills), "Alert Message", "<script language=Javascript> alert('Unable to update the line item.'); </script>")
+                        Exit Sub
                     End Try
                 End If
                 fp_AddNew2TE(lb_IsSelectedItemPaid)
@@ -474,6 +476,10 @@ Namespace RenneLin
                     Try
                         If Session("ls_GridGuid") Is Nothing Then
                             Session("ls_GridGuid") = ""
+                        End If
+                        If Session("giVB_AllowUpdate") = False Then
+                            Page.ClientScript.RegisterClientScriptBlock(GetType(RenneLin.frmVendorBills), "Alert Message", "<script language=Javascript> alert('You don\'t have permission to Update Record, Please contact your System Administrator.'); </script>")
+                            Exit Sub
                         End If
                         If Session("gs_DataProvider") = "JET" Then
                             ls_Str = "Delete from TimeEntry where TEID='{" & Session("ls_GridGuid").ToString.Replace("'", "''") & "}'"
