@@ -406,4 +406,14 @@ Public Class ClientsVendorsTests
         ClickImage(u, "cmdSave", "txtUnits", "7")
         Assert.Equal("1", Value("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID='T11B6' AND TEHours = 2"))
     End Sub
+
+    <Fact>
+    Public Sub VendorBillLineEditedTakesTheNewBillDate()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B5", "Dating vendor")
+        NewBill(b, "T11B5", {"T11DES", "2", "S"})
+        b.PostBack(RowLink(b, "gridVendorBills", "T11DES", "Select"))
+        ClickImage(b, "cmdSave", "ddMonth", "3", "ddday", "4", "ddYear", "2026")
+        Assert.Equal("2026-03-04", Value("SELECT date(TEDate) FROM TimeEntry WHERE EmployeeID='T11B5'"))
+    End Sub
 End Class

@@ -92,11 +92,11 @@ Partial Public Class frmVendorBills
                     ls_Sub = ls_Sub & "ActivityID = ?, "
                     cmdUpdate.Parameters.AddWithValue("?", txtActivity.Text)
 
-                    If txtrate.Text <> 0 And txtrate.Text <> "Infinity" Then
+                    If IsNumeric(txtrate.Text) AndAlso txtrate.Text <> "Infinity" AndAlso CDbl(txtrate.Text) <> 0 Then
                         If IsNumeric(CDec(txtrate.Text)) Then
                             ls_Sub = ls_Sub & "TECostRate = " & ControlHoursChecker.gf_ConvertNumToUSDecimal(CDec(txtrate.Text)) & ", "
                         End If
-                    ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                    ElseIf txtrate.Text = "" OrElse (IsNumeric(txtrate.Text) AndAlso CDbl(txtrate.Text) = 0) Then
                         ls_Sub = ls_Sub & "TECostRate = 0 , "
                     End If
 
@@ -176,6 +176,7 @@ Partial Public Class frmVendorBills
                         cmdUpdate.Parameters.AddWithValue("?", Convert.ToString(fp_getELMarkup("Other3", "Activity", "ActivityID", txtActivity.Text)))
                     End If
 
+                    ls_Sub = ls_Sub & "TEDate = " & ls_VBdate & ", "
                     ls_Sub = ls_Sub & "LastUpdated = '" & ControlHoursChecker.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "'"
                     ls_Sub = ls_Sub & " WHERE TEID ='" & Session("ls_GridGuid").ToString & "';"
                 Else
@@ -190,11 +191,11 @@ Partial Public Class frmVendorBills
                     cmdUpdate.Parameters.AddWithValue("?", txtActivity.Text)
 
 
-                    If txtrate.Text <> 0 And txtrate.Text <> "Infinity" Then
+                    If IsNumeric(txtrate.Text) AndAlso txtrate.Text <> "Infinity" AndAlso CDbl(txtrate.Text) <> 0 Then
                         If IsNumeric(CDec(txtrate.Text)) Then
                             ls_Sub = ls_Sub & "TECostRate = " & ControlHoursChecker.gf_ConvertNumToUSDecimal(CDec(txtrate.Text)) & ", "
                         End If
-                    ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                    ElseIf txtrate.Text = "" OrElse (IsNumeric(txtrate.Text) AndAlso CDbl(txtrate.Text) = 0) Then
                         ls_Sub = ls_Sub & "TECostRate = 0 , "
                     End If
 
@@ -228,6 +229,7 @@ Partial Public Class frmVendorBills
                         cmdUpdate.Parameters.AddWithValue("?", txtNewMemo.Text)
                         ls_Sub = ls_Sub & "TEMemoExists ='-1',"
                     Else
+                        ls_Sub = ls_Sub & "TEMemo = '', "
                         ls_Sub = ls_Sub & "TEMemoExists ='0',"
                     End If
 
@@ -271,6 +273,7 @@ Partial Public Class frmVendorBills
                         ls_Sub = ls_Sub & "Other3 = ?, "
                         cmdUpdate.Parameters.AddWithValue("?", Convert.ToString(fp_getELMarkup("Other3", "Activity", "ActivityID", txtActivity.Text)))
                     End If
+                    ls_Sub = ls_Sub & "TEDate = " & ls_VBdate & ", "
                     ls_Sub = ls_Sub & "LastUpdated = '" & ControlHoursChecker.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "'"
                     ls_Sub = ls_Sub & " WHERE TEID =" & Session("ls_GridGuid").ToString & ";"
                 End If
@@ -291,6 +294,7 @@ Partial Public Class frmVendorBills
                     End If
                     Exit Sub
                 Catch ex As Exception
+                    Throw
                 End Try
 
             Else
@@ -411,6 +415,7 @@ Partial Public Class frmVendorBills
 
             HideControls("Hide Edit Panel")
         Catch ex As Exception
+            Throw
         Finally
         End Try
 
