@@ -24,6 +24,7 @@ Partial Public Class frmVendorBills
 
             fp_getBillableStatus = Results
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
