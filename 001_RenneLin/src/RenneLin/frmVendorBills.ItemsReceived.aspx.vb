@@ -150,6 +150,7 @@ Namespace RenneLin
                 sVendorBillID = gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" + Replace(txtBillNo.Text, "'", "''") + "';", CType(Session("cnGlobal"), OleDbConnection))
                 Call fp_fillGrid(sVendorBillID, 0)
             Catch ex As Exception
+                Throw
             End Try
         End Sub
 
@@ -259,7 +260,7 @@ Namespace RenneLin
                             Else
                                 Dim sPOID As String = fp_FormatPOID(gridPORecv.Items(i).Cells(3).Text)
                                 If sPOID IsNot Nothing Then
-                                    strPOIDsSelected = strPOIDsSelected & "{" & sPOID & "}" & ","
+                                    strPOIDsSelected = strPOIDsSelected & "{guid {" & sPOID & "}}" & ","
                                 End If
                             End If
                         End If
@@ -317,7 +318,7 @@ Namespace RenneLin
                             Else
                                 Dim sPOID As String = fp_FormatPOID(gridPORecv.Items(i).Cells(3).Text)
                                 If sPOID IsNot Nothing Then
-                                    strPOIDsSelected = strPOIDsSelected & "{" & sPOID & "}" & ","
+                                    strPOIDsSelected = strPOIDsSelected & "{guid {" & sPOID & "}}" & ","
                                 End If
                             End If
                         End If
@@ -347,7 +348,7 @@ Namespace RenneLin
         ''' <summary>
         ''' Returns 0 when sID is an expense, 1 when it is an activity, and -1 when it is neither.
         ''' Expense is checked first, so an ID found in both tables counts as an expense. If a query
-        ''' throws, the function ends without a Return and yields 0.
+        ''' throws, the exception is passed on to the caller.
         ''' </summary>
         Private Function fp_ExpenseOrService(ByVal sID As String) As Integer
             Try
@@ -371,7 +372,7 @@ Namespace RenneLin
                 End If
                 Return ExpOrService
             Catch ex As Exception
-
+                Throw
             End Try
         End Function
 
