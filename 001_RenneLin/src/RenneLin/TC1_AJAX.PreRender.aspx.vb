@@ -24,7 +24,7 @@ Partial Public Class TC1_AJAX
 
         ' Supervisor and empty user IDs skip both the own-entries restriction and the
         ' project-control refill.
-        If Session("gs_UserID") <> "" And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
 
             ' Pins the user's own ID into whichever box holds the employee for the current view
             ' and makes it read-only. The other box stays editable.
