@@ -122,7 +122,7 @@ Partial Public Class wbFrmLogin
             ElseIf Session("gs_InitialCatalog") = "" And Session("gs_DataProvider") = "SQL" Then
                 Response.Redirect(Session("strAdminPage"), True)
             Else
-                lnkStartUpOptions.Attributes.Add("href", "javascript:OpenCustomizedPage('" & strAdminPage & "','Options','status=1,top=20,left=70,toolbar=0,width=850,height=800,scrollbars=1,resizable=1')")
+                lnkStartUpOptions.Attributes.Add("href", "javascript:OpenCustomizedPage('" & HttpUtility.JavaScriptStringEncode(strAdminPage).Replace("%", "%25") & "','Options','status=1,top=20,left=70,toolbar=0,width=850,height=800,scrollbars=1,resizable=1')")
                 lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/introduction/login.htm',true)")
 
                 txtDisclaimer.Style.Add("width", "352px")
