@@ -462,9 +462,7 @@ Public Class wbFrmMain
 
         If CType(Session("cnGlobal"), OleDb.OleDbConnection) IsNot Nothing Then
             If CType(Session("cnGlobal"), OleDb.OleDbConnection).State = ConnectionState.Open Then
-                If Err.Number <> 0 Then
-                    CType(Session("cnGlobal"), OleDb.OleDbConnection).Close()
-                End If
+                CType(Session("cnGlobal"), OleDb.OleDbConnection).Close()
             End If
         End If
 
