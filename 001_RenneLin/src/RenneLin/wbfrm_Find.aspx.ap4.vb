@@ -600,7 +600,7 @@ Partial Public Class Wbfrm_Find
             lblStatus.Visible = True
             lblStatus.InnerText = "Please make sure you have entered the keyword to search for in the above search criteria panel."
         Else
-            ls_WhereClause = ls_WhereClause + ls_UserOnly + ls_AndFields
+            ls_WhereClause = " WHERE (" + ls_WhereClause.Substring(Len(" WHERE ")) + ")" + ls_UserOnly + ls_AndFields
             If ls_WhereClause.Contains("*") Or ls_WhereClause.Contains("?") Then
                 ls_WhereClause = ls_WhereClause.Replace("%", "")
                 ls_WhereClause = ls_WhereClause.Replace("*", "%")
@@ -935,6 +935,16 @@ Partial Public Class Wbfrm_Find
 
             End Select
         Next
+        If ls_mySearch = "" Then
+            Select Case matchtype
+                Case "Any Part of Field"
+                    ls_mySearch = Trim(FieldName) + " LIKE '%" + ValToFind + "%'"
+                Case "Whole Field"
+                    ls_mySearch = Trim(FieldName) + " = '" + ValToFind + "'"
+                Case "Start of Field"
+                    ls_mySearch = Trim(FieldName) + " LIKE '" + ValToFind + "%'"
+            End Select
+        End If
         ls_FullClause = ls_mySearch
         Return ls_FullClause
     End Function
