@@ -29,7 +29,7 @@ Partial Public Class TimeExpense_SimpleTE
         s_Settings = String.Empty
 
         Session("TCWV_EmployeeListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_EMP_SORTFLD", "EmployeeID", True, s_Language)
-        s_Settings = gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, Session(""))
+        s_Settings = gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, s_Language)
         Session("TCWV_GridSortOrder") = s_Settings
 
         Session("TCWV_ProjectListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_PROJ_SORTFLD", "ProjectID", True, s_Language)
