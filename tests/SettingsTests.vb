@@ -536,6 +536,14 @@ Public Class SettingsTests
         b.Click("btnYesToAll", Fields("txtMsgOnInvoice", "Changed"))
         Assert.Equal("own message", Scalar("SELECT MessageOnInvoice FROM Client WHERE ClientID = 'MC3'"))
     End Sub
+
+    <Fact>
+    Public Sub Terms_FindSaysWhenNoTermMatches()
+        Dim b = Login()
+        b.Get("Terms.aspx")
+        Img(b, "cmdFind", Fields("txtFind", "No Such Term"))
+        Assert.Contains("alert('Term seems not to be in the list')", b.Html)
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>

@@ -88,7 +88,7 @@ Partial Public Class Terms
         Else
             BindGrid(" where [Name] like '%" & txtFind.Text.Replace("'", "''") & "%' order by Name")
         End If
-        If gridTerm.Visible = False Then
+        If gridTerm.Items.Count = 0 Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Term seems not to be in the list' ;alert('Term seems not to be in the list'); </script>")
             BindGrid()
         End If
@@ -156,6 +156,7 @@ Partial Public Class Terms
             gridTerm.DataSource = dtTerms
             gridTerm.DataBind()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Bind Error", "<script language=Javascript> alert('Unable to load the terms list.') ; </script>")
         Finally
         End Try
     End Sub
@@ -268,7 +269,8 @@ Partial Public Class Terms
                         oOleDbDataAdapter.Update(dtTerm)
 
                     Catch ex As Exception
-
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Unable to save the term.') ; </script>")
+                        Exit Sub
                     End Try
 
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Data Saved Successfully.' ; </script>")
@@ -294,6 +296,8 @@ Partial Public Class Terms
 
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Unable to check the term name.') ; </script>")
+            Return True
         End Try
     End Function
 
@@ -337,21 +341,28 @@ Partial Public Class Terms
             Session("TermID") = ""
             Session("TermName") = ""
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Unable to update the term.') ; </script>")
         End Try
     End Sub
 
     Private Sub fp_termDelete()
         Dim sSql As String = ""
+        Dim sTermName As String = ""
         Try
             If UCase(Session("gs_DataProvider")) = "SQL" Then
                 sSql = "DELETE FROM TermsTable WHERE TermID ='{" & Session("TermID") & "}'"
             Else
                 sSql = "DELETE FROM TermsTable WHERE TermID ={guid {" & Session("TermID") & "}}"
             End If
+            Using cmdName As New OleDbCommand("SELECT Name FROM TermsTable WHERE TermID = ?", CType(Session("cnGlobal"), OleDbConnection))
+                cmdName.Parameters.AddWithValue("?", CStr(Session("TermID")))
+                sTermName = Convert.ToString(cmdName.ExecuteScalar())
+            End Using
 
             'Execute the statement and see if it succeeded
             If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), sSql) > 0 Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Data Deleted Successfully.' ; </script>")
+                WriteToEventLogFile(Session("gs_UserID").ToString(), "Terms", "Delete", sTermName)
                 gridTerm.EditItemIndex = -1
                 gridTerm.ShowFooter = Session("giTR_AllowAddNew")
                 BindGrid()
@@ -360,7 +371,6 @@ Partial Public Class Terms
 
         End Try
 
-        WriteToEventLogFile(Session("gs_UserID").ToString(), "Terms", "Delete", CType(Session("TermName"), String))
         Session("TermID") = ""
         fp_clearTextBoxes()
     End Sub
