@@ -366,7 +366,7 @@ Partial Public Class TimeExpense_SimpleTE
             Session("gi_AllowProjectControl") = False
         End If
         If ValidateProjAct(1) = 0 Then
-            Session("gi_AllowProjectControl") = False
+            Session("gi_AllowActivityControl") = False
         End If
     End Sub
 
