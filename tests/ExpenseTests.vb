@@ -221,6 +221,15 @@ Public Class ExpenseTests
         Assert.Contains("exceeded the assigned 3 units by 1 units", b.Html)
         Assert.Equal({"2"}, Rows("SELECT ELUnits FROM ExpenseLog WHERE EmployeeID = 'EL9'"))
     End Sub
+
+    <Fact>
+    Public Sub ExpenseLogDoesNotSaveANegativeAmount()
+        Dim b = Login("EL10")
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL10"))
+        b.PostBack("lnkSave", "", Fields("UnitsAmount", "optAmount", G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "A0"), "-20", G(0, "A1"), "40"))
+        Assert.Equal({"1|40"}, Rows("SELECT ELUnits, ELCost FROM ExpenseLog WHERE EmployeeID = 'EL10'"))
+    End Sub
 End Class
 
 ''' <summary>A local mail sink (Python's DebuggingServer) on a free port; the tests read what it printed.</summary>

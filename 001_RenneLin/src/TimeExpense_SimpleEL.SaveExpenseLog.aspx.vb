@@ -25,7 +25,7 @@ Partial Public Class TimeExpense_SimpleEL
                 ' check.
                 Try
                     If Session("DATE_ENT_OLDER_EXP") <> 0 Then
-                        If lDiff > CInt(Session("DATE_ENT_OLDER_EXP")) Then
+                        If lDiff * -1 > CInt(Session("DATE_ENT_OLDER_EXP")) Then
                             Return "You are not allowed to record more than " & Session("DATE_ENT_OLDER_EXP") & " days past."
                         End If
                     End If
@@ -60,13 +60,13 @@ Partial Public Class TimeExpense_SimpleEL
     ''' <summary>
     ''' Returns True only when InsertExpenseLog succeeds. Each earlier rejection returns False
     ''' before anything is written, with the reason in the ByRef rtnMessage, except the
-    ''' negative-units check, which leaves it empty.
+    ''' negative units or cost check, which leaves it empty.
     ''' </summary>
     Private Function saveExpenseLog(ByVal pDate As String, ByVal pUnits As String, ByVal pCost As String, ByVal pExpense As String, ByVal pEmployee As String, ByVal pProject As String, ByVal pELDescription As String, ByRef rtnMessage As String, ByVal pMemo As String, ByVal pELMoreOptions As String) As Boolean
         Dim lCustomID As String = pDate
         Dim lAllowZeroHourEntry As Boolean = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY", "1", False, "")) ' If the customization value is set to 1 -> True
 
-        ' Blank units and cost both become 1 before any later check.
+        ' Blank units become 1 before any later check; blank cost stays blank.
         If pUnits <> "" Then
             pUnits = gf_ConvertUSNumToGlobalDecimal(pUnits)
         Else
@@ -76,7 +76,7 @@ Partial Public Class TimeExpense_SimpleEL
         If pCost <> "" Then
             pCost = gf_ConvertUSNumToGlobalDecimal(pCost)
         Else
-            pCost = "1"
+            pCost = ""
         End If
 
         ' CHECK IF ENTRY DATE IS PRIOR TO CLOSE DATE.
@@ -129,7 +129,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         End If
 
-        If Session("AllowNegTE") = False And (pUnits < 0 Or pUnits < 0) Then
+        If Session("AllowNegTE") = False And (pUnits < 0 Or (pCost <> "" AndAlso pCost < 0)) Then
             Return False
         End If
 
@@ -255,7 +255,7 @@ Partial Public Class TimeExpense_SimpleEL
                 ' Rows of ExpenseTableAJAX hold values joined by " |. "; the row whose ID starts
                 ' with this ExpenseID sets the billable flag. A third field of "NB" makes the
                 ' entry non-billable (0) and anything else billable (-1), overriding ExpBillable.
-                lrarray = ldt.Select("ID Like '" & lExpense.ExpenseID & " |. %'")
+                lrarray = ldt.Select("ID Like '" & Replace(lExpense.ExpenseID, "'", "''") & " |. %'")
 
                 If Not (lrarray Is Nothing) Then
                     If lrarray.Length > 0 Then
