@@ -42,7 +42,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim myPID As String = String.Empty
 
 
-        myEEID = txtEmpProj.Text
+        myEEID = System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(txtEmpProj.Text))
         myPID = ""
 
         If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
@@ -133,7 +133,8 @@ Partial Public Class TimeExpense_SimpleEL
             'convert the cost into currency system settings
             pCost = gf_ConvertUSNumToGlobalDecimal(pCost)
         Else
-            pCost = "1"
+            'keep empty so the expense's default cost is used below
+            pCost = String.Empty
         End If
 
         'This Block of Code is for Enhancement Ticket #3543
@@ -168,7 +169,7 @@ Partial Public Class TimeExpense_SimpleEL
             End Select
         End If
 
-        If Session("AllowNegTE") = False And (pUnits < 0 Or pCost < 0) Then
+        If Session("AllowNegTE") = False And (pUnits < 0 Or (pCost <> "" AndAlso pCost < 0)) Then
             Return False
         End If
 
