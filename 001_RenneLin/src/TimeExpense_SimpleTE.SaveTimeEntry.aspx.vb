@@ -12,7 +12,7 @@ Partial Public Class TimeExpense_SimpleTE
             If CBool(Session("giTEAdjustDateBeyondSystemSettings")) = True Then
                 Try
                     If Session("DATE_ENT_OLDER") <> 0 Then
-                        If li_DayDiff > CInt(Session("DATE_ENT_OLDER")) Then
+                        If li_DayDiff * -1 > CInt(Session("DATE_ENT_OLDER")) Then
                             ls_Message = "You are not allowed to record more than " & Session("DATE_ENT_OLDER") & " days past."
                             Return ls_Message
                         End If
@@ -157,10 +157,11 @@ Partial Public Class TimeExpense_SimpleTE
                             dr.Close()
                             ELGD = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                             ELGD &= "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                            ELGD = ELGD & "((BudgetActivity.BudgetID = ?));"
+                            ELGD = ELGD & "((BudgetActivity.BudgetID = ?) AND (EmployeeGroupDetail.EmployeeID = ?));"
                             cmd.CommandText = ELGD
                             cmd.Parameters.Clear()
                             cmd.Parameters.AddWithValue("@BudgetID", ls_BudgetID)
+                            cmd.Parameters.AddWithValue("@EmployeeID", oTimeEntry.EmployeeID & "")
                             dr = cmd.ExecuteReader
                             If Not dr.Read Then
                                 If dr.IsClosed = False Then
