@@ -200,7 +200,7 @@ Partial Public Class TimeExpense_SimpleTE
         If Session("gi_ShowSubmitOptionsWhenSubmittingTime") = False Then
             ls_SubmitTo = ControlHoursChecker.gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(ls_SubmitTeEmployeeID, "'", "''") & "';", Session("cnGlobal"))
 
-            If ls_SubmitTo <> "" And ls_SubmitTo <> "0" Then
+            If ls_SubmitTo <> "" Then
                 Select Case ls_SubmitTo
                     Case "1" : ls_SubmitTo = "CM"
                     Case "2" : ls_SubmitTo = "PM"
