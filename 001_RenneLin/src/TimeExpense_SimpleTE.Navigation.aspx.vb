@@ -321,10 +321,10 @@ Partial Class TimeExpense_SimpleTE
 
         Dim rowFilter() As DataRow
         Try
-            ' This is a prefix match on the ID column, so "10" is accepted when a project "100"
-            ' exists. An empty or Nothing ID gives LIKE '%', which matches any row. Any exception,
-            ' such as a missing session table, counts as valid.
-            rowFilter = CType(Session("TcSTProjectTableAJAX"), DataTable).Select("ID LIKE '" & EscapeLikeValue(pProjID) & "%'")
+            ' This matches the whole ID, either alone or followed by the " |. " name separator, so
+            ' "10" is not accepted when only a project "100" exists. Any exception, such as a
+            ' missing session table, counts as valid.
+            rowFilter = CType(Session("TcSTProjectTableAJAX"), DataTable).Select("ID = '" & Replace(pProjID, "'", "''") & "' OR ID LIKE '" & EscapeLikeValue(pProjID) & " |. %'")
             If Not rowFilter Is Nothing AndAlso rowFilter.Length > 0 Then
                 Return True
             Else
