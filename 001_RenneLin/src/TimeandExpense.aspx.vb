@@ -55,7 +55,7 @@ Partial Class TimeExpense_TimeandExpense
 
 	Protected Sub lnkTimer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkTimer.Click
 		If Session("giAllowMutipleTimer") = False Then
-			' Hidden1 is "False" once this page has opened a timer on the security path, which
+			' Hidden1 is "False" once this page has opened a timer, which
 			' blocks a second one.
 			If Hidden1.Value.Trim = "False" Then
 				Page.ClientScript.RegisterClientScriptBlock(GetType(Object), "Alert Message", "<script language=Javascript> alert('You are not allowed to run multiple Timers.'); </script>")
@@ -68,6 +68,7 @@ Partial Class TimeExpense_TimeandExpense
 						Page.ClientScript.RegisterClientScriptBlock(GetType(Object), "Alert Message", "<script language=Javascript> alert('You are not authorized to use BillQuick Web Timer.\nPlease contact your system administrator'); </script>")
 					End If
 				Else
+					Hidden1.Value = "False"
 					Page.ClientScript.RegisterClientScriptBlock(GetType(Object), "Open Timer Window", "<script language=Javascript> window.open('WbfrmTimer.aspx','_blank','status=0,top=20,left=70,toolbar=0,height=360,scrollbars=0,resizable=0,width =540');</script>")
 				End If
 			End If
