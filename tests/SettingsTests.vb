@@ -544,6 +544,14 @@ Public Class SettingsTests
         Img(b, "cmdFind", Fields("txtFind", "No Such Term"))
         Assert.Contains("alert('Term seems not to be in the list')", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub Workspace_TodayLeavesOutTomorrowsWork()
+        Dim b = Login()
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, aHours, TEBillStatus) VALUES ('{B0000000-0000-0000-0000-000000000004}', 'WS2', '" & Date.Today.AddDays(1).ToString("yyyy-MM-dd") & " 00:00:00', 4, 'N')")
+        b.Get("WS_Workspace.aspx?path=WS2")
+        Assert.Contains("<tr><td>Today</td><td align='center'>0.00</td><td align='center'>0.00</td>", b.Html)
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>

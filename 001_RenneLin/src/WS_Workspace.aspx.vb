@@ -40,8 +40,8 @@ Public Class GetSummary
         lsData &= "<td title='Billed Hours'><u>Billed</u></td><td title='Unbilled Hours'><u>Unbilled</u></td>"
         lsData &= "<td></td><td title='Billed Expense'><u>Billed</u></td><td title='Unbilled Expense'><u>Unbilled</u></td></tr>"
 
-        lsData &= "<tr><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddSeconds(1), pDate.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddSeconds(1), pDate.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " TEBillStatus='N'", "TimeSummary") & "</td>"
-        lsData &= "<td>Today</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddSeconds(1), pDate.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddSeconds(1), pDate.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " ELBilled='N'", "ExpenseSummary") & "</td></tr>"
+        lsData &= "<tr><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(pDate.Date, pDate.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate.Date, pDate.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " TEBillStatus='N'", "TimeSummary") & "</td>"
+        lsData &= "<td>Today</td><td align='center'>" & ff_GetQuickSummaryData(pDate.Date, pDate.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate.Date, pDate.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Request("path"), " ELBilled='N'", "ExpenseSummary") & "</td></tr>"
 
         Dim cnt As Integer
         Dim pInterval As String = "d"
@@ -57,9 +57,9 @@ Public Class GetSummary
         lsData &= "<tr><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddDays(-7), pDateTo, Request("path"), " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddDays(-7), pDateTo, Request("path"), " TEBillStatus='N'", "TimeSummary") & "</td>"
         lsData &= "<td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddDays(-7), pDateTo, Request("path"), " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate.AddDays(-7), pDateTo, Request("path"), " ELBilled='N'", "ExpenseSummary") & "</td></tr>"
 
-        pDate = Now
+        pDate = Today
         pDate = DateAdd("D", (-1 * DatePart("D", pDate) + 1), pDate)
-        pDateTo = pDate.AddMonths(1)
+        pDateTo = pDate.AddMonths(1).AddSeconds(-1)
 
         lsData &= "<tr><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(pDate, pDateTo, Request("path"), " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate, pDateTo, Request("path"), " TEBillStatus='N'", "TimeSummary") & "</td>"
         lsData &= "<td>Month</td><td align='center'>" & ff_GetQuickSummaryData(pDate, pDateTo, Request("path"), " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(pDate, pDateTo, Request("path"), " ELBilled='N'", "ExpenseSummary") & "</td></tr></table>"
