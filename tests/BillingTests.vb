@@ -570,4 +570,17 @@ Public Class BillingTests
         b.PostBack("lnkOK", "", Fields("Submit", "rbSubmitTo", "cmbEmp", "SUPERVISOR"))
         Assert.Equal({"1", "SUPERVISOR"}, Q("SELECT ApprovalStatus, ApprovedBy FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
     End Sub
+
+    ' The first update rebuilds the tree without a selection; a type changed in a second update still reaches the sub-account.
+    <Fact>
+    Public Sub ChartOfAccountsSecondUpdateCarriesTheTypeToTheSubAccounts()
+        Dim b = Login()
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        b.PostBack("lnkSave", "", Fields("txtaccno", "BL200", "txtaccname", "Cash", "DDAcctype", "0"))
+        b.PostBack("lnkSave", "", Fields("txtaccno", "BL210", "txtaccname", "Till", "DDAcctype", "0", "DDSubAcctOf", "BL200"))
+        b.PostBack("TreeView1", Regex.Match(b.Html, "&#39;TreeView1&#39;,&#39;(sel\|[0-9_]+)&#39;\)[^>]*>\s*BL200").Groups(1).Value)
+        b.PostBack("lnkUpdate", "", Fields("txtaccname", "Cash box"))
+        b.PostBack("lnkUpdate", "", Fields("DDAcctype", "1"))
+        Assert.Equal({"BL200|1", "BL210|1"}, Q("SELECT AccountID || '|' || AccountTypeID FROM AccountList WHERE AccountID IN ('BL200', 'BL210') ORDER BY AccountID").Cast(Of DataRow).Select(Function(r) r(0).ToString()))
+    End Sub
 End Class

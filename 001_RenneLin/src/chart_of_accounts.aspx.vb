@@ -154,6 +154,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
             DDSubAcctOf.SelectedValue = ""
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
 
@@ -185,6 +186,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
 
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
 
         End Try
 
@@ -209,10 +211,10 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
         Dim sSQL As String = ""
         If UCase(Session("gs_DataProvider")) = "JET" Then
             sSQL = "SELECT AccountID, AccountID + ' ( ' + AccountName + ' ) '   AS TText,IsInactive,(SELECT count(*) FROM AccountList "
-            sSQL &= " WHERE ParentAccountID=AL.AccountID) as childnodecount FROM AccountList AL WHERE ParentAccountID='" & parentid & "'"
+            sSQL &= " WHERE ParentAccountID=AL.AccountID) as childnodecount FROM AccountList AL WHERE ParentAccountID='" & parentid.Replace("'", "''") & "'"
         Else
             sSQL = "SELECT AccountID, AccountID + ' ( ' + AccountName  + ' ) '  AS TText,IsInactive,(SELECT count(*) FROM AccountList "
-            sSQL &= " WHERE ParentAccountID=AL.AccountID) as childnodecount FROM AccountList AL WHERE ParentAccountID='" & parentid & "'"
+            sSQL &= " WHERE ParentAccountID=AL.AccountID) as childnodecount FROM AccountList AL WHERE ParentAccountID='" & parentid.Replace("'", "''") & "'"
         End If
 
         Try
@@ -331,6 +333,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
             End If
             Return sbApparentNodeList.ToString
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
             If Not dbRcdSet Is Nothing Then
                 If dbRcdSet.IsClosed = False Then dbRcdSet.Close()
@@ -403,7 +406,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
             End If
 
             'Get Child Recored and update the account type 
-            If TreeView1.SelectedNode.ChildNodes.Count > 0 Then
+            If ff_GetAllChildNodes(txtaccno.Text) <> "" Then
                 sSQL1 = "UPDATE AccountList SET AccountTypeID = ?,LastUpdated=" & strLastUpdated & ""
                 sSQL1 = sSQL1 & " WHERE ParentAccountID='" & txtaccno.Text.Replace("'", "''") & "';"
                 Dim cmdChildType As OleDbCommand = New OleDbCommand(sSQL1, Session("cnGlobal"))
@@ -423,7 +426,8 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
                 'If the Selected Account does not have sub account too
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
+            Exit Sub
         End Try
 
         sSQL1 = "UPDATE accountlist set "
@@ -581,12 +585,12 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
 
     Public Sub fp_EditMode()
         Dim sSQL As String, cmdCommand As OleDbCommand
-        Dim drAccDeatils As OleDbDataReader
+        Dim drAccDeatils As OleDbDataReader = Nothing
 
         Try
             Session("ACC_MODE") = "EDIT"
 
-            sSQL = "SELECT * FROM AccountList WHERE AccountID = '" & TreeView1.SelectedNode.Value & "';"
+            sSQL = "SELECT * FROM AccountList WHERE AccountID = '" & TreeView1.SelectedNode.Value.Replace("'", "''") & "';"
             cmdCommand = New OleDbCommand(sSQL, Session("CnGlobal"))
             drAccDeatils = cmdCommand.ExecuteReader
 
@@ -624,8 +628,9 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
             lnkUpdate.Enabled = Session("giCOA_AllowUpdate")
             txtaccno.Enabled = False
         Catch ex As Exception
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ChartOfAccounts_ChartOfAccounts), "Alert Message", "<script language=Javascript> alert('" & ex.Message.ToString & "'); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ChartOfAccounts_ChartOfAccounts), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ex.Message.ToString) & "'); </script>")
         Finally
+            If Not drAccDeatils Is Nothing AndAlso Not drAccDeatils.IsClosed Then drAccDeatils.Close()
         End Try
 
     End Sub
@@ -686,7 +691,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
         End If
         Dim strID As String = TreeView1.SelectedNode.Value
         If strID = "" Then Exit Sub
-        sSQL1 = "SELECT COUNT(ParentAccountID) FROM AccountList WHERE ParentAccountID = '" & strID.Trim & "';"
+        sSQL1 = "SELECT COUNT(ParentAccountID) FROM AccountList WHERE ParentAccountID = '" & strID.Trim.Replace("'", "''") & "';"
 
         If gf_ExecuteQueryScalar(sSQL1, Session("CnGlobal")) <> "0" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ChartOfAccounts_ChartOfAccounts), "Alert Message", "<script language=Javascript> alert('Cannot delete Account because Of Assocaited sub-accounts.\n Delete the sub account(s) first.'); </script>")
