@@ -293,4 +293,17 @@ Public Class ReportsTests
         b.PostBack(Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">&gt;<").Groups(1).Value)
         Assert.Equal(Enumerable.Range(1, 10).Reverse().Select(Function(i) "FRS" & i.ToString("00")), Regex.Matches(b.Html, ">(FRS\d\d)<").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
     End Sub
+
+    ''' <summary>A mail to a copy recipient alone is sent (its To: line names no address).</summary>
+    <Fact>
+    Public Sub ShownReportIsMailedToACopyRecipientAlone()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('SMTPPORTNO', '" & Mail.Port & "'), ('SMTPDELIVERYMETHOD', '1'), ('SMTPOUTGOINGEMAILADD', 'office@example.com'), ('SMTPUSESSL', '0'), ('SMTPAUTHTYPE', '1')")
+        b.Get("Terms.aspx")
+        b.PostBack("lnkPrint")
+        b.Get("WebiReports/frmGlobalEmail.aspx?EmailType=0&FileName=Terms&EasyName=Terms")
+        b.PostBack("lnkSend", "", Fields("txtCC", "copies@example.com"))
+        Assert.DoesNotContain("Unable to send email", b.Html)
+        Assert.Contains("Cc: copies@example.com", Mail.WaitFor(""))
+    End Sub
 End Class

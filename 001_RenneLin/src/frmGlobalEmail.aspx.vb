@@ -110,7 +110,7 @@ Partial Class WebiReports_frmGlobalEmail
                     Response.Write(GF_BuildHTMLErrMsg(ls_Message, "", ""))
                     Response.End()
                 End Try
-                Dim lstrFileName As String = txtAttachment.Text
+                Dim lstrFileName As String = System.IO.Path.GetFileName(txtAttachment.Text)
 
                 Try
                     If (System.IO.File.Exists(lstrExportPath & "\" & lstrFileName)) Then
@@ -144,14 +144,17 @@ Partial Class WebiReports_frmGlobalEmail
 
                     f_ReportObj.Export(exportOpts)
                 Catch excep As Exception
-
+                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(WebiReports_frmGlobalEmail), "Info!", "<script language=Javascript> alert('Unable to export the report for the email attachment.'); </script>")
+                    Exit Sub
                 End Try
                 '********** Sending E-Mail using .NET Framework ************
                 Dim SmtpMail As New System.Net.Mail.SmtpClient
                 Dim objMessage As New System.Net.Mail.MailMessage
                 Dim files As New System.Net.Mail.Attachment(lstrExportFile)
                 Try
-                    objMessage.To.Add(arrNewID(0))
+                    If arrNewID(0) <> "" Then
+                        objMessage.To.Add(arrNewID(0))
+                    End If
                     If arrNewID(1) <> "" Then
                         objMessage.CC.Add(arrNewID(1))
                     End If
@@ -275,7 +278,7 @@ Partial Class WebiReports_frmGlobalEmail
                     End If
 
                     lstrTemp = GF_GETSETTINGS(CType(Session("cnGlobal"), OleDbConnection), "SMTPUSESSL", "", False, "")
-                    SmtpMail.EnableSsl = CBool(lstrTemp)
+                    SmtpMail.EnableSsl = (lstrTemp.Trim <> "" AndAlso CBool(lstrTemp))
 
                     Try
                         SmtpMail.Send(objMessage)
@@ -287,6 +290,11 @@ Partial Class WebiReports_frmGlobalEmail
                 Finally
                     Try
                         files.Dispose()
+                        objMessage.Dispose()
+                        Dim lobjSmtpDisp As IDisposable = TryCast(SmtpMail, IDisposable)
+                        If Not lobjSmtpDisp Is Nothing Then
+                            lobjSmtpDisp.Dispose()
+                        End If
                         Kill(lstrExportFile)
                         Session("DynamicControls") = Nothing
                     Catch ex As Exception
