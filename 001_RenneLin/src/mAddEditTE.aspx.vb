@@ -176,7 +176,7 @@ Partial Public Class mAddEditTE
         Session("TCWV_EmployeeListSortField") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "TCWV_EMP_SORTFLD", "EmployeeID", True, TCLoginUser)
 
         'set TimeCard Viewer TIME GRID  - SORT FIELDS
-        TCRGridSortOrder = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "TCWV_GRD_SORTFLD", "ASC", True, CStr(Session("")))
+        TCRGridSortOrder = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "TCWV_GRD_SORTFLD", "ASC", True, TCLoginUser)
         Session("TCWV_GridSortOrder") = TCRGridSortOrder
         'set TimeCard Viewer PROJECT LIST - SORT FIELDS
         Session("TCWV_ProjectListSortField") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "TCWV_PROJ_SORTFLD", "ProjectID", True, TCLoginUser)
@@ -349,10 +349,11 @@ Partial Public Class mAddEditTE
         Session("gs_DefaultGENSICK") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "MODULE_ACTIVITY_SICK", "GEN:SICK", False, "")
         Session("gs_DefaultGENHOL") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "MODULE_ACTIVITY_HOL", "GEN:HOL", False, "")
         Session("gs_DefaultGENCOMP") = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "MODULE_ACTIVITY_COMP", "GEN:COMP", False, "")
+        Dim blnIgnoreOTRates As Boolean = False
         If (((strActivityID = Session("gs_DefaultGENVAC")) Or (strActivityID = Session("gs_DefaultGENSICK")) Or (strActivityID = Session("gs_DefaultGENHOL")) Or (strActivityID = Session("gs_DefaultGENCOMP"))) And (chkOT.Checked) And (Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True)) Then
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True
+            blnIgnoreOTRates = True
         Else
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
+            blnIgnoreOTRates = False
         End If
 
         Dim obj_TimeEntry As DORVEDOR_TimeEntry.TimeEntry
@@ -411,7 +412,7 @@ Partial Public Class mAddEditTE
             obj_TimeEntry.CostRate = gf_ConvertUSNumToGlobalDecimal(CStr(txtTECostRate.Text))
         End If
 
-        obj_TimeEntry.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = CBool(Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL"))
+        obj_TimeEntry.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = blnIgnoreOTRates
 
         If txtTEHours.Text <> "" Then
             obj_TimeEntry.aHours = gf_ConvertUSNumToGlobalDecimal(CStr(txtTEHours.Text))
@@ -543,7 +544,12 @@ Partial Public Class mAddEditTE
         obj_TimeEntry.AllowOverTime = CBool(Session("gi_TEAllow_OT"))
         obj_TimeEntry.ActivityTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Activity WHERE ActivityID='" & fp_SqlQuote(Split(ddActID.SelectedValue, " |. ")(0)) & "'", 0, 10, 10, False)
         obj_TimeEntry.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Employee WHERE EmployeeID='" & fp_SqlQuote(Session("gs_UserID").ToString) & "'", 0, 10, 10, False)
-        obj_TimeEntry.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Project WHERE ProjectID='" & fp_SqlQuote(Split(ddProjID.SelectedValue, " |. ")(0)) & "'", 0, 10, 10, False)
+        Dim objProjectTable As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Project WHERE ProjectID='" & fp_SqlQuote(Split(ddProjID.SelectedValue, " |. ")(0)) & "'", 0, 10, 10, False)
+        If objProjectTable Is Nothing OrElse objProjectTable.Rows.Count = 0 Then
+            Call Me.Page.ClientScript.RegisterClientScriptBlock(GetType(mAddEditTE), "Alert Message", "<script language=Javascript>alert('Please select a " & CStr(Session("gs_Project_CusLabels_0")) & ".') </script>")
+            Return False
+        End If
+        obj_TimeEntry.ProjectTable = objProjectTable
         Dim strBudgetID As String = CStr(obj_TimeEntry.ProjectTable.Rows(0).Item("BudgetID") & "")
         Dim intUse_EmpfromBudgetOnly As Int16 = CShort(obj_TimeEntry.ProjectTable.Rows(0).Item("Use_EmpfromBudgetOnly") & "")
         If intUse_EmpfromBudgetOnly = True And Not strBudgetID = "" Then
@@ -666,7 +672,7 @@ Partial Public Class mAddEditTE
             Case "1"
                 shtNumberOfDays = 31
             Case "2"
-                shtNumberOfDays = 28
+                shtNumberOfDays = CShort(Date.DaysInMonth(CInt(ddYear.SelectedValue), 2))
             Case "3"
                 shtNumberOfDays = 31
             Case "4"
@@ -717,7 +723,8 @@ Partial Public Class mAddEditTE
 
     Private Sub GetProjectName()
         Dim strValue As String = ddProjID.SelectedValue
-        lblProjectName.Text = strValue.Substring(strValue.IndexOf(" |. ") + 4)
+        Dim intSepPos As Integer = strValue.IndexOf(" |. ")
+        If intSepPos >= 0 Then lblProjectName.Text = strValue.Substring(intSepPos + 4) Else lblProjectName.Text = ""
     End Sub
 
     Protected Sub cmdCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
