@@ -81,6 +81,9 @@ Partial Public Class FolderList
 
             Next
         Catch ex As Exception
+            Dim errNd As New TreeNode(HttpUtility.HtmlEncode(ex.Message))
+            errNd.SelectAction = TreeNodeSelectAction.None
+            nodeRYT.ChildNodes.Add(errNd)
         End Try
 
 
@@ -117,7 +120,9 @@ Partial Public Class FolderList
             If Session("pSelMode") = "File" Then
 
                 If Session("pIsAbsolutePath") = False Then
-                    tPath = Session("pRootFolder") & "\" & e.Node.Value
+                    tPath = e.Node.ValuePath
+                    tPath = tPath.Replace("/", "\")
+                    tPath = tPath.Replace("\\", "\")
                 Else
                     tPath = e.Node.ValuePath
                     tPath = tPath.Replace("/", "\")
@@ -161,6 +166,9 @@ Partial Public Class FolderList
                 End If
             End If
         Catch ex As Exception
+            Dim errNd As New TreeNode(HttpUtility.HtmlEncode(ex.Message))
+            errNd.SelectAction = TreeNodeSelectAction.None
+            e.Node.ChildNodes.Add(errNd)
         End Try
     End Sub
 
