@@ -105,6 +105,7 @@ Public Class frmNewdatabase
                     lsDBVersion = fp_checkValidDB(cnAccountingDB)
                     If lsDBVersion <> "" Then
                         txtMessage.Text = lsDBVersion
+                        cnAccountingDB.Close()
                         Exit Sub
                     End If
                 Catch oleExc As OleDb.OleDbException
@@ -114,10 +115,8 @@ Public Class frmNewdatabase
                     Dim strDebugString As String
                     Dim strTitle As String
                     strDebugString = "Web Suite encountered problem when trying to open your database.<BR><BR>"
-                    strDebugString += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
-                    strDebugString += "Error Message:-  " & ex.Message & "<BR>"
-                    strDebugString += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                    strDebugString += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                    strDebugString += "Error Message:-  " & ex.Message & "<BR><BR><BR>"
+                    System.Diagnostics.Trace.TraceError(ex.ToString())
 
                     strTitle = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
 
@@ -215,6 +214,7 @@ Public Class frmNewdatabase
                             lsDBVersion = fp_checkValidDB(cnAccountingDB)
                             If lsDBVersion <> "" Then
                                 txtMessage.Text = lsDBVersion
+                                cnAccountingDB.Close()
                                 Exit Sub
                             End If
 
@@ -227,6 +227,8 @@ Public Class frmNewdatabase
                                     Dim lfiPWDFile As New StreamReader(lsPWDFilePath)
                                     lsAccountingDBPwd = lfiPWDFile.ReadLine
                                     lfiPWDFile.Close()
+                                Else
+                                    lsAccountingDBPwd = ""
                                 End If
                                 If lsAccountingDBPwd <> "" Then
                                     lsAccountingDBPwd = DoDecrypt(lsAccountingDBPwd)
@@ -246,6 +248,7 @@ Public Class frmNewdatabase
 
                             End If
 
+                            If cnAccountingDB.State <> ConnectionState.Open Then
                             lsDBVersion = "Web Suite encountered problem when trying to open your database.<BR><BR>"
                             lsDBVersion += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
                             lsDBVersion += "Error Message:-  " & ex.Message & "<BR>"
@@ -257,6 +260,7 @@ Public Class frmNewdatabase
 
                             HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(lsDBVersion, strTitle, ""))
                             HttpContext.Current.Response.End()
+                            End If
                         Catch exp As Exception
                             Dim strDebugString As String
                             Dim strTitle As String
@@ -898,8 +902,8 @@ Public Class frmNewdatabase
             Dim ls_DataProviderType As String = "JET"
 
             If Request.QueryString.Count > 0 Then
-                ls_Mode = Request.QueryString.Item("Mode")
-                ls_DataProviderType = Request.QueryString.Item("DataProviderType")
+                If Request.QueryString.Item("Mode") IsNot Nothing Then ls_Mode = Request.QueryString.Item("Mode")
+                If Request.QueryString.Item("DataProviderType") IsNot Nothing Then ls_DataProviderType = Request.QueryString.Item("DataProviderType")
             End If
             Session("DBMode") = ls_Mode.ToUpper
             Session("DBProviderType") = ls_DataProviderType.ToUpper
@@ -919,7 +923,7 @@ Public Class frmNewdatabase
                     txtSQLServerName.Text = ff_GetSettings("APPSETTINGS", "ServerName", Session("gs_SettingPath"))
                     txtDatabaseName.Text = ff_GetSettings("APPSETTINGS", "InitialCatalog", Session("gs_SettingPath"))
                     txtSQLUserID.Text = ff_GetSettings("APPSETTINGS", "UID", Session("gs_SettingPath"))
-                    txtSQLPassword.Text = DoEncrypt(ff_GetSettings("APPSETTINGS", "PWD", Session("gs_SettingPath")))
+                    txtSQLPassword.Text = DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", Session("gs_SettingPath")))
                     chkUseWinAuth.Checked = ff_GetSettings("APPSETTINGS", "UseWinAuth", Session("gs_SettingPath"))
                 End If
             Catch ex As Exception
