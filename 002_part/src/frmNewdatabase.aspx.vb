@@ -250,10 +250,8 @@ Public Class frmNewdatabase
 
                             If cnAccountingDB.State <> ConnectionState.Open Then
                             lsDBVersion = "Web Suite encountered problem when trying to open your database.<BR><BR>"
-                            lsDBVersion += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
-                            lsDBVersion += "Error Message:-  " & ex.Message & "<BR>"
-                            lsDBVersion += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                            lsDBVersion += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                            lsDBVersion += "Error Message:-  " & ex.Message & "<BR><BR><BR>"
+                            System.Diagnostics.Trace.TraceError(ex.ToString())
 
                             Dim strTitle As String
                             strTitle = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
@@ -265,10 +263,8 @@ Public Class frmNewdatabase
                             Dim strDebugString As String
                             Dim strTitle As String
                             strDebugString = "Web Suite encountered problem when trying to open your database.<BR><BR>"
-                            strDebugString += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
-                            strDebugString += "Error Message:-  " & exp.Message & "<BR>"
-                            strDebugString += "Error Stack Trace :-  " & exp.StackTrace & "<BR>"
-                            strDebugString += "Error Source :-  " & exp.Source & "<BR><BR><BR>"
+                            strDebugString += "Error Message:-  " & exp.Message & "<BR><BR><BR>"
+                            System.Diagnostics.Trace.TraceError(exp.ToString())
 
                             strTitle = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
 
