@@ -552,6 +552,17 @@ Public Class SettingsTests
         b.Get("WS_Workspace.aspx?path=WS2")
         Assert.Contains("<tr><td>Today</td><td align='center'>0.00</td><td align='center'>0.00</td>", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub GlobalSettings_FolderPickerListsTheFilesOfANestedFolder()
+        Dim b = Login()
+        Directory.CreateDirectory(Path.Combine(Site.Root, "PickTest/A/B"))
+        File.WriteAllText(Path.Combine(Site.Root, "PickTest/A/B/Nested.rpt"), "")
+        b.Get("folderlist.aspx?frm=GlobalSettings&txtBox=txtDSFixed&RootFolder=PickTest&FileType=rpt&SelMode=File&IsAbsolutePath=False")
+        b.PostBack("tv", "ec|0_0")
+        b.PostBack("tv", "ec|0_0_0")
+        Assert.Contains(">Nested.rpt<", b.Html)
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>

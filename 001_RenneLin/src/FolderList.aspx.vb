@@ -95,7 +95,9 @@ Partial Public Class FolderList
                 root0.ChildNodes.Add(group0)
             Next
         Catch ex As Exception
-
+            Dim errNd As New TreeNode(HttpUtility.HtmlEncode(ex.Message))
+            errNd.SelectAction = TreeNodeSelectAction.None
+            root0.ChildNodes.Add(errNd)
         End Try
 
     End Sub
@@ -140,7 +142,9 @@ Partial Public Class FolderList
                 Dim Tmp As String
 
                 If Session("pIsAbsolutePath") = False Then
-                    Tmp = Session("pRootFolder") & "\" & e.Node.Value
+                    Tmp = e.Node.ValuePath
+                    Tmp = Tmp.Replace("/", "\")
+                    Tmp = Tmp.Replace("\\", "\")
                 Else
                     Tmp = e.Node.ValuePath
                     Tmp = Tmp.Replace("/", "\")
@@ -196,6 +200,9 @@ Partial Public Class FolderList
             End If
 
         Catch ex As Exception
+            Dim errNd As New TreeNode(HttpUtility.HtmlEncode(ex.Message))
+            errNd.SelectAction = TreeNodeSelectAction.None
+            e.Node.ChildNodes.Add(errNd)
         End Try
     End Sub
 End Class
