@@ -330,7 +330,10 @@ Partial Public Class Terms
                 SqlStr.Append(" WHERE (TermID = {guid {" & Session("TermID").Trim & "}})")
             End If
 
-            ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), SqlStr.ToString)
+            If ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), SqlStr.ToString) < 0 Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Unable to update the term.') ; </script>")
+                Exit Sub
+            End If
 
             Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Data Updated Successfully.' ; </script>")
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Terms", "Modify", UpdateTermName)
