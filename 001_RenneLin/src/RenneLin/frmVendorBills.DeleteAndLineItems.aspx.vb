@@ -359,6 +359,7 @@ Partial Public Class frmVendorBills
                 End If
 
                 fp_DeleteVb()
+                If Not _vbDeleted Then Exit Sub
 
 
                 _sTemp = gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & _
