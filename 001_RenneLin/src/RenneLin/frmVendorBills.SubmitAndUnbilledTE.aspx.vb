@@ -398,11 +398,12 @@ Partial Public Class frmVendorBills
                     End If
                 Next
                 ' Unlike the image-button path, this has no empty check. With no row checked,
-                ' Remove gets -1 and throws, the empty Catch swallows it, and nothing is imported.
+                ' Remove gets -1 and throws, and the user is told that nothing was imported.
                 StrTEList = StrTEList.Remove(StrTEList.Length - 1, 1)
                 fp_fillItemReceivedFrmUnbilledTE(StrTEList)
             Catch ex As Exception
-
+                Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The selected time or expense records could not be imported.'); </script>")
+                Exit Sub
             End Try
         End If
         pnlfrmTE.Visible = False
