@@ -493,6 +493,8 @@ Namespace RenneLin
                             End If
                         End If
                     Catch oExcept As Exception
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(RenneLin.frmVendorBills), "Alert Message", "<script language=Javascript> alert('Unable to update the line item.'); </script>")
+                        Exit Sub
                     End Try
                 End If
                 fp_AddNew2EL(lb_IsSelectedItemPaid)
