@@ -145,11 +145,11 @@ Partial Public Class frmVendorBills
                         End If
                     Else
                         If ls_Activity <> txtActivity.Text.Trim Then
-                            If txtrate.Text <> 0 And txtrate.Text <> "Infinity" Then
+                            If IsNumeric(txtrate.Text) AndAlso txtrate.Text <> "Infinity" AndAlso CDbl(txtrate.Text) <> 0 Then
                                 If IsNumeric(CDec(txtrate.Text)) Then
                                     ls_Sub = ls_Sub & "TEBillRate = " & ControlHoursChecker.gf_ConvertNumToUSDecimal(CDec(txtrate.Text)) & ", "
                                 End If
-                            ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                            ElseIf txtrate.Text = "" OrElse (IsNumeric(txtrate.Text) AndAlso CDbl(txtrate.Text) = 0) Then
                                 ls_Sub = ls_Sub & "TEBillRate = 0 , "
                             End If
                         End If
@@ -243,11 +243,11 @@ Partial Public Class frmVendorBills
                         End If
                     Else
                         If ls_Activity <> txtActivity.Text.Trim Then
-                            If txtrate.Text <> 0 And txtrate.Text <> "Infinity" Then
+                            If IsNumeric(txtrate.Text) AndAlso txtrate.Text <> "Infinity" AndAlso CDbl(txtrate.Text) <> 0 Then
                                 If IsNumeric(CDec(txtrate.Text)) Then
                                     ls_Sub = ls_Sub & "TEBillRate = " & ControlHoursChecker.gf_ConvertNumToUSDecimal(CDec(txtrate.Text)) & ", "
                                 End If
-                            ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                            ElseIf txtrate.Text = "" OrElse (IsNumeric(txtrate.Text) AndAlso CDbl(txtrate.Text) = 0) Then
                                 ls_Sub = ls_Sub & "TEBillRate = 0 , "
                             End If
                         End If
