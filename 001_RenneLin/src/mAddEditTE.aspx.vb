@@ -388,7 +388,12 @@ Partial Public Class mAddEditTE
             End If
         End If
         obj_TimeEntry.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Employee WHERE EmployeeID='" & fp_SqlQuote(Session("gs_UserID").ToString) & "'", 0, 10, 10, False)
-        obj_TimeEntry.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Project WHERE ProjectID='" & fp_SqlQuote(Split(ddProjID.SelectedValue, " |. ")(0)) & "'", 0, 10, 10, False)
+        Dim objProjectTable As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Project WHERE ProjectID='" & fp_SqlQuote(Split(ddProjID.SelectedValue, " |. ")(0)) & "'", 0, 10, 10, False)
+        If objProjectTable Is Nothing OrElse objProjectTable.Rows.Count = 0 Then
+            Call Me.Page.ClientScript.RegisterClientScriptBlock(GetType(mAddEditTE), "Alert Message", "<script language=Javascript>alert('Please select a " & CStr(Session("gs_Project_CusLabels_0")) & ".') </script>")
+            Return False
+        End If
+        obj_TimeEntry.ProjectTable = objProjectTable
 
         If Session("gi_TEAllowDescriptionEdit") = True Then
             If txtTEDescription.Text <> String.Empty Then
