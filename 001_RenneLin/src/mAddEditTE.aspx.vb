@@ -569,9 +569,10 @@ Partial Public Class mAddEditTE
 
                 strQuery = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                 strQuery &= "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                strQuery &= "((BudgetActivity.BudgetID = '" & fp_SqlQuote(strBudgetID) & "'));"
+                strQuery &= "((BudgetActivity.BudgetID = '" & fp_SqlQuote(strBudgetID) & "') AND (EmployeeGroupDetail.EmployeeID = ?));"
 
                 cmdObj.CommandText = strQuery
+                cmdObj.Parameters.AddWithValue("@EmployeeID", obj_TimeEntry.EmployeeID & "")
 
                 drObj = cmdObj.ExecuteReader
 
