@@ -204,7 +204,7 @@ Partial Public Class TimeExpense_SimpleTE
                     Dim dt As DataTable = CType(Session("TcSTActivityTableAJAX"), DataTable)
 
                     If Not dt Is Nothing Then
-                        Dim dr As DataRow() = dt.Select("ID Like '" & oTimeEntry.ActivityID & " |. %'")
+                        Dim dr As DataRow() = dt.Select("ID Like '" & Replace(oTimeEntry.ActivityID, "'", "''") & " |. %'")
                         If Not dr Is Nothing AndAlso dr.Length > 0 Then
                             Dim splitChar As Array
                             If dr(0).ItemArray.Length = 2 Then
