@@ -343,4 +343,53 @@ Public Class TimeEntryTests
         Assert.Contains("The activity entered does not exist.", b.Html)
         Assert.Equal({"TEA1", "5"}, Site.Query("SELECT ActivityID, aHours * 1 FROM TimeEntry WHERE EmployeeID='TEV'").Rows(0).ItemArray.Select(Function(v) v.ToString()))
     End Sub
+
+    <Fact>
+    Public Sub SimpleTimeCardShowsAnEntryWithoutDescription()
+        Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, Status, StandardDayHours, StandardHours) VALUES ('TEND', 'EmpND', 'Active', 8, 40)")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, aHours) VALUES ('{7E000000-0000-0000-0000-000000000004}', 'TEND', 'TEP2', 'TEA2', '2026-01-13 00:00:00', 4)")
+        Dim b = OpenWeek("TEND")
+        Assert.Equal("4", Box(b, Row1 & "H2"))
+    End Sub
+
+    <Fact>
+    Public Sub SimpleTimeCardKeepsABudgetOnlyProjectToTheBudgetsGroup()
+        ' TEP3 takes time only from the employees of its budget TEB, listed there through group TEG (TE8 only).
+        Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, Status, StandardDayHours, StandardHours) VALUES ('TEOUT', 'EmpOut', 'Active', 8, 40)")
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, BudgetID, Use_EmpfromBudgetOnly) VALUES ('TEP3', 'TE Gamma', 'Active', 'Hourly', 'TEB', -1)")
+        Site.Query("INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES ('{7E000000-0000-0000-0000-000000000005}', 'TEG', 'TE8')")
+        Site.Query("INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EGID) VALUES ('{7E000000-0000-0000-0000-000000000006}', 'TEB', 'TEA1', 'TEG')")
+        Dim b = OpenWeek("TEOUT")
+        b.PostBack("lnkSave", "", Fields(Row1 & "txtProjectID", "TEP3", Row1 & "txtActivityID", "TEA1", Row1 & "H1", "3"))
+        Assert.Equal(0, Rows("EmployeeID='TEOUT'").Count)
+        Assert.Contains("You are not allowed to record time against this", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub SimpleTimeCardSubmitToASpecifiedEmployeeOpensTheSubmitForm()
+        ' TSS submits to a specified employee (SubmitTo 0) and is not shown the submit options (time card right 20 off).
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, SubmitTo, StandardDayHours, StandardHours) VALUES ('TSS', 'EmpS', 'Active', '0', 8, 40)")
+        Site.Query(Session.SecurityRows("TSS", 8, 20))
+        Dim b = Session.LoginWithSecurityOn(Site, "TSS")
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "TSS", "ddMonth", "1", "ddDay", "12", "ddYear", "2026"))
+        b.PostBack("lnkSave", "", Fields(Row1 & "txtProjectID", "TEP2", Row1 & "txtActivityID", "TEA1", Row1 & "H1", "3"))
+        b.PostBack("lnkSubmit")
+        Assert.EndsWith("TimeExpense/SubmitForm.aspx", b.Url)
+        Assert.Equal("0", Rows("EmployeeID='TSS'")(0)("ApprovalStatus").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub MobileAsksForAProjectBeforeSaving()
+        Login()
+        Dim b = Site.NewClient()
+        b.Get("Mobile/Default.aspx")
+        b.Click("bn_login", Fields("Txt_Userid", "TE4", "Txt_Passcode", "TE4"))
+        b.Get("Mobile/mAddEditTE.aspx")
+        b.Click("cmdSave", Fields("ddActID", "TEA1 |. Design |. B |. 0.0", "txtTEHours", "2"))
+        Assert.Contains("alert('Please select a Project.')", b.Html)
+    End Sub
 End Class
