@@ -224,7 +224,7 @@ Partial Public Class TimeExpense_SimpleEL
                 If Not Session("ExpenseTableAJAX") Is Nothing Then
                     Dim dtwithOutCompliance As DataTable = CType(Session("ExpenseTableAJAX"), DataTable)
                     If Not dtwithOutCompliance Is Nothing Then
-                        Dim findRows() As DataRow = dtwithOutCompliance.Select("ID Like '" & objELLog.ExpenseID & " |. %'")
+                        Dim findRows() As DataRow = dtwithOutCompliance.Select("ID Like '" & Replace(objELLog.ExpenseID, "'", "''") & " |. %'")
                         If Not findRows Is Nothing Then
                             If findRows.Length > 0 Then
                                 Dim strDescArray() As String
