@@ -523,7 +523,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
             PopulateRootLevel()
             fp_NewAccount()
         Catch ex As Exception
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ChartOfAccounts_ChartOfAccounts), "Alert Message", "<script language=Javascript> alert('" & ex.Message.ToString & "'); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ChartOfAccounts_ChartOfAccounts), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ex.Message.ToString) & "'); </script>")
         End Try
     End Sub
 
