@@ -322,7 +322,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
                 dbRcdSet = cmdCommand.ExecuteReader
                 Do While dbRcdSet.Read()
                     myArraylist.Add(dbRcdSet("AccountID"))
-                    sbApparentNodeList.Append("'" & dbRcdSet("AccountID") & "',")
+                    sbApparentNodeList.Append("'" & CStr(dbRcdSet("AccountID")).Replace("'", "''") & "',")
                 Loop
                 myCount = myCount + 1
                 dbRcdSet.Close()
