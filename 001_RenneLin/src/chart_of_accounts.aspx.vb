@@ -299,7 +299,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
                 End If
                 txtaccname.Focus()
             Catch ex As Exception
-
+                gp_ExceptionHandler(ex)
             End Try
         End If
     End Sub
@@ -580,6 +580,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
                 DDSubAcctOf.DataBind()
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
 
