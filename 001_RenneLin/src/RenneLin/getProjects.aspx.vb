@@ -59,7 +59,7 @@ Namespace RenneLin
 
             ' The text is needed both blank-checked and escaped before it can go into a RowFilter
             ' string.
-            If m_InputDataString.Trim = String.Empty Then
+            If m_InputDataString Is Nothing OrElse m_InputDataString.Trim = String.Empty Then
                 Exit Sub
             Else
                 ' RowFilter string literals are delimited by single quotes, so each one is
@@ -135,7 +135,7 @@ Namespace RenneLin
                 Dim jsonwriter As New Jayrock.Json.JsonTextWriter(MyBase.Response.Output)
                 jsonwriter.WriteStartArray()
 
-                For i As Int16 = 0 To m_DV1.Count - 1
+                For i As Integer = 0 To m_DV1.Count - 1
                     jsonwriter.WriteStartObject()
                     jsonwriter.WriteMember("ID")
                     Dim s As String
