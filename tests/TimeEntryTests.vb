@@ -392,4 +392,38 @@ Public Class TimeEntryTests
         b.Click("cmdSave", Fields("ddActID", "TEA1 |. Design |. B |. 0.0", "txtTEHours", "2"))
         Assert.Contains("alert('Please select a Project.')", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub SheetViewDeletingItsOnlyEntryClearsTheForm()
+        Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate, StandardDayHours, StandardHours) VALUES ('TED', 'EmpD', 'Active', 100, 50, 8, 40)")
+        Dim b = OpenSheet("TED")
+        b.Post(Fields("gridTE$ctl02$imgEdit.x", "1", "gridTE$ctl02$imgEdit.y", "1"))
+        b.PostBack("lnkDelete")
+        Assert.Equal(0, Rows("EmployeeID='TED'").Count)
+        Assert.Contains("No time entries for this selection.", b.Html)
+        Assert.Equal("", Box(b, "txtTEID"))
+    End Sub
+
+    <Fact>
+    Public Sub TimerKeepsThePasswordOutOfItsViewState()
+        Dim b = Login()
+        b.Get("TimeExpense/WbfrmTimer.aspx")
+        Dim state = Text.RegularExpressions.Regex.Match(b.Html, "id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value
+        Assert.DoesNotContain(Session.Password, Text.Encoding.UTF8.GetString(Convert.FromBase64String(state)), StringComparison.OrdinalIgnoreCase)
+    End Sub
+
+    <Fact>
+    Public Sub FindKeepsAnOrSearchToTheUsersOwnEntries()
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('TEF', 'EmpF', 'Active')")
+        Site.Query(Session.SecurityRows("TEF", 8, 4))
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours) VALUES ('{7EF00000-0000-0000-0000-000000000001}', 'TEG', 'TEFP1', '2026-01-14', 1, 1), ('{7EF00000-0000-0000-0000-000000000002}', 'TEF', 'TEFP2', '2026-01-14', 2, 2)")
+        Dim b = Session.LoginWithSecurityOn(Site, "TEF")
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Get("Wbfrm_Find.aspx?requestedBy=SV")
+        b.PostBack("cmdSearch", "", Fields("ddl_values", "ProjectID", "ckb_1", "on", "txt_keyword1", "TEFP1", "chk1", "Or", "ckb_2", "on", "txt_keyword2", "TEFP2"))
+        Assert.Contains(">TEFP2<", b.Html)
+        Assert.DoesNotContain(">TEFP1<", b.Html)
+    End Sub
 End Class
