@@ -563,6 +563,17 @@ Public Class SettingsTests
         b.PostBack("tv", "ec|0_0_0")
         Assert.Contains(">Nested.rpt<", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub WebUsers_RefreshListsAnEmployeeWhoUsesAnotherProduct()
+        Dim b = Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, IsSub) VALUES ('WP1', 'Other', 0)")
+        Site.Query("INSERT INTO WebUsers (EmployeeID, Misc1) VALUES ('WP1', 'WS2010P')")
+        b.Get("WebUserMaint.aspx")
+        Img(b, "ibtnRefresh")
+        b.PostBack("ddRows", fields:=Fields("ddRows", "50"))
+        Assert.Contains("<td>WP1</td>", b.Html)
+    End Sub
 End Class
 
 <CollectionDefinition("Settings")>

@@ -500,11 +500,11 @@ Namespace RenneLin
             Else
                 ''Modified 21-Oct-2006
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    ' For the "all" view, the list is rebuilt here with rows whose Misc1 is this
-                    ' product or NULL, ordered by EmployeeID.
-                    lstrNewSql = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID WHERE (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) ORDER BY Employee.EmployeeID "
+                    ' For the "all" view, the list is rebuilt here with every employee, joined to
+                    ' its row of this product if any, ordered by EmployeeID.
+                    lstrNewSql = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' ORDER BY Employee.EmployeeID "
                 Else
-                    lstrNewSql = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID=Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL);"
+                    lstrNewSql = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON (WebUsers.EmployeeID=Employee.EmployeeID AND WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "');"
                 End If
                 lrstWebUserList = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lstrNewSql, 0, 10, Session("MaximumRecords"), True)
                 Session("EmpDT") = lrstWebUserList
@@ -576,23 +576,23 @@ Namespace RenneLin
             ElseIf ddShowList.SelectedIndex = 2 Then
                 'Modified 21-Oct-2006
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) AND Employee.IsSub = -1 " & lstrSortList
+                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' WHERE Employee.IsSub = -1 " & lstrSortList
                 Else
-                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID=Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) AND Employee.IsSub = -1 " & lstrSortList
+                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON (WebUsers.EmployeeID=Employee.EmployeeID AND WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "') WHERE Employee.IsSub = -1 " & lstrSortList
                 End If
             ElseIf ddShowList.SelectedIndex = 1 Then
                 'Modified 21-Oct-2006
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) AND Employee.IsSub <> -1 " & lstrSortList
+                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' WHERE Employee.IsSub <> -1 " & lstrSortList
                 Else
-                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID=Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) AND Employee.IsSub <> -1 " & lstrSortList
+                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON (WebUsers.EmployeeID=Employee.EmployeeID AND WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "') WHERE Employee.IsSub <> -1 " & lstrSortList
                 End If
             ElseIf ddShowList.SelectedIndex = 0 Then
                 'Modified 21-Oct-2006
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
                     lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, (CASE WHEN WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' THEN - 1 ELSE 0 END) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND WebUsers.Misc1 = '" & fp_SqlText(Session("ProdCode")) & "' " & lstrSortList
                 Else
-                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID=Employee.EmployeeID WHERE  (WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "' OR WebUsers.Misc1 IS NULL) " & lstrSortList
+                    lstrSelectSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, iif(WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "',true,false) AS IsRenneLinUser FROM WebUsers RIGHT JOIN Employee ON (WebUsers.EmployeeID=Employee.EmployeeID AND WebUsers.Misc1='" & fp_SqlText(Session("ProdCode")) & "') " & lstrSortList
                 End If
             End If
 
