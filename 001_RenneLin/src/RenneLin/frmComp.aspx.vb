@@ -569,7 +569,7 @@ Partial Public Class frmComp
             cmbDDMonth.Visible = False
             cmbDDYear.Visible = False
         Else
-            fp_Save()
+            If Session.Item("AllowUpdate_Company") = True Then fp_Save()
         End If
 
     End Sub
@@ -964,7 +964,7 @@ Partial Public Class frmComp
     '-----------------------------------------------------------------------------------------------------------------
 
     Protected Sub lnkRemove_Click(sender As Object, e As System.EventArgs) Handles lnkRemove.Click
-        fp_RemoveLogo()
+        If Session.Item("AllowUpdate_Company") = True Then fp_RemoveLogo()
     End Sub
 
     '-----------------------------------------------------------------------------------------------------------------
