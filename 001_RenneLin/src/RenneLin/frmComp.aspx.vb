@@ -638,7 +638,7 @@ Partial Public Class frmComp
             l_sSql = "UPDATE Project SET MessageOnInvoice = '" & fp_SqlText(txtMsgOnInvoice.Text) & "';"
             gf_ExecuteQuery(Session.Item("cnGlobal"), l_sSql)
         Catch ex As Exception
-
+            Alert.Show("Message on invoice could not be applied to all records.")
         End Try
         conformationPanel.Style.Add("top", "550px")
         conformationPanel.Style.Add("left", "12px")
@@ -655,7 +655,7 @@ Partial Public Class frmComp
             l_sSql = "UPDATE Project SET MessageOnInvoice = '" & fp_SqlText(txtMsgOnInvoice.Text) & "' WHERE MessageOnInvoice ='' OR MessageOnInvoice IS NULL;"
             gf_ExecuteQuery(Session.Item("cnGlobal"), l_sSql)
         Catch ex As Exception
-
+            Alert.Show("Message on invoice could not be applied to all records.")
         End Try
         conformationPanel.Style.Add("top", "550px")
         conformationPanel.Style.Add("left", "12px")
@@ -925,6 +925,7 @@ Partial Public Class frmComp
             Catch ex As Exception
                 Dim exp As Exception
                 exp = ex
+                Alert.Show("The logo could not be saved.")
             End Try
             cmdRemove.Enabled = True
             lnkRemove.Enabled = True
@@ -1018,6 +1019,7 @@ Partial Public Class frmComp
         Catch ex As Exception
             Dim exp As Exception
             exp = ex
+            Alert.Show("The logo could not be removed.")
         Finally
             LogoPic.ImageUrl = ""
             l_CoDataAdapter.Dispose()
