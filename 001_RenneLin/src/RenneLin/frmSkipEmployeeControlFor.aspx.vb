@@ -86,7 +86,7 @@ Partial Class Project_frmSkipEmployeeControlFor
 
                     Dim ArrAllOptions As String = chk.SkinID.ToString
                     Dim ArrOption As String() = ArrAllOptions.Split(","c)
-                    If Session("ProjIdSelecte") <> "" Or Not Session("ProjIdSelecte") Is Nothing Then
+                    If Session("ProjIdSelecte") <> "" And Not Session("ProjIdSelecte") Is Nothing Then
 
                         If obj.fp_GetSpecificSecurity(CType(Session("cnGlobal"), OleDbConnection), CShort(ArrOption(0)), CShort(ArrOption(1)), 1, Session("ProjIdSelecte").ToString) = True Then
                             CType(chk, CheckBox).Checked = True
