@@ -1671,6 +1671,7 @@ Public Class SubmitForm
             End If
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
