@@ -261,7 +261,9 @@ Partial Class WebiReports_frmGlobalEmail
                                 If lstrTemp <> "" Then
                                     MyUserCred.Password = DoDecrypt(lstrTemp)
                                 End If
-                                SmtpMail.Credentials.GetCredential(strSMTPServer, intSMTPPort, "NTLM")
+                                If MyUserCred.UserName <> "" Then
+                                    SmtpMail.Credentials = MyUserCred
+                                End If
                             Case Else
                                 SmtpMail.UseDefaultCredentials = False
 
