@@ -426,4 +426,19 @@ Public Class TimeEntryTests
         Assert.Contains(">TEFP2<", b.Html)
         Assert.DoesNotContain(">TEFP1<", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub SheetViewKeepsOvertimeLeaveAtStandardRatesAfterOtherEntries()
+        ' With FRMTIMECARD_IGNORE_OT an overtime vacation entry takes the standard rates, also after other entries.
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate, EmpOTBillRate, EmpOTCostRate) VALUES ('TEL', 'EmpL', 'Active', 100, 50, 150, 75)")
+        Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('FRMTIMECARD_IGNORE_OT', 'True')")
+        Dim b = OpenSheet("TEL")
+        b.Post(Fields("gridTE$ctl02$imgEdit.x", "1", "gridTE$ctl02$imgEdit.y", "1"))
+        b.PostBack("lnkUpdate", "", Fields("txtaHours", "6"))
+        b.PostBack("NewLink")
+        b.PostBack("lnkSave", "", Fields("txtEmpProj2", "TEP2", "txtActivity", "GEN:VAC", "ddMonth2", "1", "ddDay2", "15", "ddYear2", "2026", "txtaHours", "3", "OvertimeCheckBox", "on"))
+        Site.Query("DELETE FROM BQSTable WHERE ParamName = 'FRMTIMECARD_IGNORE_OT'")
+        Assert.Equal({"100", "50", "-1"}, Values(Rows("EmployeeID='TEL' AND date(TEDate)='2026-01-15'")(0), "TEBillRate", "TECostRate", "TEOT"))
+    End Sub
 End Class

@@ -96,7 +96,6 @@ Partial Public Class TC1_AJAX
                 IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
             Else
                 IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
-                Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
             End If
 
 
