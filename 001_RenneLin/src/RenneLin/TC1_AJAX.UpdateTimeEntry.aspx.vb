@@ -151,7 +151,7 @@ Namespace RenneLin
                 fo_TE.StopTime = (Now.ToShortDateString & " " & Me.ddStopTime.SelectedItem.Text).ToString
 
                 If gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_START_STOP_B_HOURS_ONLY", "-1", False, "") Then
-                    Dim tHours As Double = Val(Me.txtTEHours.Text)
+                    Dim tHours As Double = Convert.ToDouble(gf_ConvertUSNumToGlobalDecimal(Me.txtTEHours.Text.Trim))
                     If tHours > 0 Then
                         fo_TE.StopTime = fo_TE.StartTime.AddHours(tHours)
                     End If
