@@ -449,11 +449,12 @@ Partial Public Class TC1_AJAX
         End If
 
 
-        ' A failed custom-field check only moves focus to txtOther1; the save below still runs.
+        ' A failed custom-field check moves focus to txtOther1 and stops the save.
         If Not fp_ValidateActivity_CustomFields(New TextBox() {txtOther1, txtOther2, txtOther3}, _
                           New String() {Session("Other1TypeAct").ToString, Session("Other2TypeAct").ToString, _
                                         Session("Other3TypeAct").ToString}) Then
             Call txtOther1.Focus()
+            Exit Sub
         End If
 
         ' Only one hours box may be shown. The hidden one copies the visible one so both hold the
