@@ -121,6 +121,7 @@ Partial Public Class TC1_AJAX
                 End If
 
                 lr_Command.CommandText = ls_SQL
+                lf_TotalHours = 0
                 If Not IsDBNull(lr_Command.ExecuteScalar) Then
                     lf_TotalHours = lr_Command.ExecuteScalar
                 End If
@@ -135,7 +136,7 @@ Partial Public Class TC1_AJAX
                 If lf_TotalHours > lf_StandardHours And (pActivityID <> Session("gs_DefaultGENVAC") And pActivityID <> Session("gs_DefaultGENSICK") And pActivityID <> Session("gs_DefaultGENHOL") And pActivityID <> Session("gs_DefaultGENCOMP")) Then
                     '--------------------------------------------------------------------
                     ' In week leave time added to this week put user over max hours
-                    If lf_TotalHours - pHours > lf_StandardHours Then
+                    If lf_TotalHours > lf_StandardHours Then
                         If ls_AutoOTCheck Then
                             _overtimeFlag = True
                         Else
