@@ -114,9 +114,8 @@ Partial Public Module ControlHoursChecker
                                 strDesc = ""
                             End If
                             strMessage = strMessage & "Database Connection String : " & strDesc & "<BR>"
-                            strMessage += "Error Message:-  " & ex.Message & "<BR>"
-                            strMessage += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                            strMessage += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                            strMessage += "Error Message:-  " & ex.Message & "<BR><BR><BR>"
+                            System.Diagnostics.Trace.TraceError(ex.ToString())
                             strDesc = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
                             HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(strMessage, strDesc, HttpContext.Current.Session("strAdminPage").ToString))
                             HttpContext.Current.Response.End()
@@ -146,9 +145,8 @@ Partial Public Module ControlHoursChecker
                             strDesc = ""
                         End If
                         strMessage = strMessage & "Database Connection String : " & strDesc & "<BR>"
-                        strMessage += "Error Message:-  " & oleEx.Message & "<BR>"
-                        strMessage += "Error Stack Trace :-  " & oleEx.StackTrace & "<BR>"
-                        strMessage += "Error Source :-  " & oleEx.Source & "<BR><BR><BR>"
+                        strMessage += "Error Message:-  " & oleEx.Message & "<BR><BR><BR>"
+                        System.Diagnostics.Trace.TraceError(oleEx.ToString())
                         strDesc = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
                         HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(strMessage, strDesc, HttpContext.Current.Session("strAdminPage").ToString))
                         HttpContext.Current.Response.End()
@@ -224,9 +222,8 @@ Partial Public Module ControlHoursChecker
                         strDesc = ""
                     End If
                     strMessage = strMessage & "Database Connection String : " & strDesc & "<BR>"
-                    strMessage += "Error Message:-  " & oleEx.Message & "<BR>"
-                    strMessage += "Error Stack Trace :-  " & oleEx.StackTrace & "<BR>"
-                    strMessage += "Error Source :-  " & oleEx.Source & "<BR><BR><BR>"
+                    strMessage += "Error Message:-  " & oleEx.Message & "<BR><BR><BR>"
+                    System.Diagnostics.Trace.TraceError(oleEx.ToString())
                     strDesc = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
                     HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(strMessage, strDesc, HttpContext.Current.Session("strAdminPage").ToString))
                     HttpContext.Current.Response.End()
@@ -247,9 +244,8 @@ Partial Public Module ControlHoursChecker
                         strDesc = ""
                     End If
                     strMessage = strMessage & "Database Connection String : " & strDesc & "<BR>"
-                    strMessage += "Error Message:-  " & ex.Message & "<BR>"
-                    strMessage += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                    strMessage += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                    strMessage += "Error Message:-  " & ex.Message & "<BR><BR><BR>"
+                    System.Diagnostics.Trace.TraceError(ex.ToString())
                     strDesc = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
                     HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(strMessage, strDesc, HttpContext.Current.Session("strAdminPage").ToString))
                     HttpContext.Current.Response.End()
