@@ -336,4 +336,16 @@ Public Class StartupTests
             Assert.Contains("Report_View.aspx", b.Html)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub HomeTodayAndMonthLeaveOutTomorrowAndNextMonth()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName) VALUES ('HOME4', 'Di', 'Day')")
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, aHours, TEDate, TEBillStatus) VALUES ('{6D0E7A4E-0000-4000-8000-000000000006}', 'HOME4', 'P1', 2, '" & Date.Today.AddDays(1).ToString("yyyy-MM-dd") & " 00:00:00', 'N'), ('{6D0E7A4E-0000-4000-8000-000000000007}', 'HOME4', 'P1', 4, '" & Date.Today.AddDays(1 - Date.Today.Day).AddMonths(1).ToString("yyyy-MM-dd") & " 00:00:00', 'P')")
+        b.Get("Home.aspx")
+        b.PostBack("ddEmployeeID", "", Fields("ddEmployeeID", "HOME4"))
+        Assert.Contains("<tr><td>Today</td><td align='center'>0.00</td><td align='center'>0.00</td>", b.Html)
+        Assert.Contains("<tr><td>Month</td><td align='center'>0.00</td>", b.Html)
+        Site.Query("DELETE FROM TimeEntry WHERE EmployeeID='HOME4'; DELETE FROM Employee WHERE EmployeeID='HOME4'")
+    End Sub
 End Class

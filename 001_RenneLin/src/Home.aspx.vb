@@ -240,7 +240,7 @@ Public Class Home
                 strSummary &= "<td title='Nonbillable Hours'>Nonbillable(H)</td>"
                 strSummary &= "<td>Time</td><td title='Billable Expense'>Billable</td>"
                 strSummary &= "<td title='Nonbillable Expense Amount'>Non-Billable</td></tr>"
-                strSummary &= "<tr><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " TEBill=-1", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " TEBill=0", "TimeSummary") & "</td><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " ELBillable=-1", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " ELBillable=0", "ExpenseSummary") & "</td></tr>"
+                strSummary &= "<tr><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " TEBill=-1", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " TEBill=0", "TimeSummary") & "</td><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " ELBillable=-1", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), Session("gs_UserID"), " ELBillable=0", "ExpenseSummary") & "</td></tr>"
                 sd = DateAdd("d", 0 - Weekday(dtNow) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, "")), dtNow)
                 ed = sd.AddDays(6)
 
@@ -248,9 +248,9 @@ Public Class Home
 
                 strSummary &= "<tr><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " TEBill=-1", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " TEBill=0", "TimeSummary") & "</td><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " ELBillable=-1", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, Session("gs_UserID"), " ELBillable=0", "ExpenseSummary") & "</td></tr>"
 
-                dtNow = Now()
+                dtNow = Today
                 sd = DateAdd("D", -1 * DatePart("D", dtNow, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dtNow)
-                ed = sd.AddMonths(1)
+                ed = sd.AddMonths(1).AddSeconds(-1)
                 strSummary &= "<tr><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " TEBill=-1", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " TEBill=0", "TimeSummary") & "</td><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " ELBillable=-1", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, Session("gs_UserID"), " ELBillable=0", "ExpenseSummary") & "</td></tr></table>"
 
             Else
@@ -285,7 +285,7 @@ Public Class Home
                 strSummary &= "<tr style='font-size:small; text-align:center; '><td></td>"
                 strSummary &= "<td title='Billed Hours'><u>Billed</u></td><td title='Unbilled Hours'><u>Unbilled</u></td>"
                 strSummary &= "<td></td><td title='Billed Expense'><u>Billed</u></td><td title='Unbilled Expense'><u>Unbilled</u></td></tr>"
-                strSummary &= "<tr><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") & "</td><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.AddSeconds(1), dtNow.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " ELBilled='N'", "ExpenseSummary") & "</td></tr>"
+                strSummary &= "<tr><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") & "</td><td>Today</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(dtNow.Date, dtNow.Date.AddHours(23).AddMinutes(59).AddSeconds(59), ddEmployeeID.SelectedValue, " ELBilled='N'", "ExpenseSummary") & "</td></tr>"
 
                 Dim sd As Date = DateAdd("d", 0 - Weekday(dtNow) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, "")), dtNow)
                 Dim ed As Date = sd.AddDays(6)
@@ -293,9 +293,9 @@ Public Class Home
 
                 strSummary &= "<tr><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") & "</td><td>Bi-Weekly</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd.AddDays(-7), ed, ddEmployeeID.SelectedValue, " ELBilled='N'", "ExpenseSummary") & "</td></tr>"
 
-                dtNow = Now()
+                dtNow = Today
                 sd = DateAdd("D", -1 * DatePart("D", dtNow, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dtNow)
-                ed = sd.AddMonths(1)
+                ed = sd.AddMonths(1).AddSeconds(-1)
                 strSummary &= "<tr><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " TEBillStatus='N'", "TimeSummary") & "</td><td>Month</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " ELBilled='P'", "ExpenseSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(sd, ed, ddEmployeeID.SelectedValue, " ELBilled='N'", "ExpenseSummary") & "</td></tr></table>"
 
 
