@@ -320,10 +320,8 @@ Public Class frmStartupOptions
         Catch ex As Exception
             Dim Str As String
             Str = "Web Suite encountered problem when trying to open your database.<BR><BR>"
-            Str = Str + "Database Connection String : " + HttpContext.Current.Session("gs_ConnectString").ToString().Replace(HttpContext.Current.Session("gs_saPWD").ToString(), "*****").Replace(HttpContext.Current.Session("Password").ToString(), "*****") & "<BR>"
-            Str = Str + "Error Message:-  " & ex.Message & "<BR>"
-            Str = Str + "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-            Str = Str + "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+            Str = Str + "Error Message:-  " & ex.Message & "<BR><BR><BR>"
+            System.Diagnostics.Trace.TraceError(ex.ToString())
             Dim strSolution As String = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
 
             HttpContext.Current.Response.Write(ControlHoursChecker.gf_BuildHTMLErrMsg(Str, strSolution, ""))
