@@ -66,7 +66,7 @@ Public Class ServerEngines_ActEngine
         m_InputDataString = Request.QueryString("ids")
 
 
-        If m_InputDataString.Trim = String.Empty Then
+        If m_InputDataString Is Nothing OrElse m_InputDataString.Trim = String.Empty Then
             Exit Sub
         Else
             ' RowFilter wraps the text in single quotes, so each quote is doubled: "O'B" becomes
@@ -128,7 +128,7 @@ Public Class ServerEngines_ActEngine
             jsonwriter = New Jayrock.Json.JsonTextWriter(MyBase.Response.Output)
             jsonwriter.WriteStartArray()
 
-            For i As Int16 = 0 To m_DV1.Count - 1
+            For i As Integer = 0 To m_DV1.Count - 1
                 jsonwriter.WriteStartObject()
                 jsonwriter.WriteMember("ID")
                 Dim s As String
