@@ -125,7 +125,7 @@ Public Class ServerEngines_ExpEngine
             jsonwriter.WriteStartArray()
 
             ' Rows come out in the view's order; no Sort is set.
-            For i As Int16 = 0 To m_DV1.Count - 1
+            For i As Integer = 0 To m_DV1.Count - 1
                 jsonwriter.WriteStartObject()
                 jsonwriter.WriteMember("ID")
                 Dim s As String
