@@ -64,7 +64,7 @@ Partial Public Class ServerEnginesRpt_getProjects
         jWriter.WriteStartArray()
 
         '-- Populate with the records filtered by the ID sent up from the main Screen
-        Dim iloop As Short
+        Dim iloop As Integer
         Dim iPipe As String
         For iloop = 0 To m_DV1.Count - 1
 
