@@ -419,7 +419,6 @@ Partial Public Class WebiTimer
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
         Else
             IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False
-            Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = False
         End If
 
         Dim TimeEntry As DORVEDOR_TimeEntry.TimeEntry
@@ -478,7 +477,7 @@ Partial Public Class WebiTimer
         If txtBR.Text <> "" Then TimeEntry.BillRate = gf_ConvertUSNumToGlobalDecimal(txtBR.Text)
         If txtCR.Text <> "" Then TimeEntry.CostRate = gf_ConvertUSNumToGlobalDecimal(txtCR.Text)
 
-        TimeEntry.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = CBool(Session.Item("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL"))
+        TimeEntry.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = IGNORE_OTRatesFor_COMP_VAC_SICK_HOL
 
         TimeEntry.aHours = gf_ConvertUSNumToGlobalDecimal(txtTime.Text)
 
