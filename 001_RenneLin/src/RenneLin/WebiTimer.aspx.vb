@@ -890,7 +890,7 @@ Partial Public Class WebiTimer
     End Sub
 
     Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        If Session("gs_UserID") <> "" And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
             If Session("giTimerEmpData") = False Then
                 txtempproj2.Text = CStr(Session("gs_UserID"))
                 txtempproj2.ReadOnly = True
@@ -923,7 +923,7 @@ Partial Public Class WebiTimer
     End Function
 
     Private Sub fp_LogTime()
-        If Session("gs_UserID") <> "" And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
             If Session("giTimerEmpData") = False Then
                 txtempproj2.Text = CStr(Session("gs_UserID"))
             End If
