@@ -339,7 +339,7 @@ Partial Public Class TC1_AJAX
             txtEmpProj.Text = sPref(1)
         End If
 
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
             If Session("giTERUDNUrTEs") = False Then
                 ' this prevents users form clicking the BACK button and returning to the first record
                 '     instead of the record they were on prior to drilling down to edit and view details.
