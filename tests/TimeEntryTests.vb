@@ -441,4 +441,20 @@ Public Class TimeEntryTests
         Site.Query("DELETE FROM BQSTable WHERE ParamName = 'FRMTIMECARD_IGNORE_OT'")
         Assert.Equal({"100", "50", "-1"}, Values(Rows("EmployeeID='TEL' AND date(TEDate)='2026-01-15'")(0), "TEBillRate", "TECostRate", "TEOT"))
     End Sub
+
+    <Fact>
+    Public Sub TimerKeepsOvertimeLeaveAtStandardRatesAfterOtherEntries()
+        ' With FRMTIMECARD_IGNORE_OT an overtime vacation entry takes the standard rates, also after other entries.
+        Dim b = Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate, EmpOTBillRate, EmpOTCostRate) VALUES ('TEM', 'EmpM', 'Active', 100, 50, 150, 75)")
+        Site.Query("INSERT OR REPLACE INTO BQSTable (ParamName, ParamValue) VALUES ('FRMTIMECARD_IGNORE_OT', 'True')")
+        b.Get("TimeExpense/WbfrmTimer.aspx")
+        Dim entry = Fields("txtempProj", "TEP2", "txtempproj2", "TEM", "txtActivity", "TEA2", "txtStartTime", "9:00:00 AM", "ddMonth", "1", "ddDay", "26", "ddYear", "2026", "txtTime", "2", "chkOT", "on")
+        b.PostBack("lnkLog", "", entry)
+        entry("txtActivity") = "GEN:VAC"
+        entry("ddDay") = "27"
+        b.PostBack("lnkLog", "", entry)
+        Site.Query("DELETE FROM BQSTable WHERE ParamName = 'FRMTIMECARD_IGNORE_OT'")
+        Assert.Equal({"100", "50", "-1"}, Values(Rows("EmployeeID='TEM' AND date(TEDate)='2026-01-27'")(0), "TEBillRate", "TECostRate", "TEOT"))
+    End Sub
 End Class
