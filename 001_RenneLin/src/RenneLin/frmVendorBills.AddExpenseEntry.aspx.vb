@@ -21,7 +21,7 @@ Partial Public Class frmVendorBills
     ''' Adds or updates the ExpenseLog entry for the vendor bill whose ID is in
     ''' Session("ls_GridVBGuid"). If that bill already has an entry, an UPDATE is built, run and the
     ''' method exits. Otherwise a new row is filled through the data adapter and inserted. Any
-    ''' exception is swallowed by the outer Catch, and then nothing is saved.
+    ''' exception is passed on to the caller, and then nothing is saved.
     ''' </summary>
     Private Sub fp_AddNew2EL(Optional ByVal lb_IsEntryBilled As Boolean = False)
         Dim ls_exhid As String = String.Empty
@@ -178,14 +178,14 @@ Partial Public Class frmVendorBills
 
 
                     ' ELCost is written inline through gf_ConvertNumToUSDecimal so the decimal
-                    ' separator is fixed. Rate text that CDbl cannot convert throws here, and the
-                    ' outer Catch ends the save.
-                    If CDbl(txtrate.Text) <> 0 And txtrate.Text <> "Infinity" Then
+                    ' separator is fixed. An empty rate is stored as 0; other rate text that is not
+                    ' a number leaves ELCost as it is.
+                    If IsNumeric(txtrate.Text) AndAlso txtrate.Text <> "Infinity" AndAlso CDbl(txtrate.Text) <> 0 Then
                         If IsNumeric(CDec(txtrate.Text)) = True Then
                             strCheckQuery = strCheckQuery + "ELCost = " & gf_ConvertNumToUSDecimal(CStr(CDec(txtrate.Text))) & ", "
                         End If
 
-                    ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                    ElseIf txtrate.Text = "" OrElse (IsNumeric(txtrate.Text) AndAlso CDbl(txtrate.Text) = 0) Then
                         strCheckQuery = strCheckQuery + "ELCost = 0 , "
                     End If
 
@@ -265,6 +265,7 @@ Partial Public Class frmVendorBills
                         strCheckQuery = strCheckQuery & "Other2 = '" & fp_getELMarkup("Other2", "Expense", "ExpID", txtActivity.Text) & "', "
                         strCheckQuery = strCheckQuery & "Other3 = '" & fp_getELMarkup("Other3", "Expense", "ExpID", txtActivity.Text) & "', "
                     End If
+                    strCheckQuery = strCheckQuery & "ELDate = " & ls_VBdate & ", "
                     ' LastUpdated is stored in UTC.
                     strCheckQuery = strCheckQuery & "LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     ' For JET the braced GUID gets quotes here. For the other providers the value
@@ -283,12 +284,12 @@ Partial Public Class frmVendorBills
                     lo_UpdateParams.Add(New OleDbParameter("@ExpID", txtActivity.Text))
 
 
-                    If CDbl(txtrate.Text) <> 0 And txtrate.Text <> "Infinity" Then
+                    If IsNumeric(txtrate.Text) AndAlso txtrate.Text <> "Infinity" AndAlso CDbl(txtrate.Text) <> 0 Then
                         If IsNumeric(CDec(txtrate.Text)) = True Then
                             strCheckQuery = strCheckQuery + "ELCost = " & gf_ConvertNumToUSDecimal(CStr(CDec(txtrate.Text))) & ", "
                         End If
 
-                    ElseIf CDbl(txtrate.Text) = 0 Or txtrate.Text = "" Then
+                    ElseIf txtrate.Text = "" OrElse (IsNumeric(txtrate.Text) AndAlso CDbl(txtrate.Text) = 0) Then
                         strCheckQuery = strCheckQuery + "ELCost = 0 , "
                     End If
 
@@ -351,6 +352,7 @@ Partial Public Class frmVendorBills
                         strCheckQuery = strCheckQuery & "Other2 = '" & fp_getELMarkup("Other2", "Expense", "ExpID", txtActivity.Text) & "', "
                         strCheckQuery = strCheckQuery & "Other3 = '" & fp_getELMarkup("Other3", "Expense", "ExpID", txtActivity.Text) & "', "
                     End If
+                    strCheckQuery = strCheckQuery & "ELDate = " & ls_VBdate & ", "
                     strCheckQuery = strCheckQuery & "LastUpdated = '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
                     strCheckQuery = strCheckQuery & " WHERE ELID =" & Session("ls_GridGuid").ToString & ";"
                 End Select
@@ -376,6 +378,7 @@ Partial Public Class frmVendorBills
                     Exit Sub
 
                 Catch ex As Exception
+                    Throw
                 End Try
 
             Else
@@ -388,7 +391,7 @@ Partial Public Class frmVendorBills
             dsDataRow("ELDescription") = TxtDescription.Text
 
             ' ELCost and ELUnits are assigned as text, and the DataRow converts them to the column
-            ' type. Non-numeric text throws, and the outer Catch stops the insert.
+            ' type. Non-numeric text throws, and the error is passed on before the insert.
             dsDataRow("ELCost") = txtrate.Text
 
             dsDataRow("ELBillable") = IIf(chkBillable.Checked = True, -1, 0)
@@ -530,6 +533,7 @@ Partial Public Class frmVendorBills
             Call HideControls("Hide Edit Panel")
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
