@@ -104,6 +104,7 @@ Partial Public Class frmVendorBills
             VendorBillID = ControlHoursChecker.gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & Replace(txtBillNo.Text, "'", "''") & "';", Session("cnGlobal"))
             fp_fillGrid(VendorBillID, 0)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
