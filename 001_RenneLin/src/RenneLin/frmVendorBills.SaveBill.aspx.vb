@@ -184,10 +184,11 @@ Partial Class frmVendorBills
                         ls_Sql = ls_Sql & " WHERE BillNumber = ?;"
                     End If
                     ' The permission check runs after the SQL is built but before anything is
-                    ' executed; a refusal also clears the memo box.
+                    ' executed; a refusal also clears the memo box and ends the save.
                     If Session("giVB_AllowUpdate") = False Then
                         Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('You do not have permission to Update Record, Please contact your System Administrator.'); </script>")
                         txtMemo.Text = ""
+                        blnIsClosed = True
                         Exit Sub
                     End If
                     ' OLE DB binds "?" by position and ignores names, so these values must follow
@@ -225,6 +226,7 @@ Partial Class frmVendorBills
                     End If
                     If Session("giVB_AllowAddNew") = False Then
                         Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('You do not have  permission to Add New record, Please contact your System Administrator.'); </script>")
+                        blnIsClosed = True
                         Exit Sub
                     End If
                     ' Positional binding again: BillNumber, VendorID, BillMemo and BillRef fill
@@ -246,6 +248,8 @@ Partial Class frmVendorBills
                 End If
             End If ' end duplicate check end now
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('Unable to save the vendor bill.'); </script>")
+            blnIsClosed = True
         End Try
 
     End Sub
