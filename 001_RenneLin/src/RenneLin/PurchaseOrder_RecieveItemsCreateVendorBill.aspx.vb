@@ -706,9 +706,10 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
         Dim lsBillableStatus As String
         Try
             lsSQLcmd = ""
-            lsSQLcmd = "Select " & returnField & " from " & tbl & " where " & pID & "='" & value & "'"
+            lsSQLcmd = "Select " & returnField & " from " & tbl & " where " & pID & "='" & Replace(value, "'", "''") & "'"
             lsBillableStatus = gf_ExecuteQueryScalar(lsSQLcmd, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         Catch exc As Exception
+            Throw
         End Try
         Return lsBillableStatus
     End Function
