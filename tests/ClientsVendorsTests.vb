@@ -416,4 +416,26 @@ Public Class ClientsVendorsTests
         ClickImage(b, "cmdSave", "ddMonth", "3", "ddday", "4", "ddYear", "2026")
         Assert.Equal("2026-03-04", Value("SELECT date(TEDate) FROM TimeEntry WHERE EmployeeID='T11B5'"))
     End Sub
+
+    <Fact>
+    Public Sub VendorBillExpenseLineEditedTakesTheNewBillDate()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B7", "Dating expense vendor")
+        NewBill(b, "T11B7", {"T11MIL", "120", "E"})
+        b.PostBack(RowLink(b, "gridVendorBills", "T11MIL", "Select"))
+        ClickImage(b, "cmdSave", "ddMonth", "3", "ddday", "4", "ddYear", "2026")
+        Assert.Equal("2026-03-04", Value("SELECT date(ELDate) FROM ExpenseLog WHERE EmployeeID='T11B7'"))
+    End Sub
+
+    <Fact>
+    Public Sub VendorBillOfAUserWithoutAddNewRightIsRefusedAndNoLineIsSaved()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("T11B8", "Unadded vendor")
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('T11NA', 'No add', 'Active')")
+        Site.Query(Session.SecurityRows("T11NA", 46, 2))
+        Dim u = Session.LoginWithSecurityOn(Site, "T11NA")
+        NewBill(u, "T11B8", {"T11DES", "3", "S"})
+        Assert.Contains("permission to Add New record", u.Html)
+        Assert.Equal("0", Value("SELECT COUNT(*) FROM TimeEntry WHERE EmployeeID='T11B8'"))
+    End Sub
 End Class
