@@ -234,8 +234,9 @@ Partial Public Class GlobalSettings
                     Dim strSMTPAuthType As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
                     If (strSMTPAuthType <> "") Then
                         Dim objCredentials As New System.Net.NetworkCredential
-                        ' 1 sends without credentials and 3 uses the process's default
-                        ' credentials. Any other code uses the stored user name and password.
+                        ' 1 sends without credentials and 3 uses the stored user name and password, or
+                        ' the process's default credentials when no user name is stored. Any other code
+                        ' uses the stored user name and password.
                         Select Case UCase(strSMTPAuthType)
                             Case "1"
                                 objMail.UseDefaultCredentials = False
@@ -252,7 +253,9 @@ Partial Public Class GlobalSettings
                                     ' The stored password is passed through DoDecrypt before use.
                                     objCredentials.Password = DoDecrypt(sMecheanism)
                                 End If
-                                objMail.Credentials.GetCredential(sMailHost, CInt(sPortNo), "NTLM")
+                                If objCredentials.UserName <> "" Then
+                                    objMail.Credentials = objCredentials
+                                End If
                             Case Else
                                 objMail.UseDefaultCredentials = False
                                 sSQL = "SMTPUSERNAME"
