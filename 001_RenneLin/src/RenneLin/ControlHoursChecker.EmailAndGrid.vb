@@ -154,7 +154,9 @@ Partial Public Module ControlHoursChecker
                             If strValue <> "" Then
                                 credential.Password = DoDecrypt(strValue)
                             End If
-                            smtp.Credentials.GetCredential(strHost, CInt(strPort), "NTLM")
+                            If credential.UserName <> "" Then
+                                smtp.Credentials = credential
+                            End If
                         ' Any auth type other than 1 or 3 sends the stored user name and decrypted
                         ' password.
                         Case Else
