@@ -583,4 +583,18 @@ Public Class BillingTests
         b.PostBack("lnkUpdate", "", Fields("DDAcctype", "1"))
         Assert.Equal({"BL200|1", "BL210|1"}, Q("SELECT AccountID || '|' || AccountTypeID FROM AccountList WHERE AccountID IN ('BL200', 'BL210') ORDER BY AccountID").Cast(Of DataRow).Select(Function(r) r(0).ToString()))
     End Sub
+
+    ' A vendor bill submitted by SUPERVISOR to the employee manager goes to the vendor's manager, as a submit to the client manager does.
+    <Fact>
+    Public Sub VendorBillSubmittedToTheEmployeeManagerBySupervisorGoesToTheVendorsManager()
+        Dim b = Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub, EmpManager) VALUES ('BLV2', 'Managed', 'Active', -1, 'BLE1')")
+        Site.Query("INSERT INTO VendorBill (VendorBillID, BillNumber, BillDate, BillDueDate, VendorID, BillMemo, BillRef) VALUES ('{BBBBBBBB-4444-0000-0000-000000000003}', 'BLVB3', '2026-12-01', '2026-12-01', 'BLV2', '', '')")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        b.PostBack("LnkBtnViewVB")
+        b.PostBack("txtBillNo", "", Fields("txtBillNo", "BLVB3"))
+        b.PostBack("lnkSubmit")
+        b.PostBack("lnkOK", "", Fields("Submit", "rbEmpManager"))
+        Assert.Equal({"1", "BLE1"}, Q("SELECT ApprovalStatus, ApprovedBy FROM VendorBill WHERE BillNumber = 'BLVB3'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
 End Class

@@ -1599,7 +1599,7 @@ Public Class SubmitForm
                                 lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", conn)
                             End If
                             If lsApprovedEmp.Trim = "" Or Session("gs_UserID").ToUpper = "SUPERVISOR" Then
-                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", conn)
+                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & SqlText(Trim(l_strVendorID)) & "';", CType(conn, OleClient.OleDbConnection))
                             End If
 
                         End If
