@@ -140,15 +140,15 @@ Public Class ServerEngines_ActEngine
                 jsonwriter.WriteValue(s)
                 jsonwriter.WriteEndObject()
 
-                ' The cap is checked after the row is written. With no session value, rows 0
-                ' through 30 go out (31 entries); with a value N, up to N + 2. A comparison that
-                ' throws is ignored and the loop carries on.
+                ' The cap is checked after the row is written, so the loop stops after index
+                ' NOOFAJAXRECORDS (29 with no session value): 30 entries with the default 29.
+                ' A comparison that throws is ignored and the loop carries on.
                 Try
                     If Session("NOOFAJAXRECORDS") Is Nothing Then
-                        If i > 29 Then
+                        If i >= 29 Then
                             Exit For
                         End If
-                    ElseIf i > Session("NOOFAJAXRECORDS") Then
+                    ElseIf i >= Session("NOOFAJAXRECORDS") Then
                         Exit For
                     End If
                 Catch ex As Exception

@@ -139,14 +139,14 @@ Public Class ServerEngines_ExpEngine
                 jsonwriter.WriteEndObject()
 
                 ' The limit test follows the write. Without NOOFAJAXRECORDS this stops after index
-                ' 30, giving 31 entries. A session value that cannot be compared throws, the Try
+                ' 29, giving 30 entries. A session value that cannot be compared throws, the Try
                 ' ignores it, and no limit applies.
                 Try
                     If Session("NOOFAJAXRECORDS") Is Nothing Then
-                        If i > 29 Then
+                        If i >= 29 Then
                             Exit For
                         End If
-                    ElseIf i > Session("NOOFAJAXRECORDS") Then
+                    ElseIf i >= Session("NOOFAJAXRECORDS") Then
                         Exit For
                     End If
                 Catch ex As Exception
