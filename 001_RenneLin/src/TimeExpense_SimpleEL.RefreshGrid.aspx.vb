@@ -162,7 +162,7 @@ Partial Public Class TimeExpense_SimpleEL
                 'CONDITION:
                 'TEST TO SEE IF THE GROUP BY HAS CHANGED
                 '
-                If ls_CurrGrp = ls_GrpFldReset And CDate(ls_CurrDateGrp) > CDate(ls_DateReset) Then
+                If lr_Row IsNot Nothing AndAlso Not IsDBNull(ldt.Rows(li_LoopCounter).Item("GrpFld")) AndAlso ls_CurrGrp = ls_GrpFldReset And CDate(ls_CurrDateGrp) > CDate(ls_DateReset) Then
 
                     ' the locator is right so add to total
                     'add to total due to locator, not to just group by
@@ -374,7 +374,7 @@ Partial Public Class TimeExpense_SimpleEL
                                     If IsExpenseIDValid(dr10.Item("ExpID")) = True And IsProjectIDValid(dr10.Item("ProjectID")) = True Then
                                         'Check to see if the record already exists
 
-                                        lds_FoundRows = dtNew.Select("ProjectID = '" & dr10.Item("ProjectID") & "' AND ExpID = '" & dr10.Item("ExpID") & "' AND ELDescription = '" & gf_CleanString(dr10.Item("ELDescription")) & "'")
+                                        lds_FoundRows = dtNew.Select("ProjectID = '" & CStr(dr10.Item("ProjectID")).Replace("'", "''") & "' AND ExpID = '" & CStr(dr10.Item("ExpID")).Replace("'", "''") & "' AND ELDescription = '" & gf_CleanString(dr10.Item("ELDescription")) & "'")
 
 
                                         If lds_FoundRows.Length = 0 Then
