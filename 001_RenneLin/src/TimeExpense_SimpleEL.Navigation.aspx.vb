@@ -286,9 +286,10 @@ Partial Public Class TimeExpense_SimpleEL
     Protected Function IsProjectIDValid(ByVal pProjID As String) As Boolean
         Dim foundRows() As DataRow
         Try
-            ' Same prefix rule as the expense check, against the ID-first project table loaded in
-            ' gridPostBack.
-            foundRows = CType(Session("ELSTProjectTableAJAX"), DataTable).Select("ID LIKE '" & Replace(pProjID, "'", "''") & "%'")
+            ' This matches the whole ID, either alone or followed by the " |. " name separator, so
+            ' "10" is not accepted when only a project "100" exists, in the ID-first project table
+            ' loaded in gridPostBack.
+            foundRows = CType(Session("ELSTProjectTableAJAX"), DataTable).Select("ID = '" & Replace(pProjID, "'", "''") & "' OR ID LIKE '" & Replace(pProjID, "'", "''") & " |. %'")
             If Not foundRows Is Nothing AndAlso foundRows.Length > 0 Then
                 Return True
             Else
