@@ -150,7 +150,7 @@ Partial Class TimeExpense_SimpleEL
         ' empty and goes to SubmitForm.aspx.
         If Session("gi_ELShowSubmitoptionswhensubmitingExpense") = False Then
             DState = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(txtEmpProj.Text.Trim, "'", "''") & "';", Session("cnGlobal"))
-            If DState <> "" And DState <> "0" Then
+            If DState <> "" Then
                 Select Case DState
                     Case "1"
                         DState = "CM"
