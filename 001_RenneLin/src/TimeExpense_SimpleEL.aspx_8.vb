@@ -20,7 +20,7 @@ Partial Public Class TimeExpense_SimpleEL
         'Sets Session value to true if the 16th Custom Label is set for Project and also the Project is marked as Project Controlled
         If (Not Session("SEL_TempProjectID_PC") Is Nothing) Then Session("UseProjectCtrl") = gf_IsProjectControlON(Session("SEL_TempProjectID_PC").ToString().Trim(), CType(Session("cnGlobal"), OleDbConnection))
 
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
             If Session("giELReadAllEmpData") = False Then
                 If Session("gi_ELAllow_RUD_EmpMNGR") = True Then
                     'show the employee id textbox if manager can read update etc.
@@ -45,7 +45,7 @@ Partial Public Class TimeExpense_SimpleEL
         myEEID = System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(txtEmpProj.Text))
         myPID = ""
 
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
             Dim ssql As String = "SELECT isSub FROM Employee WHERE EmployeeID='" & Replace(txtEmpProj.Text, "'", "''") & "';"
             Dim tempSub As String
 
