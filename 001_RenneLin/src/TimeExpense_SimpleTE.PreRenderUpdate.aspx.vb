@@ -19,7 +19,7 @@ Partial Public Class TimeExpense_SimpleTE
         End If
         ' A blank user and the SUPERVISOR account skip the employee lock and the view lookup
         ' below.
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
             If Session("giTERUDNUrTEs") = False Then
                 ' Managers may pick another employee; everyone else is fixed to their own user ID.
                 If Session("gi_TEAllow_RUD_EmpMNGR") = True Then
@@ -45,7 +45,7 @@ Partial Public Class TimeExpense_SimpleTE
         strEmpMNGR_EmpID = HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(txtEmpProj.Text))
         strEmpMNGR_ProjectID = ""
 
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
             ' isSub of 0 selects the employee view and any other value the vendor view; no result
             ' leaves the current selection.
             Dim strQuery As String = "SELECT isSub FROM Employee WHERE EmployeeID='" & Replace(txtEmpProj.Text, "'", "''") & "';"
