@@ -728,7 +728,7 @@ Proc_Exit:
         '   Exit this procedure if Expense Log has an error CheckforExpenseLogErrors as well
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
 
-        If Session("AllowNegTE") = False And (CType(pUnits, Double) < 0 Or CType(pUnits, Double) < 0) Then
+        If Session("AllowNegTE") = False And (CType(pUnits, Double) < 0 Or (pCost <> "" AndAlso CType(gf_ConvertUSNumToGlobalDecimal(pCost), Double) < 0)) Then
             Return False
         ElseIf rtnMessage <> "" Then
             Return False
@@ -898,7 +898,7 @@ Proc_Exit:
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
         '   Exit this procedure if Expense Log has an error CheckforExpenseLogErrors as well
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
-        If Session("AllowNegTE") = False And (CType(pUnits, Double) < 0 Or CType(pUnits, Double) < 0) Then
+        If Session("AllowNegTE") = False And (CType(pUnits, Double) < 0 Or (pCost <> "" AndAlso CType(gf_ConvertUSNumToGlobalDecimal(pCost), Double) < 0)) Then
             Return False
         ElseIf rtnMessage <> "" Then
             Return False
