@@ -230,6 +230,39 @@ Public Class ExpenseTests
         b.PostBack("lnkSave", "", Fields("UnitsAmount", "optAmount", G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "A0"), "-20", G(0, "A1"), "40"))
         Assert.Equal({"1|40"}, Rows("SELECT ELUnits, ELCost FROM ExpenseLog WHERE EmployeeID = 'EL10'"))
     End Sub
+
+    <Fact>
+    Public Sub ExpenseLogShowsAnEntrySavedOnAProjectWithAnApostrophe()
+        Dim b = Login("EL11")
+        Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('O''HARE', 'Airport', 'Active', 'BOSS')")
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL11"))
+        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "O'HARE", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2"))
+        Assert.Contains("value=""O&#39;HARE"" name=""gridELSimple$ctl02$txtProjectID""", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseSubmitToASpecifiedEmployeeOpensTheSubmitForm()
+        ' EL12 submits to a specified employee (SubmitTo 0) and is not shown the submit options (expense log right 20 off).
+        Login("EL12")
+        Site.Query(Session.SecurityRows("EL12", 10, 20))
+        Dim b = Session.LoginWithSecurityOn(Site, "EL12")
+        SaveWeek(b, "EL12", "1", "2")
+        b.PostBack("lnkSubmit")
+        Assert.EndsWith("TimeExpense/SubmitForm.aspx", b.Url)
+        Assert.Equal({"0", "0"}, Rows("SELECT ApprovalStatus FROM ExpenseLog WHERE EmployeeID = 'EL12'"))
+    End Sub
+
+    <Fact>
+    Public Sub MobileExpenseDoesNotSaveANegativeCost()
+        Login("EL13")
+        Dim m = Site.NewClient()
+        m.Get("Mobile/Default.aspx")
+        m.Click("bn_login", Fields("Txt_Userid", "EL13", "Txt_Passcode", "el13"))
+        m.Get("Mobile/mAddEditEL.aspx")
+        m.Click("cmdSave", Fields("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "3", "txtCost", "-20"))
+        Assert.Empty(Rows("SELECT ELCost FROM ExpenseLog WHERE EmployeeID = 'EL13'"))
+    End Sub
 End Class
 
 ''' <summary>A local mail sink (Python's DebuggingServer) on a free port; the tests read what it printed.</summary>
