@@ -266,9 +266,9 @@ Partial Public Class TimeExpense_SimpleEL
     Protected Function IsExpenseIDValid(ByVal pExpID As String) As Boolean
         Dim foundRows() As DataRow
         Try
-            ' This is a prefix match, so a partial code counts as valid. Single quotes are doubled
-            ' so they stay inside the filter string. An empty code matches any row.
-            foundRows = CType(Session("ExpenseTableAJAX"), DataTable).Select("ID LIKE '" & Replace(pExpID, "'", "''") & "%'")
+            ' This is an exact match on ExpID, so "E1" is not accepted when only an expense "E10"
+            ' exists. Single quotes are doubled so they stay inside the filter string.
+            foundRows = CType(Session("ExpenseTableAJAX"), DataTable).Select("ExpID = '" & Replace(pExpID, "'", "''") & "'")
             If Not foundRows Is Nothing AndAlso foundRows.Length > 0 Then
                 Return True
             Else
