@@ -389,7 +389,7 @@ Partial Public Class TimeExpense_SimpleEL
                                 Next
 
                             Else
-                                For li_LoopCounter = 1 To li_MaxRowCount
+                                For li_LoopCounter = li_Count + 1 To li_MaxRowCount
                                     Dim dr10 As DataRow
                                     dr10 = dtNew.NewRow()
 
