@@ -21,8 +21,7 @@ Partial Public Class frmCompanyLogo
                 Dim bImage As Byte() = CType(rsTemp.Rows(0).Item("CompanyLogo"), Byte())
                 Dim oStream As New System.IO.MemoryStream(bImage)
                 Dim oBitmap As System.Drawing.Image = System.Drawing.Image.FromStream(oStream)
-                oBitmap.Dispose()
-                Dim oSource As System.Drawing.Image = System.Drawing.Image.FromStream(oStream)
+                Dim oSource As System.Drawing.Image = oBitmap
                 oBitmap = ff_ShrinkLogoImage(oSource, 96, 96)
                 oSource.Dispose()
                 oBitmap.Dispose()
