@@ -185,8 +185,7 @@ Partial Public Class frmVendorBills
             Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), _
                                 "Alert Message", "<script language=Javascript> alert('Vendor Bill with date prior to the closing date cannot be deleted..'); </script>")
         Else
-            fp_DeleteVb()
-            If Not _vbDeleted Then Exit Sub
+            If Not fp_DeleteVb() Then Exit Sub
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Delete", txtBillNo.Text)
             fp_ClearControls()
             txtBillNo.Text = ""
@@ -219,10 +218,9 @@ Partial Public Class frmVendorBills
 
     End Sub
 
-    Private _vbDeleted As Boolean
-
-    Protected Sub fp_DeleteVb()
-        _vbDeleted = False
+    ''' <summary>Deletes the vendor bill and its lines; returns True once they are deleted.</summary>
+    Protected Function fp_DeleteVb() As Boolean
+        Dim lb_Deleted As Boolean = False
         Try
 
             Dim ls_SQL As String 'SQL statement for command object
@@ -255,7 +253,7 @@ Partial Public Class frmVendorBills
                 Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), _
                         "Alert Message", "<script language=Javascript> alert('" & msg & "'); </script>")
 
-                Exit Sub
+                Return False
             End If
 
 
@@ -305,7 +303,7 @@ Partial Public Class frmVendorBills
 
             End If
 
-            _vbDeleted = True
+            lb_Deleted = True
             Me.ViewState("VBNumberDeletd") = txtBillNo.Text
 
             gf_GetLinkFilesCount(FileAttachmentEntryType.VendorBill, Me.ViewState("VBNumberDeletd"), _linkCount)
@@ -315,12 +313,13 @@ Partial Public Class frmVendorBills
             End If
 
         Catch ex As Exception
-            If Not _vbDeleted Then
+            If Not lb_Deleted Then
                 Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), _
                         "Alert Message", "<script language=Javascript> alert('The Vendor Bill could not be deleted.'); </script>")
             End If
         End Try
-    End Sub
+        Return lb_Deleted
+    End Function
 
 #End Region
 
@@ -358,8 +357,7 @@ Partial Public Class frmVendorBills
                     Exit Sub
                 End If
 
-                fp_DeleteVb()
-                If Not _vbDeleted Then Exit Sub
+                If Not fp_DeleteVb() Then Exit Sub
 
 
                 _sTemp = gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & _
