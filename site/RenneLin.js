@@ -1,4 +1,4 @@
-// startup
+// Pop-up pages, the main window's frame and logout
 function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); w.focus(); }
 function updateWin(path, box) { window.opener.document.getElementById(box).value = path; }
 function pageLoad(link, tab, title, btn) {
@@ -7,7 +7,7 @@ function pageLoad(link, tab, title, btn) {
 }
 function pageLoadfromTabs(link, tab, title, btn) { if (link) pageLoad(link, tab, title, btn); }
 function LogoutNavigator(popup) { if (popup) window.close(); else location.href = '/Home.aspx'; }
-// settings
+// Navigators, custom labels and messages
 function showManagementExpPages(link, url) { document.getElementById('objiframe').src = '../' + url; }
 function showAccExplorerPages(link, url) { document.getElementById('objiframe').src = url; }
 function showBillingPages(link, url) { document.getElementById('objiframe').src = url; }
@@ -34,7 +34,7 @@ function chkBlankInvMsg(msg) {
 }
 function gf_DisplayUpdateAddMessage(msg) { alert(msg.replace(/<br>/gi, '\n')); }
 function btn_onmouseover(img, src) { img.src = src; }
-// masters2
+// Clone checks, tab panels and the vendor bill's imports
 function chkEmptyTxt(id) { if (document.getElementById(id).value.replace(/\s/g, '') != '') return true; alert('Please enter the ID to clone from.'); return false; }
 function showPanel(show, ids) { if (typeof ids == 'string') ids = [].map.call(document.getElementById(show).parentNode.children, function (p) { return p.id; }); for (var i = 0; i < ids.length; i++) document.getElementById(ids[i]).style.display = ids[i] == show ? 'block' : 'none'; return false; }
 function showGeneralPanel(g, a, d) { return showPanel(g, [g, a, d]); }
@@ -43,7 +43,7 @@ function showAccountPanel(g, a, d) { return showPanel(a, [g, a, d]); }
 function anyChecked(grid) { var c = document.getElementsByTagName('input'); for (var i = 0; i < c.length; i++) if (c[i].type == 'checkbox' && c[i].name.indexOf(grid + '$') == 0 && c[i].checked) return true; return false; }
 function chkUnbilledTE() { document.getElementById('HiddenFieldUnbilledTE').value = anyChecked('grdFrmTE') ? 'True' : 'False'; return true; }
 function chkUnbilledRI() { document.getElementById('HiddenFieldUnReceivedPOs').value = anyChecked('gridPORecv') ? 'True' : 'False'; return true; }
-// timeexpense
+// Date stepping, delete confirmation, select-all boxes and the timer's stopwatch
 function DisableSave() { return true; }
 function ChangeDate2(day, month, year, step) {
     var d = document.getElementById(day), m = document.getElementById(month), y = document.getElementById(year);
@@ -87,18 +87,18 @@ var stopWatch = {
     }
 };
 window.addEventListener('load', function () { stopWatch.resume(); });
-// masters3
+// Hours allocation and the budget's conversion to an estimate
 function formValidation() {
     if (document.getElementById('txtEmployee').value && document.getElementById('txtProject').value) return true;
     alert('Please enter the employee and the project.'); return false;
 }
 function ShowEstimateScreenOnSave() { document.getElementById('HiddenShowEstimate').value = confirm('Open the new estimate?') ? 1 : 0; }
-// billing
+// A manual invoice line's amount
 function chkAmountOnChange(row, mode) {
     var p = row + (mode == 'edit' ? '_txtEdit' : '_txtNew'), u = document.getElementById(p + 'Units').value, r = document.getElementById(p + 'Rate').value;
     if (u != '' && r != '') document.getElementById(p + 'Amount').value = (parseFloat(u) * parseFloat(r)).toFixed(2);
 }
-// expense
+// Expense log, reviewer memo, time off and mail
 var currentRow = '', currentDay = -1, currentEntryID = '', currentProjectCell = '', currentProjectValue = '', currentActivityCell = '', currentExpenseCell = '';
 function setCurrentCells(el) { var row = el.id.replace(/[^_]*$/, ''); currentProjectCell = row + 'txtProjectID'; currentProjectValue = document.getElementById(currentProjectCell).value; currentActivityCell = row + 'txtActivityID'; currentExpenseCell = row + 'txtExpID'; }
 function SimpleELOnFocus(el) {
@@ -143,7 +143,7 @@ function StoreState(id) {
     h.value = ids.join('*');
 }
 function RefreshOpener() { document.forms[0].submit(); }
-// masters1
+// Find results
 function PrintMe() { window.print(); }
 // Key filters, checks, totals and the time card's fields
 function keyIn(e, re) { var c = e.which || e.keyCode; return c < 32 || re.test(String.fromCharCode(c)); }
