@@ -3,7 +3,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' The project pages (list, clone, groups, journal and its categories, allocation of hours), the budget pages (budget,
 ''' conversion to an estimate, new estimate) and Change ID, driven as a user from a login; rows are read back from the
-''' site's database. Grid rows are found by their text, so other areas' rows on the same site do not matter.
+''' site's database. Grid rows are found by their text, so other tests' rows on the same site do not matter.
 ''' </summary>
 <Collection("Site")>
 Public Class ProjectsTests

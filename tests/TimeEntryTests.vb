@@ -6,7 +6,7 @@
 Public Class TimeEntryTests
     Private ReadOnly Site As Site
 
-    ' The lists the entries are made on (the list pages belong to other areas): TE1-TE8 work 8-hour standard days at
+    ' The lists the entries are made on (the list pages are tested elsewhere): TE1-TE8 work 8-hour standard days at
     ' 100/50 (overtime 150/75), TEP1 bills by fee schedule TEFS (TE1 on TEA1 at 120/60, overtime x1.5), TEP2 by the
     ' employees' rates; TEA1 is billable, TEA2 not.
     Private Const Lists As String =
