@@ -34,7 +34,7 @@ Public Class ExpenseTests
     End Function
 
     ''' <summary>A cell of the expense grid's row n (0 = first).</summary>
-    Private Shared Function G(n As Integer, field As String) As String
+    Private Shared Function Cell(n As Integer, field As String) As String
         Return "gridELSimple$ctl0" & (n + 2) & "$" & field
     End Function
 
@@ -42,7 +42,7 @@ Public Class ExpenseTests
     Private Sub SaveWeek(b As Browser, emp As String, first As String, second As String)
         b.Get("TimeExpense/SimpleEL.aspx")
         b.PostBack("txtEmpProj", "", Fields("txtEmpProj", emp))
-        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), first, G(0, "H1"), second))
+        b.PostBack("lnkSave", "", Fields(Cell(0, "txtProjectID"), "P1", Cell(0, "txtExpID"), "MEAL", Cell(0, "H0"), first, Cell(0, "H1"), second))
     End Sub
 
     Private Function Rows(sql As String) As String()
@@ -54,13 +54,13 @@ Public Class ExpenseTests
         Dim b = Login("EL1")
         b.Get("TimeExpense/SimpleEL.aspx")
         b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL1"))
-        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2", G(0, "H1"), "1",
-                                    G(1, "txtProjectID"), "P1", G(1, "txtExpID"), "MILES", G(1, "H2"), "3"))
+        b.PostBack("lnkSave", "", Fields(Cell(0, "txtProjectID"), "P1", Cell(0, "txtExpID"), "MEAL", Cell(0, "H0"), "2", Cell(0, "H1"), "1",
+                                    Cell(1, "txtProjectID"), "P1", Cell(1, "txtExpID"), "MILES", Cell(1, "H2"), "3"))
         Assert.Contains("associated costs equal to zero", b.Html)
         Dim entries = "SELECT ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt, CAST(ELBillable AS INT), ELTax1, ApprovalStatus FROM ExpenseLog WHERE EmployeeID = 'EL1' ORDER BY ELDate"
         Assert.Equal({"MEAL|2|25|10|55|-1|5|0", "MEAL|1|25|10|27.5|-1|5|0"}, Rows(entries))
         b.PostBack("lnkRefresh")
-        b.PostBack("lnkSave", "", Fields(G(0, "H0"), "4", G(0, "H1"), "", G(0, "ELMemo0"), "Client lunch", G(0, "hdnELMoreOptions0"), "-1|0|-1|0|-1|N"))
+        b.PostBack("lnkSave", "", Fields(Cell(0, "H0"), "4", Cell(0, "H1"), "", Cell(0, "ELMemo0"), "Client lunch", Cell(0, "hdnELMoreOptions0"), "-1|0|-1|0|-1|N"))
         Assert.Equal({"MEAL|4|25|10|110|-1|5|0"}, Rows(entries))
         Assert.Equal({"Client lunch|-1"}, Rows("SELECT ELMemo, CAST(Reimbursable AS INT) FROM ExpenseLog WHERE EmployeeID = 'EL1'"))
     End Sub
@@ -217,7 +217,7 @@ Public Class ExpenseTests
         Next
         b.Get("TimeExpense/SimpleEL.aspx")
         b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL9"))
-        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "PCX", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2"))
+        b.PostBack("lnkSave", "", Fields(Cell(0, "txtProjectID"), "PCX", Cell(0, "txtExpID"), "MEAL", Cell(0, "H0"), "2"))
         Assert.Contains("exceeded the assigned 3 units by 1 units", b.Html)
         Assert.Equal({"2"}, Rows("SELECT ELUnits FROM ExpenseLog WHERE EmployeeID = 'EL9'"))
     End Sub
@@ -227,7 +227,7 @@ Public Class ExpenseTests
         Dim b = Login("EL10")
         b.Get("TimeExpense/SimpleEL.aspx")
         b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL10"))
-        b.PostBack("lnkSave", "", Fields("UnitsAmount", "optAmount", G(0, "txtProjectID"), "P1", G(0, "txtExpID"), "MEAL", G(0, "A0"), "-20", G(0, "A1"), "40"))
+        b.PostBack("lnkSave", "", Fields("UnitsAmount", "optAmount", Cell(0, "txtProjectID"), "P1", Cell(0, "txtExpID"), "MEAL", Cell(0, "A0"), "-20", Cell(0, "A1"), "40"))
         Assert.Equal({"1|40"}, Rows("SELECT ELUnits, ELCost FROM ExpenseLog WHERE EmployeeID = 'EL10'"))
     End Sub
 
@@ -237,7 +237,7 @@ Public Class ExpenseTests
         Site.Query("INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID) VALUES ('O''HARE', 'Airport', 'Active', 'BOSS')")
         b.Get("TimeExpense/SimpleEL.aspx")
         b.PostBack("txtEmpProj", "", Fields("txtEmpProj", "EL11"))
-        b.PostBack("lnkSave", "", Fields(G(0, "txtProjectID"), "O'HARE", G(0, "txtExpID"), "MEAL", G(0, "H0"), "2"))
+        b.PostBack("lnkSave", "", Fields(Cell(0, "txtProjectID"), "O'HARE", Cell(0, "txtExpID"), "MEAL", Cell(0, "H0"), "2"))
         Assert.Contains("value=""O&#39;HARE"" name=""gridELSimple$ctl02$txtProjectID""", b.Html)
     End Sub
 
