@@ -45,7 +45,7 @@ Public Class GeneralTimeEntry
             If fdbl_TimeIncr <= 0.017 Then
                 ldec_TotHrs = FormatNumber(hours, 2)
             Else       ' If we have a time increment.
-                ldec_TotHrs = Int(CDbl(hours))    ' break out and add the hours up to time increment
+                ldec_TotHrs = Int(hours)    ' break out and add the hours up to time increment
                 OR1 = hours - Int(hours)
                 OR2 = OR1 Mod fdbl_TimeIncr
                 Or3 = OR1 - OR2
@@ -117,7 +117,7 @@ Public Class GeneralTimeEntry
                 For k = 0 To 59 Step incronmins
                     Select Case i
                         Case 0
-                            If CInt(hr) = CInt(j) And CInt(ampm) = CInt(i) Then
+                            If hr = j And ampm = i Then
                                 ' if hr = 9, etc and a match for time....
                                 If min >= k And min <= k + incronmins Then
                                     '  incrementally step down .....the entered time falls here....go get right timeincr
@@ -135,7 +135,7 @@ Public Class GeneralTimeEntry
                             End If
                             tempminutes = tempminutes + incronmins
                         Case 1
-                            If CInt(hr) = j And CInt(ampm) = CInt(i) Then
+                            If hr = j And ampm = i Then
                                 ' if hr = 9, etc and a match for time....
                                 If min >= k And min <= k + incronmins Then
                                     '  incrementally step down .....the entered time falls here....go get right timeincr
@@ -159,7 +159,7 @@ Public Class GeneralTimeEntry
                 For k = 0 To 59 Step incronmins
                     Select Case i
                         Case 0
-                            If CInt(hr) = CInt(j) And CInt(ampm) = CInt(i) Then
+                            If hr = j And ampm = i Then
                                 ' if hr = 9, etc and a match for time....
                                 If min >= k And min <= k + incronmins Then
                                     '  incrementally step down .....the entered time falls here....go get right timeincr
@@ -177,7 +177,7 @@ Public Class GeneralTimeEntry
                             End If
                             tempminutes = tempminutes + incronmins
                         Case 1
-                            If CInt(hr) = j And CInt(ampm) = CInt(i) Then
+                            If hr = j And ampm = i Then
                                 ' if hr = 9, etc and a match for time....
                                 If min >= k And min <= k + incronmins Then
                                     '  incrementally step down .....the entered time falls here....go get right timeincr
