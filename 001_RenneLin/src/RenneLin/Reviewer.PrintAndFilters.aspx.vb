@@ -270,7 +270,7 @@ Partial Public Class Reviewer
         ls_type = ""
         Dim ImgBtn As WebControls.Image
         Dim entType As Integer
-        For rowCt = CType(0, Integer) To CType(_reviewTable.Rows.Count - 1, Integer)
+        For rowCt = 0 To _reviewTable.Rows.Count - 1
             If grdReviewer.Items.Count = rowCt Then Exit For
 
             ls_type = CType(grdReviewer.Items(rowCt).FindControl("LBLType"), Label).Text.Trim()

@@ -119,7 +119,7 @@ Namespace RenneLin
 
             Try
                 'Validate the input for the text boxes
-                For i = CType(0, Int16) To txtOther.Length - 1 Step 1
+                For i = 0 To txtOther.Length - 1 Step 1
                     If txtOther(i).Text.Trim() <> "" Then
                         'Make the string uppercase.
                         str = othertype(i).ToUpper()
