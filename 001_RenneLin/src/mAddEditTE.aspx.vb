@@ -682,21 +682,21 @@ Partial Public Class mAddEditTE
             Case "3"
                 shtNumberOfDays = 31
             Case "4"
-                shtNumberOfDays = CShort(30)
+                shtNumberOfDays = 30
             Case "5"
                 shtNumberOfDays = 31
             Case "6"
-                shtNumberOfDays = CShort(30)
+                shtNumberOfDays = 30
             Case "7"
                 shtNumberOfDays = 31
             Case "8"
                 shtNumberOfDays = 31
             Case "9"
-                shtNumberOfDays = CShort(30)
+                shtNumberOfDays = 30
             Case "10"
                 shtNumberOfDays = 31
             Case "11"
-                shtNumberOfDays = CShort(30)
+                shtNumberOfDays = 30
             Case "12"
                 shtNumberOfDays = 31
         End Select

@@ -234,19 +234,19 @@ Partial Public Class TC1_AJAX
 
 
             If chkFlag1.Checked = True Then
-                myTE.Flag1 = CInt(-1)
+                myTE.Flag1 = -1
             Else
-                myTE.Flag1 = CInt(0)
+                myTE.Flag1 = 0
             End If
             If chkFlag2.Checked = True Then
-                myTE.Flag2 = CInt(-1)
+                myTE.Flag2 = -1
             Else
-                myTE.Flag2 = CInt(0)
+                myTE.Flag2 = 0
             End If
             If chkFlag3.Checked = True Then
-                myTE.Flag3 = CInt(-1)
+                myTE.Flag3 = -1
             Else
-                myTE.Flag3 = CInt(0)
+                myTE.Flag3 = 0
             End If
             If Session("MinTimeIncrement") = "" Then Session("MinTimeIncrement") = "0.25"
             myTE.MinimumTimeIncrement = Convert.ToDouble(CDec(gf_ConvertUSNumToGlobalDecimal(CStr(Session("MinTimeIncrement")))))

@@ -132,7 +132,7 @@ Partial Public Class WebiTimer
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Me.HiddenField1.Value = CInt(0)
+        Me.HiddenField1.Value = 0
         Dim blnPostLogin As Boolean = False
 
         If Session("ID") <> Session.SessionID Then
