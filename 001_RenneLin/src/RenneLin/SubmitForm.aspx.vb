@@ -570,7 +570,7 @@ Public Class SubmitForm
                                         rowsTODO(0)("ApprovalStatus") = 1
                                         rowsTODO(0)("ApprovedBy") = lsApprovedEmp
                                     ElseIf rowsTODO(0)("ApprovalStatus") = 1 Then
-                                        If CType(lsApprovedEmp, String) <> rowsTODO(0)("ApprovedBy") Then
+                                        If lsApprovedEmp <> rowsTODO(0)("ApprovedBy") Then
                                             rowsTODO(0)("ApprovalStatus") = 3
                                         End If
                                         rowsTODO(0)("ApprovedBy") = lsApprovedEmp
@@ -601,7 +601,7 @@ Public Class SubmitForm
                                     rowsTODO(0)("ApprovalStatus") = 1
                                     rowsTODO(0)("ApprovedBy") = l_strsubmitTo
                                 ElseIf rowsTODO(0)("ApprovalStatus") = 1 Then
-                                    If CType(l_strsubmitTo, String) <> rowsTODO(0)("ApprovedBy") Then
+                                    If l_strsubmitTo <> rowsTODO(0)("ApprovedBy") Then
                                         rowsTODO(0)("ApprovalStatus") = 3
                                     End If
                                     rowsTODO(0)("ApprovedBy") = l_strsubmitTo
@@ -767,7 +767,7 @@ Public Class SubmitForm
                                             rowsTODO(0)("ApprovalStatus") = 1
                                             rowsTODO(0)("ApprovedBy") = lsApprovedEmp
                                         ElseIf rowsTODO(0)("ApprovalStatus") = 1 Then
-                                            If CType(lsApprovedEmp, String) <> rowsTODO(0)("ApprovedBy") Then
+                                            If lsApprovedEmp <> rowsTODO(0)("ApprovedBy") Then
                                                 rowsTODO(0)("ApprovalStatus") = 3
                                                 rowsTODO(0)("ApprovedBy") = lsApprovedEmp
                                             End If
@@ -798,7 +798,7 @@ Public Class SubmitForm
                                             rowsTODO(0)("ApprovalStatus") = 1
                                             rowsTODO(0)("ApprovedBy") = l_strsubmitTo
                                         ElseIf rowsTODO(0)("ApprovalStatus") = 1 Then
-                                            If CType(l_strsubmitTo, String) <> rowsTODO(0)("ApprovedBy") Then
+                                            If l_strsubmitTo <> rowsTODO(0)("ApprovedBy") Then
                                                 rowsTODO(0)("ApprovalStatus") = 3
                                             End If
                                             rowsTODO(0)("ApprovedBy") = l_strsubmitTo
@@ -1035,18 +1035,18 @@ Public Class SubmitForm
                         ElseIf rbSubmitTo.Checked = False Then
                             Dim lsApprovedEmp As String = ""
                             If rbClientmanager.Checked = True Then
-                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Client.EmployeeID FROM Project LEFT JOIN Client ON Project.ClientID = Client.ClientID WHERE Project.ProjectID ='" & SqlText(Trim(rowOfInvNo(0)("ProjectID").ToString)) & "'", CType(conn, OleClient.OleDbConnection))
+                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Client.EmployeeID FROM Project LEFT JOIN Client ON Project.ClientID = Client.ClientID WHERE Project.ProjectID ='" & SqlText(Trim(rowOfInvNo(0)("ProjectID").ToString)) & "'", conn)
                                 If lsApprovedEmp.Trim = "" Then
-                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(rowOfInvNo(0)("ProjectID").ToString) & "';", CType(conn, OleClient.OleDbConnection))
+                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(rowOfInvNo(0)("ProjectID").ToString) & "';", conn)
                                 End If
                             ElseIf rbProjManager.Checked = True Then
-                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(rowOfInvNo(0)("ProjectID").ToString) & "';", CType(conn, OleClient.OleDbConnection))
+                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(rowOfInvNo(0)("ProjectID").ToString) & "';", conn)
                             ElseIf rbEmpManager.Checked = True Then
                                 If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
-                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", CType(conn, OleClient.OleDbConnection))
+                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", conn)
                                 End If
                                 If lsApprovedEmp.Trim = "" Or Session("gs_UserID").ToUpper = "SUPERVISOR" Then
-                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(rowOfInvNo(0)("ProjectID").ToString) & "';", CType(conn, OleClient.OleDbConnection))
+                                    lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(rowOfInvNo(0)("ProjectID").ToString) & "';", conn)
                                 End If
                             End If
 
@@ -1059,7 +1059,7 @@ Public Class SubmitForm
                                 rowOfInvNo(0)("ApprovalStatus") = 1
                                 rowOfInvNo(0)("ApprovedBy") = lsApprovedEmp
                             ElseIf rowOfInvNo(0)("ApprovalStatus") = 1 Then
-                                If CType(lsApprovedEmp.ToUpper, String) <> rowOfInvNo(0)("ApprovedBy").ToString.ToUpper Then
+                                If lsApprovedEmp.ToUpper <> rowOfInvNo(0)("ApprovedBy").ToString.ToUpper Then
                                     rowOfInvNo(0)("SubmittedBy") = Session("gs_UserID")
                                     rowOfInvNo(0)("ApprovalStatus") = 3
                                     rowOfInvNo(0)("ApprovedBy") = lsApprovedEmp
@@ -1084,7 +1084,7 @@ Public Class SubmitForm
                                 rowOfInvNo(0)("ApprovalStatus") = 1
                                 rowOfInvNo(0)("ApprovedBy") = l_strSubmitTo
                             ElseIf rowOfInvNo(0)("ApprovalStatus") = 1 Then
-                                If CType(l_strSubmitTo.Trim, String) <> rowOfInvNo(0)("ApprovedBy") Then
+                                If l_strSubmitTo.Trim <> rowOfInvNo(0)("ApprovedBy") Then
                                     rowOfInvNo(0)("SubmittedBy") = Session("gs_UserID")
                                     rowOfInvNo(0)("ApprovalStatus") = 3
                                 End If
@@ -1368,13 +1368,13 @@ Public Class SubmitForm
                         Dim lsApprovedEmp As String = ""
 
                         If rbClientmanager.Checked = True Then
-                            lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Client.EmployeeID FROM Client WHERE Client.ClientID = '" & SqlText(Trim(pl_ClientID)) & "';", CType(conn, OleClient.OleDbConnection))
+                            lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Client.EmployeeID FROM Client WHERE Client.ClientID = '" & SqlText(Trim(pl_ClientID)) & "';", conn)
 
                             If lsApprovedEmp.Trim = "" Then
                                 lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(Trim(pl_ProjectID)) & "';", conn)
                             End If
                         ElseIf rbProjManager.Checked = True Then
-                            lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(Trim(pl_ProjectID)) & "';", CType(conn, OleClient.OleDbConnection))
+                            lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID = '" & SqlText(Trim(pl_ProjectID)) & "';", conn)
 
                             If lsApprovedEmp.Trim = "" Or Session("gs_UserID").ToUpper = "SUPERVISOR" Then
                                 lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", conn)
@@ -1463,7 +1463,7 @@ Public Class SubmitForm
                 QuerypartPO &= " '{" & SqlText(Request.Params("pPOID")) & "}'"
             End If
 
-            gf_ExecuteQuery(CType(conn, OleClient.OleDbConnection), QuerypartPO)
+            gf_ExecuteQuery(conn, QuerypartPO)
 
 
             If MsgType <> "" And Not IsNothing(lsArrsEmails) AndAlso lsArrsEmails.Length > 0 Then
@@ -1590,16 +1590,16 @@ Public Class SubmitForm
 
                         If rbClientmanager.Checked = True Then
                             If lsApprovedEmp.Trim = "" Then
-                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & SqlText(Trim(l_strVendorID)) & "';", CType(conn, OleClient.OleDbConnection))
+                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & SqlText(Trim(l_strVendorID)) & "';", conn)
                             End If
                         ElseIf rbProjManager.Checked = True Then
-                            lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & SqlText(Trim(l_strVendorID)) & "';", CType(conn, OleClient.OleDbConnection))
+                            lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & SqlText(Trim(l_strVendorID)) & "';", conn)
                         ElseIf rbEmpManager.Checked = True Then
                             If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
                                 lsApprovedEmp = gf_ExecuteQueryScalar("SELECT Employee.EmpManager FROM Employee WHERE EmployeeID='" & SqlText(Session("gs_UserID")) & "';", conn)
                             End If
                             If lsApprovedEmp.Trim = "" Or Session("gs_UserID").ToUpper = "SUPERVISOR" Then
-                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & SqlText(Trim(l_strVendorID)) & "';", CType(conn, OleClient.OleDbConnection))
+                                lsApprovedEmp = gf_ExecuteQueryScalar("SELECT EmpManager FROM Employee WHERE EmployeeID = '" & SqlText(Trim(l_strVendorID)) & "';", conn)
                             End If
 
                         End If
@@ -1665,7 +1665,7 @@ Public Class SubmitForm
                 QuerypartVB &= " '{" & SqlText(Request.QueryString("pVB_GuidID")) & "}'"
             End If
 
-            gf_ExecuteQuery(CType(conn, OleClient.OleDbConnection), QuerypartVB)
+            gf_ExecuteQuery(conn, QuerypartVB)
             If MsgType <> "" And Not IsNothing(lsArrsEmails) AndAlso lsArrsEmails.Length > 0 Then
                 fp_SendNotification(lsArrsEmails, CType(Session("gs_UserID"), String), MsgType, conn, "Submit")
             End If
@@ -1866,41 +1866,41 @@ Public Class SubmitForm
             End If
             Select Case pType.ToUpper
                 Case "SUBMIT TIME"
-                    lsMessage = CType(lsUserName, String) & " has submitted time."
-                    lsSubject = CType(lsUserName, String) & " has submitted time for your approval - RenneLin Notification"
+                    lsMessage = lsUserName & " has submitted time."
+                    lsSubject = lsUserName & " has submitted time for your approval - RenneLin Notification"
                 Case "SUBMIT EXPENSE"
-                    lsMessage = CType(lsUserName, String) & " has submitted expense."
-                    lsSubject = CType(lsUserName, String) & " has submitted expense for your approval - RenneLin Notification"
+                    lsMessage = lsUserName & " has submitted expense."
+                    lsSubject = lsUserName & " has submitted expense for your approval - RenneLin Notification"
                 Case "REJECT TIME"
-                    lsMessage = CType(lsUserName, String) & " has rejected your time."
-                    lsSubject = CType(lsUserName, String) & " has rejected your time - RenneLin Notification"
+                    lsMessage = lsUserName & " has rejected your time."
+                    lsSubject = lsUserName & " has rejected your time - RenneLin Notification"
                 Case "APPROVE TIME"
-                    lsMessage = CType(lsUserName, String) & " has approved your time."
-                    lsSubject = CType(lsUserName, String) & " has approved your time - RenneLin Notification"
+                    lsMessage = lsUserName & " has approved your time."
+                    lsSubject = lsUserName & " has approved your time - RenneLin Notification"
                 Case "REJECT EXPENSE"
-                    lsMessage = CType(lsUserName, String) & " has rejected your expense."
-                    lsSubject = CType(lsUserName, String) & " has rejected your expense - RenneLin Notification"
+                    lsMessage = lsUserName & " has rejected your expense."
+                    lsSubject = lsUserName & " has rejected your expense - RenneLin Notification"
                 Case "APPROVE EXPENSE"
-                    lsMessage = CType(lsUserName, String) & " has approved your expense."
-                    lsSubject = CType(lsUserName, String) & " has approved your expense - RenneLin Notification"
+                    lsMessage = lsUserName & " has approved your expense."
+                    lsSubject = lsUserName & " has approved your expense - RenneLin Notification"
                 Case "SUBMIT INVOICE"
-                    lsMessage = CType(lsUserName, String) & " has submitted invoice(s)"
-                    lsSubject = CType(lsUserName, String) & " has submitted invoice(s) for your approval - RenneLin Notification"
+                    lsMessage = lsUserName & " has submitted invoice(s)"
+                    lsSubject = lsUserName & " has submitted invoice(s) for your approval - RenneLin Notification"
                 Case "SUBMIT VB"
-                    lsMessage = CType(lsUserName, String) & " has submitted vendor bill(s)"
-                    lsSubject = CType(lsUserName, String) & " has submitted vendor bill(s) for your approval - RenneLin Notification"
+                    lsMessage = lsUserName & " has submitted vendor bill(s)"
+                    lsSubject = lsUserName & " has submitted vendor bill(s) for your approval - RenneLin Notification"
                 Case "SUBMIT PO"
-                    lsMessage = CType(lsUserName, String) & " has submitted purchase order(s)"
-                    lsSubject = CType(lsUserName, String) & " has submitted purchase order(s) for your approval - RenneLin Notification"
+                    lsMessage = lsUserName & " has submitted purchase order(s)"
+                    lsSubject = lsUserName & " has submitted purchase order(s) for your approval - RenneLin Notification"
                 Case "SUBMIT PTO"
-                    lsMessage = CType(lsUserName, String) & " has requested Personal Time Off"
-                    lsSubject = CType(lsUserName, String) & " has requested Personal Time Off for your approval - RenneLin Notification"
+                    lsMessage = lsUserName & " has requested Personal Time Off"
+                    lsSubject = lsUserName & " has requested Personal Time Off for your approval - RenneLin Notification"
                 Case "APPROVE PTO"
-                    lsMessage = CType(lsUserName, String) & " has approved your Personal Time Off request"
-                    lsSubject = CType(lsUserName, String) & " has approved your Personal Time Off request - RenneLin Notification"
+                    lsMessage = lsUserName & " has approved your Personal Time Off request"
+                    lsSubject = lsUserName & " has approved your Personal Time Off request - RenneLin Notification"
                 Case "REJECT PTO"
-                    lsMessage = CType(lsUserName, String) & " has rejected your Personal Time Off request"
-                    lsSubject = CType(lsUserName, String) & " has rejected your Personal Time Off request - RenneLin Notification"
+                    lsMessage = lsUserName & " has rejected your Personal Time Off request"
+                    lsSubject = lsUserName & " has rejected your Personal Time Off request - RenneLin Notification"
             End Select
 
 
