@@ -100,7 +100,7 @@ Partial Public Class mAddEditEL
             ddMonth.DataBind()
 
             If Request.QueryString.Get("ELID") Is Nothing Then
-                lblTitle.Text = "Add Expense Log" : ddDay.SelectedValue = CType(Date.Today.Day.ToString(), String) : ddMonth.SelectedIndex = CType(Date.Today.Month - 1, Integer) : ddYear.SelectedValue = CType(Date.Today.Year, String)
+                lblTitle.Text = "Add Expense Log" : ddDay.SelectedValue = Date.Today.Day.ToString() : ddMonth.SelectedIndex = Date.Today.Month - 1 : ddYear.SelectedValue = CType(Date.Today.Year, String)
             Else : lblTitle.Text = "Update Expense Log" : FillControls()
             End If
             Me.Page.Title = lblTitle.Text
@@ -476,8 +476,8 @@ Partial Public Class mAddEditEL
         Dim dtELDate As Date = CDate(gf_ConvertDateToString(ddDay.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue))
         strEmployee = CType(Session("gs_UserID"), String)
         'vl-071 six -> |.
-        strProject = Split(CType(ddProjID.SelectedValue, String), " |. ", , CompareMethod.Binary)(0)
-        strExpense = Split(CType(ddExpID.SelectedValue, String), " |. ", , CompareMethod.Binary)(0)
+        strProject = Split(ddProjID.SelectedValue, " |. ", , CompareMethod.Binary)(0)
+        strExpense = Split(ddExpID.SelectedValue, " |. ", , CompareMethod.Binary)(0)
 
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
         '   Produce Error Message
@@ -923,8 +923,8 @@ Proc_Exit:
         expl.ProjectTable = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Project WHERE ProjectID='" & Replace(pProject, "'", "''") & "'", 0, 10, 10, False)
         'Get the previous hour entry ans assign to variable "ELHoursOld" so later on the program 
         'can reconcile any changes to this.
-        Dim ELHoursOld As Double = CType(expl.Units, Double)
-        If CType(expl.ExpenseID, String) = pExpense Then
+        Dim ELHoursOld As Double = expl.Units
+        If expl.ExpenseID = pExpense Then
             expl.ExpenseTable = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Expense WHERE ExpID='" & Replace(pExpense, "'", "''") & "'", 0, 10, 10, False)
         Else
             expl.ExpenseTable = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Expense WHERE ExpID='" & Replace(pExpense, "'", "''") & "'", 0, 10, 10, False)

@@ -411,17 +411,17 @@ Partial Public Class mAddEditTE
         obj_TimeEntry.Billable = CInt(chkBillable.Checked)
 
         If txtTEBillRate.Text <> "" Then
-            obj_TimeEntry.BillRate = gf_ConvertUSNumToGlobalDecimal(CStr(txtTEBillRate.Text))
+            obj_TimeEntry.BillRate = gf_ConvertUSNumToGlobalDecimal(txtTEBillRate.Text)
         End If
         If txtTECostRate.Text <> "" Then
-            obj_TimeEntry.CostRate = gf_ConvertUSNumToGlobalDecimal(CStr(txtTECostRate.Text))
+            obj_TimeEntry.CostRate = gf_ConvertUSNumToGlobalDecimal(txtTECostRate.Text)
         End If
 
         obj_TimeEntry.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = blnIgnoreOTRates
 
         If txtTEHours.Text <> "" Then
-            obj_TimeEntry.aHours = gf_ConvertUSNumToGlobalDecimal(CStr(txtTEHours.Text))
-            obj_TimeEntry.TEHours = gf_ConvertUSNumToGlobalDecimal(CStr(txtTEHours.Text))
+            obj_TimeEntry.aHours = gf_ConvertUSNumToGlobalDecimal(txtTEHours.Text)
+            obj_TimeEntry.TEHours = gf_ConvertUSNumToGlobalDecimal(txtTEHours.Text)
         End If
 
         If Session("MinTimeIncrement") = "" Then
@@ -489,7 +489,7 @@ Partial Public Class mAddEditTE
     ''' <returns>boolean representing success: true or failure: false.</returns>
     ''' <remarks></remarks>
     Private Function saveTimeEntry() As Boolean
-        Dim strTeDateString As String = gf_ConvertDateToString(CStr(ddDay.SelectedValue), CStr(ddMonth.SelectedValue), CStr(ddYear.SelectedValue))
+        Dim strTeDateString As String = gf_ConvertDateToString(ddDay.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue)
 
         Dim intLimitDate As Integer = DateDiff(DateInterval.Day, CDate(strTeDateString), CDate(Now.ToShortDateString))
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then
@@ -633,15 +633,15 @@ Partial Public Class mAddEditTE
         obj_TimeEntry.SSTimeIncr = CStr(IIf(Session("SSTimeIncr") Is Nothing, "15", Session("SSTimeIncr")))
 
         If txtTEBillRate.Text <> "" Then
-            obj_TimeEntry.BillRate = gf_ConvertUSNumToGlobalDecimal(CStr(txtTEBillRate.Text))
+            obj_TimeEntry.BillRate = gf_ConvertUSNumToGlobalDecimal(txtTEBillRate.Text)
         End If
         If txtTECostRate.Text <> "" Then
-            obj_TimeEntry.CostRate = gf_ConvertUSNumToGlobalDecimal(CStr(txtTECostRate.Text))
+            obj_TimeEntry.CostRate = gf_ConvertUSNumToGlobalDecimal(txtTECostRate.Text)
         End If
 
         If txtTEHours.Text <> "" Then
-            obj_TimeEntry.TEHours = gf_ConvertUSNumToGlobalDecimal(CStr(txtTEHours.Text))
-            obj_TimeEntry.aHours = gf_ConvertUSNumToGlobalDecimal(CStr(txtTEHours.Text))
+            obj_TimeEntry.TEHours = gf_ConvertUSNumToGlobalDecimal(txtTEHours.Text)
+            obj_TimeEntry.aHours = gf_ConvertUSNumToGlobalDecimal(txtTEHours.Text)
         End If
         obj_TimeEntry.MinimumTimeIncrement = gf_ConvertUSNumToGlobalDecimal(CStr(Session("MinTimeIncrement")))
 
