@@ -454,7 +454,7 @@ Partial Class TimeExpense_SimpleEL
         fp_SaveDisplaySettings()
 
         ' Only a real text change refreshes the grid.
-        If CType(txtEmpProj.Text, String) <> "" And Not e Is Nothing Then fp_Refresh()
+        If txtEmpProj.Text <> "" And Not e Is Nothing Then fp_Refresh()
     End Sub
 
 #End Region

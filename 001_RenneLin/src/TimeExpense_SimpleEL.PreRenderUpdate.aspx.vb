@@ -195,7 +195,7 @@ Partial Public Class TimeExpense_SimpleEL
         objELLog.EmployeeTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Employee WHERE EmployeeID='" & Replace(pEmployee, "'", "''") & "'", 0, 10, 10, False)
         objELLog.ProjectTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Project WHERE ProjectID='" & Replace(pProject, "'", "''") & "'", 0, 10, 10, False)
 
-        Dim tempUnits As Double = CDbl(objELLog.Units)
+        Dim tempUnits As Double = objELLog.Units
 
         'Start Enh 3638. Working in QA. If Vendor ez TE is enabled, it should allow user to select any defined expense
 

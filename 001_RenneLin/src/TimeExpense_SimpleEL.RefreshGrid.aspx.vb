@@ -497,7 +497,7 @@ Partial Public Class TimeExpense_SimpleEL
             If ls_tProjAmount = "0" Or ls_tProjAmount = "" Then
                 Me.lblTotalBillableAmt.Text = FormatCurrency("0", Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             Else
-                Me.lblTotalBillableAmt.Text = FormatCurrency(CStr(ls_tProjAmount), Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                Me.lblTotalBillableAmt.Text = FormatCurrency(ls_tProjAmount, Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             End If
             'get the non billable amt for expense items
             ls_Invoiced = "SELECT SUM (ELCost*ELUnits) as Amount FROM ExpenseLog " & Session("ELST_Where") & Session("gs_EmpFilter") & " "
@@ -506,7 +506,7 @@ Partial Public Class TimeExpense_SimpleEL
             If ls_tProjAmount = "0" Or ls_tProjAmount = "" Then
                 Me.lblTotalNonBillableAmt.Text = FormatCurrency("0", Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             Else
-                Me.lblTotalNonBillableAmt.Text = FormatCurrency(CStr(ls_tProjAmount), Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                Me.lblTotalNonBillableAmt.Text = FormatCurrency(ls_tProjAmount, Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
 
             End If
             ls_Invoiced = "SELECT SUM (ELCost*ELUnits) FROM ExpenseLog " & Session("ELST_Where") & Session("gs_EmpFilter") & ";"
@@ -514,7 +514,7 @@ Partial Public Class TimeExpense_SimpleEL
             If ls_tProjAmount = "0" Or ls_tProjAmount = "" Then
                 Me.lblTotalCostAmt.Text = FormatCurrency("0", Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
             Else
-                Me.lblTotalCostAmt.Text = FormatCurrency(CStr(ls_tProjAmount), Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
+                Me.lblTotalCostAmt.Text = FormatCurrency(ls_tProjAmount, Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
 
             End If
 

@@ -72,7 +72,7 @@ Partial Public Class TC1_AJAX
             If Not IsDBNull(objTE.StartTime) Then
                 ' The invariant format must match the dropdown values exactly, e.g. 14:05 gives
                 ' "2:05 PM". When no item matches, the selection stays as it was.
-                tmpDate = CDate(objTE.StartTime).ToString(kDateFormat, System.Globalization.DateTimeFormatInfo.InvariantInfo)
+                tmpDate = objTE.StartTime.ToString(kDateFormat, System.Globalization.DateTimeFormatInfo.InvariantInfo)
                 tmpObj = ddStartTime.Items.FindByValue(tmpDate)
                 If Not tmpObj Is Nothing Then
                     ' ListItem.ToString returns the item's text, so this selection depends on the
@@ -82,7 +82,7 @@ Partial Public Class TC1_AJAX
             End If
 
             If Not IsDBNull(objTE.StopTime) Then
-                tmpDate = CDate(objTE.StopTime).ToString(kDateFormat, System.Globalization.DateTimeFormatInfo.InvariantInfo)
+                tmpDate = objTE.StopTime.ToString(kDateFormat, System.Globalization.DateTimeFormatInfo.InvariantInfo)
                 tmpObj = ddStopTime.Items.FindByValue(tmpDate)
                 If Not tmpObj Is Nothing Then
                     ddStopTime.SelectedValue = tmpObj.ToString

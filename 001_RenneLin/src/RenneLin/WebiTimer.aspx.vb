@@ -360,8 +360,8 @@ Partial Public Class WebiTimer
 
     Private Function saveTimeEntry() As Boolean
         Dim lb_Save As Boolean
-        Dim ls_TDate As String = gf_ConvertDateToString(CType(ddDay.SelectedValue, String), _
-                        CType(ddMonth.SelectedValue, String), CType(ddYear.SelectedValue, String))
+        Dim ls_TDate As String = gf_ConvertDateToString(ddDay.SelectedValue, _
+                        ddMonth.SelectedValue, ddYear.SelectedValue)
 
         If CType(ls_TDate, Date) <= Session("gs_ClosingDate") Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(WebiTimer), "Alert Message", "<script language=Javascript> alert('Time Entry with date prior to the closing date is not permitted.'); </script>")
