@@ -194,8 +194,8 @@ Partial Public Class TC1_AJAX
             myTE.SSTimeIncr = IIf(Session("SSTimeIncr") Is Nothing, "15", Session("SSTimeIncr"))
 
             If ddStartTime.Visible = True Then
-                myTE.StartTime = (Now.ToShortDateString() & " " & ddStartTime.SelectedItem.Text).ToString()
-                myTE.StopTime = (Now.ToShortDateString() & " " & ddStopTime.SelectedItem.Text).ToString()
+                myTE.StartTime = Now.ToShortDateString() & " " & ddStartTime.SelectedItem.Text
+                myTE.StopTime = Now.ToShortDateString() & " " & ddStopTime.SelectedItem.Text
 
                 '------- IF used to have both Hrs & StarStop then enter badly massage new Stop based on hours -----
                 ' time entry table needs "Total Hrs" to equal Stop - Start Time!!!!!

@@ -147,8 +147,8 @@ Namespace RenneLin
 
             fo_TE.SSTimeIncr = IIf(Session("SSTimeIncr") Is Nothing, "15", Session("SSTimeIncr"))
             If ddStartTime.Visible = True Then
-                fo_TE.StartTime = (Now.ToShortDateString & " " & Me.ddStartTime.SelectedItem.Text).ToString
-                fo_TE.StopTime = (Now.ToShortDateString & " " & Me.ddStopTime.SelectedItem.Text).ToString
+                fo_TE.StartTime = Now.ToShortDateString & " " & Me.ddStartTime.SelectedItem.Text
+                fo_TE.StopTime = Now.ToShortDateString & " " & Me.ddStopTime.SelectedItem.Text
 
                 If gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_START_STOP_B_HOURS_ONLY", "-1", False, "") Then
                     Dim tHours As Double = Convert.ToDouble(gf_ConvertUSNumToGlobalDecimal(Me.txtTEHours.Text.Trim))

@@ -471,8 +471,8 @@ Partial Public Class WebiTimer
         Dim startLessAllow As Integer = gf_TimeSlotValue(txtStartTime.Text.Trim, Session("MinTimeIncrement"))
         Dim stopLessAllow As Integer = gf_TimeSlotValue(Now.ToLongTimeString(), Session("MinTimeIncrement"))
 
-        TimeEntry.StartTime = (Now.ToShortDateString() & " " & Me.txtStartTime.Text.Trim).ToString()
-        TimeEntry.StopTime = (Now.ToLongTimeString()).ToString()
+        TimeEntry.StartTime = Now.ToShortDateString() & " " & Me.txtStartTime.Text.Trim
+        TimeEntry.StopTime = Now.ToLongTimeString()
 
         If txtBR.Text <> "" Then TimeEntry.BillRate = gf_ConvertUSNumToGlobalDecimal(txtBR.Text)
         If txtCR.Text <> "" Then TimeEntry.CostRate = gf_ConvertUSNumToGlobalDecimal(txtCR.Text)
