@@ -293,7 +293,7 @@ Namespace RenneLin
             url = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" + System.Web.HttpUtility.JavaScriptStringEncode(Uri.EscapeDataString(gui_TEID))
 
 
-            url = url & "&Type=" & 2 & "'"
+            url = url & "&Type=" & FileAttachmentEntryType.TimeEntry & "'"
 
             'If the record is not present in the SQL tables the do not open the window.
             'This check is added because the prev folder was populated with TimeEntryID instead of GUID.
