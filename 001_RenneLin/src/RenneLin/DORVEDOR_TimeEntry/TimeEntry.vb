@@ -757,7 +757,7 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                     'Only evaluate further if prevent TE/EL - ON is not true
 
                     If dblProjectConAmt <> 0 Then       'by ver 4.4
-                        '#4094 24-06-2004 .. This modification is done in the calling functions
+                        '24-06-2004 .. This modification is done in the calling functions
                         'If the Project Contract Amount is Zero or No Contract  Amt - No Stofakk 
                         gp_ContractAmountSpent(_ProjectTable.Rows(0)("ProjectID"), _EvaluateTEBillableOnly, _ProjectTable.Rows(0)("ExpPartofContract"), ld_SpentAmount, SpentPortion)
                         ''-----------------------------------------------------------------------
@@ -1265,7 +1265,6 @@ Namespace RenneLin.DORVEDOR_TimeEntry
 
             lo_DataRow("IsSub") = _isSub
 
-            '**Logic for bug 1374**
             Dim dblStartTime As String = ""
             Try
                 ' The time is formatted with the invariant culture, so GetTimeSlotValue always
@@ -1419,7 +1418,7 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                 Return False
             End If
 
-            ''''''''''''''Changed by ver4.4: Bug Fixes:#4374, To keep the Control hours same for import and Manual Time entry
+            ''''''''''''''Changed by ver4.4: To keep the Control hours same for import and Manual Time entry
 
             If _TEMemo.Length > 0 Then
                 _TEMemoExists = -1
@@ -2201,7 +2200,7 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                     objDataReader.Dispose()
                     objDataReader = Nothing
 
-                    '#4094 24-06-2004 .. This modification is done in the calling functions
+                    '24-06-2004 .. This modification is done in the calling functions
                     'See modification done by ver 4.4 || If the Project Contract Amount is Zero - No Stofakk
 
                     Dim dbl_CurrentLaborBillable As Double = ff_ContractAmountSpentByCurrentEntry(pv_DataSet.Tables("Proj").Rows(0)("ExpPartofContract"))
@@ -2218,7 +2217,6 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                         _IsContractAmountExceeding = True
                         Return False
                     End If
-                    '** Logic for bug 1, 2
                     Dim dblCTETemp As Boolean = True
 
                     ' The budget split applies only when all of these hold: the call is not a
@@ -2251,11 +2249,9 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                     Else
                         dblCalc_LaborBillAmount = 0
                     End If
-                    '**
 
                     Dim temp As Integer = 0
 
-                    'Logic for Bug# 2
                     If dblExtraTime > 0 And _TEBill = True Then
                         ' The loop runs two passes. The first adds the billable part to both the
                         ' cost and the bill totals. The second adds only the cost of the
@@ -2282,7 +2278,6 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                             dblcalc_TotalLaborCostAmt = CDbl(dblcalc_TotLaborCostWOExtra) + CDbl(dblcalc_TotLaborCostExtra)
 
                             '*** Calculate total Expense Cost Amount in Website ***
-                            '*** Fix for Bug#527 ***
 
                             dblcalc_TotalExpCostAmt = dr_Hourly(0)("calc_TotalExpCostAmt") & ""
                             If dblcalc_TotalExpCostAmt = "" Then
@@ -2366,7 +2361,6 @@ Namespace RenneLin.DORVEDOR_TimeEntry
                         dblcalc_TotalLaborCostAmt = CDbl(dblcalc_TotLaborCostWOExtra) + CDbl(dblcalc_TotLaborCostExtra)
 
                         '***Calculate total Expense Cost Amount in Rennelin**
-                        '*** FIX for Bug#527 ***
 
                         dblcalc_TotalExpCostAmt = dr_Hourly(0)("calc_TotalExpCostAmt") & ""
                         If dblcalc_TotalExpCostAmt = "" Then
