@@ -137,7 +137,6 @@ Partial Public Class TimeExpense_SimpleEL
             pCost = String.Empty
         End If
 
-        'This Block of Code is for Enhancement Ticket #3543
         Dim DtCheck As DateInterval = DateInterval.Day
         Dim DtTE As DateTime = CType(pELDate, DateTime)    'We Parse the Date into Stardard
         Dim DtSchuduled As DateTime = Now()     'We get the current date of the System
@@ -197,7 +196,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         Dim tempUnits As Double = objELLog.Units
 
-        'Start Enh 3638. Working in QA. If Vendor ez TE is enabled, it should allow user to select any defined expense
+        'If Vendor ez TE is enabled, it should allow user to select any defined expense
 
         If objELLog.ExpenseID = pExpense Then
             objELLog.ExpenseTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "Select * FROM Expense WHERE ExpID='" & Replace(pExpense, "'", "''") & "'", 0, 10, 10, False)
@@ -249,7 +248,6 @@ Partial Public Class TimeExpense_SimpleEL
                 End If
             End If
         End If
-        'End 3638
 
         If Session("gi_ELAllowDescriptionEdit") = True Then
             objELLog.Description = pELDescription
@@ -257,7 +255,7 @@ Partial Public Class TimeExpense_SimpleEL
             objELLog.Description = CStr(objELLog.ExpenseTable.Rows(0)("ExpDescription"))
         End If
 
-        'Start Fix -> To update the Units & Cost if in Amount Mode as per the resolution in Ticket# 2956
+        'Start Fix -> To update the Units & Cost if in Amount Mode
         If pUnits <> "" Then
             objELLog.Units = CDbl(pUnits)
         Else

@@ -12,8 +12,8 @@ Partial Public Class mAddEditEL
     '   Purpose : 
     '       This form allows adding/editing/viewing a expense.
     '
-    '   Change  : vl-068 Protection of Negative Unit entries has been added.
-    '             vl-071 Support inserting Memo to Journal Expenses
+    '   Change  : Protection of Negative Unit entries has been added.
+    '             Support inserting Memo to Journal Expenses
     '............................................................................................................
 #End Region
 
@@ -387,7 +387,7 @@ Partial Public Class mAddEditEL
         End If
         Dim sDisplaySetting As String = gf_GetSettings(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "EL_DisplaySettings", "0", True, sUser)
         Dim sArray() As String = Split(sDisplaySetting, ",")
-        'vl-077 Load "Project Control" Flag from registry
+        'Load "Project Control" Flag from registry
         If TimeLockRegLic.ff_GetSettings("APPSETTINGS", "ProjectControl", CType(Session("gs_SettingPath"), String)) = -1 Then
             Session("UseProjectCtrl") = True
             Session("UseProjectCtrl") = CType(gf_GetSettings(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "USE_PROJECT_CONTROL", CType(Session("UseProjectCtrl"), String), False, ""), Boolean)
@@ -475,7 +475,6 @@ Partial Public Class mAddEditEL
 
         Dim dtELDate As Date = CDate(gf_ConvertDateToString(ddDay.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue))
         strEmployee = CType(Session("gs_UserID"), String)
-        'vl-071 six -> |.
         strProject = Split(ddProjID.SelectedValue, " |. ", , CompareMethod.Binary)(0)
         strExpense = Split(ddExpID.SelectedValue, " |. ", , CompareMethod.Binary)(0)
 
@@ -807,7 +806,6 @@ Proc_Exit:
         expl.Tax2 = 0.0
         expl.Tax3 = 0.0
 
-        'vl-068 from here
         If pUnits <> "" Then expl.Units = CType(pUnits, Double) Else expl.Units = 1.0
         If pCost <> "" Then
             expl.ELCost = CDec(gf_ConvertUSNumToGlobalDecimal(pCost))
