@@ -319,7 +319,7 @@ Partial Public Class TimeExpense_SimpleEL
     ''' "Save" saves.
     ''' </summary>
     Protected Sub cmdNew_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdNew.Click
-        'BT 572 - STimecard Pressing the enter key triggers to add a new row instead of a tab to the expense field
+        'STimecard Pressing the enter key triggers to add a new row instead of a tab to the expense field
         'Also converting the IFrame to the EXP_Log and it is throwing off a window inside the IFrame that
         'needs to be ignored, in the cell below. (Not sure why the additional frame is being thrown off -- only when running 
         'locally, something with all the IFrames on the screen locally.

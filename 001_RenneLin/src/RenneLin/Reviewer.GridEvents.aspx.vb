@@ -261,7 +261,6 @@ Partial Public Class Reviewer
                 LBLType = e.Item.FindControl("LBLType")
                 LnkMemo = e.Item.FindControl("LnkMemo")
                 If LBLType.Text = "Time" Then
-                    'Ref :1018 
                     If CBool(Session("giTEAllowMemo")) Then
                         LnkMemo.Attributes.Add("onclick", "javascript:return SimpleTEOnFocus22(this,true)")
                     Else
