@@ -1575,10 +1575,10 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             Dim dblLogged_Hours As Double = 0
             Dim dblControl_Hours As Double = 0
             Dim dblTehours As Double = _TEHours
-            Dim Exceed As Boolean = False
+            Dim ControlHoursPresent As Boolean = False
             Dim TE_ExcMessage As String = ""
-            gp_CheckControlHoursUnits(HttpContext.Current.Session, _ProjectID, _EmployeeID, _ActivityID, 0, dblLogged_Hours, dblControl_Hours, Exceed, _TEID, _TEDate.ToString)
-            If Exceed Then
+            gp_CheckControlHoursUnits(HttpContext.Current.Session, _ProjectID, _EmployeeID, _ActivityID, 0, dblLogged_Hours, dblControl_Hours, ControlHoursPresent, _TEID, _TEDate.ToString)
+            If ControlHoursPresent Then
                 If dblControl_Hours > 0 Then
                 End If
                 ' The entry is blocked only when all three hold: control hours are set, logged
