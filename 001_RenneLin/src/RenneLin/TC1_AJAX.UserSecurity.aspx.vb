@@ -207,23 +207,23 @@ Partial Public Class TC1_AJAX
     ''' entry controls to match.
     ''' </summary>
     Private Sub fp_GetOtherSettings()
-        Dim sTimeCardSort As String
+        Dim sUserID As String
         Dim sValue As String
         Dim sPart() As String
 
         ' This upper-case user ID is passed as the last argument to every lookup below that uses
         ' True.
-        sTimeCardSort = UCase(Session("gs_UserID"))
+        sUserID = UCase(Session("gs_UserID"))
         ' The stored field name is built into a ready ORDER BY clause with a trailing space. The
         ' default gives "ORDER BY TEDate ".
-        Session("TCSV_OrderBy") = "ORDER BY " & gf_GetSettings(Session("cnGlobal"), "TCSV_GRID_SORTFLD", "TEDate", True, sTimeCardSort) & " "
-        Session("TCSV_EmployeeListSortField") = gf_GetSettings(Session("cnGlobal"), "TCSV_EMP_SORTFLD", "EmployeeID", True, sTimeCardSort)
-        Session("TCSV_ProjectListSortField") = gf_GetSettings(Session("cnGlobal"), "TCSV_PROJ_SORTFLD", "ProjectID", True, sTimeCardSort)
-        Session("TCSV_ActivityListSortField") = gf_GetSettings(Session("cnGlobal"), "TCSV_ACTIVITY_SORTFLD", "ActivityID", True, sTimeCardSort)
-        Session("ShowVendors") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_VENDORS", "True", True, sTimeCardSort))
-        Session("RBAddNewModeTE") = CBool(gf_GetSettings(Session("cnGlobal"), "RETURN_NEW_MODE_TE", "True", True, sTimeCardSort))
+        Session("TCSV_OrderBy") = "ORDER BY " & gf_GetSettings(Session("cnGlobal"), "TCSV_GRID_SORTFLD", "TEDate", True, sUserID) & " "
+        Session("TCSV_EmployeeListSortField") = gf_GetSettings(Session("cnGlobal"), "TCSV_EMP_SORTFLD", "EmployeeID", True, sUserID)
+        Session("TCSV_ProjectListSortField") = gf_GetSettings(Session("cnGlobal"), "TCSV_PROJ_SORTFLD", "ProjectID", True, sUserID)
+        Session("TCSV_ActivityListSortField") = gf_GetSettings(Session("cnGlobal"), "TCSV_ACTIVITY_SORTFLD", "ActivityID", True, sUserID)
+        Session("ShowVendors") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_VENDORS", "True", True, sUserID))
+        Session("RBAddNewModeTE") = CBool(gf_GetSettings(Session("cnGlobal"), "RETURN_NEW_MODE_TE", "True", True, sUserID))
         'Flag to show or hide tax 1, 2 and 3
-        Session("ShowTax1FieldforTE") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_TAX1_FLD_TE", "False", True, sTimeCardSort))
+        Session("ShowTax1FieldforTE") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_TAX1_FLD_TE", "False", True, sUserID))
         If Session("ShowTax1FieldforTE") = True Then
             txtTETax1.Visible = True
             TimeEntryTax1Label.Visible = True
@@ -231,7 +231,7 @@ Partial Public Class TC1_AJAX
             txtTETax1.Visible = False
             TimeEntryTax1Label.Visible = False
         End If
-        Session("ShowTax2FieldforTE") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_TAX2_FLD_TE", "False", True, sTimeCardSort))
+        Session("ShowTax2FieldforTE") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_TAX2_FLD_TE", "False", True, sUserID))
         If Session("ShowTax2FieldforTE") = True Then
             txtTETax2.Visible = True
             TimeEntryTax2Label.Visible = True
@@ -239,7 +239,7 @@ Partial Public Class TC1_AJAX
             txtTETax2.Visible = False
             TimeEntryTax2Label.Visible = False
         End If
-        Session("ShowTax3FieldforTE") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_TAX3_FLD_TE", "False", True, sTimeCardSort))
+        Session("ShowTax3FieldforTE") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_TAX3_FLD_TE", "False", True, sUserID))
         If Session("ShowTax3FieldforTE") = True Then
             txtTETax3.Visible = True
             TimeEntryTax3Label.Visible = True
@@ -296,12 +296,12 @@ Partial Public Class TC1_AJAX
         Session("DATE_ENT_GREATER") = gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_TEDATELIMITFORWARD", "365", False, "")
 
         'Start & Stop time Feature
-        Session("SHOW_START_STOP") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_START_STOP", "0", True, sTimeCardSort))
+        Session("SHOW_START_STOP") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_START_STOP", "0", True, sUserID))
         'Allow Negative Entry when entering TE
         Session("AllowNegTE") = CBool(gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_ALLOW_NEGATIVE_ENTRY", "0", False, ""))
         ' Action List Settings
         '--------------------------------------------
-        sValue = gf_GetSettings(Session("cnGlobal"), "TCSV_DisplaySettings", "0", True, sTimeCardSort)
+        sValue = gf_GetSettings(Session("cnGlobal"), "TCSV_DisplaySettings", "0", True, sUserID)
         sPart = Split(sValue, ",")
         ' Needs at least 4 comma parts. The default "0" has one, so the saved view is then left
         ' alone.
@@ -316,12 +316,12 @@ Partial Public Class TC1_AJAX
             End Try
         End If
 
-        lblOther3.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER3_FLD_TE", "False", True, sTimeCardSort)
-        txtOther3.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER3_FLD_TE", "False", True, sTimeCardSort)
-        lblOther2.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER2_FLD_TE", "False", True, sTimeCardSort)
-        txtOther2.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER2_FLD_TE", "False", True, sTimeCardSort)
-        lblOther1.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER1_FLD_TE", "False", True, sTimeCardSort)
-        txtOther1.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER1_FLD_TE", "False", True, sTimeCardSort)
+        lblOther3.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER3_FLD_TE", "False", True, sUserID)
+        txtOther3.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER3_FLD_TE", "False", True, sUserID)
+        lblOther2.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER2_FLD_TE", "False", True, sUserID)
+        txtOther2.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER2_FLD_TE", "False", True, sUserID)
+        lblOther1.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER1_FLD_TE", "False", True, sUserID)
+        txtOther1.Visible = gf_GetSettings(Session("cnGlobal"), "SHOW_OTHER1_FLD_TE", "False", True, sUserID)
 
     End Sub
 End Class
