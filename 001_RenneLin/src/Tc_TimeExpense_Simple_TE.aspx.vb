@@ -22,20 +22,20 @@ Partial Public Class TimeExpense_SimpleTE
 
         ' The upper-cased user ID is passed as the last argument to the calls that have True as
         ' the fourth argument.
-        Dim s_Language As String = UCase(Session("gs_UserID"))
+        Dim s_UserID As String = UCase(Session("gs_UserID"))
 
         Dim s_Settings As String
         Dim as_Settings() As String = Nothing
         s_Settings = String.Empty
 
-        Session("TCWV_EmployeeListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_EMP_SORTFLD", "EmployeeID", True, s_Language)
-        s_Settings = gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, s_Language)
+        Session("TCWV_EmployeeListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_EMP_SORTFLD", "EmployeeID", True, s_UserID)
+        s_Settings = gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", "ASC", True, s_UserID)
         Session("TCWV_GridSortOrder") = s_Settings
 
-        Session("TCWV_ProjectListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_PROJ_SORTFLD", "ProjectID", True, s_Language)
-        Session("TCWV_ActivityListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_ACTIVITY_SORTFLD", "ActivityID", True, s_Language)
-        Session("ShowVendors") = CBool(gf_GetSettings(Session("cnGlobal"), "TCWV_SHOW_VENDORS", "True", True, s_Language))
-        Session("RBAddNewModeTE") = CBool(gf_GetSettings(Session("cnGlobal"), "RETURN_NEW_MODE_TE", "True", True, s_Language))
+        Session("TCWV_ProjectListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_PROJ_SORTFLD", "ProjectID", True, s_UserID)
+        Session("TCWV_ActivityListSortField") = gf_GetSettings(Session("cnGlobal"), "TCWV_ACTIVITY_SORTFLD", "ActivityID", True, s_UserID)
+        Session("ShowVendors") = CBool(gf_GetSettings(Session("cnGlobal"), "TCWV_SHOW_VENDORS", "True", True, s_UserID))
+        Session("RBAddNewModeTE") = CBool(gf_GetSettings(Session("cnGlobal"), "RETURN_NEW_MODE_TE", "True", True, s_UserID))
         Session("ShowAHrs") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_A_HRS", "True", False))
         Session("ShowBHrs") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_B_HRS", "False", False))
         Session("DoNotShowTotalsSys") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_TOTALS_SYS", "False", False))
@@ -51,11 +51,11 @@ Partial Public Class TimeExpense_SimpleTE
         Session("DATE_ENT_OLDER") = gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_TEDATELIMIT", "365", False)
         Session("DATE_ENT_GREATER") = gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_TEDATELIMITFORWARD", "365", False)
         Session("ShowWeekEnds") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_WEEKENDS", "0", True, Session("gs_UserID").ToUpper))
-        Session("SHOW_START_STOP") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_START_STOP", "0", True, s_Language))
+        Session("SHOW_START_STOP") = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_START_STOP", "0", True, s_UserID))
         Session("AllowNegTE") = CBool(gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_ALLOW_NEGATIVE_ENTRY", "0", False))
 
         'Display settings
-        s_Settings = gf_GetSettings(Session("cnGlobal"), "TCST_DisplaySettings", "0", True, s_Language)
+        s_Settings = gf_GetSettings(Session("cnGlobal"), "TCST_DisplaySettings", "0", True, s_UserID)
         ' Split uses the whole four-character string " .| " as one separator, not each character.
         ' "2 .| a .| b .| c .| d .| True" gives index 0 = "2" and index 5 = "True". Indexes 1 to 4
         ' are not read here.
