@@ -187,7 +187,7 @@ Partial Public Class Reviewer
         Static ActualSelectedELID As String = String.Empty
         Static TEIDtoReject As String = String.Empty
         Static ELIDtoReject As String = String.Empty
-        Static TEIDtoDelete As String = String.Empty
+        Static ELIDtoUnapprove As String = String.Empty
 
         ' Entry IDs are GUIDs; anything else raises a FormatException here
         Dim lg_SelectedID As Guid = New Guid(ls_SelectedList)
@@ -214,11 +214,11 @@ Partial Public Class Reviewer
                         Return ELIDtoReject
                     Case ApprovalTypes.UNAPPROVE
                         If UCase(Session(("gs_DataProvider"))) = "JET" Then
-                            TEIDtoDelete = TEIDtoDelete & "{guid {" & ls_SelectedList & "}}" & ","
+                            ELIDtoUnapprove = ELIDtoUnapprove & "{guid {" & ls_SelectedList & "}}" & ","
                         Else
-                            TEIDtoDelete = TEIDtoDelete & "'" & "{" & ls_SelectedList & "}" & "'" & ","
+                            ELIDtoUnapprove = ELIDtoUnapprove & "'" & "{" & ls_SelectedList & "}" & "'" & ","
                         End If
-                        Return TEIDtoDelete
+                        Return ELIDtoUnapprove
                 End Select
             Case "Time"
                 Select Case approvalType
