@@ -34,8 +34,8 @@ Partial Public Class Reviewer
             Dim ls_type As String = String.Empty
             Dim ls_ApproveTimeEntrySQL As String = String.Empty
             Dim ls_ApproveExpenseEntrySQL As String = String.Empty
-            Dim ls_RejectTimeEntrySQL As String = String.Empty
-            Dim ls_RejectExpenseEntrySQL As String = String.Empty
+            Dim ls_UnapproveTimeEntrySQL As String = String.Empty
+            Dim ls_UnapproveExpenseEntrySQL As String = String.Empty
             Dim li_GridCount As Integer = 0
 
             For li_LoopCount As Integer = li_GridCount To grdReviewer.Items.Count - 1
@@ -77,7 +77,7 @@ Partial Public Class Reviewer
                                     ' ApprovalStatus=2 limits unapproval to entries that are
                                     ' approved now. Unticked rows that were never approved are
                                     ' left as they are.
-                                    ls_RejectExpenseEntrySQL = "UPDATE ExpenseLog " & _
+                                    ls_UnapproveExpenseEntrySQL = "UPDATE ExpenseLog " & _
                                                       "SET ApprovalStatus=0" & _
                                                       ",ELPosted=0, Approvedby='' " & _
                                                       "WHERE ApprovalStatus=2 " & _
@@ -94,7 +94,7 @@ Partial Public Class Reviewer
                                                                  "WHERE ELID in ( " & ff_getSelectedTEID(grdReviewer.Items(li_LoopCount).Cells(15).Text, "Expense", ApprovalTypes.APPROVE) & " )"
 
                                 Case ApprovalTypes.UNAPPROVE
-                                    ls_RejectExpenseEntrySQL = "UPDATE ExpenseLog " & _
+                                    ls_UnapproveExpenseEntrySQL = "UPDATE ExpenseLog " & _
                                                       "SET ApprovalStatus=0" & _
                                                       ",ELPosted=0, Approvedby='' " & _
                                                       "WHERE ApprovalStatus=2 " & _
@@ -113,7 +113,7 @@ Partial Public Class Reviewer
                                                                 ",TEPosted=-1, Approvedby='" & Replace(Session("gs_UserID").ToString, "'", "''") & "' " & _
                                                                  "WHERE TEID IN ( " & ff_getSelectedTEID(grdReviewer.Items(li_LoopCount).Cells(15).Text, "Time", ApprovalTypes.APPROVE) & " )"
                                 Case ApprovalTypes.UNAPPROVE
-                                    ls_RejectTimeEntrySQL = "UPDATE TimeEntry " & _
+                                    ls_UnapproveTimeEntrySQL = "UPDATE TimeEntry " & _
                                                       "SET ApprovalStatus=0" & _
                                                       ",TEPosted=0, Approvedby='' " & _
                                                       "WHERE ApprovalStatus=2 " & _
@@ -132,7 +132,7 @@ Partial Public Class Reviewer
                                                                  "WHERE TEID IN ( " & ff_getSelectedTEID(grdReviewer.Items(li_LoopCount).Cells(15).Text, "Time", ApprovalTypes.APPROVE) & " )"
                                 Case ApprovalTypes.UNAPPROVE
 
-                                    ls_RejectTimeEntrySQL = "UPDATE TimeEntry " & _
+                                    ls_UnapproveTimeEntrySQL = "UPDATE TimeEntry " & _
                                                       "SET ApprovalStatus=0" & _
                                                       ",TEPosted=0, Approvedby='' " & _
                                                       "WHERE ApprovalStatus=2 " & _
@@ -149,20 +149,20 @@ Partial Public Class Reviewer
             If Not String.IsNullOrEmpty(ls_ApproveTimeEntrySQL) Then
                 ls_ApproveTimeEntrySQL = Mid(ls_ApproveTimeEntrySQL, 1, ls_ApproveTimeEntrySQL.LastIndexOf(",")) & " )"
             End If
-            If Not String.IsNullOrEmpty(ls_RejectTimeEntrySQL) Then
-                ls_RejectTimeEntrySQL = Mid(ls_RejectTimeEntrySQL, 1, ls_RejectTimeEntrySQL.LastIndexOf(",")) & " )"
+            If Not String.IsNullOrEmpty(ls_UnapproveTimeEntrySQL) Then
+                ls_UnapproveTimeEntrySQL = Mid(ls_UnapproveTimeEntrySQL, 1, ls_UnapproveTimeEntrySQL.LastIndexOf(",")) & " )"
             End If
             If Not String.IsNullOrEmpty(ls_ApproveExpenseEntrySQL) Then
                 ls_ApproveExpenseEntrySQL = Mid(ls_ApproveExpenseEntrySQL, 1, ls_ApproveExpenseEntrySQL.LastIndexOf(",")) & " )"
             End If
-            If Not String.IsNullOrEmpty(ls_RejectExpenseEntrySQL) Then
-                ls_RejectExpenseEntrySQL = Mid(ls_RejectExpenseEntrySQL, 1, ls_RejectExpenseEntrySQL.LastIndexOf(",")) & " )"
+            If Not String.IsNullOrEmpty(ls_UnapproveExpenseEntrySQL) Then
+                ls_UnapproveExpenseEntrySQL = Mid(ls_UnapproveExpenseEntrySQL, 1, ls_UnapproveExpenseEntrySQL.LastIndexOf(",")) & " )"
             End If
 
             ' These are four separate calls. gf_ExecuteQuery returns -1 when a statement fails; the
             ' first failure stops the rest, the ones before it stay applied, and the user is
             ' alerted below.
-            For Each ls_UpdateSQL As String In New String() {ls_ApproveTimeEntrySQL, ls_RejectTimeEntrySQL, ls_ApproveExpenseEntrySQL, ls_RejectExpenseEntrySQL}
+            For Each ls_UpdateSQL As String In New String() {ls_ApproveTimeEntrySQL, ls_UnapproveTimeEntrySQL, ls_ApproveExpenseEntrySQL, ls_UnapproveExpenseEntrySQL}
                 If Not String.IsNullOrEmpty(ls_UpdateSQL) AndAlso ControlHoursChecker.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_UpdateSQL) = -1 Then Throw New Exception("Update failed")
             Next
 
