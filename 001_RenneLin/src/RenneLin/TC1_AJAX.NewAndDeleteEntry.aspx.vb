@@ -98,21 +98,21 @@ Partial Public Class TC1_AJAX
         Session("TCSV_LastProjectID") = Session("TCSV_CurrentProjectID")
         Session("TCSV_LastEmployeeID") = Session("TCSV_CurrentEmployeeID")
         Session("TCSV_LastActivityID") = Session("TCSV_CurrentActivityID")
-        Dim ls_ProjectID As String
+        Dim ls_ID As String
 
         ' Views 0 and 2 hold the project in txtEmpProj2 and the employee in txtEmpProj. View 1
         ' swaps them, and only view 1 reads the activity.
         If (cmbViewBy.SelectedIndex = 0) Or (cmbViewBy.SelectedIndex = 2) Then
             If (txtEmpProj2 Is Nothing) = False Then
                 If txtEmpProj2.Text <> "" Then
-                    ls_ProjectID = txtEmpProj2.Text
+                    ls_ID = txtEmpProj2.Text
                     ' Only the text before the first "|. " is kept, e.g. "P100|. Main Office"
                     ' gives "P100". Text without the separator is used whole, and an empty box
                     ' leaves the session value unchanged.
-                    If ls_ProjectID.IndexOf("|. ") <> -1 Then
-                        Session("TCSV_CurrentProjectID") = ls_ProjectID.Substring(0, ls_ProjectID.IndexOf("|. "))
+                    If ls_ID.IndexOf("|. ") <> -1 Then
+                        Session("TCSV_CurrentProjectID") = ls_ID.Substring(0, ls_ID.IndexOf("|. "))
                     Else
-                        Session("TCSV_CurrentProjectID") = ls_ProjectID
+                        Session("TCSV_CurrentProjectID") = ls_ID
                     End If
                 End If
             End If
@@ -120,11 +120,11 @@ Partial Public Class TC1_AJAX
 
             If (txtEmpProj Is Nothing) = False Then
                 If txtEmpProj.Text <> "" Then
-                    ls_ProjectID = txtEmpProj.Text
-                    If ls_ProjectID.IndexOf("|. ") <> -1 Then
-                        Session("TCSV_CurrentEmployeeID") = ls_ProjectID.Substring(0, ls_ProjectID.IndexOf("|. "))
+                    ls_ID = txtEmpProj.Text
+                    If ls_ID.IndexOf("|. ") <> -1 Then
+                        Session("TCSV_CurrentEmployeeID") = ls_ID.Substring(0, ls_ID.IndexOf("|. "))
                     Else
-                        Session("TCSV_CurrentEmployeeID") = ls_ProjectID
+                        Session("TCSV_CurrentEmployeeID") = ls_ID
                     End If
                 End If
             End If
@@ -132,32 +132,32 @@ Partial Public Class TC1_AJAX
         ElseIf cmbViewBy.SelectedIndex = 1 Then
             If (txtEmpProj Is Nothing) = False Then
                 If txtEmpProj.Text <> "" Then
-                    ls_ProjectID = txtEmpProj.Text
-                    If ls_ProjectID.IndexOf("|. ") <> -1 Then
-                        Session("TCSV_CurrentProjectID") = ls_ProjectID.Substring(0, ls_ProjectID.IndexOf("|. "))
+                    ls_ID = txtEmpProj.Text
+                    If ls_ID.IndexOf("|. ") <> -1 Then
+                        Session("TCSV_CurrentProjectID") = ls_ID.Substring(0, ls_ID.IndexOf("|. "))
                     Else
-                        Session("TCSV_CurrentProjectID") = ls_ProjectID
+                        Session("TCSV_CurrentProjectID") = ls_ID
                     End If
                 End If
             End If
 
             If (txtEmpProj2 Is Nothing) = False Then
                 If txtEmpProj2.Text <> "" Then
-                    ls_ProjectID = txtEmpProj2.Text
-                    If ls_ProjectID.IndexOf("|. ") <> -1 Then
-                        Session("TCSV_CurrentEmployeeID") = ls_ProjectID.Substring(0, ls_ProjectID.IndexOf("|. "))
+                    ls_ID = txtEmpProj2.Text
+                    If ls_ID.IndexOf("|. ") <> -1 Then
+                        Session("TCSV_CurrentEmployeeID") = ls_ID.Substring(0, ls_ID.IndexOf("|. "))
                     Else
-                        Session("TCSV_CurrentEmployeeID") = ls_ProjectID
+                        Session("TCSV_CurrentEmployeeID") = ls_ID
                     End If
                 End If
             End If
             If (txtActivity Is Nothing) = False Then
                 If txtActivity.Text <> "" Then
-                    ls_ProjectID = txtActivity.Text
-                    If ls_ProjectID.IndexOf("|. ") <> -1 Then
-                        Session("TCSV_CurrentActivityID") = ls_ProjectID.Substring(0, ls_ProjectID.IndexOf("|. "))
+                    ls_ID = txtActivity.Text
+                    If ls_ID.IndexOf("|. ") <> -1 Then
+                        Session("TCSV_CurrentActivityID") = ls_ID.Substring(0, ls_ID.IndexOf("|. "))
                     Else
-                        Session("TCSV_CurrentActivityID") = ls_ProjectID
+                        Session("TCSV_CurrentActivityID") = ls_ID
                     End If
                 End If
             End If
