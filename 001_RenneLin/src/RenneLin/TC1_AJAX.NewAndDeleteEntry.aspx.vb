@@ -170,23 +170,23 @@ Partial Public Class TC1_AJAX
     ''' activity. True only when all three exist.
     ''' </summary>
     Private Function ReqFieldVal(ByVal Proj As String, ByVal Act As String, ByVal Emp As String) As Boolean
-        Dim a As Object
+        Dim recordCount As Object
 
         ' Single quotes are doubled so an ID containing an apostrophe still forms a valid literal.
-        a = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM PROJECT WHERE PROJECTID = '" & Replace(Proj, "'", "''") & "'", Session("CnGlobal"))
+        recordCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM PROJECT WHERE PROJECTID = '" & Replace(Proj, "'", "''") & "'", Session("CnGlobal"))
         ' An empty result is treated the same as a zero count.
-        If (a = "") Or (a = 0) Then
+        If (recordCount = "") Or (recordCount = 0) Then
             Return False
         End If
 
-        a = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM EMPLOYEE WHERE EMPLOYEEID = '" & Replace(Emp, "'", "''") & "'", Session("CnGlobal"))
-        If (a = "") Or (a = 0) Then
+        recordCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM EMPLOYEE WHERE EMPLOYEEID = '" & Replace(Emp, "'", "''") & "'", Session("CnGlobal"))
+        If (recordCount = "") Or (recordCount = 0) Then
             Return False
         End If
 
-        a = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM ACTIVITY WHERE ACTIVITYID = '" & Replace(Act, "'", "''") & "'", Session("CnGlobal"))
+        recordCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM ACTIVITY WHERE ACTIVITYID = '" & Replace(Act, "'", "''") & "'", Session("CnGlobal"))
         ' explicit parantheses required due to new code in VB2010 compiler
-        If (a = "") Or (a = 0) Then
+        If (recordCount = "") Or (recordCount = 0) Then
             Return False
         End If
         Return True
