@@ -63,7 +63,7 @@ Partial Public Class TimeExpense_SimpleEL
     ''' negative units or cost check, which leaves it empty.
     ''' </summary>
     Private Function saveExpenseLog(ByVal pDate As String, ByVal pUnits As String, ByVal pCost As String, ByVal pExpense As String, ByVal pEmployee As String, ByVal pProject As String, ByVal pELDescription As String, ByRef rtnMessage As String, ByVal pMemo As String, ByVal pELMoreOptions As String) As Boolean
-        Dim lCustomID As String = pDate
+        Dim lEntryDate As String = pDate
         Dim lAllowZeroHourEntry As Boolean = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY", "1", False, "")) ' If the customization value is set to 1 -> True
 
         ' Blank units become 1 before any later check; blank cost stays blank.
@@ -80,7 +80,7 @@ Partial Public Class TimeExpense_SimpleEL
         End If
 
         ' CHECK IF ENTRY DATE IS PRIOR TO CLOSE DATE.
-        If CDate(lCustomID) <= Session("gs_ClosingDate") Then
+        If CDate(lEntryDate) <= Session("gs_ClosingDate") Then
             rtnMessage = "Expense Entries with date prior to the closing date are not permitted."
             Return False
         End If
@@ -88,7 +88,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim lDay As Integer
         ' Here the difference runs from the entry date to today, so past dates are positive: an
         ' entry dated 10 days ago gives 10. This is the opposite sign to fp_ValidatebeforeSave.
-        lDay = DateDiff(DateInterval.Day, CDate(lCustomID), CDate(Now.ToShortDateString()))
+        lDay = DateDiff(DateInterval.Day, CDate(lEntryDate), CDate(Now.ToShortDateString()))
 
         ' These limits apply only when giELAdjustDateBeyondSystemSettings is False. A limit of 0
         ' then rejects any past or future date; today always passes.
