@@ -145,7 +145,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim sMessage As String
         If Session("giELAdjustDateBeyondSystemSettings") = False Then       ' only if adjustment should not be made beyond system settings
             Dim oldExpensedays As Integer = CInt(Session("DATE_ENT_OLDER_EXP"))
-            Dim newionExpensedays As Integer = CInt(Session("DATE_ENT_GREATER_EXP"))
+            Dim futureExpensedays As Integer = CInt(Session("DATE_ENT_GREATER_EXP"))
             Select Case intDiff     ' an expense entry can only be in the past or present cannot be in the future
                 Case 0          ' if the date entered is todays date then no problem
                 Case Is > 0
@@ -158,10 +158,10 @@ Partial Public Class TimeExpense_SimpleEL
                         Return False   ' False Time Expense Older Than Date Settings
                     End If
                 Case Is < 0
-                    If -(intDiff) <= newionExpensedays Then       ' if the difference is negative it should be less than the newion expense setting
+                    If -(intDiff) <= futureExpensedays Then       ' if the difference is negative it should be less than the future expense setting
                     Else
                         sMessage = "Your security settings restrict you from recording a expense entry " & "\n"
-                        sMessage += "that is more than " & CStr(newionExpensedays) & " days in advance."
+                        sMessage += "that is more than " & CStr(futureExpensedays) & " days in advance."
                         rtnMessage = sMessage
                         Return False   ' False Time Expense Newion Than Date Settings
                     End If
