@@ -662,7 +662,7 @@ Proc_Exit:
 
         Dim strELDate As String = pDate
         Dim AllowZeroHourEntry As Boolean = CType(gf_GetSettings(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY", "1", False, ""), Boolean)
-        Dim dlFormDefaultsToEmp As Integer
+        Dim dlDaysOldLimit As Integer
         Dim dlDateLimit As Integer
 
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -680,7 +680,7 @@ Proc_Exit:
             '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
             'Verify that Timesheet Date is not older or younger from Today's Date	
             '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
-            dlFormDefaultsToEmp = CType(Session("DATE_ENT_OLDER_EXP"), Integer)
+            dlDaysOldLimit = CType(Session("DATE_ENT_OLDER_EXP"), Integer)
             dlDateLimit = CType(Session("DATE_ENT_GREATER_EXP"), Integer)
 
             '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -699,10 +699,10 @@ Proc_Exit:
                     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
                 Case Is > 0
 
-                    If _DateDiff <= dlFormDefaultsToEmp Then
+                    If _DateDiff <= dlDaysOldLimit Then
                     Else
                         Dim strError As String = "Your security settings restrict you from recording a expense entry \n"
-                        strError &= "that is more than " & CType(dlFormDefaultsToEmp, String) & " days old."
+                        strError &= "that is more than " & CType(dlDaysOldLimit, String) & " days old."
                         rtnMessage = strError
                         Return False
                     End If                                  '##########  This is end of Checklimit Section.
@@ -859,7 +859,7 @@ Proc_Exit:
             '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
             '   Verify that Timesheet Date is not older or younger from Today's Date	
             '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
-            Dim dlFormDefaultsToEmp As Integer = CType(Session("DATE_ENT_OLDER_EXP"), Integer)
+            Dim dlDaysOldLimit As Integer = CType(Session("DATE_ENT_OLDER_EXP"), Integer)
             Dim dlDateLimit As Integer = CType(Session("DATE_ENT_GREATER_EXP"), Integer)
             '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
             'Expense Entry is Today's Date
@@ -873,10 +873,10 @@ Proc_Exit:
                     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
                     'Timesheet Entry is Older Than Today's Date
                     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
-                    If _DateDiff <= dlFormDefaultsToEmp Then
+                    If _DateDiff <= dlDaysOldLimit Then
                     Else
                         Dim strError As String = "Your security settings restrict you from recording a expense entry \n"
-                        strError &= "that is more than " & CType(dlFormDefaultsToEmp, String) & " days old."
+                        strError &= "that is more than " & CType(dlDaysOldLimit, String) & " days old."
                         rtnMessage = strError
                         Return False
                     End If      '##########  This is end of Checklimit Section.
