@@ -81,7 +81,7 @@ Imports RenneLin.ControlHoursChecker
             Dim ldt_CurrentGroupFld As String = ""
             Dim ldt_CurrentDateEntry As String = ""
             Dim ldr_noddy_eb As DataRow = Nothing
-            Dim LastName As String = ""
+            Dim DayIndex As String = ""
             Dim lda_Amounts(6) As Double
             Dim dtTemp As New DataTable
 
@@ -106,25 +106,25 @@ Imports RenneLin.ControlHoursChecker
                         'Add to a yet to be confirmed existing row
                         ldr_noddy_eb("RowTotal") = CDec(ldr_noddy_eb("RowTotal")) + ldt.Rows(IX)("aHours")
                         ldt_CalDate = ldt.Rows(IX)("TEDate")
-                        LastName = CStr(ldt_CalDate.DayOfWeek - CInt(Session("FirstDayOfWeek")) + 1)
-                        If LastName < 0 Then
-                            LastName = LastName + 7
+                        DayIndex = CStr(ldt_CalDate.DayOfWeek - CInt(Session("FirstDayOfWeek")) + 1)
+                        If DayIndex < 0 Then
+                            DayIndex = DayIndex + 7
                         End If
-                        ldr_noddy_eb("H" & LastName) = ldt.Rows(IX)("aHours")
-                        ldr_noddy_eb("TEID" & LastName) = ldt.Rows(IX)("TEID")
-                        ldr_noddy_eb("TEBill" & LastName) = ldt.Rows(IX)("TEBill")
-                        ldr_noddy_eb("TEBillStatus" & LastName) = ldt.Rows(IX)("TEBillStatus")
-                        ldr_noddy_eb("TEPosted" & LastName) = ldt.Rows(IX)("TEPosted")
+                        ldr_noddy_eb("H" & DayIndex) = ldt.Rows(IX)("aHours")
+                        ldr_noddy_eb("TEID" & DayIndex) = ldt.Rows(IX)("TEID")
+                        ldr_noddy_eb("TEBill" & DayIndex) = ldt.Rows(IX)("TEBill")
+                        ldr_noddy_eb("TEBillStatus" & DayIndex) = ldt.Rows(IX)("TEBillStatus")
+                        ldr_noddy_eb("TEPosted" & DayIndex) = ldt.Rows(IX)("TEPosted")
                         If Not IsDBNull(ldt.Rows(IX)("TEMemo")) Then
-                            ldr_noddy_eb("TEMemo" & LastName) = CRTF2Text(ldt.Rows(IX)("TEMemo"))
+                            ldr_noddy_eb("TEMemo" & DayIndex) = CRTF2Text(ldt.Rows(IX)("TEMemo"))
                         Else
-                            ldr_noddy_eb("TEMemo" & LastName) = ""
+                            ldr_noddy_eb("TEMemo" & DayIndex) = ""
                         End If
-                        ldr_noddy_eb("TEOT" & LastName) = ldt.Rows(IX)("TEOT")
-                        ldr_noddy_eb("TEXtraWork" & LastName) = ldt.Rows(IX)("TEXtraWork")
+                        ldr_noddy_eb("TEOT" & DayIndex) = ldt.Rows(IX)("TEOT")
+                        ldr_noddy_eb("TEXtraWork" & DayIndex) = ldt.Rows(IX)("TEXtraWork")
                         ldt_LastDateEntry = ldt.Rows(IX)("TEDate") & ""
                         ldt_LastGroupFld = ldt.Rows(IX)("GrpFld") & ""
-                        lda_Amounts(LastName) += ldt.Rows(IX)("aHours")
+                        lda_Amounts(DayIndex) += ldt.Rows(IX)("aHours")
 
                         If IX = ldt.Rows.Count - 1 Then
                             dtNew.Rows.Add(ldr_noddy_eb)
@@ -149,24 +149,24 @@ Imports RenneLin.ControlHoursChecker
                         ldr_noddy_eb("TEDescription") = ldt.Rows(IX)("TEDescription") & ""
                         ldr_noddy_eb("RowTotal") = ldt.Rows(IX)("aHours") & ""
                         ldt_CalDate = ldt.Rows(IX)("TEDate")
-                        LastName = CStr(ldt_CalDate.DayOfWeek - CInt(Session("FirstDayOfWeek")) + 1)
-                        If LastName < 0 Then
-                            LastName = LastName + 7
+                        DayIndex = CStr(ldt_CalDate.DayOfWeek - CInt(Session("FirstDayOfWeek")) + 1)
+                        If DayIndex < 0 Then
+                            DayIndex = DayIndex + 7
                         End If
 
-                        ldr_noddy_eb("H" & LastName) = ldt.Rows(IX)("aHours")
-                        ldr_noddy_eb("TEID" & LastName) = ldt.Rows(IX)("TEID")
-                        ldr_noddy_eb("TEBill" & LastName) = ldt.Rows(IX)("TEBill")
-                        ldr_noddy_eb("TEBillStatus" & LastName) = ldt.Rows(IX)("TEBillStatus")
-                        ldr_noddy_eb("TEPosted" & LastName) = ldt.Rows(IX)("TEPosted")
+                        ldr_noddy_eb("H" & DayIndex) = ldt.Rows(IX)("aHours")
+                        ldr_noddy_eb("TEID" & DayIndex) = ldt.Rows(IX)("TEID")
+                        ldr_noddy_eb("TEBill" & DayIndex) = ldt.Rows(IX)("TEBill")
+                        ldr_noddy_eb("TEBillStatus" & DayIndex) = ldt.Rows(IX)("TEBillStatus")
+                        ldr_noddy_eb("TEPosted" & DayIndex) = ldt.Rows(IX)("TEPosted")
                         If Not IsDBNull(ldt.Rows(IX)("TEMemo")) Then
-                            ldr_noddy_eb("TEMemo" & LastName) = CRTF2Text(ldt.Rows(IX)("TEMemo"))
+                            ldr_noddy_eb("TEMemo" & DayIndex) = CRTF2Text(ldt.Rows(IX)("TEMemo"))
                         Else
-                            ldr_noddy_eb("TEMemo" & LastName) = ""
+                            ldr_noddy_eb("TEMemo" & DayIndex) = ""
                         End If
-                        ldr_noddy_eb("TEOT" & LastName) = ldt.Rows(IX)("TEOT")
-                        ldr_noddy_eb("TEXtraWork" & LastName) = ldt.Rows(IX)("TEXtraWork")
-                        lda_Amounts(LastName) += ldt.Rows(IX)("aHours")
+                        ldr_noddy_eb("TEOT" & DayIndex) = ldt.Rows(IX)("TEOT")
+                        ldr_noddy_eb("TEXtraWork" & DayIndex) = ldt.Rows(IX)("TEXtraWork")
+                        lda_Amounts(DayIndex) += ldt.Rows(IX)("aHours")
 
                         If IX = ldt.Rows.Count - 1 Then
                             dtNew.Rows.Add(ldr_noddy_eb)
