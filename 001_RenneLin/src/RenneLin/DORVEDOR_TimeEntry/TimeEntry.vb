@@ -805,7 +805,6 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             Dim ls_message As String
             Dim ls_Sql As String
             Dim ls_result As String
-            Dim ld_result As Double
 
             If ls_CurTEID = "" Then
                 Return ld_OriginalAmount
@@ -833,8 +832,7 @@ Namespace RenneLin.DORVEDOR_TimeEntry
             ' An empty result, from no matching row or a null SUM, leaves the amount at 0.
             If ls_result = "" Then
             Else
-                ld_result = CDbl(ls_result)
-                ld_OriginalAmount = ld_result
+                ld_OriginalAmount = CDbl(ls_result)
             End If
             Return ld_OriginalAmount
         End Function
