@@ -453,14 +453,12 @@ Partial Public Class mAddEditTE
 
         If txtTEDescription.Text.Trim.Equals(String.Empty) Then
             Dim strQuery As String = "SELECT ActivityDescription FROM Activity WHERE ActivityID = '" & fp_SqlQuote(Split(ddActID.SelectedValue, " |. ")(0)) & "';"
-            Dim strDescriptionValue As String = gf_ExecuteQueryScalar(strQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            txtTEDescription.Text = strDescriptionValue
+            txtTEDescription.Text = gf_ExecuteQueryScalar(strQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         End If
 
         If lblProjectName.Text.Trim.Equals(String.Empty) Then
             Dim strQuery As String = "SELECT ProjectName FROM Project WHERE ProjectID = '" & fp_SqlQuote(Split(ddProjID.SelectedValue, " |. ")(0)) & "';"
-            Dim strDescriptionValue As String = gf_ExecuteQueryScalar(strQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            lblProjectName.Text = strDescriptionValue
+            lblProjectName.Text = gf_ExecuteQueryScalar(strQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
 
         End If
         If gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY", "1", False, "") = True Then
