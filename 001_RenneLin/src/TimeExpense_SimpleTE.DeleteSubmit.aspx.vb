@@ -174,8 +174,7 @@ Partial Public Class TimeExpense_SimpleTE
         '*************************************************************************************************************************************
         'Remembering Manager  of given Employee
         If cmbViewBy.SelectedValue <> Session("gs_Project_CusLabels_0") Then
-            Dim ls_SubmitToSettingEmp As String = ControlHoursChecker.gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(txtEmpProj.Text.Trim, "'", "''") & "';", Session("cnGlobal"))
-            Session("SubmitTowhome") = ls_SubmitToSettingEmp
+            Session("SubmitTowhome") = ControlHoursChecker.gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(txtEmpProj.Text.Trim, "'", "''") & "';", Session("cnGlobal"))
         End If
         '**************************************************************************************************************************************
 
