@@ -117,21 +117,21 @@ Partial Public Class ManualInvoice
                 If Not CType(e.Item.FindControl("txtNewPercentComplete"), TextBox) Is Nothing Then
                     CType(e.Item.FindControl("txtNewPercentComplete"), TextBox).Text = gf_ConvertUSNumToGlobalDecimal(CType(e.Item.FindControl("txtNewPercentComplete"), TextBox).Text)
                     If Not Double.TryParse(CType(e.Item.FindControl("txtNewPercentComplete"), TextBox).Text, convertToDbl) Then
-                        CType(e.Item.FindControl("txtNewPercentComplete"), TextBox).Text = CStr("")
+                        CType(e.Item.FindControl("txtNewPercentComplete"), TextBox).Text = ""
                     End If
                 End If
 
                 If Not CType(e.Item.FindControl("txtNewRate"), TextBox) Is Nothing Then
                     CType(e.Item.FindControl("txtNewRate"), TextBox).Text = gf_ConvertUSNumToGlobalDecimal(CType(e.Item.FindControl("txtNewRate"), TextBox).Text)
                     If Not Double.TryParse(CType(e.Item.FindControl("txtNewRate"), TextBox).Text, convertToDbl) Then
-                        CType(e.Item.FindControl("txtNewRate"), TextBox).Text = CStr("")
+                        CType(e.Item.FindControl("txtNewRate"), TextBox).Text = ""
                     End If
                 End If
 
                 If Not CType(e.Item.FindControl("txtNewUnits"), TextBox) Is Nothing Then
                     CType(e.Item.FindControl("txtNewUnits"), TextBox).Text = gf_ConvertUSNumToGlobalDecimal(CType(e.Item.FindControl("txtNewUnits"), TextBox).Text)
                     If Not Double.TryParse(CType(e.Item.FindControl("txtNewUnits"), TextBox).Text, convertToDbl) Then
-                        CType(e.Item.FindControl("txtNewUnits"), TextBox).Text = CStr("")
+                        CType(e.Item.FindControl("txtNewUnits"), TextBox).Text = ""
                     End If
                 End If
 
@@ -290,7 +290,7 @@ Partial Public Class ManualInvoice
         If Not CType(e.Item.FindControl("txtEditPercentComplete"), TextBox) Is Nothing Then
             CType(e.Item.FindControl("txtEditPercentComplete"), TextBox).Text = gf_ConvertUSNumToGlobalDecimal(CType(e.Item.FindControl("txtEditPercentComplete"), TextBox).Text)
             If Not Double.TryParse(CType(e.Item.FindControl("txtEditPercentComplete"), TextBox).Text, convertToDbl) Then
-                CType(e.Item.FindControl("txtEditPercentComplete"), TextBox).Text = CStr("")
+                CType(e.Item.FindControl("txtEditPercentComplete"), TextBox).Text = ""
             End If
 
         End If
@@ -299,7 +299,7 @@ Partial Public Class ManualInvoice
         If Not CType(e.Item.FindControl("txtEditRate"), TextBox) Is Nothing Then
             CType(e.Item.FindControl("txtEditRate"), TextBox).Text = gf_ConvertUSNumToGlobalDecimal(CType(e.Item.FindControl("txtEditRate"), TextBox).Text)
             If Not Double.TryParse(CType(e.Item.FindControl("txtEditRate"), TextBox).Text, convertToDbl) Then
-                CType(e.Item.FindControl("txtEditRate"), TextBox).Text = CStr("")
+                CType(e.Item.FindControl("txtEditRate"), TextBox).Text = ""
             End If
 
         End If
@@ -307,7 +307,7 @@ Partial Public Class ManualInvoice
         If Not CType(e.Item.FindControl("txtEditUnits"), TextBox) Is Nothing Then
             CType(e.Item.FindControl("txtEditUnits"), TextBox).Text = gf_ConvertUSNumToGlobalDecimal(CType(e.Item.FindControl("txtEditUnits"), TextBox).Text)
             If Not Double.TryParse(CType(e.Item.FindControl("txtEditUnits"), TextBox).Text, convertToDbl) Then
-                CType(e.Item.FindControl("txtEditUnits"), TextBox).Text = CStr("")
+                CType(e.Item.FindControl("txtEditUnits"), TextBox).Text = ""
             End If
 
         End If
