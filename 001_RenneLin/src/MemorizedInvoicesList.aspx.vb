@@ -1358,8 +1358,8 @@ ErrHandle:
             ls_SQL = "INSERT INTO RetainerHistory (ProjectID, TransactionDate, InvoiceDate, LastUpdated, TransactionID, TransactionInvBillAmt,"
             ls_SQL = ls_SQL + "TransactionInvNum, ClientID, TransactionMemo) VALUES(?,"
             If UCase(Session.Item("gs_DataProvider")) = "JET" Then
-                ls_SQL = ls_SQL + "#" & CStr(MakeUSDATE(Now(), False)) & "#,"
-                ls_SQL = ls_SQL + "#" & CStr(MakeUSDATE(ldInvoiceDate, False)) & "#,"
+                ls_SQL = ls_SQL + "#" & MakeUSDATE(Now(), False) & "#,"
+                ls_SQL = ls_SQL + "#" & MakeUSDATE(ldInvoiceDate, False) & "#,"
                 ' Under Jet, LastUpdated is stored as a decimal date rather than a date literal.
                 ls_SQL = ls_SQL + gf_GetDecimalDate(Now) & ","
                 ls_SQL = ls_SQL & "{guid {" & Guid.NewGuid.ToString() & "}},"

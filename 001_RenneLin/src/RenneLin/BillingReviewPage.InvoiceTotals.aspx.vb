@@ -283,7 +283,7 @@ Partial Public Class BillingReviewPage
                 TransRows(0)("calcLastBillAmt") = sl_LastBillAmt
                 TransRows(0)("calcLastBillPayAmt") = sl_LastBillPayAmt
                 ' Set only when an invoice was found.
-                If Not (dtmLastBillDate = CType("", String)) Then
+                If Not (dtmLastBillDate = "") Then
                     TransRows(0)("calcLastBillDate") = CType(dtmLastBillDate, Date)
                 End If
                 TransRows(0)("calcTotRetAmtApplied") = sl_TotRetAmtApplied

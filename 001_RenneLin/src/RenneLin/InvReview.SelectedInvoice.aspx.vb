@@ -38,7 +38,7 @@ Namespace RenneLin
 
             ' ApprovalStatus "2" marks an approved invoice, which is locked only when the user
             ' lacks the approved-invoice edit right.
-            If Session("AllowEditingofApprovedInvoice_IR") = False And CType(drTemp(0).Item("ApprovalStatus").ToString, String) = "2" Then
+            If Session("AllowEditingofApprovedInvoice_IR") = False And drTemp(0).Item("ApprovalStatus").ToString = "2" Then
                 CType(gridIR.Items(gridIR.SelectedIndex).FindControl("txtInvoiceNo"), Global.System.Web.UI.WebControls.TextBox).Enabled = False
                 lnkUpdateInvNo.Enabled = False
                 cmdUpdateInvNo.Enabled = False

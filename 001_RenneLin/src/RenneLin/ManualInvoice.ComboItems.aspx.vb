@@ -54,7 +54,7 @@ Partial Public Class ManualInvoice
             ' A non-empty result means the project restricts this item type. In that case the
             ' saved filters below are not applied.
             If sValue.Trim <> "" Then
-                If (CType(Session("gs_DataProvider").ToString.ToUpper, String) = "JET") Then
+                If (Session("gs_DataProvider").ToString.ToUpper = "JET") Then
                     SQLStr = "SELECT ActivityID,ActivityID & ' |. ' & ActivityDescription & ' |. ' & " & " '1' & ' |. ' & " & _
                          "AC_BillRate & ' |. ' &  Tax1_Rate &  ' |. ' &  Tax2_Rate &  ' |. ' &  Tax3_Rate &  ' |. ' &  AC_MinHours  AS ID "
                     SQLStr = SQLStr & " FROM Activity INNER JOIN ProjectControl ON [ProjectControl].[ControlID]=[Activity].[ActivityID]"
@@ -66,7 +66,7 @@ Partial Public Class ManualInvoice
                     SQLStr = SQLStr & " WHERE [ProjectControl].[ControlType]=2 And [ProjectControl].[ProjectID]='" & Me.txtProjectID.Text.Trim.Replace("'", "''") & "' AND (isInActive=0 OR isInActive Is Null)"
                 End If
             Else
-                If (CType(Session("gs_DataProvider").ToString.ToUpper, String) = "JET") Then
+                If (Session("gs_DataProvider").ToString.ToUpper = "JET") Then
                     SQLStr = "SELECT ActivityID,ActivityID & ' |. ' & ActivityDescription & ' |. ' & " & " '1' & ' |. ' & " & _
                          "AC_BillRate & ' |. ' &  Tax1_Rate &  ' |. ' &  Tax2_Rate &  ' |. ' &  Tax3_Rate  &  ' |. ' &  AC_MinHours AS ID "
                     SQLStr = SQLStr & " FROM Activity WHERE (IsInActive = 0 OR IsInActive IS NULL) "
@@ -92,7 +92,7 @@ Partial Public Class ManualInvoice
         SQLStr = SQLStr & " UNION "
 
         If Session("giBR_SkipEmployeeControl") = False Then
-            If CType(Session("gs_DataProvider").ToString.ToUpper, String) = "JET" Then
+            If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
                 ' Expense rows carry the type flag '0', then cost, three tax rates, markup and a
                 ' trailing '1'. That makes nine fields against the activity's eight.
                 SQLStr = SQLStr & "SELECT ExpID,ExpID & ' |. ' & ExpDescription & ' |. ' & " & " '0' & ' |. ' & " & _
@@ -114,7 +114,7 @@ Partial Public Class ManualInvoice
             Dim sValue As String = ControlHoursChecker.gf_GetProjectCtrlItems(iControlType, sProject, CType(Session("cnGlobal"), OleDbConnection))
 
             If sValue.Trim <> "" Then
-                If CType(Session("gs_DataProvider").ToString.ToUpper, String) = "JET" Then
+                If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
                     SQLStr = SQLStr & "SELECT ExpID,ExpID & ' |. ' & ExpDescription & ' |. ' & " & " '0' & ' |. ' & " & _
                                 "ExpCost & ' |. ' &  Tax1_Rate &  ' |. ' &  Tax2_Rate &  ' |. ' &  Tax3_Rate &  ' |. ' &  ExpMarkup " & _
                                 "&  ' |. ' &  '1' AS ID "
@@ -127,7 +127,7 @@ Partial Public Class ManualInvoice
                     SQLStr = SQLStr & " WHERE [ProjectControl].[ControlType]=3 And [ProjectControl].[ProjectID]='" & Me.txtProjectID.Text.Trim.Replace("'", "''") & "' AND (isInActive=0 OR isInActive Is Null) "
                 End If
             Else
-                If CType(Session("gs_DataProvider").ToString.ToUpper, String) = "JET" Then
+                If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
                     SQLStr = SQLStr & "SELECT ExpID,ExpID & ' |. ' & ExpDescription & ' |. ' & " & " '0' & ' |. ' & " & _
                                   "ExpCost & ' |. ' &  Tax1_Rate &  ' |. ' &  Tax2_Rate &  ' |. ' &  Tax3_Rate &  ' |. ' &  ExpMarkup " & _
                                   "&  ' |. ' &  '1' AS ID "

@@ -139,7 +139,7 @@ Partial Public Class ManualInvoice
             Dim CurTransRows() As DataRow = MIMasterTable.Select("TransactionID = '" & CurTransactionID.ToString & "'", "ManInvLineNum ASC")
             'PVCS 1818 Ln: 106
             If CurTransRows.Length > 0 Then
-                If CStr(CurTransRows(0)("InvoiceDate").ToString) <> "" Then
+                If CurTransRows(0)("InvoiceDate").ToString <> "" Then
                     If Session("gs_ClosingDate").ToString.Trim <> "" Then
                         If CDate(CurTransRows(0)("InvoiceDate").ToString) <= CDate(Session("gs_ClosingDate")) Then
                             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "AlertMsg", "<script language=Javascript> alert('Invoice with date prior to the closing date cannot be updated.')</script>")
