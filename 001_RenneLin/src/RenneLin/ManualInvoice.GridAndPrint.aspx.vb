@@ -215,7 +215,7 @@ Partial Public Class ManualInvoice
             ' For this contract type the percentage is taken as stored and fd_fixedfeeTillDate
             ' keeps its earlier value.
             fd_fixedfeepercent = CType(f_dsProject.Tables("projectvalues").Rows(0).Item("fixedfeepercentage"), Decimal)
-            fd_Maxfixedfee = CDec(0)
+            fd_Maxfixedfee = 0
             fb_isfixedfee = True
         Else
             fb_isfixedfee = False
