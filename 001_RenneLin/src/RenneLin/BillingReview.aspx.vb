@@ -125,9 +125,7 @@ Partial Public Class BillingReviewPage
         End If
 
         ' Column names match regardless of case, and an unmatched name changes nothing.
-        Dim strTest1 As String = colChanged.ToUpper
-
-        Select Case strTest1
+        Select Case colChanged.ToUpper
             Case "DISCOUNT" 'Discount Amt
                 'Then set to Remaining Available ( - Retainer)
                 strAmtBillable = (CType(strServiceAmt, Decimal) + CType(strServiceTaxAmt, Decimal) + _
@@ -215,15 +213,12 @@ Partial Public Class BillingReviewPage
                 CType(gridBR.Rows(rowNumber).FindControl("txtDiscount"), TextBox).Text = FormatCurrency(strDiscount, 2)
 
             Case "PERCENTCOMPLETE" 'Percent Complete Col
-                'Get Contract Amt
-                Dim strTest As String = strContractAmount
-
                 Dim strBillAmt As String
                 Dim strPrevBillAmt As String
 
                 ' Without a positive contract amount, a percent complete change recalculates
                 ' nothing.
-                If CType(strTest, Double) > 0 Then
+                If CType(strContractAmount, Double) > 0 Then
                     ' For example, 40 percent of a 10,000 contract gives a bill amount of 4,000.
                     strBillAmt = (Convert.ToDouble(CType(strPercentComplete, Decimal) / 100)) * _
                         CType(strContractAmount, Double)

@@ -175,7 +175,6 @@ Namespace RenneLin
         Public Function gf_GetClientRetainerPaid(ByVal pClientID As String) As Decimal
             Dim strSQLString As String
             Dim strRetainer As String
-            Dim decRetainer As Decimal
             strSQLString = "SELECT  Sum(TransactionPayAmtApplied) AS RetPaid "
             strSQLString = strSQLString & "FROM TransactionTable "
             strSQLString = strSQLString & "WHERE (TransactionTable.TransactionInvNum = '0') "
@@ -183,8 +182,7 @@ Namespace RenneLin
             strSQLString = strSQLString & "AND (ProjectID = '{CLIENT RETAINER}');"
             strRetainer = ControlHoursChecker.gf_ExecuteQueryScalar(strSQLString, CType(Session("CnGlobal"), OleDbConnection))
             If strRetainer = "" Then strRetainer = "0"
-            decRetainer = CDec(strRetainer)
-            Return decRetainer
+            Return CDec(strRetainer)
         End Function
 
         ''' <summary>
@@ -193,15 +191,13 @@ Namespace RenneLin
         Public Function gf_GetClientRetainerApplied(ByVal pClientID As String) As Decimal
             Dim strSQLString As String
             Dim strRetainer As String
-            Dim decRetainer As Decimal
             strSQLString = "SELECT Sum(TransactionTable.CRA) "
             strSQLString = strSQLString & "AS RetAmtApplied From TransactionTable "
             strSQLString = strSQLString & "WHERE "
             strSQLString = strSQLString & " (((TransactionTable.ClientID)= '" & Replace(pClientID, "'", "''") & "'));"
             strRetainer = ControlHoursChecker.gf_ExecuteQueryScalar(strSQLString, CType(Session("CnGlobal"), OleDbConnection))
             If strRetainer = "" Then strRetainer = "0"
-            decRetainer = CDec(strRetainer)
-            Return decRetainer
+            Return CDec(strRetainer)
         End Function
         Protected Sub cmdProcess_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdProcess.Click
             fp_ProcessInvoices()

@@ -13,8 +13,7 @@ Partial Public Class ManualInvoice
             lb_RetVal = True
             cmd.Connection = Session("cnGlobal")
             cmd.CommandType = CommandType.Text
-            Dim ControlvalueIN As String = Trim(txtInv.Text) & ""
-            If ControlvalueIN = "" Then
+            If Trim(txtInv.Text) & "" = "" Then
                 GetNewInvNumberMI()
             End If
             

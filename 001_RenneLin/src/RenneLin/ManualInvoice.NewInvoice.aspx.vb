@@ -99,8 +99,7 @@ Partial Public Class ManualInvoice
             Dim sRetainer As Double = foundRows(0)("ProjectConRetainer")
 
             ' For example, payments 1,500 and PRA 400 show as 1,100 in currency format.
-            Dim RetAva As Double = lPayAmt - lLiabAmt
-            txtRetAva.Text = FormatCurrency(RetAva)
+            txtRetAva.Text = FormatCurrency(lPayAmt - lLiabAmt)
 
             txtClientRetainer.Text = FormatCurrency(CStr(lClientPayAmt - lClientLiabAmt))
 
