@@ -68,7 +68,7 @@ Partial Public Class BillingReviewPage
         Dim sl_LastBillPayAmt As Double   'Amount of most recent bill that was paid
         Dim dtmLastBillDate As String 'Date of most recent bill'
         Dim sl_TotRetAmtApplied As Double
-        Dim sl_RetainerAmt As Double      'Total amount owed for Transaction
+        Dim sl_AmtOwedToDate As Double      'Total amount owed for Transaction
         Dim sl_Credit As Double           'invoice credit amount
         Dim sl_AmtBillable As Double      'billable time and expense amount
         Dim lngResult As Double
@@ -91,7 +91,7 @@ Partial Public Class BillingReviewPage
             sl_NetPaidAmt = 0
             sl_Credit = 0
             sl_WrittenOff = 0
-            sl_RetainerAmt = 0
+            sl_AmtOwedToDate = 0
             sl_HoursWorked = 0
             sl_LastBillAmt = 0
             sl_LastBillPayAmt = 0
@@ -219,7 +219,7 @@ Partial Public Class BillingReviewPage
             ' Owed is billed minus paid, credited and written off, with retainer applied not
             ' subtracted. For example, billed 1000, paid 600, credit 50 and written off 25 gives
             ' 325.
-            sl_RetainerAmt = sl_AmtBilledToDate - (sl_NetPaidAmt + sl_Credit + sl_WrittenOff)
+            sl_AmtOwedToDate = sl_AmtBilledToDate - (sl_NetPaidAmt + sl_Credit + sl_WrittenOff)
 
 
             'Get hours worked
@@ -278,7 +278,7 @@ Partial Public Class BillingReviewPage
                 TransRows(0)("calcAmtCreditedtoDate") = sl_Credit
                 TransRows(0)("calcAmtWriteOfftoDate") = sl_WrittenOff
                 f_daTransaction.Update(rsTrans2)
-                TransRows(0)("calcAmtOwedToDate") = sl_RetainerAmt
+                TransRows(0)("calcAmtOwedToDate") = sl_AmtOwedToDate
                 TransRows(0)("calcHoursWorked") = sl_HoursWorked
                 TransRows(0)("calcLastBillAmt") = sl_LastBillAmt
                 TransRows(0)("calcLastBillPayAmt") = sl_LastBillPayAmt
