@@ -135,7 +135,7 @@ Partial Public Class BillingReviewPage
             da.Fill(ds, "Trans")
             ' Cleared so the later queries on cmdTrans run with no parameters.
             cmdTrans.Parameters.Clear()
-            Dim tiptable As DataTable = ds.Tables("Trans")
+            Dim dtTrans As DataTable = ds.Tables("Trans")
             Dim strInv As String
             Dim m_pay As String
             Dim m_bill, m_retain As String
@@ -143,16 +143,16 @@ Partial Public Class BillingReviewPage
             For i = 0 To ds.Tables("Trans").Rows.Count - 1
                 ' A row with no PayID is an invoice, and a row with a PayID is a payment applied
                 ' to one.
-                If IsDBNull(tiptable.Rows(i)("PayID")) Then
+                If IsDBNull(dtTrans.Rows(i)("PayID")) Then
                     strInv = ""
                 Else
-                    payID = tiptable.Rows(i)("PayID")
+                    payID = dtTrans.Rows(i)("PayID")
                     strInv = payID.ToString
                 End If
                 m_pay = strInv
                 Select Case (m_pay)
                     Case "", "0"        'invoice
-                        m_bill = tiptable.Rows(i)("TransactionInvBillAmt") & ""
+                        m_bill = dtTrans.Rows(i)("TransactionInvBillAmt") & ""
                         If m_bill = "" Then
                             m_bill = "0"
                         End If
@@ -162,9 +162,9 @@ Partial Public Class BillingReviewPage
                         If CType(currinvdate, Date) < ds.Tables("Trans").Rows(i)("InvoiceDate") _
                                 Or (currinvdate = CType(ds.Tables("Trans").Rows(i)("InvoiceDate"), String) _
                                 And UCase(lastinvnum) <= UCase(ds.Tables("Trans").Rows(i)("TransactionInvNum"))) Then
-                            lastinvnum = tiptable.Rows(i)("TransactionInvNum")
-                            currinvdate = CType(tiptable.Rows(i)("InvoiceDate"), String)
-                            m_bill = tiptable.Rows(i)("TransactionInvBillAmt") & ""
+                            lastinvnum = dtTrans.Rows(i)("TransactionInvNum")
+                            currinvdate = CType(dtTrans.Rows(i)("InvoiceDate"), String)
+                            m_bill = dtTrans.Rows(i)("TransactionInvBillAmt") & ""
                             If m_bill = "" Then
                                 m_bill = "0"
                             End If
@@ -172,7 +172,7 @@ Partial Public Class BillingReviewPage
                             dtmLastBillDate = currinvdate
                         End If
                     Case Else
-                        m_retain = tiptable.Rows(i)("InvRetainerAmtApplied") & ""
+                        m_retain = dtTrans.Rows(i)("InvRetainerAmtApplied") & ""
                         If m_retain = "" Then
                             m_retain = "0"
                         End If
@@ -181,8 +181,8 @@ Partial Public Class BillingReviewPage
                         ' The Payment lookup runs only when PayID changes from the previous row,
                         ' so consecutive rows of one payment reuse its method and date. If the
                         ' PayID is not found, the method and date from the earlier row stay.
-                        If Not lastPayID.Equals(tiptable.Rows(i)("PayID")) Then
-                            lastPayID = tiptable.Rows(i)("PayID")
+                        If Not lastPayID.Equals(dtTrans.Rows(i)("PayID")) Then
+                            lastPayID = dtTrans.Rows(i)("PayID")
                             rows = ds.Tables("Payment").Select("PayID = '" & lastPayID.ToString & "'")
                             If rows.Length > 0 Then
                                 paymethod = rows(0)("PayMethod") & ""
@@ -193,11 +193,11 @@ Partial Public Class BillingReviewPage
                         'get last invoice paid and invoice pay
                         If CType(paidinvdate, Date) <= CType(paydate, Date) Then
                             paidinvdate = paydate
-                            lastPayID = tiptable.Rows(i)("PayID")
-                            sl_LastBillPayAmt = CType(tiptable.Rows(i)("TransactionPayAmtApplied"), Double)
+                            lastPayID = dtTrans.Rows(i)("PayID")
+                            sl_LastBillPayAmt = CType(dtTrans.Rows(i)("TransactionPayAmtApplied"), Double)
                         End If
 
-                        m_pay = tiptable.Rows(i)("TransactionPayAmtApplied") & ""
+                        m_pay = dtTrans.Rows(i)("TransactionPayAmtApplied") & ""
                         If m_pay = "" Then
                             m_pay = "0"
                         End If
@@ -214,7 +214,7 @@ Partial Public Class BillingReviewPage
                         End Select
                 End Select
             Next
-            tiptable = Nothing
+            dtTrans = Nothing
 
             ' Owed is billed minus paid, credited and written off, with retainer applied not
             ' subtracted. For example, billed 1000, paid 600, credit 50 and written off 25 gives
