@@ -136,7 +136,7 @@ Partial Public Class BillingReviewPage
             ' Cleared so the later queries on cmdTrans run with no parameters.
             cmdTrans.Parameters.Clear()
             Dim dtTrans As DataTable = ds.Tables("Trans")
-            Dim strInv As String
+            Dim strPayID As String
             Dim m_pay As String
             Dim m_bill, m_retain As String
             Dim i As Integer
@@ -144,12 +144,12 @@ Partial Public Class BillingReviewPage
                 ' A row with no PayID is an invoice, and a row with a PayID is a payment applied
                 ' to one.
                 If IsDBNull(dtTrans.Rows(i)("PayID")) Then
-                    strInv = ""
+                    strPayID = ""
                 Else
                     payID = dtTrans.Rows(i)("PayID")
-                    strInv = payID.ToString
+                    strPayID = payID.ToString
                 End If
-                m_pay = strInv
+                m_pay = strPayID
                 Select Case (m_pay)
                     Case "", "0"        'invoice
                         m_bill = dtTrans.Rows(i)("TransactionInvBillAmt") & ""
