@@ -292,10 +292,10 @@ Partial Public Class BillingReviewPage
         Dim ls_prefix As String
         Dim ls_num As String
         Dim ls_postfix As String
-        Dim df As Integer
-        Dim dl As Long
-        Dim dt As String
-        Dim dr As Integer
+        Dim li_NumLength As Integer
+        Dim ll_NextNum As Long
+        Dim ls_Zeros As String
+        Dim li_ZeroCount As Integer
         Dim i As Short
         Dim fl_doesExist As Boolean
 
@@ -339,26 +339,26 @@ Partial Public Class BillingReviewPage
                             ls_postfix = ldrSQL("InvPostfix") & ""
                         End If
 
-                        df = ls_num.Length
+                        li_NumLength = ls_num.Length
 
                         Dim strComplete, strNumOnly As String
                         Do
                             '-- Get the number and increment by one
-                            dl = Convert.ToInt64(ls_num) + 1
+                            ll_NextNum = Convert.ToInt64(ls_num) + 1
                             '-- Convert the value to string
-                            ls_num = dl.ToString
-                            dt = ""
+                            ls_num = ll_NextNum.ToString
+                            ls_Zeros = ""
                             '-- Calculate the new invoice number...
                             '-- This algorithm retains any 0 used for leading numbers...
                             '-- first calculate the number of 0's that we should add at
                             '-- the beginning of the number...
-                            dr = (df - ls_num.Length)
-                            For i = 0 To (dr - 1) Step 1
-                                dt = dt & "0"
+                            li_ZeroCount = (li_NumLength - ls_num.Length)
+                            For i = 0 To (li_ZeroCount - 1) Step 1
+                                ls_Zeros = ls_Zeros & "0"
                             Next i
 
                             strComplete = ls_prefix & ls_num & ls_postfix
-                            strNumOnly = ls_prefix & dt & ls_num & ls_postfix
+                            strNumOnly = ls_prefix & ls_Zeros & ls_num & ls_postfix
 
                             fl_doesExist = False
                             If fl_doesExist = False Then
@@ -366,7 +366,7 @@ Partial Public Class BillingReviewPage
                                 strValue = gf_ExecuteQueryScalar("SELECT TransactionInvNum FROM TransactionTable WHERE TransactionInvNum ='" & strComplete.Replace("'", "''") & "' OR TransactionInvNum ='" & strNumOnly.Replace("'", "''") & "';", Session.Item("cnGlobal"))
                                 'If the number is already used, try the next one
                                 If (strValue = "") Then
-                                    ls_ToReturn = ls_prefix & "{" & dt & ls_num & "}" & ls_postfix
+                                    ls_ToReturn = ls_prefix & "{" & ls_Zeros & ls_num & "}" & ls_postfix
                                 Else
                                     fl_doesExist = True
                                 End If
