@@ -293,7 +293,7 @@ Partial Public Class ManualInvoice
     End Sub
 
     Private Sub DisableManualInvoice(ByVal EnableDisable As Boolean)
-        Dim dt As String
+        Dim ls_SQL As String
         ddBudget.SelectedValue = ""
         ddEstimate.SelectedValue = ""
         fb_IsInvByBudget = EnableDisable
@@ -336,8 +336,8 @@ Partial Public Class ManualInvoice
         txtMemo.ReadOnly = Not EnableDisable 'PVCS 2086 disable memo box
 
         If fb_DeleteJournalEntries = True Then
-            dt = "DELETE FROM ProjectJournal WHERE LinkID Like 'ManInv{}'"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), dt)
+            ls_SQL = "DELETE FROM ProjectJournal WHERE LinkID Like 'ManInv{}'"
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_SQL)
             fb_DeleteJournalEntries = False
         End If
     End Sub
