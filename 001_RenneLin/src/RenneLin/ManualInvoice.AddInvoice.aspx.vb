@@ -338,16 +338,16 @@ Partial Public Class ManualInvoice
             fp_AssocBillSched(lg_tmpID)
             'Check if project needs to be auto-completed
             Dim ls_projectID As String
+            Dim ProjBilledAmount As String
             Dim ProjConAmount As String
-            Dim projectBillGross As String
 
             ls_projectID = Trim(txtProjectID.Text.Trim())
             If gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMBILLREV_AUTO_COMPLETED", "0", False, "") = "-1" Then
-                ProjConAmount = gf_ExecuteQueryScalar("SELECT SUM(TransactionTable.ServiceAmt) FROM TransactionTable where ProjectID ='" & Replace(ls_projectID, "'", "''") & "'", Session("cnGlobal"))
-                projectBillGross = gf_ExecuteQueryScalar("SELECT ProjectConAmt FROM Project where ProjectID ='" & Replace(ls_projectID, "'", "''") & "' AND  ProjectStatus <>'Completed'", Session("cnGlobal"))
-                If Not ProjConAmount = "" And Not projectBillGross = "" Then
-                    If Decimal.Parse(projectBillGross, Globalization.NumberStyles.Currency) > 0 Then
-                        If Decimal.Parse(ProjConAmount, Globalization.NumberStyles.Currency) >= Decimal.Parse(projectBillGross, Globalization.NumberStyles.Currency) Then
+                ProjBilledAmount = gf_ExecuteQueryScalar("SELECT SUM(TransactionTable.ServiceAmt) FROM TransactionTable where ProjectID ='" & Replace(ls_projectID, "'", "''") & "'", Session("cnGlobal"))
+                ProjConAmount = gf_ExecuteQueryScalar("SELECT ProjectConAmt FROM Project where ProjectID ='" & Replace(ls_projectID, "'", "''") & "' AND  ProjectStatus <>'Completed'", Session("cnGlobal"))
+                If Not ProjBilledAmount = "" And Not ProjConAmount = "" Then
+                    If Decimal.Parse(ProjConAmount, Globalization.NumberStyles.Currency) > 0 Then
+                        If Decimal.Parse(ProjBilledAmount, Globalization.NumberStyles.Currency) >= Decimal.Parse(ProjConAmount, Globalization.NumberStyles.Currency) Then
                             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE Project SET ProjectStatus ='Completed' WHERE ProjectID ='" & Replace(ls_projectID, "'", "''") & "'")
                             Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('One or more of your " & Session("gs_Project_CusLabels_0").ToString() & "(s) have been billed 100% of the Contract Amount.'); </script>")
                         End If
