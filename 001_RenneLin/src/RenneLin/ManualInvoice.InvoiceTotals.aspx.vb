@@ -33,7 +33,7 @@ Partial Public Class ManualInvoice
         Dim dblHrsWorked As Double
         Dim dblHrsBilledUnbilled As Double
         Dim strLastBillInvNum As String
-        Dim strLastBillInvNumCurr As String
+        Dim strCalcLastBillDate As String
         Dim strLastPayInvNum As String
         Dim strCurType As String
         Dim intCurType As Integer
@@ -58,7 +58,7 @@ Partial Public Class ManualInvoice
             dblHrsWorked = 0
             dblLastBillAmt = 0
             dblLastPayApplied = 0
-            strLastBillInvNumCurr = 0
+            strCalcLastBillDate = 0
             dblTotRetApplied = 0
             dblHrsBilledUnbilled = 0
             strLastBillInvNum = 0
@@ -83,7 +83,7 @@ Partial Public Class ManualInvoice
             ' comparison.
             strLastPayDate = "1/1/1800"
             strLastBillDate = "1/1/1800"
-            strLastBillInvNumCurr = ""
+            strCalcLastBillDate = ""
 
 
             strSQLComm = "SELECT PayID, PayMethod, PayDate FROM Payment;"
@@ -173,10 +173,9 @@ Partial Public Class ManualInvoice
                                     strTemp = "0"
                                 End If
                                 dblLastBillAmt = CDbl(strTemp)
-                                ' This holds the last bill date, not an invoice number. It stays
-                                ' empty when no bill row is found, and then calcLastBillDate is
-                                ' left as it was.
-                                strLastBillInvNumCurr = strLastBillDate
+                                ' This stays empty when no bill row is found, and then
+                                ' calcLastBillDate is left as it was.
+                                strCalcLastBillDate = strLastBillDate
                             End If
 
                         Case Else
@@ -286,8 +285,8 @@ Partial Public Class ManualInvoice
                 dr(0).Item("calcHoursWorked") = dblHrsWorked
                 dr(0).Item("calcLastBillAmt") = dblLastBillAmt
                 dr(0).Item("calcLastBillPayAmt") = dblLastPayApplied
-                If strLastBillInvNumCurr <> "" Then
-                    dr(0).Item("calcLastBillDate") = CDate(strLastBillInvNumCurr)
+                If strCalcLastBillDate <> "" Then
+                    dr(0).Item("calcLastBillDate") = CDate(strCalcLastBillDate)
                 End If
                 dr(0).Item("calcTotRetAmtApplied") = dblTotRetApplied
                 dr(0).Item("calcLastBillInvNum") = strLastBillInvNum
