@@ -8,7 +8,7 @@ Partial Public Class ManualInvoice
     Private Sub fp_CalcInvTotals(ByRef transaction As System.Guid, ByRef project As String, ByRef rsTrans2 As DataTable)
         Dim guidPayID As System.Guid
         Dim guidPayID2 As System.Guid
-        Dim strDueDate As String
+        Dim strPayDate As String
 
         Dim dsGlobal As New DataSet
         Dim dadGlobal As OleDbDataAdapter = Nothing
@@ -187,7 +187,7 @@ Partial Public Class ManualInvoice
                             dblTotRetApplied = dblTotRetApplied + CDbl(strTemp)
                             ' The Payment lookup only repeats when PayID differs from the previous
                             ' payment row, so consecutive rows of the same payment reuse
-                            ' strCurType and strDueDate. If no Payment row matches, the method and
+                            ' strCurType and strPayDate. If no Payment row matches, the method and
                             ' date of the previous payment stay in effect.
                             If guidPayID.Equals(.Rows(idx).Item("PayID")) = False Then
                                 guidPayID = .Rows(idx).Item("PayID")
@@ -197,12 +197,12 @@ Partial Public Class ManualInvoice
                                     If strCurType = "" Then
                                         strCurType = "5"
                                     End If
-                                    strDueDate = drsView(0).Item("PayDate")
+                                    strPayDate = drsView(0).Item("PayDate")
                                 End If
                             End If
                             ' Ties on payment date go to the later row, because the test is <=.
-                            If CDate(strLastPayDate) <= CDate(strDueDate) Then
-                                strLastPayDate = strDueDate
+                            If CDate(strLastPayDate) <= CDate(strPayDate) Then
+                                strLastPayDate = strPayDate
                                 guidPayID = .Rows(idx).Item("PayID")
                                 dblLastPayApplied = .Rows(idx).Item("TransactionPayAmtApplied")
                             End If
