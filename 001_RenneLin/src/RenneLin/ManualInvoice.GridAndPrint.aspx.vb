@@ -434,8 +434,8 @@ Partial Public Class ManualInvoice
                 Exit Sub
             End If
             If PrintPreview = "Print" Then
-                Dim li_TaxItemsExist As Integer = ff_process(True)
-                If li_TaxItemsExist = 0 Then Exit Sub
+                Dim li_Processed As Integer = ff_process(True)
+                If li_Processed = 0 Then Exit Sub
             End If
             Dim strINIFilePath As String = ""
             ' Report file choice: the project's custom file, then the MODULE_REPORTS_MANUALINV
