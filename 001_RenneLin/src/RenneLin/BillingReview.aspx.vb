@@ -263,7 +263,7 @@ Partial Public Class BillingReviewPage
 
                 Dim strOutsideProductTotal As String
                 Dim strTotalAmount As String
-                Dim strOutsideProductTotalAddOn As String
+                Dim strServiceAddOn As String
                 Dim strTotalOutsideProductAddOn As String
                 Dim strPercentRemain As String
                 Dim strServiceTotal As String
@@ -287,14 +287,14 @@ Partial Public Class BillingReviewPage
                 ' of 1,000.00 and an add-on of 50.
                 strServiceTotal = CType(strAmtBillable, Decimal) - CType(strTotalAmount, Decimal)
                 strServiceNet = FormatNumber(CType(strServiceTotal, Decimal) / (1 + (CType(strMST, Decimal) / 100)), 2)
-                strOutsideProductTotalAddOn = CType(strServiceTotal, Decimal) - CType(strServiceNet, Decimal)
+                strServiceAddOn = CType(strServiceTotal, Decimal) - CType(strServiceNet, Decimal)
 
-                ' The expense add-on goes to MainExpenseTaxAmt, and the service add-on, held in
-                ' strOutsideProductTotalAddOn, goes to MainServiceTaxAmt.
+                ' The expense add-on goes to MainExpenseTaxAmt, and the service add-on goes to
+                ' MainServiceTaxAmt.
                 gridBR.Rows(rowNumber).Cells(gp_GetCellIndex(gridBR, "MainExpenseTaxAmt")).Text = _
                     FormatCurrency(strTotalOutsideProductAddOn, 2)
                 gridBR.Rows(rowNumber).Cells(gp_GetCellIndex(gridBR, "MainServiceTaxAmt")).Text = _
-                    FormatCurrency(strOutsideProductTotalAddOn, 2)
+                    FormatCurrency(strServiceAddOn, 2)
 
                 ' The ratio is service plus service tax over service, both without the fixed fee.
                 ' For example, (1,100 + 55 - 100) / (1,100 - 100) = 1.055. Below 0.01 of non-fixed
