@@ -214,7 +214,7 @@ L_Exit:
     Friend Sub fp_calculateFixedFee(ByVal i As Integer)
 
 
-        Dim ls_ProjectFixedFeeTot As String = ""
+        Dim ls_SQL As String = ""
         ' The fee already on the bill is captured before fs_fixedFee is overwritten. It is
         ' subtracted from the base so the fee is not charged on itself, and only the difference is
         ' added to the totals, so a repeat call does not add the fee twice.
@@ -241,8 +241,8 @@ L_Exit:
             ' ServiceAmt gets the same delta as AmtNextDue so later totals include the new fee.
             fs_ServiceAmt(i) = CDbl(fs_ServiceAmt(i)) + CDbl(fs_fixedFee(i)) - ldbl_fixedFeeNow 'to recalc total amount
         ElseIf fs_ConType(i) = "Cost + Percentage" Then
-            ls_ProjectFixedFeeTot = "SELECT FixedFeePercentage FROM Project WHERE ProjectID = '" & Replace(fs_ProjID(i), "'", "''") & "'"
-            Dim ls_percentageFF As String = gf_ExecuteQueryScalar(ls_ProjectFixedFeeTot, Session("cnGlobal"))
+            ls_SQL = "SELECT FixedFeePercentage FROM Project WHERE ProjectID = '" & Replace(fs_ProjID(i), "'", "''") & "'"
+            Dim ls_percentageFF As String = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
 
             If fs_ExpensesPartOfContract(i) = "1" Then
                 ' For Cost + Percentage, the fee is a straight percentage of the base. Example:
