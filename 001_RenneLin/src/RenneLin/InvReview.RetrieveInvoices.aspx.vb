@@ -68,19 +68,19 @@ Partial Public Class InvReview
         If chkPM.Checked = True Then
             Dim sArray As New System.Text.StringBuilder
             For liInd = 0 To getEmplyeeIds.Length - 1
-                Dim lPMID As String = Me.getEmplyeeIds(liInd).ToString
+                Dim lsID As String = Me.getEmplyeeIds(liInd).ToString
                 ' Each entry is "ID|.text". The ID is everything before "|.". An entry without
                 ' "|." makes Substring throw, which jumps to L0 before anything is bound.
-                sArray.Append("'" & lPMID.Substring(0, lPMID.IndexOf("|.")).Replace("'", "''") & "',")
+                sArray.Append("'" & lsID.Substring(0, lsID.IndexOf("|.")).Replace("'", "''") & "',")
             Next
-            Dim listPMIDs As String = sArray.ToString
-            If listPMIDs.Length > 0 Then
+            Dim lsIDList As String = sArray.ToString
+            If lsIDList.Length > 0 Then
                 'there is something in string join to remove the last ,
                 If lsWhere <> "" Then
                     lsWhere = lsWhere & " AND "
                 End If
                 lsWhere = lsWhere & "(Project.EmployeeID IN ( "
-                lsWhere = lsWhere & listPMIDs
+                lsWhere = lsWhere & lsIDList
                 ' Drops the trailing comma of the list, e.g. "'A','B'," becomes "'A','B'".
                 lsWhere = lsWhere.Substring(0, lsWhere.Length - 1) & ")) "
             End If
@@ -90,17 +90,17 @@ Partial Public Class InvReview
         If chkProj.Checked = True Then
             Dim sArray As New System.Text.StringBuilder
             For liInd = 0 To getProjectIds.Length - 1
-                Dim lPMID As String = Me.getProjectIds(liInd).ToString
-                sArray.Append("'" & lPMID.Substring(0, lPMID.IndexOf("|.")).Replace("'", "''") & "',")
+                Dim lsID As String = Me.getProjectIds(liInd).ToString
+                sArray.Append("'" & lsID.Substring(0, lsID.IndexOf("|.")).Replace("'", "''") & "',")
             Next
-            Dim listPMIDs As String = sArray.ToString
-            If listPMIDs.Trim.Length > 0 Then
+            Dim lsIDList As String = sArray.ToString
+            If lsIDList.Trim.Length > 0 Then
                 'there is something in string join to remove the last ,
                 If lsWhere <> "" Then
                     lsWhere = lsWhere & " AND "
                 End If
                 lsWhere = lsWhere & "(Project.ProjectID IN ("
-                lsWhere = lsWhere & listPMIDs
+                lsWhere = lsWhere & lsIDList
                 lsWhere = lsWhere.Substring(0, lsWhere.Length - 1) & ")) "
             End If
         End If
@@ -110,14 +110,14 @@ Partial Public Class InvReview
             Dim sArray As New System.Text.StringBuilder
             For liInd = 0 To lbPG.Items.Count - 1
                 If lbPG.Items(liInd).Selected = True Then
-                    Dim lPMID As String = lbPG.Items(liInd).Text
+                    Dim lsID As String = lbPG.Items(liInd).Text
                     ' List box texts use "|. " with a trailing space as the separator, unlike the
                     ' ID arrays above.
-                    sArray.Append("'" & lPMID.Substring(0, lPMID.IndexOf("|. ")).Replace("'", "''") & "',")
+                    sArray.Append("'" & lsID.Substring(0, lsID.IndexOf("|. ")).Replace("'", "''") & "',")
                 End If
             Next
-            Dim listPMIDs As String = sArray.ToString
-            If listPMIDs.Length > 0 Then
+            Dim lsIDList As String = sArray.ToString
+            If lsIDList.Length > 0 Then
                 'there is something in string join to remove the last ,
                 If lsWhere <> "" Then
                     lsWhere = lsWhere & " AND "
@@ -125,7 +125,7 @@ Partial Public Class InvReview
                 lsWhere = lsWhere & " (Project.ProjectID IN (SELECT ProjectGroupDetail.ProjectID FROM ProjectGroupDetail "
                 lsWhere = lsWhere & " WHERE ProjectGroupDetail.PGID "
                 lsWhere = lsWhere & " IN ("
-                lsWhere = lsWhere & listPMIDs
+                lsWhere = lsWhere & lsIDList
                 lsWhere = lsWhere.Substring(0, lsWhere.Length - 1) & "))) "
             End If
 
@@ -135,17 +135,17 @@ Partial Public Class InvReview
         If chkClient.Checked = True Then
             Dim sArray As New System.Text.StringBuilder
             For liInd = 0 To getClientIds.Length - 1
-                Dim lPMID As String = Me.getClientIds(liInd).ToString
-                sArray.Append("'" & lPMID.Substring(0, lPMID.IndexOf("|.")).Replace("'", "''") & "',")
+                Dim lsID As String = Me.getClientIds(liInd).ToString
+                sArray.Append("'" & lsID.Substring(0, lsID.IndexOf("|.")).Replace("'", "''") & "',")
             Next
-            Dim listPMIDs As String = sArray.ToString
-            If listPMIDs.Length > 0 Then
+            Dim lsIDList As String = sArray.ToString
+            If lsIDList.Length > 0 Then
                 'there is something in string join to remove the last ,
                 If lsWhere <> "" Then
                     lsWhere = lsWhere & " AND "
                 End If
                 lsWhere = lsWhere & "(Project.ClientID IN ("
-                lsWhere = lsWhere & listPMIDs
+                lsWhere = lsWhere & lsIDList
                 lsWhere = lsWhere.Substring(0, lsWhere.Length - 1) & ")) "
             End If
         End If
@@ -157,15 +157,15 @@ Partial Public Class InvReview
 
                 If lbCG.Items(liInd).Selected = True Then
 
-                    Dim lPMID As String = lbCG.Items(liInd).Text
+                    Dim lsID As String = lbCG.Items(liInd).Text
 
-                    sArray.Append("'" & lPMID.Substring(0, lPMID.IndexOf("|. ")).Replace("'", "''") & "',")
+                    sArray.Append("'" & lsID.Substring(0, lsID.IndexOf("|. ")).Replace("'", "''") & "',")
 
                 End If
 
             Next
-            Dim listPMIDs As String = sArray.ToString
-            If listPMIDs.Length > 0 Then
+            Dim lsIDList As String = sArray.ToString
+            If lsIDList.Length > 0 Then
                 'there is something in string join to remove the last ,
                 If lsWhere <> "" Then
                     lsWhere = lsWhere & " AND "
@@ -173,7 +173,7 @@ Partial Public Class InvReview
                 lsWhere = lsWhere & " (Project.ClientID IN (SELECT ClientGroupDetail.ClientID FROM ClientGroupDetail "
                 lsWhere = lsWhere & " WHERE ClientGroupDetail.CGID "
                 lsWhere = lsWhere & " IN ("
-                lsWhere = lsWhere & listPMIDs
+                lsWhere = lsWhere & lsIDList
                 lsWhere = lsWhere.Substring(0, lsWhere.Length - 1) & "))) "
             End If
 
@@ -216,19 +216,19 @@ Partial Public Class InvReview
                 Dim sArray As New System.Text.StringBuilder
                 For liInd = 0 To lbInvNo.Items.Count - 1
                     If lbInvNo.Items(liInd).Selected = True Then
-                        Dim lPMID As String = lbInvNo.Items(liInd).Text
-                        sArray.Append("'" & lPMID.Replace("'", "''") & "',")
+                        Dim lsID As String = lbInvNo.Items(liInd).Text
+                        sArray.Append("'" & lsID.Replace("'", "''") & "',")
                     End If
                 Next
 
-                Dim listPMIDs As String = sArray.ToString
-                If listPMIDs.Length > 0 Then
+                Dim lsIDList As String = sArray.ToString
+                If lsIDList.Length > 0 Then
                     'there is something in string join to remove the last ,
                     If lsWhere <> "" Then
                         lsWhere = lsWhere & " AND "
                     End If
                     lsWhere = lsWhere & "(" & ls_SelectTimeRecordsTable & ".TransactionInvNum IN ("
-                    lsWhere = lsWhere & listPMIDs
+                    lsWhere = lsWhere & lsIDList
                     lsWhere = lsWhere.Substring(0, lsWhere.Length - 1) & "))"
                 End If
 
