@@ -137,7 +137,6 @@ Partial Public Class ManualInvoice
             MIMasterTable.Clear()
             MIMasterTable.Load(cmd.ExecuteReader)
             Dim CurTransRows() As DataRow = MIMasterTable.Select("TransactionID = '" & CurTransactionID.ToString & "'", "ManInvLineNum ASC")
-            'PVCS 1818 Ln: 106
             If CurTransRows.Length > 0 Then
                 If CurTransRows(0)("InvoiceDate").ToString <> "" Then
                     If Session("gs_ClosingDate").ToString.Trim <> "" Then
@@ -151,7 +150,7 @@ Partial Public Class ManualInvoice
             End If
             fp_ResetGlobalVariables(False)
 
-            myTable = Session("MInvmyTable") 'PVCS 1746 used to set myTable = new datatable this caused amount total to be wrong
+            myTable = Session("MInvmyTable") 'used to set myTable = new datatable this caused amount total to be wrong
             myTable.Clear()
 
             For i As Integer = 0 To CurTransRows.Length - 1
@@ -299,7 +298,6 @@ Partial Public Class ManualInvoice
         fb_IsInvByBudget = EnableDisable
         fb_IsInvByEstimate = EnableDisable
         cmdProcess.Enabled = EnableDisable
-        'PVCS 1746 Added cmdRefreshTE
         cmdRefreshTE.Enabled = EnableDisable
         cmdRefresh.Enabled = EnableDisable
         grdManualInv.Enabled = EnableDisable
@@ -333,7 +331,7 @@ Partial Public Class ManualInvoice
 
         End If
 
-        txtMemo.ReadOnly = Not EnableDisable 'PVCS 2086 disable memo box
+        txtMemo.ReadOnly = Not EnableDisable 'disable memo box
 
         If fb_DeleteJournalEntries = True Then
             ls_SQL = "DELETE FROM ProjectJournal WHERE LinkID Like 'ManInv{}'"
