@@ -34,7 +34,7 @@ Partial Class Billing_MemorizedInvoicesMain
             ddEndMonth.SelectedValue = Today.Month
             ddEndDay.SelectedValue = Today.Day
             ddEndYear.SelectedValue = Today.Year
-            gridMI.Columns(2).HeaderText = Session("gs_Project_CusLabels_0") & " ID:"   'd-239
+            gridMI.Columns(2).HeaderText = Session("gs_Project_CusLabels_0") & " ID:"
             fp_FillEmployeeID()
             If Not Request.QueryString("CalledFrom") Is Nothing Then
                 fp_fillEditPanel()
@@ -90,7 +90,6 @@ Partial Class Billing_MemorizedInvoicesMain
                 ddEndYear.SelectedValue = Today.Year
             End If
         Else
-            'd-400 - start
             optRepeat.Checked = True
             strTempDate = gridMI.SelectedItem.Cells(10).Text
             Dim dteTempDate As DateTime = gf_ConvertDateToString(ddStartDay.SelectedItem.Text, ddStartMonth.SelectedItem.Text, ddStartYear.SelectedItem.Text)
@@ -105,7 +104,6 @@ Partial Class Billing_MemorizedInvoicesMain
                     strTempDate = DateDiff(DateInterval.Day, dteTempDate, dteTempDate.AddDays(CInt(strTempDate)), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) / 7
             End Select
             txtRepeat.Text = strTempDate
-            'd-400 - stop
         End If
 
         If gridMI.SelectedItem.Cells(12).Text = "1" OrElse gridMI.SelectedItem.Cells(12).Text = "4" OrElse gridMI.SelectedItem.Cells(12).Text = "7" OrElse gridMI.SelectedItem.Cells(12).Text = "10" Then
@@ -153,7 +151,7 @@ Partial Class Billing_MemorizedInvoicesMain
             e.Item.ItemType = ListItemType.AlternatingItem Or _
             e.Item.ItemType = ListItemType.SelectedItem Then
 
-            If e.Item.Cells(18).Text.Trim = "0" Then 'd-1026 - e.Item.Cells(11).Text.Trim => e.Item.Cells(18).Text.Trim
+            If e.Item.Cells(18).Text.Trim = "0" Then
                 CType(e.Item.FindControl("imgType"), ImageButton).ImageUrl = "../Images/Buttons/ManualInvoice.png"
                 CType(e.Item.FindControl("imgType"), ImageButton).ToolTip = "Manual Invoice"
             Else
@@ -368,7 +366,7 @@ Partial Class Billing_MemorizedInvoicesMain
         Dim dbRecurValue As Double
         Dim intTransactionOption As Integer
 
-        strSQLQuery = "UPDATE RecurringSchedules SET "   'MIVANIA-1302
+        strSQLQuery = "UPDATE RecurringSchedules SET "
         Try
             If txtName.Text.Trim = "" Then
                 Alert.Show("Please enter memorised record name.")
@@ -470,7 +468,7 @@ Partial Class Billing_MemorizedInvoicesMain
             Else
                 strSQLQuery = strSQLQuery + "StartDate = '" & MakeUSDATE(strTempDate, False) & "', "
             End If
-            strSQLQuery = strSQLQuery + "NextInvNo = '" & fp_SqlText(txtPrefix.Text) & Chr(254) & fp_SqlText(txtLastInvoiceNo.Text) & Chr(254) & fp_SqlText(txtSuffix.Text) & "', "  ''MIVANIA-1302, d-1022
+            strSQLQuery = strSQLQuery + "NextInvNo = '" & fp_SqlText(txtPrefix.Text) & Chr(254) & fp_SqlText(txtLastInvoiceNo.Text) & Chr(254) & fp_SqlText(txtSuffix.Text) & "', "
             strSQLQuery = strSQLQuery + "RecMemo = '" & fp_SqlText(txtMemo.Text.Trim) & "', "
             If CType(gridMI.SelectedItem.FindControl("chkGridInactive"), CheckBox).Checked And Not chkInactive.Checked Then
                 If gridMI.SelectedItem.Cells(17).Text < DateDiff(DateInterval.Day, gf_ConvertStringToDate(gf_ConvertDateToString(ddStartDay.SelectedItem.Text, ddStartMonth.SelectedItem.Text, ddStartYear.SelectedItem.Text)), System.DateTime.Now.Date, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) Then
@@ -480,7 +478,7 @@ Partial Class Billing_MemorizedInvoicesMain
             strSQLQuery = strSQLQuery + "isInActive = " & CInt(chkInactive.Checked) & ", "
             strSQLQuery = strSQLQuery + "CreatedBy = '" & Session("gs_UserID") & "', "
             strSQLQuery = strSQLQuery + "UseMemoOnInvoice = " & CInt(chkUseMemo.Checked) & ", "
-            ' d-322, Time Zone conversion at server side.
+            ' Time Zone conversion at server side.
             If UCase(Session("gs_DataProvider")) = "JET" Then
                 strSQLQuery = strSQLQuery + "LastUpdated = #" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#"
                 strSQLQuery = strSQLQuery + " WHERE RecurringID= {guid {" & gridMI.SelectedItem.Cells(0).Text & "}} "
@@ -616,8 +614,8 @@ Partial Class Billing_MemorizedInvoicesMain
                 strSQLQuery1 = strSQLQuery1 + "StartDate, "
                 strSQLQuery2 = strSQLQuery2 + "'" & MakeUSDATE(strTempDate, False) & "', "
             End If
-            strSQLQuery1 = strSQLQuery1 + "NextInvNo, " 'd-1022
-            strSQLQuery2 = strSQLQuery2 + "'" & fp_SqlText(txtPrefix.Text) & Chr(254) & fp_SqlText(txtLastInvoiceNo.Text) & Chr(254) & fp_SqlText(txtSuffix.Text) & "', " 'd-1022, MIVANIA-1302
+            strSQLQuery1 = strSQLQuery1 + "NextInvNo, "
+            strSQLQuery2 = strSQLQuery2 + "'" & fp_SqlText(txtPrefix.Text) & Chr(254) & fp_SqlText(txtLastInvoiceNo.Text) & Chr(254) & fp_SqlText(txtSuffix.Text) & "', "
             strSQLQuery1 = strSQLQuery1 + "RecMemo, "
             strSQLQuery2 = strSQLQuery2 + "'" & fp_SqlText(txtMemo.Text.Trim) & "', "
             strSQLQuery1 = strSQLQuery1 + "isInActive, "
@@ -742,7 +740,7 @@ Partial Class Billing_MemorizedInvoicesMain
 
     Private Sub fp_ImplementSecurities()
         If ViewState("giMemInv_AllowRead") = False Then
-            MaintainScrollPositionOnPostBack = False 'd-320
+            MaintainScrollPositionOnPostBack = False
             Response.Write(gs_SecurityPermissionMessage)
             Response.End()
         End If
