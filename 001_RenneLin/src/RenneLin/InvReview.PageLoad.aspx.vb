@@ -47,7 +47,6 @@ Partial Public Class InvReview
             sValue = sValue & "," & Me.ddLFYear.SelectedIndex
             sValue = sValue & "," & CInt(Me.chkLateFee.Checked)
 
-            'phase II
             sValue = sValue & "," & ff_GetSettingsPattern(chkPM, lbPM)
 
             cn = Session("cnGlobal")
