@@ -47,7 +47,7 @@ Partial Public Class ManualInvoice
 
         Else
             Dim sProject As String = txtProjectID.Text.Trim
-            Dim iControlType As Short = 2
+            Dim iControlType As Short = BQENUMS.DORVEDOR_ProjectControlType.Activity
 
             Dim sValue As String = ControlHoursChecker.gf_GetProjectCtrlItems(iControlType, sProject, CType(Session("cnGlobal"), OleDbConnection))
 
@@ -109,7 +109,7 @@ Partial Public Class ManualInvoice
 
         Else
             Dim sProject As String = txtProjectID.Text.Trim
-            Dim iControlType As Short = 3
+            Dim iControlType As Short = BQENUMS.DORVEDOR_ProjectControlType.Expense
 
             Dim sValue As String = ControlHoursChecker.gf_GetProjectCtrlItems(iControlType, sProject, CType(Session("cnGlobal"), OleDbConnection))
 
