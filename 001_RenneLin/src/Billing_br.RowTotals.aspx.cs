@@ -324,7 +324,7 @@ public partial class Billing_br : System.Web.UI.Page
                     if (Conversions.ToDouble(strContractAmount) > 0.0)
                     {
                         // Target = percent / 100 × contract, e.g. 40% of 10000 = 4000.
-                        string strUnitData = Conversions.ToString(Convert.ToDouble(Conversions.ToDecimal(txtPercentComplete) / 100) * Conversions.ToDouble(strContractAmount));
+                        string strBillAmt = Conversions.ToString(Convert.ToDouble(Conversions.ToDecimal(txtPercentComplete) / 100) * Conversions.ToDouble(strContractAmount));
                         string SqlStatement = "SELECT ";
                         SqlStatement = SqlStatement + " Sum(TransactionTable.fixedfee) AS SumfixedfeeAmountToDate";
                         SqlStatement = SqlStatement + " From TransactionTable ";
@@ -343,7 +343,7 @@ public partial class Billing_br : System.Web.UI.Page
 
                         // Target minus service and service tax billed to date, plus fixed fee
                         // billed to date.
-                        string strNetAmtNextDue = Convert.ToString((Conversions.ToDecimal(strUnitData) - Conversions.ToDecimal(strServiceAmtBilledtoDate) - Conversions.ToDecimal(strServiceTaxAmtBilledtoDate) + Conversions.ToDecimal(strFixedFeeBT)));
+                        string strNetAmtNextDue = Convert.ToString((Conversions.ToDecimal(strBillAmt) - Conversions.ToDecimal(strServiceAmtBilledtoDate) - Conversions.ToDecimal(strServiceTaxAmtBilledtoDate) + Conversions.ToDecimal(strFixedFeeBT)));
                         strNetAmtNextDue = Convert.ToString((Conversions.ToDecimal(strNetAmtNextDue) - Conversions.ToDecimal(strExpAmtBilledtoDate) - Conversions.ToDecimal(strExpTaxAmtBilledToDate)));
                         // Extra amounts and taxes, current and billed to date, are added here
                         // rather than subtracted.
@@ -385,7 +385,7 @@ public partial class Billing_br : System.Web.UI.Page
                     // Expense cost is grossed up by MET percent, e.g. 210 × 1.05 = 220.5, so the
                     // tax difference is 10.5.
                     string strAmtServiceBilledBackOut = Convert.ToString(Conversions.ToDecimal(strAmtExpenseCost) + (Conversions.ToDecimal(strAmtExpenseCost) * (Conversions.ToDecimal(strMET) / 100)));
-                    string strError = Conversions.ToString(Conversions.ToDouble(strAmtServiceBilledBackOut) - Conversions.ToDouble(strAmtExpenseCost));
+                    string strExpenseAddOn = Conversions.ToString(Conversions.ToDouble(strAmtServiceBilledBackOut) - Conversions.ToDouble(strAmtExpenseCost));
                     string strAmtServiceExtraWPHCorrection;
                     // When the service amount above fixed fee is under 0.01, the ratio is forced
                     // to 1 to avoid dividing by zero or a near-zero value.
@@ -405,20 +405,20 @@ public partial class Billing_br : System.Web.UI.Page
                     // The remainder after expenses is divided by 1 + MST/100 and rounded to 2
                     // places. For example, 1050 / 1.05 = 1000, which leaves 50 as the main service
                     // tax.
-                    string strAmtBagel = Strings.FormatNumber((Conversions.ToDecimal(strAmtRemainder) / (Decimal.One + (Conversions.ToDecimal(strMST) / 100))), 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault);
+                    string strServiceNet = Strings.FormatNumber((Conversions.ToDecimal(strAmtRemainder) / (Decimal.One + (Conversions.ToDecimal(strMST) / 100))), 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault);
                     // FormatNumber may insert group separators, which ToDecimal must accept under
                     // the current culture.
-                    string strAmtLoc = Convert.ToString((Conversions.ToDecimal(strAmtRemainder) - Conversions.ToDecimal(strAmtBagel)));
+                    string strServiceAddOn = Convert.ToString((Conversions.ToDecimal(strAmtRemainder) - Conversions.ToDecimal(strServiceNet)));
 
                     GridView grid = gridBR;
                     int cellIndex = RenneLin.mdlGProc.gp_GetCellIndex(ref grid, "MainExpenseTaxAmt");
                     gridBR = grid;
-                    gridBR.Rows[rowNumber].Cells[cellIndex].Text = Strings.FormatCurrency(strError, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault);
+                    gridBR.Rows[rowNumber].Cells[cellIndex].Text = Strings.FormatCurrency(strExpenseAddOn, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault);
 
                     grid = gridBR;
                     cellIndex = RenneLin.mdlGProc.gp_GetCellIndex(ref grid, "MainServiceTaxAmt");
                     gridBR = grid;
-                    gridBR.Rows[rowNumber].Cells[cellIndex].Text = Strings.FormatCurrency(strAmtLoc, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault);
+                    gridBR.Rows[rowNumber].Cells[cellIndex].Text = Strings.FormatCurrency(strServiceAddOn, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault);
                     // The ratio is computed again from the values as they stand before
                     // strAmtServiceBilled is overwritten below.
                     if ((System.Convert.ToDouble((Conversions.ToDecimal(strAmtServiceBilled) - Conversions.ToDecimal(strAllocationFixedFeeAmt))) < 0.01))
@@ -434,8 +434,8 @@ public partial class Billing_br : System.Web.UI.Page
                     // The amount less the fixed fee is divided by the ratio to separate out service
                     // tax, and the fixed fee is added back after the tax split, so the tax is never
                     // charged on it.
-                    strAmtServiceBilled = Convert.ToString(((Conversions.ToDecimal(strAmtBagel) - Conversions.ToDecimal(strAllocationFixedFeeAmt)) / Conversions.ToDecimal(strAmtServiceExtraWPHCorrection)));
-                    strAmtServiceBilledTax = Convert.ToString((Conversions.ToDecimal(strAmtBagel) - Conversions.ToDecimal(strAllocationFixedFeeAmt) - Conversions.ToDecimal(strAmtServiceBilled)));
+                    strAmtServiceBilled = Convert.ToString(((Conversions.ToDecimal(strServiceNet) - Conversions.ToDecimal(strAllocationFixedFeeAmt)) / Conversions.ToDecimal(strAmtServiceExtraWPHCorrection)));
+                    strAmtServiceBilledTax = Convert.ToString((Conversions.ToDecimal(strServiceNet) - Conversions.ToDecimal(strAllocationFixedFeeAmt) - Conversions.ToDecimal(strAmtServiceBilled)));
                     strAmtServiceBilled = Convert.ToString((Conversions.ToDecimal(strAmtServiceBilled) + Conversions.ToDecimal(strAllocationFixedFeeAmt)));
 
                     grid = gridBR;
