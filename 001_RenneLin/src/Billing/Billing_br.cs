@@ -312,7 +312,7 @@ namespace Billing
 							}
 							
 							int intCounterLen = strCounter.Length;
-							long lngCommodity;
+							long lngCounter;
 							string strPadding;
 							int iPad1;
 							short i;
@@ -322,8 +322,8 @@ namespace Billing
 							bool blnIsInvoiceNumFound = false;
 							
 							do {
-								lngCommodity = Convert.ToInt64(strCounter) + 1;
-								strCounter = lngCommodity.ToString();
+								lngCounter = Convert.ToInt64(strCounter) + 1;
+								strCounter = lngCounter.ToString();
 								strPadding = "";
 								iPad1 = intCounterLen - strCounter.Length;
 								for (i = 0; i <= iPad1 - 1; i++) {
