@@ -98,7 +98,7 @@ public partial class Billing_br : System.Web.UI.Page {
             string vPeriod;
             DateTime vRunDate;
             DateTime vLogBackTo = default;
-            DateTime vStartDate = default;
+            DateTime vEndDate = default;
             vPeriod = _with3.cmbPeriod.SelectedValue.ToString().ToUpper();
             if ((vPeriod ?? "") == "ALL") {
                 _with3.txtDateFrom.Text = RenneLin.mdlGProc.gf_ConvertDateToString("1", "1", "1980");
@@ -109,7 +109,7 @@ public partial class Billing_br : System.Web.UI.Page {
                 // carry the current time; only day, month and year are written to the text boxes.
                 vLogBackTo = Conversions.ToDate(vRunDate.ToString());
                 vRunDate = DateAndTime.Now;
-                vStartDate = Conversions.ToDate(vRunDate.ToString());
+                vEndDate = Conversions.ToDate(vRunDate.ToString());
                 int vDay = 0;
                 // vDay is the day of the month minus one; subtracting it lands on the 1st. For 17
                 // March, vDay is 16 and the result is 1 March.
@@ -117,33 +117,33 @@ public partial class Billing_br : System.Web.UI.Page {
                 vLogBackTo = DateAndTime.DateAdd(DateInterval.Day, checked((double)(-1 * vDay)), vLogBackTo);
                 // One month past the 1st, minus one day, gives the last day of that month: 1 March
                 // becomes 1 April, then 31 March.
-                vStartDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Day, -1, vStartDate);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Day, -1, vEndDate);
             } else if ((vPeriod ?? "") == "LAST MONTH") {
                 // Stepping back a month first makes the same first-day and last-day arithmetic
                 // produce the previous month's range.
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -1, DateAndTime.Now);
                 vLogBackTo = Conversions.ToDate(vRunDate.ToString());
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -1, DateAndTime.Now);
-                vStartDate = Conversions.ToDate(vRunDate.ToString());
+                vEndDate = Conversions.ToDate(vRunDate.ToString());
                 int vDay = 0;
                 vDay = (int)Math.Round(Conversion.Val(Conversions.ToString(DateAndTime.DatePart(DateInterval.Day, vLogBackTo, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1d);
                 vLogBackTo = DateAndTime.DateAdd(DateInterval.Day, checked((double)(-1 * vDay)), vLogBackTo);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Day, -1, vStartDate);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Day, -1, vEndDate);
             } else if ((vPeriod ?? "") == "AS OF LAST MONTH") {
                 // Log Back To
                 vLogBackTo = Conversions.ToDate(RenneLin.mdlGProc.gf_ConvertDateToString("1", "1", "1980"));
                 // Start Date
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -1, DateAndTime.Now);
-                vStartDate = Conversions.ToDate(vRunDate.ToString());
+                vEndDate = Conversions.ToDate(vRunDate.ToString());
                 int vDay = 0;
-                // Here the first-day step runs on vStartDate alone; it is only used to reach last
+                // Here the first-day step runs on vEndDate alone; it is only used to reach last
                 // month's final day.
-                vDay = (int)Math.Round(Conversion.Val(Conversions.ToString(DateAndTime.DatePart(DateInterval.Day, vStartDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1d);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Day, checked((double)(-1 * vDay)), vStartDate);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Month, +1, vStartDate);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Day, -1, vStartDate);
+                vDay = (int)Math.Round(Conversion.Val(Conversions.ToString(DateAndTime.DatePart(DateInterval.Day, vEndDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1d);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Day, checked((double)(-1 * vDay)), vEndDate);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Month, +1, vEndDate);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Day, -1, vEndDate);
             } else if ((vPeriod ?? "") == "THIS YEAR TO DATE") {
                 int vDayOffset = 0;
                 vRunDate = DateAndTime.Today;
@@ -151,17 +151,17 @@ public partial class Billing_br : System.Web.UI.Page {
                 // 20 February (day 51) moves back 50 days.
                 vLogBackTo = DateAndTime.DateAdd(DateInterval.Day, checked((double)(vDayOffset - vRunDate.DayOfYear + 1)), DateAndTime.Today);
                 vRunDate = DateAndTime.Now;
-                vStartDate = Conversions.ToDate(vRunDate.ToShortDateString());
+                vEndDate = Conversions.ToDate(vRunDate.ToShortDateString());
             } else if ((vPeriod ?? "") == "LAST 2 MONTHS") {
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -1, DateAndTime.Now);
                 vLogBackTo = Conversions.ToDate(vRunDate.ToString());
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -1, DateAndTime.Now);
-                vStartDate = Conversions.ToDate(vRunDate.ToString());
+                vEndDate = Conversions.ToDate(vRunDate.ToString());
                 int vDay = 0;
                 vDay = (int)Math.Round(Conversion.Val(Conversions.ToString(DateAndTime.DatePart(DateInterval.Day, vLogBackTo, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1d);
                 vLogBackTo = DateAndTime.DateAdd(DateInterval.Day, checked((double)(-1 * vDay)), vLogBackTo);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Day, -1, vStartDate);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Day, -1, vEndDate);
                 // The range ends at the end of last month but starts one month earlier, so it
                 // spans two whole months; the end date must be computed before vLogBackTo is
                 // moved.
@@ -171,12 +171,12 @@ public partial class Billing_br : System.Web.UI.Page {
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -1, DateAndTime.Now);
                 vLogBackTo = Conversions.ToDate(vRunDate.ToString());
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -1, DateAndTime.Now);
-                vStartDate = Conversions.ToDate(vRunDate.ToString());
+                vEndDate = Conversions.ToDate(vRunDate.ToString());
                 int vDay = 0;
                 vDay = (int)Math.Round(Conversion.Val(Conversions.ToString(DateAndTime.DatePart(DateInterval.Day, vLogBackTo, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1d);
                 vLogBackTo = DateAndTime.DateAdd(DateInterval.Day, checked((double)(-1 * vDay)), vLogBackTo);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
-                vStartDate = DateAndTime.DateAdd(DateInterval.Day, -1, vStartDate);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Month, +1, vLogBackTo);
+                vEndDate = DateAndTime.DateAdd(DateInterval.Day, -1, vEndDate);
                 // Moving back two more months from last month's 1st gives three whole months
                 // ending at the end of last month.
                 vRunDate = DateAndTime.DateAdd(DateInterval.Month, -2, vLogBackTo);
@@ -185,14 +185,14 @@ public partial class Billing_br : System.Web.UI.Page {
                 // Custom uses the typed dates as they are; text that does not parse as a date
                 // makes the conversion throw.
                 vLogBackTo = Conversions.ToDate(_with3.txtDateFrom.Text);
-                vStartDate = Conversions.ToDate(_with3.txtDateTo.Text);
+                vEndDate = Conversions.ToDate(_with3.txtDateTo.Text);
             }
             // Every period except ALL rewrites both boxes, including CUSTOM, which rewrites the
             // typed dates in the shared format. An unlisted period leaves both dates at their
             // default value.
             if ((_with3.cmbPeriod.SelectedValue.ToString().ToUpper() ?? "") != "ALL") {
                 _with3.txtDateFrom.Text = RenneLin.mdlGProc.gf_ConvertDateToString(Conversions.ToString(vLogBackTo.Day), Conversions.ToString(vLogBackTo.Month), Conversions.ToString(vLogBackTo.Year));
-                _with3.txtDateTo.Text = RenneLin.mdlGProc.gf_ConvertDateToString(Conversions.ToString(vStartDate.Day), Conversions.ToString(vStartDate.Month), Conversions.ToString(vStartDate.Year));
+                _with3.txtDateTo.Text = RenneLin.mdlGProc.gf_ConvertDateToString(Conversions.ToString(vEndDate.Day), Conversions.ToString(vEndDate.Month), Conversions.ToString(vEndDate.Year));
             }
         }
     }
