@@ -32,7 +32,7 @@ public partial class Billing_br
 			string strDue;
 			string recurr;
 			string pid = "";
-			int areDue = 0;
+			int iSelectionType = 0;
 			string f = txtIDFrom.Text + "";
 			string t = txtIDTo.Text + "";
 			string f2 = txtIDFrom.Text + "";
@@ -227,11 +227,11 @@ public partial class Billing_br
 					}
 					if (!Information.IsDBNull(row["SelectionFlag"]))
 					{
-						areDue = Convert.ToInt32(row["SelectionFlag"] + "");
+						iSelectionType = Convert.ToInt32(row["SelectionFlag"] + "");
 					}
 					else
 					{
-						areDue = 0;
+						iSelectionType = 0;
 					}
 					fs_ProjID[i] = pid;
 					fs_ProjJointFlag[i] = Conversions.ToBoolean(row["Joint_Invoice"]);
@@ -594,7 +594,7 @@ public partial class Billing_br
 						{
 						}
 					}
-					else if (areDue != -1)
+					else if (iSelectionType != -1)
 					{
 						bSkip = false;
 						continue;
