@@ -45,7 +45,7 @@ Partial Public Class InvReview
         Session("IR_ContractType") = Nothing
         Session("IR_TransID") = Nothing
 
-        Dim ls_SelectTimeRecordsTable As String = "TransactionTable"
+        Dim ls_SelectTransTable As String = "TransactionTable"
         Dim lb_InvIsvoid As Boolean
 
         ' An explicit True from the caller wins. Otherwise the checkbox decides whether the
@@ -58,10 +58,10 @@ Partial Public Class InvReview
         If chkUnprinted.Checked = True And chkPrinted.Checked = False Then
             ' A print filter applies only when exactly one of the two boxes is checked. With both
             ' or neither, all print states are listed.
-            lsWhere = "(" & ls_SelectTimeRecordsTable & ".TransactionInvSendBillFlag = 'Y') "
+            lsWhere = "(" & ls_SelectTransTable & ".TransactionInvSendBillFlag = 'Y') "
         End If
         If chkUnprinted.Checked = False And chkPrinted.Checked = True Then
-            lsWhere = "(" & ls_SelectTimeRecordsTable & ".TransactionInvSendBillFlag = 'B') "
+            lsWhere = "(" & ls_SelectTransTable & ".TransactionInvSendBillFlag = 'B') "
         End If
 
         'SEE IF THEY ARE LOOKING FOR SPECIFIC Project Managers
@@ -188,7 +188,7 @@ Partial Public Class InvReview
             If lsWhere <> "" Then
                 lsWhere = lsWhere & " AND "
             End If
-            lsWhere = lsWhere & "(" & ls_SelectTimeRecordsTable & ".InvoiceDate "
+            lsWhere = lsWhere & "(" & ls_SelectTransTable & ".InvoiceDate "
             ' SQL Server takes quoted date strings, while the other provider uses #-delimited
             ' dates. Both span from the start of the first day to 23:59:59 of the last.
             If UCase(Session("gs_DataProvider")) = "SQL" Then
@@ -209,7 +209,7 @@ Partial Public Class InvReview
                     If lsWhere <> "" Then
                         lsWhere = lsWhere & " AND "
                     End If
-                    lsWhere += "(" & ls_SelectTimeRecordsTable & ".TransactionInvNum = '" & CStr(Session("ShowSubmittedInvNum")).Replace("'", "''") & "') "
+                    lsWhere += "(" & ls_SelectTransTable & ".TransactionInvNum = '" & CStr(Session("ShowSubmittedInvNum")).Replace("'", "''") & "') "
                     Session("ShowSubmittedInvNum") = ""
                 End If
             Else
@@ -227,7 +227,7 @@ Partial Public Class InvReview
                     If lsWhere <> "" Then
                         lsWhere = lsWhere & " AND "
                     End If
-                    lsWhere = lsWhere & "(" & ls_SelectTimeRecordsTable & ".TransactionInvNum IN ("
+                    lsWhere = lsWhere & "(" & ls_SelectTransTable & ".TransactionInvNum IN ("
                     lsWhere = lsWhere & lsIDList
                     lsWhere = lsWhere.Substring(0, lsWhere.Length - 1) & "))"
                 End If
@@ -243,7 +243,7 @@ Partial Public Class InvReview
             End If
             ' -1 is the stored true value, the same convention used for IsVoid and IsManualInv
             ' below.
-            lsWhere = lsWhere & "(" & ls_SelectTimeRecordsTable & ".IsDraft = " & -1 & " ) "
+            lsWhere = lsWhere & "(" & ls_SelectTransTable & ".IsDraft = " & -1 & " ) "
         Else
             lnkCalLateFee.Enabled = CBool(Session("AllowCreateLateFeeInvoices_IR"))
             Session("IsDraftInvs") = False
@@ -251,7 +251,7 @@ Partial Public Class InvReview
                 lsWhere = lsWhere & " AND "
             End If
             ' A null IsDraft counts as not a draft.
-            lsWhere = lsWhere & "(" & ls_SelectTimeRecordsTable & ".IsDraft = " & 0 & " OR " & ls_SelectTimeRecordsTable & ".IsDraft Is Null) "
+            lsWhere = lsWhere & "(" & ls_SelectTransTable & ".IsDraft = " & 0 & " OR " & ls_SelectTransTable & ".IsDraft Is Null) "
         End If
 
         If chkShowLateFeeInv.Checked = True Then
@@ -290,9 +290,9 @@ Partial Public Class InvReview
         End If
 
         'BUILD SELECT QUERY
-        lsSQL = "SELECT " & ls_SelectTimeRecordsTable & ".TransactionInvNum "
-        lsSQL = lsSQL & "FROM Project INNER JOIN (Payment RIGHT JOIN " & ls_SelectTimeRecordsTable & " ON Payment.PayID = " & ls_SelectTimeRecordsTable & ".PayID) "
-        lsSQL = lsSQL & "ON Project.ProjectID = " & ls_SelectTimeRecordsTable & ".ProjectID "
+        lsSQL = "SELECT " & ls_SelectTransTable & ".TransactionInvNum "
+        lsSQL = lsSQL & "FROM Project INNER JOIN (Payment RIGHT JOIN " & ls_SelectTransTable & " ON Payment.PayID = " & ls_SelectTransTable & ".PayID) "
+        lsSQL = lsSQL & "ON Project.ProjectID = " & ls_SelectTransTable & ".ProjectID "
         ' The parenthesis opened after WHERE is closed by the final ")" in the invoice-number
         ' condition added below. Any filter added between the two must keep that pairing, or the
         ' statement will not parse.
@@ -305,12 +305,12 @@ Partial Public Class InvReview
         If Session("AllowRUDAllEmpData_IR") = False Then
             ' Without rights to all employees' data, only invoices whose rows carry the user's own
             ' EmployeeID are counted. Rows with invoice number '0' are always excluded.
-            lsSQL = lsSQL & "(" & ls_SelectTimeRecordsTable & ".TransactionInvNum)<>'0') AND (" & ls_SelectTimeRecordsTable & ".EmployeeID ='" & Replace(CStr(Session("gs_Userid")), "'", "''") & "') "
+            lsSQL = lsSQL & "(" & ls_SelectTransTable & ".TransactionInvNum)<>'0') AND (" & ls_SelectTransTable & ".EmployeeID ='" & Replace(CStr(Session("gs_Userid")), "'", "''") & "') "
         Else
-            lsSQL = lsSQL & "(" & ls_SelectTimeRecordsTable & ".TransactionInvNum)<>'0') "
+            lsSQL = lsSQL & "(" & ls_SelectTransTable & ".TransactionInvNum)<>'0') "
         End If
-        lsSQL = lsSQL & "GROUP BY " & ls_SelectTimeRecordsTable & ".TransactionInvNum "
-        lsSQL = lsSQL & "ORDER BY " & ls_SelectTimeRecordsTable & ".TransactionInvNum DESC; "
+        lsSQL = lsSQL & "GROUP BY " & ls_SelectTransTable & ".TransactionInvNum "
+        lsSQL = lsSQL & "ORDER BY " & ls_SelectTransTable & ".TransactionInvNum DESC; "
         ' This query only counts invoices to decide on the warning. Fill stops at 5001 rows. It
         ' has no EmployeeControl join, so it can count invoices the listing below leaves out.
         Dim LadpProject As OleDbDataAdapter = New OleDbDataAdapter(lsSQL, Session("gs_Connectstring").ToString)
@@ -330,30 +330,30 @@ Partial Public Class InvReview
         End If
         'BUILD SELECT QUERY
 
-        lsSQL = "SELECT " & ls_SelectTimeRecordsTable & ".TransactionInvNum, Min(" & ls_SelectTimeRecordsTable & ".InvoiceDate) AS cTransactionDate, "
-        lsSQL = lsSQL + "Max(" & ls_SelectTimeRecordsTable & ".ApprovalStatus) AS cApprovalStatus,Max(" & ls_SelectTimeRecordsTable & ".SubmittedBy) AS cSubmittedBy,Max(" & ls_SelectTimeRecordsTable & ".ApprovedBy) AS cApprovedBy,  "
-        lsSQL = lsSQL + "Max(" & ls_SelectTimeRecordsTable & ".ProjectID) AS cProjectID, Max(Project.ProjectName) AS "
+        lsSQL = "SELECT " & ls_SelectTransTable & ".TransactionInvNum, Min(" & ls_SelectTransTable & ".InvoiceDate) AS cTransactionDate, "
+        lsSQL = lsSQL + "Max(" & ls_SelectTransTable & ".ApprovalStatus) AS cApprovalStatus,Max(" & ls_SelectTransTable & ".SubmittedBy) AS cSubmittedBy,Max(" & ls_SelectTransTable & ".ApprovedBy) AS cApprovedBy,  "
+        lsSQL = lsSQL + "Max(" & ls_SelectTransTable & ".ProjectID) AS cProjectID, Max(Project.ProjectName) AS "
         If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
-            lsSQL = lsSQL + "cProjectName, Sum(" & ls_SelectTimeRecordsTable & ".TransactionInvBillAmt) AS cNetAmount, Max(CONVERT(VARCHAR(40)," & ls_SelectTimeRecordsTable & ".TransactionID)) AS cTransactionID, "
+            lsSQL = lsSQL + "cProjectName, Sum(" & ls_SelectTransTable & ".TransactionInvBillAmt) AS cNetAmount, Max(CONVERT(VARCHAR(40)," & ls_SelectTransTable & ".TransactionID)) AS cTransactionID, "
         Else
-            lsSQL = lsSQL + "cProjectName, Sum(" & ls_SelectTimeRecordsTable & ".TransactionInvBillAmt) AS cNetAmount, Max(" & ls_SelectTimeRecordsTable & ".TransactionID) AS cTransactionID, "
+            lsSQL = lsSQL + "cProjectName, Sum(" & ls_SelectTransTable & ".TransactionInvBillAmt) AS cNetAmount, Max(" & ls_SelectTransTable & ".TransactionID) AS cTransactionID, "
         End If
 
-        lsSQL = lsSQL + " Min(" & ls_SelectTimeRecordsTable & ".TransactionInvSendBillFlag) AS cTransactionInvSendBillFlag, Min(" & ls_SelectTimeRecordsTable & ".QBLinkID) AS cQBLinkID, "
-        lsSQL = lsSQL + " Max(" & ls_SelectTimeRecordsTable & ".TransactionInvBillAmt) as cMaxAmt, Max(" & ls_SelectTimeRecordsTable & ".EmployeeID) as cMaxEmpID,"
-        lsSQL = lsSQL + "Min(" & ls_SelectTimeRecordsTable & ".TransactionJointInv) AS cTransactionJointInv,MAX(" & ls_SelectTimeRecordsTable & ".LateFeeAmt) AS cTransactionLateFeeAmt, Sum(" & ls_SelectTimeRecordsTable & ".TransactionPayLateFeeRecd) as cTransactionLateFeeRecd, Sum(" & ls_SelectTimeRecordsTable & ".TransactionPayAmtApplied) "
+        lsSQL = lsSQL + " Min(" & ls_SelectTransTable & ".TransactionInvSendBillFlag) AS cTransactionInvSendBillFlag, Min(" & ls_SelectTransTable & ".QBLinkID) AS cQBLinkID, "
+        lsSQL = lsSQL + " Max(" & ls_SelectTransTable & ".TransactionInvBillAmt) as cMaxAmt, Max(" & ls_SelectTransTable & ".EmployeeID) as cMaxEmpID,"
+        lsSQL = lsSQL + "Min(" & ls_SelectTransTable & ".TransactionJointInv) AS cTransactionJointInv,MAX(" & ls_SelectTransTable & ".LateFeeAmt) AS cTransactionLateFeeAmt, Sum(" & ls_SelectTransTable & ".TransactionPayLateFeeRecd) as cTransactionLateFeeRecd, Sum(" & ls_SelectTransTable & ".TransactionPayAmtApplied) "
         lsSQL += "AS TotPaid,  Max(Project.ProjectInvoiceType) AS cProjectInvoiceType, Max(Project.ProjectMIType) "
         lsSQL += "AS cProjectMIType, Max(Project.ProjectInvoiceFile) AS cProjectInvoiceFile, Max(Project.ProjectMIFile) "
         lsSQL += "AS cProjectMIFile, Max(Project.ProjectStatementType) AS cProjectStatementType, "
         lsSQL += "Max(Project.ProjectStatementFile) AS cProjectStatementFile, Max(Project.ProjectIRateDays) as cProjectIRateDays, "
         lsSQL += "Max(Project.ProjectIRate) as cProjectIRate, Max(Project.ProjectConType) as cProjectConType, "
-        lsSQL += "Min(" & ls_SelectTimeRecordsTable & ".TransactionManInv) as cTransactionManInv,  Max(Project.ProjectJointInvType) AS cProjectJointInvType, "
+        lsSQL += "Min(" & ls_SelectTransTable & ".TransactionManInv) as cTransactionManInv,  Max(Project.ProjectJointInvType) AS cProjectJointInvType, "
         lsSQL += "Max(Project.ProjectJointInvFile) AS cProjectJointInvFile, Min(Project.Email_Invoice) as cEmail_Invoice, Max(Project.ClientID) as cClientID, "
         ' Amount is services plus expenses before tax. Tax is summed separately into cMST, cMET
         ' and cTotalTax.
-        lsSQL += "(Sum(" & ls_SelectTimeRecordsTable & ".ServiceAmt) + Sum(" & ls_SelectTimeRecordsTable & ".ExpAmt)) AS cAmount, "
-        lsSQL += "Sum(" & ls_SelectTimeRecordsTable & ".MainServiceTaxAmt) AS cMST, Sum(" & ls_SelectTimeRecordsTable & ".MainExpenseTaxAmt) AS cMET, "
-        lsSQL += "(Sum(" & ls_SelectTimeRecordsTable & ".MainServiceTaxAmt)+Sum(" & ls_SelectTimeRecordsTable & ".MainExpenseTaxAmt)) AS cTotalTax, MAX(Project.EmployeeID) AS ProjectManager,  "
+        lsSQL += "(Sum(" & ls_SelectTransTable & ".ServiceAmt) + Sum(" & ls_SelectTransTable & ".ExpAmt)) AS cAmount, "
+        lsSQL += "Sum(" & ls_SelectTransTable & ".MainServiceTaxAmt) AS cMST, Sum(" & ls_SelectTransTable & ".MainExpenseTaxAmt) AS cMET, "
+        lsSQL += "(Sum(" & ls_SelectTransTable & ".MainServiceTaxAmt)+Sum(" & ls_SelectTransTable & ".MainExpenseTaxAmt)) AS cTotalTax, MAX(Project.EmployeeID) AS ProjectManager,  "
         lsSQL += "SUM(TransactionTable.RetainageAmount) AS cRetainageAmount, SUM(TransactionTable.RetainagePayAmt) AS cRetainagePayAmt, SUM(TransactionTable.FixedFee) AS cFixedFee, MAX(IsDraft) AS cIsDraft,  "
         lsSQL += "MIN(TransactionTable.IsLateFeeInvoice) AS IsLateFeeInvoice "
 
@@ -374,8 +374,8 @@ Partial Public Class InvReview
 
             'BUILD SELECT QUERY
 
-            lsSQL = lsSQL + "FROM Project INNER JOIN (Payment RIGHT JOIN " & ls_SelectTimeRecordsTable & " ON Payment.PayID = " & ls_SelectTimeRecordsTable & ".PayID) "
-            lsSQL = lsSQL + "ON Project.ProjectID = " & ls_SelectTimeRecordsTable & ".ProjectID "
+            lsSQL = lsSQL + "FROM Project INNER JOIN (Payment RIGHT JOIN " & ls_SelectTransTable & " ON Payment.PayID = " & ls_SelectTransTable & ".PayID) "
+            lsSQL = lsSQL + "ON Project.ProjectID = " & ls_SelectTransTable & ".ProjectID "
             lsSQL = lsSQL + "WHERE (" & lsWhere & " "
 
             If lsWhere <> "" Then
@@ -394,15 +394,15 @@ Partial Public Class InvReview
 
             ' These two conditions must match the count query's, so that the warning and the
             ' listing use the same limits.
-            lsSQL = lsSQL + "(" & ls_SelectTimeRecordsTable & ".TransactionInvNum)<>'0') AND (" & ls_SelectTimeRecordsTable & ".EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
+            lsSQL = lsSQL + "(" & ls_SelectTransTable & ".TransactionInvNum)<>'0') AND (" & ls_SelectTransTable & ".EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') "
 
         Else
-            lsSQL = lsSQL + "(" & ls_SelectTimeRecordsTable & ".TransactionInvNum)<>'0') "
+            lsSQL = lsSQL + "(" & ls_SelectTransTable & ".TransactionInvNum)<>'0') "
 
         End If
 
-        lsSQL = lsSQL + " GROUP BY " & ls_SelectTimeRecordsTable & ".TransactionInvNum "
-        lsSQL = lsSQL + " ORDER BY " & ls_SelectTimeRecordsTable & ".TransactionInvNum DESC; "
+        lsSQL = lsSQL + " GROUP BY " & ls_SelectTransTable & ".TransactionInvNum "
+        lsSQL = lsSQL + " ORDER BY " & ls_SelectTransTable & ".TransactionInvNum DESC; "
 
         ' The table is reused from session and must already have the named and numbered columns
         ' written below. Clearing it only before the loop lets the archive pass add to the live
@@ -645,7 +645,7 @@ Partial Public Class InvReview
             lrdProject = Nothing
             lrsProject = Nothing
             If lb_RetriveVoid Then
-                ls_SelectTimeRecordsTable = "TransactionArchive"
+                ls_SelectTransTable = "TransactionArchive"
                 ' Every table reference in lsSQL is the literal TransactionTable, so this one
                 ' Replace points the whole query, its joins and its filters at TransactionArchive.
                 lsSQL = lsSQL.Replace("TransactionTable", "TransactionArchive")
