@@ -34,8 +34,8 @@ Partial Public Class ManualInvoice
         bl_ExcludeTax = False
 
         strSQLCommand = "SELECT MainExpenseTax FROM Project WHERE ProjectID='" & Replace(txtProjectID.Text.Trim(), "'", "''") & "';"
-        Dim cySessionVar_AddExpTax As Double
-        cySessionVar_AddExpTax = CDbl(gf_ExecuteQueryScalar(strSQLCommand, Session("cnGlobal")))
+        Dim cyAddExpTax As Double
+        cyAddExpTax = CDbl(gf_ExecuteQueryScalar(strSQLCommand, Session("cnGlobal")))
 
         ' The project flag is checked first, and the client flag only when the project's is not
         ' "-1". When either is "-1", the additional expense tax is charged on the pre-tax amount
@@ -231,7 +231,7 @@ Partial Public Class ManualInvoice
 
                     'Apply Add Exp Tax
                     Dim douTempTax As Double
-                    douTempTax = cySessionVar_AddExpTax
+                    douTempTax = cyAddExpTax
                     If bl_ExcludeTax Then
                         douTempTax = douAmount * douTempTax / 100
                     Else
@@ -292,7 +292,7 @@ Partial Public Class ManualInvoice
 
                     'Apply Add Exp Tax
                     Dim douTempTax As Double
-                    douTempTax = cySessionVar_AddExpTax
+                    douTempTax = cyAddExpTax
                     If bl_ExcludeTax Then
                         douTempTax = douAmount * douTempTax / 100
                     Else
