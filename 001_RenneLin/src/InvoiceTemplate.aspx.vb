@@ -104,12 +104,12 @@ Partial Class Billing_InvoiceTemplate
             Dim ls_FullPath As String = (fs_InvoiceDir & "\" & e.Node.Text)
 
             If Directory.Exists(ls_FullPath) = True Then
-                Dim lsFtpFileName As String
-                For Each lsFtpFileName In Directory.GetFiles(ls_FullPath & "\", "*.rpc")
+                Dim lsFileName As String
+                For Each lsFileName In Directory.GetFiles(ls_FullPath & "\", "*.rpc")
                     Dim qChildNode As New TreeNode
                     qChildNode.SelectAction = TreeNodeSelectAction.Select
-                    qChildNode.Text = Path.GetFileName(lsFtpFileName)
-                    qChildNode.Value = Path.GetFileName(lsFtpFileName)
+                    qChildNode.Text = Path.GetFileName(lsFileName)
+                    qChildNode.Value = Path.GetFileName(lsFileName)
                     qChildNode.PopulateOnDemand = False
                     qParentNode.ChildNodes.Add(qChildNode)
                 Next
@@ -131,16 +131,16 @@ Partial Class Billing_InvoiceTemplate
             Dim ls_FullPath As String = (fs_InvoiceDir & "\" & InvoiceTree.SelectedNode.Text)
 
             If Directory.Exists(ls_FullPath) = True Then
-                Dim lsFtpFileName As String
-                For Each lsFtpFileName In Directory.GetFiles(ls_FullPath & "\", "*.rpc")
+                Dim lsFileName As String
+                For Each lsFileName In Directory.GetFiles(ls_FullPath & "\", "*.rpc")
                     Dim qChildNode As New TreeNode
                     qChildNode.SelectAction = TreeNodeSelectAction.Select
-                    qChildNode.Text = Path.GetFileName(lsFtpFileName)
-                    qChildNode.Value = Path.GetFileName(lsFtpFileName)
+                    qChildNode.Text = Path.GetFileName(lsFileName)
+                    qChildNode.Value = Path.GetFileName(lsFileName)
                     qChildNode.PopulateOnDemand = False
                     qParentNode.ChildNodes.Add(qChildNode)
 
-                    If ViewState("FileName") = Path.GetFileName(lsFtpFileName) Then
+                    If ViewState("FileName") = Path.GetFileName(lsFileName) Then
                         qChildNode.Selected = True
                         ImageButton1.ImageUrl = "../" & qChildNode.ValuePath.Replace(".rpc", ".jpg")
                         ImageButton1.Width = "780"
