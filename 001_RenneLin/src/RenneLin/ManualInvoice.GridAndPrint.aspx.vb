@@ -505,13 +505,13 @@ Partial Public Class ManualInvoice
         If lsTransactionID = "" Then Exit Function
 
         Dim lsCurrTransInvNum As String = txtInv.Text.Trim
-        Dim lsCurrTransBRID As String = lsTransactionID
+        Dim lsCurrTransID As String = lsTransactionID
         Dim blnCurrTransInvPrinted As String = "0"
         ' A non-zero numeric string converts to True. The "0" above converts to False.
         Dim lblnCurrTransManInv As Boolean = CType("-1", Boolean) 'New true/false variable
 
         ll_errvalue = 0
-        ll_errvalue = ff_Reverse(0, lsCurrTransInvNum, lsCurrTransBRID, CType(blnCurrTransInvPrinted, Boolean), lblnCurrTransManInv)
+        ll_errvalue = ff_Reverse(0, lsCurrTransInvNum, lsCurrTransID, CType(blnCurrTransInvPrinted, Boolean), lblnCurrTransManInv)
         If ll_errvalue = 0 Then
             fp_ReverseInvoice = False
         Else
