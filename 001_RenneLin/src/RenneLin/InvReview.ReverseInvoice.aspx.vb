@@ -460,8 +460,8 @@ Partial Public Class InvReview
                     End If
                 Else
                     ' The global counter is compared with braces stripped and case ignored.
-                    Dim LastProjectInvoice As String = Replace(Replace(CStr(Session("LastInvNum")), "{", ""), "}", "")
-                    If LastProjectInvoice.ToUpper = InvNum.ToUpper Then gf_AutoIncrement(CType(Session("LastInvNum"), String), "LastInvNum", True, "INV")
+                    Dim sLastInvNum As String = Replace(Replace(CStr(Session("LastInvNum")), "{", ""), "}", "")
+                    If sLastInvNum.ToUpper = InvNum.ToUpper Then gf_AutoIncrement(CType(Session("LastInvNum"), String), "LastInvNum", True, "INV")
                 End If
             End If
         End If
