@@ -244,7 +244,7 @@ Partial Public Class InvReview
 
         Dim sSql As String = String.Empty
         Dim sFilter As String = String.Empty
-        Dim sInvFilter As String = String.Empty
+        Dim sMessage As String = String.Empty
         Dim sFilter2 As String = String.Empty
         Dim wrkReader As OleDb.OleDbDataReader = Nothing
         Dim wrkCmd As OleDb.OleDbCommand = Nothing
@@ -273,9 +273,9 @@ Partial Public Class InvReview
         wrkCmd = New OleDb.OleDbCommand(sSql, Session("cnGlobal"))
         wrkReader = wrkCmd.ExecuteReader
         If wrkReader.Read Then
-            sInvFilter = "Invoice #:" & InvNum.Trim & " can not be reversed until you delete the payments " _
+            sMessage = "Invoice #:" & InvNum.Trim & " can not be reversed until you delete the payments " _
                        & "associated with this invoice."
-            Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('" & sInvFilter & "'); </script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('" & sMessage & "'); </script>")
             wrkReader.Close()
             wrkReader = Nothing
             wrkCmd = Nothing
