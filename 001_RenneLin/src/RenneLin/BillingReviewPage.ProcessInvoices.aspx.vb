@@ -25,7 +25,7 @@ Namespace RenneLin
         ''' entries in the parallel arrays. Any exception is caught and ignored, and array entries
         ''' written before a failure are put back to their loaded values.
         ''' </summary>
-        Private Sub PrintAmtPercent(ByVal i As Integer)
+        Private Sub CalcAmtPercent(ByVal i As Integer)
             Dim blnSaved As Boolean = False
             Dim strOldAmtNextDue, strOldMainExpTax, strOldMainSvcTax, strOldSvcAmt, strOldSvcTax, strOldRatio As String
             Try

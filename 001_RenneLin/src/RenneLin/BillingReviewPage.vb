@@ -1622,7 +1622,7 @@ Partial Public Class BillingReviewPage
                 subApplyTaxCeiling(fs_MainServiceTaxAmt(iAllowCount), fs_MainExpenseTaxAmt(iAllowCount), fs_AmtNextDue(iAllowCount))
 
                 If blnUsePercent And Not Convert.ToInt16(fs_HasRules(iAllowCount).Trim()) <> 0 Then
-                    PrintAmtPercent(iAllowCount)
+                    CalcAmtPercent(iAllowCount)
                 End If
 
                 If Convert.ToDecimal(fs_AmtNextDue(iAllowCount)) < Decimal.Parse(ViewState("GSMinimumBillAmount"), NumberStyles.Currency) And Not fs_HasRules(iAllowCount).Trim() = "-1" And iSelectionFlag <> -1 Then
