@@ -128,7 +128,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
     End Function
     Sub fp_showFirstRecordOnlOad()
         If Not IsNothing(Request.QueryString("ParamchkShowAll")) Then
-            Session("Preserved_ChkAllState_RI") = CType(Request.QueryString("ParamchkShowAll").ToString, String)
+            Session("Preserved_ChkAllState_RI") = Request.QueryString("ParamchkShowAll").ToString
         End If
 
         If IsNothing(Request.QueryString("ParamPONumber")) Then
@@ -525,9 +525,9 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
             Session("PORIDateMonth") = Today.Month
             Session("PORIDateYear") = Today.Year
         Else
-            Session("PORIDateDay") = CType(cmbDay.SelectedValue, String)
-            Session("PORIDateMonth") = CType(cmbMonth.SelectedValue, String)
-            Session("PORIDateYear") = CType(cmbYear.SelectedValue, String)
+            Session("PORIDateDay") = cmbDay.SelectedValue
+            Session("PORIDateMonth") = cmbMonth.SelectedValue
+            Session("PORIDateYear") = cmbYear.SelectedValue
         End If
         Dim strRealDate As String = gf_ConvertDateToString(CType(Session("PORIDateDay"), String), CType(Session("PORIDateMonth"), String), CType(Session("PORIDateYear"), String))
         Return strRealDate
@@ -546,9 +546,9 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
             ' 5. Insert the RI record for the selected Item of the PO.
             Dim objRow As DataRow = DT.NewRow()
             Dim guidPOrCURow As Guid = Guid.NewGuid()
-            objRow("POReceiveID") = CType(guidPOrCURow, Guid)
-            objRow("PODetailID") = CType(CType(e.Item.FindControl("PODetailID"), Label).Text, String)
-            objRow("UnitsReceived") = CType(CType(e.Item.FindControl("TxtBxunitsRcvd"), TextBox).Text, String)
+            objRow("POReceiveID") = guidPOrCURow
+            objRow("PODetailID") = CType(e.Item.FindControl("PODetailID"), Label).Text
+            objRow("UnitsReceived") = CType(e.Item.FindControl("TxtBxunitsRcvd"), TextBox).Text
             objRow("DateReceived") = CType(ff_ReceiveDate(), Date)
             objRow("LastUpdated") = DateTime.UtcNow
             If ChkBxCreateVndrBill.Checked = True Then
@@ -718,7 +718,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
         Dim row As Data.DataRow
         Try
             row = dsVendorBill.Tables("TE").NewRow
-            row("TEID") = CType(System.Guid.NewGuid(), Guid)
+            row("TEID") = System.Guid.NewGuid()
             row("EmployeeID") = TxtAjxVendor.Text
             row("ActivityID") = CType(gRow.FindControl("ItemID"), Label).Text
             row("TEDescription") = CType(gRow.FindControl("Description"), Label).Text
@@ -788,7 +788,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
         Dim row As Data.DataRow
         Try
             row = dsVendorBill.Tables("EL").NewRow
-            row("ELID") = CType(System.Guid.NewGuid(), Guid)
+            row("ELID") = System.Guid.NewGuid()
             row("EmployeeID") = TxtAjxVendor.Text
             row("ExpID") = CType(gRow.FindControl("ItemID"), Label).Text
             row("ELDescription") = CType(gRow.FindControl("Description"), Label).Text
@@ -1044,7 +1044,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
     End Function
     Protected Sub GridPODetail_SortCommand(ByVal source As System.Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles GridPODetail.SortCommand
         Try
-            sortfield = CType(e.SortExpression, String)
+            sortfield = e.SortExpression
             Session("sortfield_PODetailRecieveItems") = sortfield
             toggle = Not toggle
             fp_BindGrid(gf_ExecuteQueryScalar("select POID from PurchaseOrder where PONumber='" & TxtBxAjxListPON.Text.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDb.OleDbConnection)).ToString, GridPODetail.CurrentPageIndex)
@@ -1282,12 +1282,12 @@ B:      Return flagCheckRates
                     If CType(gRow.FindControl("ChckApply"), CheckBox).Checked Then
                         Dim objRow As DataRow = DT.NewRow()
                         Dim guidPOrCURow As Guid = Guid.NewGuid()
-                        objRow("POReceiveID") = CType(guidPOrCURow, Guid)
-                        objRow("PODetailID") = CType(CType(gRow.FindControl("PODetailID"), Label).Text, String)
-                        objRow("UnitsReceived") = CType(CType(gRow.FindControl("TxtBxunitsRcvd"), TextBox).Text, String)
+                        objRow("POReceiveID") = guidPOrCURow
+                        objRow("PODetailID") = CType(gRow.FindControl("PODetailID"), Label).Text
+                        objRow("UnitsReceived") = CType(gRow.FindControl("TxtBxunitsRcvd"), TextBox).Text
                         objRow("DateReceived") = CType(ff_ReceiveDate(), Date)
                         objRow("LastUpdated") = DateTime.UtcNow
-                        If CType(TxtBxID_Hidden.Text.Trim, String) = CType(CType(gRow.FindControl("PODetailID"), Label).Text.Trim, String) Then objRow("PORMemo") = txtMemo.Text.Replace("'", "")
+                        If TxtBxID_Hidden.Text.Trim = CType(gRow.FindControl("PODetailID"), Label).Text.Trim Then objRow("PORMemo") = txtMemo.Text.Replace("'", "")
                         If ChkBxCreateVndrBill.Checked = True Then
                             objRow("VendorBillID") = VendorGuid
                             If CType(gRow.FindControl("ChckBxSrvcExp"), CheckBox).Checked Then
