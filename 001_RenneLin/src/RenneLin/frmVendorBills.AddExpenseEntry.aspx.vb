@@ -170,7 +170,7 @@ Partial Public Class frmVendorBills
                     strCheckQuery = "UPDATE ExpenseLog SET "
 
                     strCheckQuery = strCheckQuery & "EmployeeID = ?, "
-                    lo_UpdateParams.Add(New OleDbParameter("@EmployeeID", CType(txtVendorID.Text, String)))
+                    lo_UpdateParams.Add(New OleDbParameter("@EmployeeID", txtVendorID.Text))
                     strCheckQuery = strCheckQuery & "ELDescription = ?, "
                     lo_UpdateParams.Add(New OleDbParameter("@ELDescription", TxtDescription.Text))
                     strCheckQuery = strCheckQuery & "ExpID = ?, "
@@ -198,7 +198,7 @@ Partial Public Class frmVendorBills
                     lo_UpdateParams.Add(New OleDbParameter("@ELUnits", gf_ConvertNumToUSDecimal(gf_CleanString(txtUnits.Text))))
                     strCheckQuery = strCheckQuery + "isSub ='-1',"
                     ' The bill ID is looked up again by bill number and written in braces.
-                    strCheckQuery = strCheckQuery & "VendorBillID = '{" & CType(gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal")), String) & "}', "
+                    strCheckQuery = strCheckQuery & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal")) & "}', "
                     strCheckQuery = strCheckQuery + "ExpType ='0',"
                     strCheckQuery = strCheckQuery & "ProjectID = ?, "
                     lo_UpdateParams.Add(New OleDbParameter("@ProjectID", txtProj.Text))
@@ -238,7 +238,7 @@ Partial Public Class frmVendorBills
                     Else
                         If gridVendorBills.SelectedItem.Cells(16).Text.Trim.Replace("&nbsp;", "") = "" OrElse gridVendorBills.SelectedItem.Cells(16).Text.Trim = "0" Then
                             strCheckQuery = strCheckQuery + "ApprovalStatus ='0',"
-                            strCheckQuery = strCheckQuery & "ApprovedBy = '" & CType(gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID='" & txtProj.Text.Replace("'", "''") & "';", Session("cnGlobal")), String) & "', "
+                            strCheckQuery = strCheckQuery & "ApprovedBy = '" & gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID='" & txtProj.Text.Replace("'", "''") & "';", Session("cnGlobal")) & "', "
                             strCheckQuery = strCheckQuery + "ELPosted ='0',"
                         End If
                     End If
@@ -277,7 +277,7 @@ Partial Public Class frmVendorBills
                     strCheckQuery = "UPDATE ExpenseLog SET "
 
                     strCheckQuery = strCheckQuery & "EmployeeID = ?, "
-                    lo_UpdateParams.Add(New OleDbParameter("@EmployeeID", CType(txtVendorID.Text, String)))
+                    lo_UpdateParams.Add(New OleDbParameter("@EmployeeID", txtVendorID.Text))
                     strCheckQuery = strCheckQuery & "ELDescription = ?, "
                     lo_UpdateParams.Add(New OleDbParameter("@ELDescription", TxtDescription.Text))
                     strCheckQuery = strCheckQuery & "ExpID = ?, "
@@ -298,7 +298,7 @@ Partial Public Class frmVendorBills
                     strCheckQuery = strCheckQuery & "ELUnits = ?, "
                     lo_UpdateParams.Add(New OleDbParameter("@ELUnits", gf_ConvertNumToUSDecimal(gf_CleanString(txtUnits.Text))))
                     strCheckQuery = strCheckQuery + "isSub ='-1',"
-                    strCheckQuery = strCheckQuery & "VendorBillID = '{" & CType(gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal")), String) & "}', "
+                    strCheckQuery = strCheckQuery & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & txtBillNo.Text.Replace("'", "''") & "';", Session("cnGlobal")) & "}', "
                     strCheckQuery = strCheckQuery + "ExpType ='0',"
                     strCheckQuery = strCheckQuery & "ProjectID = ?, "
                     lo_UpdateParams.Add(New OleDbParameter("@ProjectID", txtProj.Text))
@@ -330,7 +330,7 @@ Partial Public Class frmVendorBills
                     Else
                         If gridVendorBills.SelectedItem.Cells(16).Text.Trim.Replace("&nbsp;", "") = "" OrElse gridVendorBills.SelectedItem.Cells(16).Text.Trim = "0" Then
                             strCheckQuery = strCheckQuery + "ApprovalStatus ='0',"
-                            strCheckQuery = strCheckQuery & "ApprovedBy = '" & CType(gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID='" & txtProj.Text.Replace("'", "''") & "';", Session("cnGlobal")), String) & "', "
+                            strCheckQuery = strCheckQuery & "ApprovedBy = '" & gf_ExecuteQueryScalar("SELECT EmployeeID FROM Project WHERE ProjectID='" & txtProj.Text.Replace("'", "''") & "';", Session("cnGlobal")) & "', "
                             strCheckQuery = strCheckQuery + "ELPosted ='0',"
                         End If
                     End If

@@ -197,7 +197,7 @@ Partial Class frmVendorBills
                     fp_ExecuteWithValues(ls_Sql, txtVendorID.Text, txtMemo.Text, txtReference.Text, txtBillNo.Text.Trim)
 
                     'Write to Event Log
-                    WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Modify", CStr(txtBillNo.Text))
+                    WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Modify", txtBillNo.Text)
                     ' This date is what the closing-date check reads on later saves while the grid
                     ' has rows.
                     Session("ls_VBdate") = gf_ConvertDateToString(ddday.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue)
@@ -238,7 +238,7 @@ Partial Class frmVendorBills
                     gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "VB_LASTVBNUM", CStr(ViewState("VBInvNumFull")), False, "")
 
                     'Write to Event Log
-                    WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "New", CStr(txtBillNo.Text))
+                    WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "New", txtBillNo.Text)
 
                     Session("ls_VBdate") = gf_ConvertDateToString(ddday.SelectedValue, ddMonth.SelectedValue, ddYear.SelectedValue)
                     ' The journal link and image are enabled only after a new bill is inserted.

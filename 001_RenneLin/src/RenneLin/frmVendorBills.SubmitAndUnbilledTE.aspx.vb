@@ -262,10 +262,10 @@ Partial Public Class frmVendorBills
                 If chkService.Checked Then
                     ' Cell 10 holds the record ID. chkService decides whether it goes to the time
                     ' list or the expense list.
-                    TEIDs(countTE) = CType(item.Cells(10).Text, String)
+                    TEIDs(countTE) = item.Cells(10).Text
                     countTE = countTE + 1
                 Else
-                    ELIDs(countEL) = CType(item.Cells(10).Text, String)
+                    ELIDs(countEL) = item.Cells(10).Text
                     countEL = countEL + 1
                 End If
             End If
