@@ -103,7 +103,7 @@ Partial Class PurchaseOrder_POTransHistory
         Try
             ' Single quotes are doubled so that a PO number containing one stays inside the
             ' literal.
-            ViewState("POID") = CType(gf_ExecuteQueryScalar("select POID from PurchaseOrder where PONumber='" & TxtBxAjxListPON.Text.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection)), String).ToString
+            ViewState("POID") = gf_ExecuteQueryScalar("select POID from PurchaseOrder where PONumber='" & TxtBxAjxListPON.Text.Replace("'", "''") & "'", CType(Session("cnGlobal"), OleDbConnection)).ToString
             ' This is the Jet GUID literal form. For SQL Server the GUID is sent as a quoted
             ' string instead.
             strSQL = "SELECT * FROM PurchaseOrder WHERE POID = {guid {" & ViewState("POID") & "}};"
@@ -563,7 +563,7 @@ Partial Class PurchaseOrder_POTransHistory
         Try
             ' Switching to active-only while an inactive PO is shown clears the box and remembers
             ' the number. Switching back restores it only if the box is still empty.
-            If CBool(ChkShowActive.Checked = True) And ViewState("IsPOInActive") = True Then
+            If ChkShowActive.Checked = True And ViewState("IsPOInActive") = True Then
                 ViewState("LastPONumber") = TxtBxAjxListPON.Text
                 TxtBxAjxListPON.Text = ""
             ElseIf ChkShowActive.Checked = False Then
