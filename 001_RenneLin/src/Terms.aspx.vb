@@ -50,7 +50,7 @@ Partial Public Class Terms
         gridTerm.ShowFooter = False
         'get the row index to edit the appropriate row of grid
         gridTerm.EditItemIndex = e.Item.ItemIndex
-        EditIndex = CType(gridTerm.EditItemIndex + 2, Integer)
+        EditIndex = gridTerm.EditItemIndex + 2
         BindGrid()
         Session("TermID") = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("lblTermID"), Label).Text.Trim
         Session("TermName") = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("txtEditName"), TextBox).Text.Trim
