@@ -529,8 +529,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
             Session("PORIDateMonth") = cmbMonth.SelectedValue
             Session("PORIDateYear") = cmbYear.SelectedValue
         End If
-        Dim strRealDate As String = gf_ConvertDateToString(CType(Session("PORIDateDay"), String), CType(Session("PORIDateMonth"), String), CType(Session("PORIDateYear"), String))
-        Return strRealDate
+        Return gf_ConvertDateToString(CType(Session("PORIDateDay"), String), CType(Session("PORIDateMonth"), String), CType(Session("PORIDateYear"), String))
     End Function
     Protected Sub GridPODetail_UpdateCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles GridPODetail.UpdateCommand
         Dim DT As New DataTable
@@ -671,8 +670,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
             End If
         Loop
 
-        Dim lsReturnVal As String = CType(OldPNum, String)
-        Return lsReturnVal
+        Return CType(OldPNum, String)
 
     End Function
 
@@ -697,8 +695,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
             End If
         Loop
 
-        Dim lsReturnVal As String = CType(OldVBNum, String)
-        Return lsReturnVal
+        Return CType(OldVBNum, String)
     End Function
 
     Private Function fp_getBillableStatus(ByVal returnField As String, ByVal tbl As String, ByVal pID As String, ByVal value As String) As String
