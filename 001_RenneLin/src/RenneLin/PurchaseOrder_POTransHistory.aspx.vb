@@ -192,16 +192,12 @@ Partial Class PurchaseOrder_POTransHistory
     End Sub
 
     Protected Sub cmdPrint_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdPrint.Click
-        Dim strValue As String
-        strValue = TxtBxAjxListPON.Text.Trim
-        Session("PONumber") = strValue
+        Session("PONumber") = TxtBxAjxListPON.Text.Trim
         gp_OpenReport("Purchase Orders History", Session, Me.Page, True, False)
     End Sub
 
     Protected Sub lnkPrint_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrint.Click
-        Dim strValue As String
-        strValue = TxtBxAjxListPON.Text.Trim
-        Session("PONumber") = strValue
+        Session("PONumber") = TxtBxAjxListPON.Text.Trim
         gp_OpenReport("Purchase Orders History", Session, Me.Page, True, False)
     End Sub
 
