@@ -259,9 +259,7 @@ Partial Public Class Terms
                         cmdBuilder = New OleDbCommandBuilder(oOleDbDataAdapter)
                         oOleDbDataAdapter.Fill(dtTerm)
                         Dim drTerm As DataRow = dtTerm.NewRow
-                        Dim NewTermID As String = String.Empty
-                        NewTermID = System.Guid.NewGuid.ToString()
-                        drTerm.Item("TermID") = NewTermID
+                        drTerm.Item("TermID") = System.Guid.NewGuid.ToString()
                         drTerm.Item("Name") = NewTermName
                         drTerm.Item("GraceDays") = TermGraceValue
                         drTerm.Item("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now)
