@@ -113,10 +113,8 @@ Partial Public Class frmVendorBills
         dt = ControlHoursChecker.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), sSelString, PageNumber, 10, Session("MaximumRecords"), False)
 
         If dt Is Nothing Then Exit Sub
-        Dim curColName As String
-        curColName = "Units*Cost"
         ' Computed per row, for example 7.5 hours at a cost rate of 40 gives 300.
-        Dim dcAmount As New DataColumn("Amount", Type.GetType("System.Double"), curColName)
+        Dim dcAmount As New DataColumn("Amount", Type.GetType("System.Double"), "Units*Cost")
         dt.Columns.Add(dcAmount)
         Dim i As Integer
         ' dt holds only the current page, so this total covers the visible rows, not the whole
