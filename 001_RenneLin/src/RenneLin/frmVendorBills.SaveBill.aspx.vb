@@ -35,12 +35,12 @@ Partial Class frmVendorBills
         cmdSave_Click(Nothing, Nothing)
     End Sub
 
-    Private Function ff_IsDuplicateVBID(ByVal NewEmpID As String) As Boolean
+    Private Function ff_IsDuplicateVBID(ByVal NewBillNo As String) As Boolean
 
         Dim ls_Sql As String = "SELECT Count(*) FROM VendorBill where BillNumber=?;"
         Dim LoFun_Cmd As New OleDb.OleDbCommand(ls_Sql, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         ' Nothing is sent as an empty string, so the count then looks for an empty bill number.
-        LoFun_Cmd.Parameters.AddWithValue("@BillNumber", If(NewEmpID, String.Empty))
+        LoFun_Cmd.Parameters.AddWithValue("@BillNumber", If(NewBillNo, String.Empty))
 
         Try
             If LoFun_Cmd.ExecuteScalar > 0 Then
