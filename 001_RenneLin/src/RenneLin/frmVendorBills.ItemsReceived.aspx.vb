@@ -86,12 +86,12 @@ Namespace RenneLin
                             ' Column 0 is PODetailID, the first field in the SELECT. JET needs the
                             ' {guid {...}} literal, while other providers take a quoted braced
                             ' string.
-                            Dim sGuidExpId As String = ds.Rows(i)(0).ToString()
+                            Dim sGuidPODetailID As String = ds.Rows(i)(0).ToString()
 
                             If UCase(Session("gs_DataProvider")) = "JET" Then
-                                mystrPODetailIDs = " {guid {" & sGuidExpId & "}}"
+                                mystrPODetailIDs = " {guid {" & sGuidPODetailID & "}}"
                             Else
-                                mystrPODetailIDs = " '{" & sGuidExpId & "}'"
+                                mystrPODetailIDs = " '{" & sGuidPODetailID & "}'"
                             End If
 
                             If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -126,12 +126,12 @@ Namespace RenneLin
                         Call fp_AddNew2TE(False)
                         strSql = ""
                         Try
-                            Dim sGuidMileageMasterId As String = ds.Rows(i)(0).ToString()
+                            Dim sGuidPODetailID As String = ds.Rows(i)(0).ToString()
 
                             If UCase(Session("gs_DataProvider")) = "JET" Then
-                                mystrPODetailIDs = " {guid {" & sGuidMileageMasterId & "}}"
+                                mystrPODetailIDs = " {guid {" & sGuidPODetailID & "}}"
                             Else
-                                mystrPODetailIDs = " '{" & sGuidMileageMasterId & "}'"
+                                mystrPODetailIDs = " '{" & sGuidPODetailID & "}'"
                             End If
 
                             If UCase(Session("gs_DataProvider")) = "JET" Then
