@@ -171,7 +171,7 @@ Namespace RenneLin
             txtVendorID_TextChanged(Nothing, Nothing)
         End Sub
 
-        Private Sub fp_displayRecivedItems(ByVal POIDsSelected As String)
+        Private Sub fp_displayRecivedItems(ByVal sVendorID As String)
             Dim strSql As String
             strSql = "SELECT [PurchaseOrder].[POID],[PurchaseOrder].[PODate], "
             strSql = strSql & " [PurchaseOrder].[PONumber] FROM PurchaseOrder WHERE "
@@ -186,7 +186,7 @@ Namespace RenneLin
             strSql = strSql & " WHERE ( (myPurchaseOrderReceivedTable.RecievedUnits>0)  AND "
             strSql = strSql & " (myPurchaseOrderReceivedTable.VendorBillID IS NULL))) AND "
             ' The argument is matched against PurchaseOrder.VendorID, not against PO IDs.
-            strSql = strSql & " PurchaseOrder.VendorID='" & Replace(POIDsSelected, "'", "''") & "';"
+            strSql = strSql & " PurchaseOrder.VendorID='" & Replace(sVendorID, "'", "''") & "';"
 
             Dim ds As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSql, 1, 10, CInt(Session("MaximumRecords")), True)
             gridPORecv.DataSource = ds
