@@ -106,9 +106,9 @@ Partial Public Class frmVendorBills
         ' Full row count of the unpaged query. Only one page of rows is bound below, so the grid's
         ' pager depends on VirtualItemCount.
         Dim recsCount As Integer = ControlHoursChecker.gf_GetDataTable2(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), sSelString).Rows.Count
-        Dim CurPgIdx As Integer
-        If Not IsNothing(recsCount) Or recsCount < 1 Then CurPgIdx = recsCount Else CurPgIdx = 1
-        gridVendorBills.VirtualItemCount = CurPgIdx
+        Dim iItemCount As Integer
+        If Not IsNothing(recsCount) Or recsCount < 1 Then iItemCount = recsCount Else iItemCount = 1
+        gridVendorBills.VirtualItemCount = iItemCount
         ' The page size here must match PageSize above, or the pager and the rows shown disagree.
         dt = ControlHoursChecker.gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), sSelString, PageNumber, 10, Session("MaximumRecords"), False)
 
