@@ -46,9 +46,9 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
         End If
     End Sub
     Sub fp_SetControlAttributes()
-        Dim UIOempIDPassed As Boolean = CType(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPURCHASEORDER_ALLOWRECEIVEUNAPPROVEDPO", "0", False, ""), Boolean)
+        Dim blnApprovedPosOnly As Boolean = CType(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "FRMPURCHASEORDER_ALLOWRECEIVEUNAPPROVEDPO", "0", False, ""), Boolean)
         Dim sChkAllState As String = System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(CStr(Session("Preserved_ChkAllState_RI"))))
-        ImgListPONOS.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=20&ReqObj=0&reqtextbxName=TxtBxAjxListPON&flts=false&ReceivePOS=true&ReceivePOSAll=" & sChkAllState & "&pblnAllowApprovedPOSonly=" & UIOempIDPassed & "','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();document.getElementById('HiddnDoPostBkPONO').value=1;")
+        ImgListPONOS.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=20&ReqObj=0&reqtextbxName=TxtBxAjxListPON&flts=false&ReceivePOS=true&ReceivePOSAll=" & sChkAllState & "&pblnAllowApprovedPOSonly=" & blnApprovedPosOnly & "','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();document.getElementById('HiddnDoPostBkPONO').value=1;")
         TxtBxAjxListPON.Attributes.Add("onfocus", "if(document.getElementById('HiddnDoPostBkPONO').value==1) __doPostBack('TxtBxAjxListPON','');")
         cmdHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/accounting/recieve_items.htm',false);")
         lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/accounting/recieve_items.htm',false);")
