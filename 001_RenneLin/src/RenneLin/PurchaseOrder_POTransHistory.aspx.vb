@@ -381,9 +381,9 @@ Partial Class PurchaseOrder_POTransHistory
         ' With this setting on, the receive link needs an active PO with ApprovalStatus 2. With it
         ' off, the PO only has to be not inactive. A POValue of "0" or empty means no link is
         ' added.
-        Dim AllowPOInActive As Boolean = gf_GetSettings(db2, "FRMPURCHASEORDER_ALLOWRECEIVEUNAPPROVEDPO", "0", False, "")
+        Dim blnApprovedPosOnly As Boolean = gf_GetSettings(db2, "FRMPURCHASEORDER_ALLOWRECEIVEUNAPPROVEDPO", "0", False, "")
         Dim POValue As String = ""
-        If AllowPOInActive Then
+        If blnApprovedPosOnly Then
             Dim sSQL As String = "select count(*) from PurchaseOrder where poNumber=  '" & TxtBxAjxListPON.Text.Trim.Replace("'", "''") & "' and IsInActive <> -1 and ApprovalStatus=2"
             POValue = gf_ExecuteQueryScalar(sSQL, CType(Session("cnGlobal"), OleDbConnection))
         Else
