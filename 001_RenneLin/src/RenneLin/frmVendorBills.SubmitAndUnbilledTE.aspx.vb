@@ -182,7 +182,7 @@ Partial Public Class frmVendorBills
         Dim pVBGuidID As String = ""
         Dim pVBSubmittedBy As String = ""
         ' Submission goes ahead only when a vendor bill with this bill number exists.
-        If fp_GetPOStatus(pVBApprovalStaus, pVBApprovedBy, pVBGuidID, pVBSubmittedBy) Then
+        If fp_GetVBStatus(pVBApprovalStaus, pVBApprovedBy, pVBGuidID, pVBSubmittedBy) Then
             If txtVendorID.Text.Trim <> "" Then
                 Session("SubmitTowhome") = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(txtVendorID.Text.Trim, "'", "''") & "';", CType(Session("cnGlobal"), OleDb.OleDbConnection))
             End If
@@ -192,13 +192,13 @@ Partial Public Class frmVendorBills
             Response.Redirect("../TimeExpense/SubmitForm.aspx?pVB_GuidID=" & pVBGuidID & "&pVB_ApprovalStatus=" & pVBApprovalStaus & "&pVB_ApprovedBy=" & Server.UrlEncode(pVBApprovedBy.ToString) & "&pVB_SubmittedBy=" & Server.UrlEncode(pVBSubmittedBy.ToString) & "&pVB_VendorID=" & Server.UrlEncode(txtVendorID.Text.Trim) & "&pCalledFrmVB=VB")
         End If
     End Sub
-    Private Function fp_GetPOStatus(ByRef pVBApprovalStaus As String, ByRef pVBApprovedBy As String, ByRef pVBGuidID As String, ByRef pVBSubmittedBy As String) As Boolean
+    Private Function fp_GetVBStatus(ByRef pVBApprovalStaus As String, ByRef pVBApprovedBy As String, ByRef pVBGuidID As String, ByRef pVBSubmittedBy As String) As Boolean
         Dim dreader As OleDb.OleDbDataReader = Nothing
         Dim myCommand As OleDb.OleDbCommand = Nothing
         ' OLE DB binds "?" by position, so the parameter name added below is not used for
         ' matching.
-        Dim sSQLGetPO As String = "select ApprovalStatus,ApprovedBy,VendorBillID,SubmittedBy from VendorBill where BillNumber=?"
-        myCommand = New OleDb.OleDbCommand(sSQLGetPO, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+        Dim sSQLGetVB As String = "select ApprovalStatus,ApprovedBy,VendorBillID,SubmittedBy from VendorBill where BillNumber=?"
+        myCommand = New OleDb.OleDbCommand(sSQLGetVB, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         myCommand.Parameters.AddWithValue("@BillNumber", txtBillNo.Text)
 
         Try
@@ -213,7 +213,7 @@ Partial Public Class frmVendorBills
                     pVBApprovedBy = CStr(dreader("ApprovedBy") & "")
                     pVBGuidID = dreader("VendorBillID").ToString
                     pVBSubmittedBy = CStr(dreader("SubmittedBy") & "")
-                    fp_GetPOStatus = True
+                    fp_GetVBStatus = True
                 Loop
             Else
                 Return False
