@@ -20,8 +20,8 @@ Partial Public Class frmVendorBills
     ''' an employee-level answer replaces it only when one exists.
     ''' </summary>
     Private Function fp_getBillableStatus2(ByVal pID As String, ByVal tbl As String, ByVal sProjectID As String) As String
-        Dim bIsProjectBillable As Boolean
-        Dim bIsEmployeeBillable As Boolean
+        Dim bProjectControlFound As Boolean
+        Dim bEmployeeControlFound As Boolean
         Dim iBillable As String
         Try
             Dim sSQL As String = ""
@@ -43,7 +43,7 @@ Partial Public Class frmVendorBills
                     sSQL &= "ControlType = 2;"
                     Temp = ControlHoursChecker.gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
                     If Temp <> "" And Temp <> "0" Then
-                        bIsProjectBillable = True
+                        bProjectControlFound = True
                         sSQL = "SELECT ProjectControl.Billable FROM Activity INNER JOIN "
                         sSQL &= " ProjectControl ON Activity.ActivityID = ProjectControl.ControlID "
                         sSQL &= " WHERE (ProjectControl.ControlType=2 AND projectControl.ProjectID='" & sProjectID & "' AND Activity.ActivityID='" & pID & "');"
@@ -56,7 +56,7 @@ Partial Public Class frmVendorBills
                     sSQL &= "ControlType = 3;"
                     Temp = ControlHoursChecker.gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
                     If Temp <> "" And Temp <> "0" Then
-                        bIsProjectBillable = True
+                        bProjectControlFound = True
                         sSQL = "SELECT ProjectControl.Billable FROM EXPENSE INNER JOIN "
                         sSQL &= " ProjectControl ON EXPENSE.ExpID = ProjectControl.ControlID "
                         sSQL &= " WHERE (ProjectControl.ControlType=3 AND ProjectControl.ProjectID='" & sProjectID & "' AND EXPENSE.ExpID ='" & pID & "');"
@@ -67,7 +67,7 @@ Partial Public Class frmVendorBills
 
             ' A project with controls of this type but no row for this item falls back to the
             ' item's own billable flag instead of reading as not billable.
-            If bIsProjectBillable = True Then
+            If bProjectControlFound = True Then
                 If (ControlHoursChecker.gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))) = "" Then
                     If tbl.ToUpper = "ACTIVITY" Then
                         sSQL = "Select ActivityBillable from Activity where ActivityID='" & pID & "'"
@@ -97,7 +97,7 @@ Partial Public Class frmVendorBills
                         Temp &= "ControlType = 2;"
                         Temp = ControlHoursChecker.gf_ExecuteQueryScalar(Temp, CType(Session("CnGlobal"), OleDb.OleDbConnection))
                         If Temp <> "" And Temp <> "0" Then
-                            bIsEmployeeBillable = True
+                            bEmployeeControlFound = True
                             sSQL = "SELECT EmployeeControl.Billable FROM Activity INNER JOIN "
                             sSQL &= " EmployeeControl ON Activity.ActivityID = EmployeeControl.ControlID "
                             sSQL += " WHERE (EmployeeControl.ControlType=2 AND EmployeeControl.EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' AND Activity.ActivityID='" & pID & "');"
@@ -108,7 +108,7 @@ Partial Public Class frmVendorBills
                         Temp &= "ControlType = 3;"
                         Temp = ControlHoursChecker.gf_ExecuteQueryScalar(Temp, CType(Session("CnGlobal"), OleDb.OleDbConnection))
                         If Temp <> "" And Temp <> "0" Then
-                            bIsEmployeeBillable = True
+                            bEmployeeControlFound = True
                             sSQL = "SELECT EmployeeControl.Billable FROM EXPENSE INNER JOIN "
                             sSQL &= " EmployeeControl ON EXPENSE.ExpID = EmployeeControl.ControlID "
                             sSQL += " WHERE (EmployeeControl.ControlType=3 AND EmployeeControl.EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' AND EXPENSE.ExpID ='" & pID & "');"
@@ -117,7 +117,7 @@ Partial Public Class frmVendorBills
                 ' Replaces the project or item result only when the employee has controls of this
                 ' type and a row matches this item. With no matching row, iBillable keeps the
                 ' earlier value.
-                If bIsEmployeeBillable = True Then
+                If bEmployeeControlFound = True Then
                     If ControlHoursChecker.gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection)) <> "" Then
                         iBillable = ControlHoursChecker.gf_ExecuteQueryScalar(sSQL, CType(Session("CnGlobal"), OleDb.OleDbConnection))
                         If iBillable <> "0" Then
