@@ -30,7 +30,7 @@ Partial Public Class frmVendorBills
         Dim ls_AccountID As String = ""
         Dim lb_isTaxedExempted As Boolean = False
         Dim ldec_rate, lde_BillRate, lde_TotMarkup, lde_Tax11, lde_Tax21, lde_Tax31 As Double
-        Dim lde_Markup1 As Integer
+        Dim li_Reimbursable As Integer
 
         '** If No Activity Selected Add' Button Code is Executed
         '** Check if Any Invoice is Selected in Grid
@@ -111,17 +111,17 @@ Partial Public Class frmVendorBills
 
                 '***********************RATES FROM EFS (BEGIN)******************
                 Dim lde_Tax1, lde_Tax2, lde_Tax3 As Double
-                lb_IsEFSRate = fp_getRatesfromEFS(txtProj.Text, txtVendorID.Text, txtActivity.Text, ldec_rate, lde_BillRate, lde_TotMarkup, lde_Tax11, lde_Tax21, lde_Tax31, lde_Markup1)
+                lb_IsEFSRate = fp_getRatesfromEFS(txtProj.Text, txtVendorID.Text, txtActivity.Text, ldec_rate, lde_BillRate, lde_TotMarkup, lde_Tax11, lde_Tax21, lde_Tax31, li_Reimbursable)
 
                 If lb_IsEFSRate = True Then
                     lde_TotMarkup1 = lde_TotMarkup
-                    lde_Markup1 = lde_Markup1
+                    li_Reimbursable = li_Reimbursable
                     lde_Tax1 = lde_Tax11
                     lde_Tax2 = lde_Tax21
                     lde_Tax3 = lde_Tax31
                 Else
                     lde_TotMarkup1 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
-                    lde_Markup1 = fp_getReimbStatus("Reimbursable", "Expense", "ExpID", txtActivity.Text)
+                    li_Reimbursable = fp_getReimbStatus("Reimbursable", "Expense", "ExpID", txtActivity.Text)
                     lde_Tax1 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
                     lde_Tax2 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
                     lde_Tax3 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
@@ -212,7 +212,7 @@ Partial Public Class frmVendorBills
 
                     If ls_ReturnValue = "ExemptTaxReimbChrgAmnt" OrElse ls_ReturnValue = "ReimbChrgAmnt" Then
 
-                        strCheckQuery = strCheckQuery & "Reimbursable = " & lde_Markup1 & ", "
+                        strCheckQuery = strCheckQuery & "Reimbursable = " & li_Reimbursable & ", "
                         ' ELMarkup is stored as the percent, not the 1 + x / 100 multiplier.
                         strCheckQuery = strCheckQuery & "ELMarkup = " & lde_TotMarkup & ", "
                         strCheckQuery = strCheckQuery & "ELTax1 = " & lde_Tax1 & ", "
@@ -308,7 +308,7 @@ Partial Public Class frmVendorBills
 
                     If ls_ReturnValue = "ExemptTaxReimbChrgAmnt" OrElse ls_ReturnValue = "ReimbChrgAmnt" Then
 
-                        strCheckQuery = strCheckQuery & "Reimbursable = " & lde_Markup1 & ", "
+                        strCheckQuery = strCheckQuery & "Reimbursable = " & li_Reimbursable & ", "
                         strCheckQuery = strCheckQuery & "ELMarkup = " & lde_TotMarkup & ", "
                         strCheckQuery = strCheckQuery & "ELTax1 = " & lde_Tax1 & ", "
                         strCheckQuery = strCheckQuery & "ELTax2 = " & lde_Tax2 & ", "
@@ -456,11 +456,11 @@ Partial Public Class frmVendorBills
             dsDataRow("Other3") = fp_getELMarkup("Other3", "Expense", "ExpID", CType(dsDataRow("ExpID"), String))
 
             ' Rates are read again for the new row, using its stored employee and expense IDs.
-            lb_IsEFSRate = fp_getRatesfromEFS(txtProj.Text, CType(dsDataRow("EmployeeID"), String), CType(dsDataRow("ExpID"), String), ldec_rate, lde_BillRate, lde_TotMarkup, lde_Tax11, lde_Tax21, lde_Tax31, lde_Markup1)
+            lb_IsEFSRate = fp_getRatesfromEFS(txtProj.Text, CType(dsDataRow("EmployeeID"), String), CType(dsDataRow("ExpID"), String), ldec_rate, lde_BillRate, lde_TotMarkup, lde_Tax11, lde_Tax21, lde_Tax31, li_Reimbursable)
 
             If lb_IsEFSRate = True Then
                 dsDataRow("ELMarkup") = lde_TotMarkup
-                dsDataRow("Reimbursable") = lde_Markup1
+                dsDataRow("Reimbursable") = li_Reimbursable
                 dsDataRow("ELTax1") = lde_Tax11
                 dsDataRow("ELTax2") = lde_Tax21
                 dsDataRow("ELTax3") = lde_Tax31
