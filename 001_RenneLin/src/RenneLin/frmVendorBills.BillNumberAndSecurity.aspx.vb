@@ -238,12 +238,12 @@ Partial Public Class frmVendorBills
 
                     ls_VBLastInvNum = lsPrefixNum & "{" & lsNextNum & "}" & lsPostfixNum
                     ls_VBInvNum = lsPrefixNum + lsNextNum + lsPostfixNum
-                    Dim BillNum As String
+                    Dim BillCount As String
 
-                    BillNum = String.Empty
-                    BillNum = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM VendorBill WHERE BillNumber='" & ls_VBInvNum.ToString.Replace("'", "''") & "';", Session("CnGlobal"))
+                    BillCount = String.Empty
+                    BillCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM VendorBill WHERE BillNumber='" & ls_VBInvNum.ToString.Replace("'", "''") & "';", Session("CnGlobal"))
 
-                    If BillNum = "" OrElse BillNum = "0" Then
+                    If BillCount = "" OrElse BillCount = "0" Then
                         Exit Do
                     End If
 
