@@ -114,7 +114,7 @@ Partial Public Class frmVendorBills
         Dim baStates(12) As Byte ' Holds User Permissions [State array]
         Dim sAllowed As String ' Composite from DB
         Dim i As Int16 ' Loop Counter
-        Dim iErrCount As Int16 ' Error Counter
+        Dim iStateIndex As Int16 ' Index into baStates
 
         Session("giVB_AllowRead") = True
         Session("giVB_AllowUpdate") = True
@@ -146,15 +146,15 @@ Partial Public Class frmVendorBills
 
                 For i = 0 To CShort(Len(Trim(sAllowed)) - 1) Step 2
                     Try
-                        baStates(iErrCount) = CByte("1")
+                        baStates(iStateIndex) = CByte("1")
                     Catch
                     End Try
                     Try
-                        baStates(iErrCount) = CByte(sAllowed.Substring(i, 1))
+                        baStates(iStateIndex) = CByte(sAllowed.Substring(i, 1))
                     Catch
                     End Try
 
-                    iErrCount = CShort(iErrCount + 1)
+                    iStateIndex = CShort(iStateIndex + 1)
                 Next i
 
                 If baStates(0) = 0 Then ' Read [*1.2.57] 
