@@ -493,7 +493,7 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
             dtrow(4) = gf_CleanString(txtaccDescrpsn.Text.Trim)
             dtrow(5) = txtaccBlnc.Text.Replace(gs_decCurrSym, "")
 
-            Dim AccountOpenBalance
+            Dim AccountOpenBalanceDate
             If cmbMonth.SelectedItem.Text = "MM" Or cmbDay.SelectedItem.Text = "DD" Or cmbYear.SelectedItem.Text = "YYYY" Or cmbMonth.SelectedItem.Text = "" Or cmbDay.SelectedItem.Text = "" Or cmbYear.SelectedItem.Text = "" Then
                 Session("AccountBlncDay") = Today.Day
                 Session("AccountBlncMonth") = Today.Month
@@ -505,12 +505,12 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
             End If
 
             If Session("AccountBlncMonth").ToString = "MM" Or Session("AccountBlncDay").ToString = "DD" Or Session("AccountBlncYear").ToString = "YYYY" Then
-                AccountOpenBalance = gf_ConvertDateToString(Today.Day, Today.Month, Today.Year)
+                AccountOpenBalanceDate = gf_ConvertDateToString(Today.Day, Today.Month, Today.Year)
             Else
-                AccountOpenBalance = gf_ConvertDateToString(Session("AccountBlncDay"), Session("AccountBlncMonth"), Session("AccountBlncYear"))
+                AccountOpenBalanceDate = gf_ConvertDateToString(Session("AccountBlncDay"), Session("AccountBlncMonth"), Session("AccountBlncYear"))
             End If
 
-            dtrow(6) = AccountOpenBalance
+            dtrow(6) = AccountOpenBalanceDate
             If chkinactive.Checked Then
                 dtrow("IsInActive") = -1
             Else
