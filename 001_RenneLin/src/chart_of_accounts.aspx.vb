@@ -192,18 +192,18 @@ Partial Public Class ChartOfAccounts_ChartOfAccounts
 
     End Sub
 
-    Private Function Fp_GetAccoutTypeName(ByVal AccountID As String)
-        Dim sAccountName As String = ""
+    Private Function Fp_GetAccoutTypeName(ByVal AccountTypeID As String)
+        Dim sAccountTypeName As String = ""
         Dim cmdCommand As OleDbCommand = Nothing
         Try
-            Dim sSQL As String = "SELECT AccountTypeName FROM AccountTypeList WHERE AccountTypeID = " & AccountID & ";"
+            Dim sSQL As String = "SELECT AccountTypeName FROM AccountTypeList WHERE AccountTypeID = " & AccountTypeID & ";"
             cmdCommand = New OleDbCommand(sSQL, Session("CnGlobal"))
-            sAccountName = cmdCommand.ExecuteScalar
+            sAccountTypeName = cmdCommand.ExecuteScalar
         Catch Ex As Exception
         Finally
             cmdCommand.Dispose()
         End Try
-        Return sAccountName
+        Return sAccountTypeName
     End Function
 
     Private Sub PopulateSubLevel(ByVal parentid As String, ByVal parentNode As TreeNode)
