@@ -127,7 +127,7 @@ Partial Public Class frmVendorBills
         Session("giVB_AllowEditApproved") = True
         Session("giVB_AllowDelete") = True
         Session("giVB_AllowPrint") = True
-        Session("giVB_SkipEmployeeControl") = True ' [*1.2.22]
+        Session("giVB_SkipEmployeeControl") = True
 
         Try
             ' Preset all to 1
@@ -139,7 +139,7 @@ Partial Public Class frmVendorBills
 
                 ' Get settings for User's Group
                 sAllowed = gf_GetSecuritySettings(46, UID, CType(Session("cnGlobal"), OleDb.OleDbConnection), True)
-                sAllowed = sAllowed.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|") '[*1.2.84.5]
+                sAllowed = sAllowed.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
                 If Left(sAllowed, 1) = "|" Then sAllowed = Mid(sAllowed, 2, sAllowed.Length - 2)
 
                 ' Start by setting to user's level
@@ -157,7 +157,7 @@ Partial Public Class frmVendorBills
                     iStateIndex = CShort(iStateIndex + 1)
                 Next i
 
-                If baStates(0) = 0 Then ' Read [*1.2.57] 
+                If baStates(0) = 0 Then ' Read
                     Session("giVB_AllowRead") = False
                 End If
                 If Session("giVB_AllowRead") = False Then
