@@ -734,10 +734,10 @@ Public Class ActivityCodes
             If Session("AC_OTBillRate").ToString() <> "" Then
                 txtactotbillrate.Text = Session("AC_OTBillRate")
             Else
-                txtactotbillrate.Text = CStr("0")
+                txtactotbillrate.Text = "0"
             End If
         Else
-            txtactotbillrate.Text = CStr("0")
+            txtactotbillrate.Text = "0"
         End If
         txtminhrs.Text = CStr(Session("AC_MinHours"))
 

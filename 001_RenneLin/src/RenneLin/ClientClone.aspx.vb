@@ -167,7 +167,7 @@ Public Class ClientClone
                 ldtClientTable = Nothing
 
                 Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
-                Session("NewCCloneID") = CStr(txtCloneID.Text.Trim)
+                Session("NewCCloneID") = txtCloneID.Text.Trim
                 gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), txtCloneID.Text.Trim, "Client", Session("gs_DataProvider"), "")
             End If
         Catch ex As IndexOutOfRangeException

@@ -103,7 +103,7 @@ Public Class ColumnChooser : Inherits System.Web.UI.Page : Implements System.Web
             For i = 0 To ColCooserColumns_Visibility.GetUpperBound(0) - 1
                 dr = dt.NewRow
                 dr(0) = CType(ColCooserColumns_Visibility(i), Boolean) ' for visibility
-                dr(1) = CStr(coll(i + 1))
+                dr(1) = coll(i + 1)
                 dt.Rows.Add(dr)
             Next
             grdShowHideCols.DataSource = Nothing

@@ -623,7 +623,7 @@ Partial Class ExpenseCodes
       pparam1 = FileAttachmentEntryType.Expense
       pParam2 = gridExp.SelectedItem.Cells(1).Text.Trim
       pParam3 = 0
-      Dim liCount As String = gf_GetLinkFilesCount(CType(pparam1, Short), CType(pParam2, String), pParam3)
+      Dim liCount As String = gf_GetLinkFilesCount(CType(pparam1, Short), pParam2, pParam3)
       cmdLinkFile.ToolTip = liCount
       lnkAttachFiles.ToolTip = liCount
    End Sub

@@ -225,7 +225,7 @@ Public Class ProjectClone
                 cb = New OleDbCommandBuilder(da)
                 da.Fill(dt)
 
-                For i As Int16 = CType(0, Int16) To CType(dt.Rows.Count - 1, Int16)
+                For i As Int16 = 0 To CType(dt.Rows.Count - 1, Int16)
 
 
                     dr = Nothing

@@ -150,7 +150,7 @@ Public Class ProjectGroup
         End If
         GrpCommand.Dispose()
 
-        Me.gridProject.VirtualItemCount = CType(FieldObjectID, Integer)
+        Me.gridProject.VirtualItemCount = FieldObjectID
 
         Dim strsql As String = "SELECT PGID,PGName FROM ProjectGroup where IsInActive=0 ORDER BY PGID;"
         dt = gf_GetDataTable(CType(Session.Item("cnGlobal"), OleDbConnection), strsql, 0, 100, CType(Session.Item("MaximumRecords"), Integer), False)
@@ -264,7 +264,7 @@ Public Class ProjectGroup
             blnLoadSettings = True
         End If
         If blnLoadSettings Then
-            gs_Groups = CType(gf_GetGroupSettings(CType(Session.Item("cnGlobal"), OleDbConnection), UCase(Session.Item("gs_UserID")), "PROJ_GROUP", ""), String)
+            gs_Groups = gf_GetGroupSettings(CType(Session.Item("cnGlobal"), OleDbConnection), UCase(Session.Item("gs_UserID")), "PROJ_GROUP", "")
         Else
             gs_Groups = CType(Session.Item("ProjGroup_" & PageNumber), String)
         End If
@@ -275,7 +275,7 @@ Public Class ProjectGroup
             Else
                 strIndex = CStr(intI + 2)
             End If
-            Dim str As String = String.Concat(CType(gridProject.Items(intI).Cells(1).Text, String), "")
+            Dim str As String = String.Concat(gridProject.Items(intI).Cells(1).Text, "")
             If str <> "" Then
                 If gs_Groups.IndexOf(str) >= 0 Then
                     Dim chk As CheckBox
