@@ -257,9 +257,9 @@ Partial Public Class ChangeID
             lsSQL = lsSQL & "WHERE (LinkedRecordID = '" & gf_CleanString(Trim(txtOldID.Text)) & "') "
 
             If SelectIDtoChange.SelectedValue = "Vendor" Then
-                lsSQL = lsSQL & "AND (EntryType = " & CStr(5) & ");"
+                lsSQL = lsSQL & "AND (EntryType = " & FileAttachmentEntryType.Vendor & ");"
             Else
-                lsSQL = lsSQL & "AND (EntryType = " & CStr(6) & ");"
+                lsSQL = lsSQL & "AND (EntryType = " & FileAttachmentEntryType.Employee & ");"
             End If
 
             gf_ExecuteQuery(CType(HttpContext.Current.Session.Item("cnGlobal"), System.Data.OleDb.OleDbConnection), lsSQL)

@@ -273,7 +273,7 @@ Partial Public Class ChangeID
             ls_SQL = "UPDATE LinkedFiles "
             ls_SQL = ls_SQL & "SET LinkedRecordID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             ls_SQL = ls_SQL & "WHERE (LinkedRecordID = '" & gf_CleanString(Trim(txtOldID.Text)) & "') "
-            ls_SQL = ls_SQL & "AND (EntryType = " & CStr(3) & ");"
+            ls_SQL = ls_SQL & "AND (EntryType = " & FileAttachmentEntryType.Project & ");"
             ldcn_Global = HttpContext.Current.Session("cnGlobal")
             gf_ExecuteQuery(ldcn_Global, ls_SQL)
 

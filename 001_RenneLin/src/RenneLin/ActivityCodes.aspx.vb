@@ -890,7 +890,7 @@ Public Class ActivityCodes
             HideControls("Hide Grid")
 
             Dim iRecordsThatHaveAttachments As Integer
-            Dim tooltipText As String = gf_GetLinkFilesCount(CShort(19), Me.gridActivity.SelectedItem.Cells(1).Text.Trim, iRecordsThatHaveAttachments)
+            Dim tooltipText As String = gf_GetLinkFilesCount(FileAttachmentEntryType.Activity, Me.gridActivity.SelectedItem.Cells(1).Text.Trim, iRecordsThatHaveAttachments)
             Me.cmdLinkFile.ToolTip = tooltipText
             Me.lnkAttachFiles.ToolTip = tooltipText
 
@@ -1703,7 +1703,7 @@ Public Class ActivityCodes
 
             Path = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & varID
 
-            Path = Path & "&Type=" & CStr(19) & "'"
+            Path = Path & "&Type=" & FileAttachmentEntryType.Activity & "'"
 
             If varID <> "" Then
 
