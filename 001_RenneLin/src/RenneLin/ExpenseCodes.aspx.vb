@@ -1488,11 +1488,11 @@ Partial Class ExpenseCodes
       strItemType = e.Item.Cells(iExpenseType).Text
 
       If strItemType = "0" Then
-         e.Item.Cells(14).Text = "Other Charge Item"
+         e.Item.Cells(iExpenseType).Text = "Other Charge Item"
       ElseIf strItemType = "1" Then
-         e.Item.Cells(14).Text = "Inventory"
+         e.Item.Cells(iExpenseType).Text = "Inventory"
       ElseIf strItemType = "2" Then
-         e.Item.Cells(14).Text = "Non-Inventory"
+         e.Item.Cells(iExpenseType).Text = "Non-Inventory"
       End If
 
       If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or _
