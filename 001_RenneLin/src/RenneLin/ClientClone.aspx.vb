@@ -71,7 +71,6 @@ Public Class ClientClone
 #Region " Control Attributes "
 
     Private Sub fp_ControlAttributes()
-        '---- For Issue#1588, Added Control-V in the allowed keys
         txtCloneID.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
 
         cmbCancel.Attributes.Add("onclick", "javascript:window.close()")

@@ -637,7 +637,6 @@ Public Class ClientGroup
             For i As Integer = 0 To (GridRowCount - 1)
                 Dim chksel As CheckBox = CType(gridGroup.Items(i).FindControl("ChkGSel"), CheckBox)
                 If Not chksel Is Nothing Then
-                    'Bug 63
                     If chksel.Checked = True Then
                         If gridGroup.Items(i).Cells(1).Text <> "ALL" Then
                             lstr_CheckedIDs = lstr_CheckedIDs & gridGroup.Items(i).Cells(1).Text & ","
@@ -646,7 +645,6 @@ Public Class ClientGroup
                         If gridGroup.Items(i).Cells(1).Text <> "ALL" Then
                             lstr_UncheckedIDs = lstr_UncheckedIDs & gridGroup.Items(i).Cells(1).Text & ","
                         End If
-                        'End Bug 63
                     End If
                 End If
             Next i

@@ -1,6 +1,6 @@
 Option Strict Off
 Imports System
-Imports System.Web.UI 'Added for VPS Changes
+Imports System.Web.UI
 Imports Microsoft.Win32
 Imports Microsoft.VisualBasic
 Imports System.Data.OleDb

@@ -1340,7 +1340,6 @@ Partial Class ExpenseCodes
          Select Case CStr(Session("ExpSortField"))
 
             Case "IsProduct"
-               'bug 990000177 Need a find button for ExpenseCodes/PaymentCodes/OtherCharges/BillCodes List
                'need to have the 'IsProduct' as the sortexpression to get the correct Search "Product.."
                txtFind.Text = "Search Product ..."
 
