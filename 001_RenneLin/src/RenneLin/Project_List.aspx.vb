@@ -72,7 +72,7 @@ Public Class Project
             Call fp_GetProjectCustomLabel() 'Get Project related custom label if available
 
 
-            If Session("gs_Project_CusLabels_0") & "" <> "" Then	 '000220 added. 11.0701.002
+            If Session("gs_Project_CusLabels_0") & "" <> "" Then
                 gridProject.Columns(1).HeaderText = Session("gs_Project_CusLabels_0") & " ID:"
             End If
 
@@ -102,7 +102,7 @@ Public Class Project
             Session("chk_Auto_Inc_Proj_Code") = CBool(gf_GetSettings(Session("cnGlobal"), "AUTO_PROJECTID", "0", False, "")) 'set the autonumber setting on this screen as session obj
             Session("pfs_OrderBy") = " ORDER BY " & gf_GetSettings(Session("cnGlobal"), "PROJ_GRID_SORTFLD", "ProjectID", True, Session("gs_UserID").ToUpper)
             fs_MaxRecords = CInt(gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", CStr(Session("MaximumRecords")), False, ""))
-            chkShowActive.Checked = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_ACTIVE_PROJECT", "0", True, Session("gs_UserID").ToUpper))  '000089 date  08/16/2.00 added for the setting memory for Show Active
+            chkShowActive.Checked = CBool(gf_GetSettings(Session("cnGlobal"), "SHOW_ACTIVE_PROJECT", "0", True, Session("gs_UserID").ToUpper))  'setting memory for Show Active
         Catch Exc As Exception
         End Try
     End Sub
@@ -113,7 +113,7 @@ Public Class Project
         Dim iCount As Short
         Dim lCount As Short
         Dim j As Short 'for the addition variable
-        Dim lSecuritySettings(15) As Byte 'upto 16 settings as per incr in getv04.bas #GD-MP
+        Dim lSecuritySettings(15) As Byte 'upto 16 settings as per getv04.bas
 
         For lCount = 0 To lSecuritySettings.Length - 1
             lSecuritySettings(lCount) = CByte("1")
@@ -144,10 +144,10 @@ Public Class Project
         Try
             'Enforce security
             If Session("gb_SecurityOn") = True And Not (Session("gs_UserID").ToString.ToUpper = "SUPERVISOR") Then
-                s = gf_GetSecuritySettings(16, UID, Session("cnGlobal"), True) '//changed from 15 to 16 for adding the emp constrol incr in getv04.bas #GD-MP
+                s = gf_GetSecuritySettings(16, UID, Session("cnGlobal"), True) '//changed from 15 to 16 for adding the emp constrol in getv04.bas
                 s = s.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
-                If Left(s, 1) = "|" Then ' adding if condition #GD-MP
+                If Left(s, 1) = "|" Then
                     s = Mid(s, 2, s.Length - 2)
                 End If
 
@@ -257,15 +257,15 @@ Public Class Project
         Session("gs_Project_CusLabels_7") = "Custom 7"
 
         Session("gs_Project_CusLabels_8") = "State"
-        Session("gs_Project_CusLabels_9") = "Zip" '000031 ### ' added zip code incr by 1
+        Session("gs_Project_CusLabels_9") = "Zip"
 
-        Session("gs_Project_CusLabels_10") = "Main Service Tax" '000470 
+        Session("gs_Project_CusLabels_10") = "Main Service Tax"
         Session("gs_Project_CusLabels_11") = "Main Expense Tax"
 
-        Session("gs_Project_CusLabels_12") = "Code" '000020 ### LINE ADDDED INCR BY ONE '//GD1 #916
-        Session("gs_Project_CusLabels_13") = "Phase" '000020 ### LINE ADDDED INCR BY ONE '//GD1 #916
+        Session("gs_Project_CusLabels_12") = "Code"
+        Session("gs_Project_CusLabels_13") = "Phase"
 
-        Session("gs_Project_CusLabels_14") = "Due Date" '//GD1 #916/#GD6 #128
+        Session("gs_Project_CusLabels_14") = "Due Date"
 
         'ffGetInitialCustFldType
         Session("ProjOther1Type") = ""
@@ -343,10 +343,10 @@ Public Class Project
                         If Not IsDBNull(tmpReader.Item("cFieldCaption")) Then
                             Session("gs_Project_CusLabels_13") = tmpReader.Item("cFieldCaption")
                         End If
-                    Case "DUE DATE"    '//GD1 #916
-                        If Not IsDBNull(tmpReader.Item("cFieldCaption")) Then    '//GD1 #916
-                            Session("gs_Project_CusLabels_14") = tmpReader.Item("cFieldCaption")    '//GD1 #916
-                        End If    '//GD1 #916
+                    Case "DUE DATE"
+                        If Not IsDBNull(tmpReader.Item("cFieldCaption")) Then
+                            Session("gs_Project_CusLabels_14") = tmpReader.Item("cFieldCaption")
+                        End If
                 End Select ' select
 
             End While
@@ -434,13 +434,12 @@ Public Class Project
 
         If Session("AllowReadUpdateDeleteAll_Proj") = True Then ' 'Allow Select * in SQL
             sSQL = "SELECT Project.ProjectID,Project.ProjectName,Project.EmployeeID,Project.ClientID,Project.LastUpdated,Project.ProjectStatus FROM Project "
-            '* '000256 This is some of the place changes has been worked upon as per #GD37274
             If Session("giProject_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True And Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
                 sSQL = sSQL + "INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE  ControlType = 1 AND EmployeeControl.EmployeeID = '" & Session("gs_UserID") & "') EC "
                 sSQL = sSQL + "ON Project.ProjectID = EC.ControlID "
             End If
             If chkShowActive.Checked = True Then
-                sSQL = sSQL + " WHERE (ProjectStatus = 'Active' or ProjectStatus = 'Main') " '000069 DATE APRIL 15,02 3.18 IF CONDITION INCLUDED FOR THE FILTER ON THE ShowActive CHECKBOX 
+                sSQL = sSQL + " WHERE (ProjectStatus = 'Active' or ProjectStatus = 'Main') " 'filter for the ShowActive checkbox
             Else
                 sSQL = sSQL + ""
             End If
@@ -492,7 +491,7 @@ Public Class Project
     Protected Sub gridProject_ItemDataBound(ByVal sender As System.Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridProject.ItemDataBound
         If e.Item.Cells(5).Text = "Inactive" Then
             e.Item.ToolTip = "InActive"
-            e.Item.ForeColor = Color.FromArgb(0, 128, 128, 128) '//GD1 #993
+            e.Item.ForeColor = Color.FromArgb(0, 128, 128, 128)
         End If
 
         'Make sure that no delete button shows up if the delete permission is not there
@@ -586,10 +585,8 @@ Public Class Project
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdClose.Click
         Session("ProjectID") = ""
         Session("ProjectName") = ""
-        Session("ViewBYAssign") = "" '000032 ### incr by 1
-        'GD1 #929
+        Session("ViewBYAssign") = ""
         Session.Remove("TempTableProjectID")
-        'GD1 #929
         Call fp_NavigateToHome()
 
     End Sub
@@ -597,10 +594,8 @@ Public Class Project
     Private Sub lnkClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkClose.Click
         Session("ProjectID") = ""
         Session("ProjectName") = ""
-        Session("ViewBYAssign") = "" '000032 ### incr by 1
-        'GD1 #929
+        Session("ViewBYAssign") = ""
         Session.Remove("TempTableProjectID")
-        'GD1 #929
         Call fp_NavigateToHome()
 
     End Sub
@@ -646,7 +641,6 @@ Public Class Project
             End If
             tmpCommand.Dispose()
 
-            'BACKLOG #GD7 #468
             pSQL = "SELECT ExpenseLog.ProjectID"
             pSQL = pSQL & " FROM ExpenseLog"
             pSQL = pSQL & " WHERE ExpenseLog.ProjectID = ?;"
@@ -662,7 +656,6 @@ Public Class Project
             End If
             tmpCommand.Dispose()
 
-            'BACKLOG #GD7 #468
             pSQL = "SELECT TransactionTable.ProjectID"
             pSQL = pSQL & " FROM TransactionTable"
             pSQL = pSQL & " WHERE TransactionTable.ProjectID = ?;"
@@ -943,7 +936,7 @@ Public Class Project
 
     Private Sub fp_PopulateAjaxTable(Optional ByVal FloodClientOnly As Boolean = False)
 
-        '// Note: make sure that most recent data is inserted on the top -GD2 #63
+        '// Note: make sure that most recent data is inserted on the top
         Dim dt As DataTable
 
         Try
@@ -955,7 +948,6 @@ Public Class Project
                     " FROM Client "
             End If
 
-            ' '-- Changed for incr bug #GD7 #817
             If Session("giProject_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True And Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
                 S = S & "INNER JOIN (SELECT DISTINCT Project.CLIENTID FROM Project INNER JOIN " & _
                         "(SELECT ControlID FROM EmployeeControl WHERE ControlType =1 AND " & _
@@ -967,7 +959,7 @@ Public Class Project
             ' '-- Take only active clients when loading the dropdown
             S = S & " WHERE (Status = 'Active'  OR Status Is Null) "
 
-            Dim pClientFilters As String = gf_GetSettings(Session("cnGlobal"), "CLIENT_FILTERS", "", True, UCase(Session("gs_UserID")))   ' incr by to #GD1 #873
+            Dim pClientFilters As String = gf_GetSettings(Session("cnGlobal"), "CLIENT_FILTERS", "", True, UCase(Session("gs_UserID")))
 
             S = S & " ORDER BY Client.ClientID;"
             dt = gf_GetDataTable(Session("cnGlobal"), S, 0, 10, Session("MaximumRecords"), True)
@@ -985,7 +977,6 @@ Public Class Project
 
         Try
 
-            '10/19  GD2 #48
             Dim S As String
 
             If UCase(Session("gs_DataProvider")) = "SQL" Then
@@ -995,9 +986,9 @@ Public Class Project
             End If
 
             S = S & " FROM Employee WHERE (  (Status IS NULL OR Status='Active')) "
-            Dim pEmpFilters As String = gf_GetSettings(Session("cnGlobal"), "EMP_FILTERS", "", True, UCase(Session("gs_UserID")))   '#GD4 #55
+            Dim pEmpFilters As String = gf_GetSettings(Session("cnGlobal"), "EMP_FILTERS", "", True, UCase(Session("gs_UserID")))
 
-            ' to avoid ", " in the ending #GD1 #873
+            ' to avoid ", " in the ending
             If pEmpFilters.EndsWith(",") Then
                 pEmpFilters = pEmpFilters.Substring(0, pEmpFilters.Length - 1)
             End If
@@ -1010,7 +1001,6 @@ Public Class Project
         End Try
 
         Try
-            '10/19  GD2 #48
             Dim S As String
             If UCase(Session("gs_DataProvider")) = "SQL" Then
                 S = "SELECT ProjectID  AS ID FROM Project "
@@ -1021,14 +1011,12 @@ Public Class Project
 
             If Session("giProject_SkipEmployeeControl") = False Then
                 ' '-- Take only projects in which employee is assigned when loading the dropdown
-                '' '-- Changed for incr bug #GD7 #825
                 S = S & " INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE  ControlType = 1 AND EmployeeControl.EmployeeID = '" & Session("gs_UserID") & "') EC "
                 S = S & " ON Project.ProjectID = EC.ControlID "
             End If
 
             S = S & " WHERE ( ProjectStatus <> 'Inactive')"
 
-            ' '-- Changed for incr bug #GD1 #821
             If Session("AllowReadUpdateDeleteAll_Proj") = False And UCase(Session("gs_UserID")) <> "SUPERVISOR" Then
                 S = S & " AND EmployeeID='" & Session("gs_UserID") & "'"
             End If
@@ -1068,7 +1056,7 @@ Public Class Project
                 s = gf_GetSecuritySettings(6, UID, Session("cnGlobal"), True)
                 s = s.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
-                If Left(s, 1) = "|" Then ' adding if condition #GD-MP
+                If Left(s, 1) = "|" Then
                     s = Mid(s, 2, s.Length - 2)
                 End If
 
@@ -1109,9 +1097,9 @@ Public Class Project
     Protected Sub chkShowActive_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkShowActive.CheckedChanged
         Call fp_CancelCP()
         If chkShowActive.Checked = True Then
-            gf_WriteSettings(Session("cnGlobal"), "SHOW_ACTIVE_PROJECT", "1", True, UCase(Session("gs_UserID")))  '000089 date  08/16/2.00  settng entered to show active check mark 
+            gf_WriteSettings(Session("cnGlobal"), "SHOW_ACTIVE_PROJECT", "1", True, UCase(Session("gs_UserID")))  'settng entered to show active check mark
         Else
-            gf_WriteSettings(Session("cnGlobal"), "SHOW_ACTIVE_PROJECT", "0", True, UCase(Session("gs_UserID")))  '000089 date  08/16/2.00  settng entered to show active check mark 
+            gf_WriteSettings(Session("cnGlobal"), "SHOW_ACTIVE_PROJECT", "0", True, UCase(Session("gs_UserID")))  'settng entered to show active check mark
         End If
 
     End Sub
@@ -1144,7 +1132,6 @@ Public Class Project
 
 
     End Function
-    'incr #GD5 #630
 
 
 #Region " Navigation to Other Screens "
