@@ -178,10 +178,9 @@ Partial Public Class ChangeID
                 imglistNew.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=" & lnTextCtrlTypeLen & "&ReqObj=" & lnCommandType & "&reqtextbxName=CmbMergeID&flts=True','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();document.getElementById('Hidden1').value=1;")
             End If
             Dim cn_Sql As OleDb.OleDbConnection = CType(Session("CnGlobal"), OleDb.OleDbConnection)
-            Dim dt = gf_GetDataTable(cn_Sql, ls_Sql, 1, 10, CInt(Session("MaximumRecords")), True)
             ' The table is kept in session for later requests. On any error the user gets the
             ' message and this session value is left as it was.
-            Session("SelectedID") = dt
+            Session("SelectedID") = gf_GetDataTable(cn_Sql, ls_Sql, 1, 10, CInt(Session("MaximumRecords")), True)
         Catch ex As Exception
             Alert.Show(ex.Message)
         Finally

@@ -1152,8 +1152,7 @@ Public Class ActivityCodes
     End Sub
     'Converts the entered number to US format and returns it as a numeric SQL literal.
     Private Function ff_ToSqlNumber(ByVal pValue As String) As String
-        Dim dblValue As Double = Double.Parse(CStr(gf_ConvertNumToUSDecimal(pValue)), NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.InvariantCulture)
-        Return dblValue.ToString("R", CultureInfo.InvariantCulture)
+        Return Double.Parse(CStr(gf_ConvertNumToUSDecimal(pValue)), NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.InvariantCulture).ToString("R", CultureInfo.InvariantCulture)
     End Function
     'This routine calls the fp_updateRecord() During update operation.
     'parameters: 	1. sender as object-contains the object that has called this event.

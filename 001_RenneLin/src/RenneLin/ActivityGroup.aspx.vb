@@ -33,7 +33,6 @@ Partial Class ActivityGroup
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Put user code to initialize the page here
-        Dim dt As DataTable
         If Session("ID") <> Session.SessionID Then
             Response.Write(gs_SessionExpireMessage)
             Response.End()
@@ -65,8 +64,7 @@ Partial Class ActivityGroup
             fp_FloodGrid()
             Session("FrmGroups") = ""
         End If
-        dt = fp_FillActivityID()
-        Session("cActivityIDGroupTableAjax") = dt
+        Session("cActivityIDGroupTableAjax") = fp_FillActivityID()
         fp_ControlAttributes()
     End Sub
     Private Sub fp_setBrowserCompSettings()

@@ -70,8 +70,7 @@ Public Class ClientGroup
         End If
         ' Rebuilt on every request, including postbacks, and cached under the key the return
         ' handlers remove.
-        Dim dtClientID As DataTable = fp_FillClientID()
-        Session("cClientIDGroupTableAjax") = dtClientID
+        Session("cClientIDGroupTableAjax") = fp_FillClientID()
         fp_ControlAttributes()
     End Sub
     'Setting for Read Only restrictions

@@ -20,8 +20,7 @@ Public Class ColumnChooser : Inherits System.Web.UI.Page : Implements System.Web
     Protected Sub lnkReturn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkReturn.Click
         Try
             Dim dr As DataRow = Nothing
-            Dim ct As Integer = 0
-            For i = ct To grdShowHideCols.Items.Count - 1
+            For i = 0 To grdShowHideCols.Items.Count - 1
                 ' Grid items are written back to table rows by position, so item i must match dt
                 ' row i.
                 dt.Rows(i)(0) = CType(grdShowHideCols.Items(i).FindControl("chkShowHide"), CheckBox).Checked

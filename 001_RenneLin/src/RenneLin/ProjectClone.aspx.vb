@@ -112,8 +112,7 @@ Public Class ProjectClone
         lsSQL = lsSQL + " ORDER BY ProjectID;"
 
 
-        Dim ldt As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSQL, 0, 10, CType(Session("MaximumRecords"), Integer), True)
-        Session("ProjCloneData") = ldt
+        Session("ProjCloneData") = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), lsSQL, 0, 10, CType(Session("MaximumRecords"), Integer), True)
 
     End Sub
 #End Region
@@ -418,7 +417,6 @@ Public Class ProjectClone
     ' Recursive Function to fetch all the child nodes of selected account
     ' Returns comma and single quotes delimited list of child Accid's
     Function ff_GetAllChildNodes(ByVal pSelectedAccID As String) As String
-        Dim lstrAccIDList As String = String.Empty
         Dim lstrChildQuery As String = String.Empty
         Dim lrdr1 As OleDbDataReader = Nothing
         Dim lrdr2 As OleDbDataReader = Nothing
@@ -474,9 +472,7 @@ Public Class ProjectClone
             ' Last character is always ",". So remove that.
             If Not lstrIDList.Length = 0 Then lstrIDList = lstrIDList.Remove(lstrIDList.Length - 1, 1)
 
-            lstrAccIDList = lstrIDList.ToString()
-
-            Return lstrAccIDList
+            Return lstrIDList.ToString()
         Catch ex As Exception
 
         Finally

@@ -1137,7 +1137,6 @@ Public Class Project
 #Region " Navigation to Other Screens "
 
     Public Function ff_GetAllChildNodes(ByVal pSelectedAccID As String) As String
-        Dim pResult As String
         Dim pSQL As String = String.Empty
         Dim tmpReader As OleDb.OleDbDataReader = Nothing
         Dim tmpCommand As New OleDb.OleDbCommand
@@ -1164,9 +1163,7 @@ Public Class Project
             If sAppendData.Length <> 0 Then
                 sAppendData = sAppendData.Remove(sAppendData.Length - 1, 1)
             End If
-            pResult = sAppendData.ToString
-
-            Return pResult
+            Return sAppendData.ToString
         Catch Exc As Exception
         Finally
             If (Not (tmpReader Is Nothing) AndAlso Not (tmpReader.IsClosed)) Then

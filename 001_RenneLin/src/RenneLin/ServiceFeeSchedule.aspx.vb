@@ -706,8 +706,7 @@ Partial Public Class ServiceFeeSchedule
         Session("SFS_sSQL") = "SELECT * FROM FeeScheduleDetail where FSID='" & fp_SqlText(vFindSFSID) & "' " & Session("SFS_OrderBySFS") & ";"
         ' Currently CrossTab does not support sorting.  Therefore he DataGrid is the
         ' best/only way to sort until the CrossTab is fixed.
-        Dim dtTmp = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("SFS_sSQL"), SFSGrid.CurrentPageIndex, CInt(Session("MaximumRecords_AC")), 0, False)
-        BindGrid(SFSGrid, dtTmp)
+        BindGrid(SFSGrid, gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("SFS_sSQL"), SFSGrid.CurrentPageIndex, CInt(Session("MaximumRecords_AC")), 0, False))
 
         'Save new sort settings
         gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "GRIDSORTFIELD_SFS", NewSortFld, True, Session("gs_UserID").ToUpper)

@@ -1072,8 +1072,7 @@ Partial Public Class Vendor_Vendor
 
             strSql = strSql & " ORDER BY EmployeeID;"
 
-            Dim dt As DataTable = gf_GetDataTable(Session.Item("cnGlobal"), strSql, 1, 10, Session.Item("MaximumRecords"), True)
-            Session.Item("VenManagerData") = dt
+            Session.Item("VenManagerData") = gf_GetDataTable(Session.Item("cnGlobal"), strSql, 1, 10, Session.Item("MaximumRecords"), True)
 
         Catch ex As Exception
         Finally
