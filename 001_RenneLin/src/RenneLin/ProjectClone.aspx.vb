@@ -414,36 +414,36 @@ Public Class ProjectClone
 #End Region
 
 
-    ' Recursive Function to fetch all the child nodes of selected account
-    ' Returns comma and single quotes delimited list of child Accid's
-    Function ff_GetAllChildNodes(ByVal pSelectedAccID As String) As String
+    ' Recursive Function to fetch all the child nodes of selected project
+    ' Returns comma and single quotes delimited list of child ProjectIDs
+    Function ff_GetAllChildNodes(ByVal pSelectedProjectID As String) As String
         Dim lstrChildQuery As String = String.Empty
         Dim lrdr1 As OleDbDataReader = Nothing
         Dim lrdr2 As OleDbDataReader = Nothing
         Dim lcmd As New OleDbCommand
-        Dim lAccId As String = pSelectedAccID.Trim
+        Dim lProjectID As String = pSelectedProjectID.Trim
 
         Dim lstrIDList As New System.Text.StringBuilder
 
         'for outer loop
         Dim lintQueIndex As Int32 = 1 ' for outer loop
-        Dim larQueAccIDs As New ArrayList()
-        larQueAccIDs.Add(lAccId)
+        Dim larQueProjectIDs As New ArrayList()
+        larQueProjectIDs.Add(lProjectID)
 
         Try
             ' Loop until all the child nodes are fetched
-            While larQueAccIDs.Count >= lintQueIndex
+            While larQueProjectIDs.Count >= lintQueIndex
 
                 ' For each record in the level, get the first level child nodes
                 lstrChildQuery = "SELECT ProjectID from Project WHERE ParentProjectID = ?;"
                 lcmd.CommandText = lstrChildQuery
                 lcmd = New OleDbCommand(lstrChildQuery, CType(Session("cnGlobal"), OleDbConnection))
-                lcmd.Parameters.AddWithValue("@ParentProjectID", larQueAccIDs.Item(lintQueIndex - 1))
+                lcmd.Parameters.AddWithValue("@ParentProjectID", larQueProjectIDs.Item(lintQueIndex - 1))
 
                 lrdr1 = lcmd.ExecuteReader()
 
                 While lrdr1.Read()
-                    larQueAccIDs.Add(lrdr1.Item("ProjectID")) ' child node Added to the Queue
+                    larQueProjectIDs.Add(lrdr1.Item("ProjectID")) ' child node Added to the Queue
                     lstrIDList.Append("'" & Replace(lrdr1.Item("ProjectID").ToString, "'", "''") & "',") ' comma, single quotes delimited child node is added to the String builder
 
                     lstrChildQuery = " SELECT ProjectID from Project WHERE ParentProjectID = ?;"
@@ -455,7 +455,7 @@ Public Class ProjectClone
 
                     If lrdr2.HasRows Then
                         While lrdr2.Read()
-                            larQueAccIDs.Add(lrdr2.Item("ProjectID")) ' child node Added to the Queue
+                            larQueProjectIDs.Add(lrdr2.Item("ProjectID")) ' child node Added to the Queue
                             lstrIDList.Append("'" & Replace(lrdr2.Item("ProjectID").ToString, "'", "''") & "',") ' comma, single quotes delimited child node is added to the String builder
                         End While
                     End If
@@ -465,7 +465,7 @@ Public Class ProjectClone
                 lintQueIndex = 1 'Reset it to the queue to next outer loop
 
                 lrdr1.Close()
-                larQueAccIDs.Clear()
+                larQueProjectIDs.Clear()
             End While
 
 

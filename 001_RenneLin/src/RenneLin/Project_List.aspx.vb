@@ -1136,11 +1136,11 @@ Public Class Project
 
 #Region " Navigation to Other Screens "
 
-    Public Function ff_GetAllChildNodes(ByVal pSelectedAccID As String) As String
+    Public Function ff_GetAllChildNodes(ByVal pSelectedProjectID As String) As String
         Dim pSQL As String = String.Empty
         Dim tmpReader As OleDb.OleDbDataReader = Nothing
         Dim tmpCommand As New OleDb.OleDbCommand
-        Dim pParentID As String = pSelectedAccID.Trim
+        Dim pParentID As String = pSelectedProjectID.Trim
         Dim sAppendData As New System.Text.StringBuilder
         Dim index As Integer = 1
         Dim datamemory As New ArrayList
