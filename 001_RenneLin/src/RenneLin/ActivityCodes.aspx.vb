@@ -982,7 +982,7 @@ Public Class ActivityCodes
         Dim dtAC As Data.DataTable
         Dim dr As DataRow
         Dim sUID As String
-        Dim cmdNew As OleDbCommandBuilder
+        Dim cmdBuilder As OleDbCommandBuilder
         Try
 
             If Not ff_GeneralRequiredFieldsExists() Then Exit Sub
@@ -1005,7 +1005,7 @@ Public Class ActivityCodes
             strSQL = "SELECT * FROM Activity WHERE 1 = 2 ;"
             adpAdapter = New OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDbConnection))
             dtAC = New Data.DataTable
-            cmdNew = New OleDbCommandBuilder(adpAdapter)
+            cmdBuilder = New OleDbCommandBuilder(adpAdapter)
 
             adpAdapter.Fill(dtAC)
 
