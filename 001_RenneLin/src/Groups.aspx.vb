@@ -739,9 +739,9 @@ Public Class Groups
     End Sub
     Function ff_findRows(ByRef pcnGlobal As OleDbConnection, ByVal SQL As String) As DataTable
         Dim myTable As New DataTable
-        Dim share As OleDbDataAdapter
-        share = New OleDbDataAdapter(SQL, pcnGlobal)
-        share.Fill(myTable)
+        Dim myAdapter As OleDbDataAdapter
+        myAdapter = New OleDbDataAdapter(SQL, pcnGlobal)
+        myAdapter.Fill(myTable)
         Return myTable
     End Function
 

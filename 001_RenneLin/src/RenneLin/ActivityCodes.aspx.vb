@@ -1488,9 +1488,9 @@ Public Class ActivityCodes
     End Sub
     Function ff_findRows(ByRef pcnGlobal As OleDbConnection, ByVal SQL As String) As Data.DataTable
         Dim dstemp As New DataTable
-        Dim daGroupID As New OleDbDataAdapter(SQL, pcnGlobal)
+        Dim daFind As New OleDbDataAdapter(SQL, pcnGlobal)
 
-        daGroupID.Fill(dstemp)
+        daFind.Fill(dstemp)
         Return dstemp
     End Function
     Private Sub lnkNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkNew.Click
