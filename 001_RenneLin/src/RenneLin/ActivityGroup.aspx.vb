@@ -190,11 +190,11 @@ Partial Class ActivityGroup
                 txtActivityDesc.Text = dtrName.Item("ActivityDescription")
             End If
             For r As Int16 = 0 To MaxRowIndex
-                Dim count As String
+                Dim sRowNum As String
                 Dim ch As CheckBox
                 If r < 8 Then
-                    count = CType(0, String) & CType(r + 2, String)
-                    ch = CType(FindControl("gridActGrp$ctl" & count & "$chkSel"), CheckBox)
+                    sRowNum = CType(0, String) & CType(r + 2, String)
+                    ch = CType(FindControl("gridActGrp$ctl" & sRowNum & "$chkSel"), CheckBox)
                 Else
                     ch = CType(FindControl("gridActGrp$ctl" & CType(r + 2, String) & "$chkSel"), CheckBox)
                 End If
@@ -228,12 +228,12 @@ Partial Class ActivityGroup
             While dtr.Read
                 For r As Int16 = 0 To MaxRowIndex
 
-                    Dim count As String
+                    Dim sRowNum As String
                     Dim ch As CheckBox
 
                     If r < 8 Then
-                        count = CType(0, String) & CType(r + 2, String)
-                        ch = CType(FindControl("gridActGrp$ctl" & count & "$chkSel"), CheckBox)
+                        sRowNum = CType(0, String) & CType(r + 2, String)
+                        ch = CType(FindControl("gridActGrp$ctl" & sRowNum & "$chkSel"), CheckBox)
                     Else
                         ch = CType(FindControl("gridActGrp$ctl" & CType(r + 2, String) & "$chkSel"), CheckBox)
                     End If
@@ -248,12 +248,12 @@ Partial Class ActivityGroup
             'clear check box
             For r As Int16 = 0 To MaxRowIndex
 
-                Dim count As String
+                Dim sRowNum As String
                 Dim ch As CheckBox
 
                 If r < 8 Then
-                    count = CType(0, String) & CType(r + 2, String)
-                    ch = CType(FindControl("gridActGrp$ctl" & count & "$chkSel"), CheckBox)
+                    sRowNum = CType(0, String) & CType(r + 2, String)
+                    ch = CType(FindControl("gridActGrp$ctl" & sRowNum & "$chkSel"), CheckBox)
                 Else
                     ch = CType(FindControl("gridActGrp$ctl" & CType(r + 2, String) & "$chkSel"), CheckBox)
                 End If
@@ -287,18 +287,18 @@ Partial Class ActivityGroup
         Dim strChkGorup As String = String.Empty
         Dim UchkGorup As String = String.Empty
         Dim sSql As String = String.Empty
-        Dim FName As String = String.Empty
-        Dim count1 As String = String.Empty
+        Dim strActivityID As String = String.Empty
+        Dim sRowNum As String = String.Empty
         Try
 
 
             Dim RCount As Integer = gridActGrp.Items.Count
-            FName = Request.Form("txtcActivityIDGr")
+            strActivityID = Request.Form("txtcActivityIDGr")
             For R As Integer = 0 To RCount - 1
                 Dim ch As CheckBox
                 If R < 8 Then
-                    count1 = CType(0, String) & CType(R + 2, String)
-                    ch = CType(FindControl("gridActGrp$ctl" & count1 & "$chkSel"), CheckBox)
+                    sRowNum = CType(0, String) & CType(R + 2, String)
+                    ch = CType(FindControl("gridActGrp$ctl" & sRowNum & "$chkSel"), CheckBox)
                 Else
                     ch = CType(FindControl("gridActGrp$ctl" & CType(R + 2, String) & "$chkSel"), CheckBox)
 
@@ -325,7 +325,7 @@ Partial Class ActivityGroup
                 For R As Integer = 0 To Length - 1
                     sSql = "DELETE FROM ActivityGroupDetail WHERE (ActivityID = ? AND AGID = ?);"
                     Dim cmd As New OleDbCommand(sSql, CType(Session("cnGlobal"), OleDbConnection))
-                    cmd.Parameters.AddWithValue("@ActivityID", If(FName, String.Empty))
+                    cmd.Parameters.AddWithValue("@ActivityID", If(strActivityID, String.Empty))
                     cmd.Parameters.AddWithValue("@AGID", UChkArray(R))
                     cmd.ExecuteNonQuery()
                     cmd.Dispose()
@@ -342,11 +342,11 @@ Partial Class ActivityGroup
             Length = ChkArray.Length - 1
             If Length >= 1 Then
                 For R As Integer = 0 To Length - 1
-                    If ff_ChechDupe(FName, ChkArray(R)) = False Then
+                    If ff_ChechDupe(strActivityID, ChkArray(R)) = False Then
                         Dim gid As Guid = System.Guid.NewGuid
                         sSql = "INSERT INTO ActivityGroupDetail(AGDetailID, ActivityID, AGID, LastUpdated) VALUES('" & gid.ToString & "' , ?, ?," & rDate & ");"
                         Dim cmd2 As New OleDbCommand(sSql, CType(Session("cnGlobal"), OleDbConnection))
-                        cmd2.Parameters.AddWithValue("@ActivityID", If(FName, String.Empty))
+                        cmd2.Parameters.AddWithValue("@ActivityID", If(strActivityID, String.Empty))
                         cmd2.Parameters.AddWithValue("@AGID", ChkArray(R))
                         cmd2.ExecuteNonQuery()
                         cmd2.Dispose()
@@ -412,12 +412,12 @@ Partial Class ActivityGroup
     Protected Sub gridActGrp_ItemDataBound(ByVal sender As Object, ByVal e As DataGridItemEventArgs) Handles gridActGrp.ItemDataBound
 
         If e.Item.Cells(1).Text.Trim = "ALL" Then
-            Dim count As String = String.Empty
+            Dim sRowNum As String = String.Empty
             Dim ch As CheckBox
             Dim r As Int16 = e.Item.ItemIndex
             If r < 8 Then
-                count = CType(0, String) & CType(r + 2, String)
-                ch = CType(FindControl("gridActGrp$ctl" & count & "$chkSel"), CheckBox)
+                sRowNum = CType(0, String) & CType(r + 2, String)
+                ch = CType(FindControl("gridActGrp$ctl" & sRowNum & "$chkSel"), CheckBox)
             Else
                 ch = CType(FindControl("gridActGrp$ctl" & CType(r + 2, String) & "$chkSel"), CheckBox)
             End If
