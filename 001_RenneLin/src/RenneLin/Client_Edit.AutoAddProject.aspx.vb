@@ -29,7 +29,7 @@ Partial Public Class Client_Edit
         Dim blnProjectSelected As Boolean = False
         Dim intItemNo As Int16 = 0
         Dim strProjID As String
-        Dim ObjectValue As Int16
+        Dim intIDChanged As Int16
         Dim intRtn As Int16
         Dim strSql As String
         Dim objDestDA As OleDb.OleDbDataAdapter
@@ -99,7 +99,7 @@ Partial Public Class Client_Edit
                 Dim strMsg As String = "Project ID Already Exists. Web Suite will Automatically create a new ID for You."
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> alert('" + strMsg + "'); </script>")
                 ' Marks that the ID was changed, so a notice is shown after the save.
-                ObjectValue = -1
+                intIDChanged = -1
                 intItemNo = intItemNo + 1
                 f_strProjPhase = Session("ProjPhase") & CStr(intItemNo)
                 ' The phase is capped at 10 characters by keeping the rightmost ones. Example:
@@ -329,7 +329,7 @@ Partial Public Class Client_Edit
             ControlHoursChecker.gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDb.OleDbConnection), Trim(strProjID), "Project", CStr(Session("gs_DataProvider")), "")
 
             '*********** ***********
-            If ObjectValue = -1 Then
+            If intIDChanged = -1 Then
                 ' ****** Let the user know that the new Project ID was assigned by BQ.
                 Dim strMsg As String
                 ' The labels and the ID go inside a single-quoted script string, so they are
@@ -347,7 +347,7 @@ Partial Public Class Client_Edit
         Finally
             DestDS.Dispose()
             DestDS = Nothing
-            ObjectValue = Nothing
+            intIDChanged = Nothing
             strSql = Nothing
             intItemNo = 0
             strProjID = Nothing
