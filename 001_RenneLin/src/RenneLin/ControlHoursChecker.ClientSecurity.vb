@@ -148,9 +148,9 @@ Partial Public Module ControlHoursChecker
         End Try
     End Sub
 #End Region
-    Public Function gf_ValidateCustomFields(ByVal txtOther1 As TextBox, ByVal txtOther2 As TextBox, ByVal txtOther3 As TextBox, ByVal othertype1 As String, ByVal othertype2 As String, ByVal othertype3 As String, ByVal PageName As Page, Optional ByVal pCheckOnEdit As Boolean = False) As Boolean
+    Public Function gf_ValidateCustomFields(ByVal txtOther1 As TextBox, ByVal txtOther2 As TextBox, ByVal txtOther3 As TextBox, ByVal othertype1 As String, ByVal othertype2 As String, ByVal othertype3 As String, ByVal pPage As Page, Optional ByVal pCheckOnEdit As Boolean = False) As Boolean
         Dim aCustFields As TextBox() = {txtOther1, txtOther2, txtOther3}
-        Dim aCustLabel As String() = {othertype1, othertype2, othertype3}
+        Dim aCustType As String() = {othertype1, othertype2, othertype3}
 
         Dim iIndex As Int16
 
@@ -159,14 +159,14 @@ Partial Public Module ControlHoursChecker
 
             For iIndex = 0 To aCustFields.Length - 1
                 If aCustFields(iIndex).Text <> "" Then
-                    strFieldType = aCustLabel(iIndex).ToUpper
+                    strFieldType = aCustType(iIndex).ToUpper
                     Select Case strFieldType
                         Case "NUMERIC"
                             If Not IsNumeric(aCustFields(iIndex).Text.Trim) Then
                                 If pCheckOnEdit Then
                                     aCustFields(iIndex).Text = ""
                                 Else
-                                    PageName.Page.ClientScript.RegisterClientScriptBlock(GetType(ControlHoursChecker), "Alert Message", "<script language=Javascript> alert('Please enter a valid Numeric Value.'); </script>")
+                                    pPage.Page.ClientScript.RegisterClientScriptBlock(GetType(ControlHoursChecker), "Alert Message", "<script language=Javascript> alert('Please enter a valid Numeric Value.'); </script>")
                                     '**GetType is used only for the Scope of registered client script. We could have used any object just 
                                     '** to satisfy the syntax.
                                     aCustFields(iIndex).Text = ""
@@ -180,7 +180,7 @@ Partial Public Module ControlHoursChecker
                                 If pCheckOnEdit Then
                                     aCustFields(iIndex).Text = ""
                                 Else
-                                    PageName.Page.ClientScript.RegisterClientScriptBlock(GetType(ControlHoursChecker), "Alert Message", "<script language=Javascript> alert('Please enter a valid Date.'); </script>")
+                                    pPage.Page.ClientScript.RegisterClientScriptBlock(GetType(ControlHoursChecker), "Alert Message", "<script language=Javascript> alert('Please enter a valid Date.'); </script>")
                                     '**GetType is used only for the Scope of registered client script. We could have used any object just 
                                     '** to satisfy the syntax.
                                     aCustFields(iIndex).Text = ""
@@ -197,7 +197,7 @@ Partial Public Module ControlHoursChecker
                                 If pCheckOnEdit Then
                                     aCustFields(iIndex).Text = ""
                                 Else
-                                    PageName.Page.ClientScript.RegisterClientScriptBlock(GetType(ControlHoursChecker), "Alert Message", "<script language=Javascript> alert('Please enter a valid Currency Value. '); </script>")
+                                    pPage.Page.ClientScript.RegisterClientScriptBlock(GetType(ControlHoursChecker), "Alert Message", "<script language=Javascript> alert('Please enter a valid Currency Value. '); </script>")
                                     '**GetType is used only for the Scope of registered client script. We could have used any object just 
                                     '** to satisfy the syntax.
                                     aCustFields(iIndex).Text = ""
@@ -280,16 +280,16 @@ Partial Public Module ControlHoursChecker
             sSQL = Nothing
         End Try
     End Sub
-    Public Sub gp_HandleCollapsible_Panel(ByVal ExpandBtnPressed As LinkButton, ByVal PanelID As Panel, ByVal BtnCaptionBeforeExpand As String, _
+    Public Sub gp_HandleCollapsible_Panel(ByVal ExpandBtnPressed As LinkButton, ByVal CollapsiblePanel As Panel, ByVal BtnCaptionBeforeExpand As String, _
                                                  ByVal BtnCaptionAfterExpand As String)
         'Assign text to be displayed while collapsing the control back to normal.
 
         ExpandBtnPressed.Text = IIf(ExpandBtnPressed.Text.Contains(BtnCaptionBeforeExpand), ExpandBtnPressed.Text.Replace(BtnCaptionBeforeExpand, BtnCaptionAfterExpand), ExpandBtnPressed.Text.Replace(BtnCaptionAfterExpand, BtnCaptionBeforeExpand))
 
         If ExpandBtnPressed.Text.Contains(BtnCaptionBeforeExpand) Then
-            PanelID.Visible = False     'Collapse the collapsiblePanel            
+            CollapsiblePanel.Visible = False     'Collapse the collapsiblePanel            
         Else
-            PanelID.Visible = True      'Expand the CollapsiblePanel            
+            CollapsiblePanel.Visible = True      'Expand the CollapsiblePanel            
         End If
     End Sub
 
