@@ -485,7 +485,7 @@ Partial Public Class Employee_Employee
         Dim lnintRes As Short   'Holds the Returned Value from the Delete
 
         Try
-            If Me.lf_IsEmpManager(Session("txtEmpID")) = False Then
+            If Me.lf_IsNotEmpManager(Session("txtEmpID")) = False Then
                 Exit Sub
             End If
             lnintRes = gf_DeleteRecord(Session("txtEmpID"), "EmployeeID", "Employee", Session("gs_DataProvider"), Session("cnGlobal"))
@@ -532,7 +532,7 @@ Partial Public Class Employee_Employee
         End Try
     End Sub
 
-    Private Function lf_IsEmpManager(ByVal strID As String) As Boolean
+    Private Function lf_IsNotEmpManager(ByVal strID As String) As Boolean
       
         Dim strSQL As String = "SELECT EmployeeID FROM Client WHERE EmployeeID = '" & Replace(strID, "'", "''") & "';"
         If gf_ExecuteQueryScalar(strSQL, Session("cnGlobal")) <> "" Then

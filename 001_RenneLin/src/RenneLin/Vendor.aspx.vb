@@ -596,7 +596,7 @@ Partial Public Class Vendor_Vendor
             Else
                 Try
                     'to make sure there are no project records linked to this vendor
-                    If Not lf_IsEmpManager(Session.Item("txtEmpID")) Then Exit Sub
+                    If Not lf_IsNotEmpManager(Session.Item("txtEmpID")) Then Exit Sub
 
                     rtnCode = ControlHoursChecker.gf_DeleteRecord(Session.Item("txtEmpID").ToString, "EmployeeID", "Employee", Session.Item("gs_DataProvider"), Session.Item("cnGlobal"))
                     If rtnCode = 0 Then
@@ -625,7 +625,7 @@ Partial Public Class Vendor_Vendor
         End If
     End Sub
     'Check whether the Vendor ID is referenced as a manager in a Client or Project
-    Private Function lf_IsEmpManager(ByVal strID As String) As Boolean
+    Private Function lf_IsNotEmpManager(ByVal strID As String) As Boolean
         Dim ls_SQL As String
         Dim ls_EmpID As String
 
