@@ -492,7 +492,7 @@ Partial Public Class VendorGroup
 
     End Sub
 
-    Protected Sub Label1_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblEmpId.PreRender
+    Protected Sub lblEmpId_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblEmpId.PreRender
         fp_DisplaySelectedGroupValues()
     End Sub
 
