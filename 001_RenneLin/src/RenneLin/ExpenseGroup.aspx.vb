@@ -394,14 +394,13 @@ Partial Class ExpenseGroup
                     End If
                 End If
             Next
-            ' The names are swapped against their content: xNotselected holds the checked group
-            ' ids and X holds the unchecked ones. Each list ends with a comma, so Split leaves an
-            ' empty last element. For example "3,5," gives {"3","5",""} (length 3), so the loops
-            ' stop at Length - 2 and skip the empty entry.
-            Dim xNotselected() As String = Split(lsSelected, ",")
-            Dim X() As String = Split(lsNonSelected, ",")
-            If X.Length - 1 >= 1 Then
-                For ix = 0 To (X.Length - 1) - 1 Step 1
+            ' xSelected holds the checked group ids and xNotselected the unchecked ones. Each list
+            ' ends with a comma, so Split leaves an empty last element. For example "3,5," gives
+            ' {"3","5",""} (length 3), so the loops stop at Length - 2 and skip the empty entry.
+            Dim xSelected() As String = Split(lsSelected, ",")
+            Dim xNotselected() As String = Split(lsNonSelected, ",")
+            If xNotselected.Length - 1 >= 1 Then
+                For ix = 0 To (xNotselected.Length - 1) - 1 Step 1
                     ' Unchecked pairs are deleted first, whether or not a row exists. Inserts come
                     ' after and skip pairs already stored, so saving twice adds no duplicates. No
                     ' transaction wraps these statements, so an exception midway leaves the
@@ -410,7 +409,7 @@ Partial Class ExpenseGroup
 
                     Dim l_Cmd As New OleDbCommand(lsSQL, Session("cnGlobal"))
                     l_Cmd.Parameters.AddWithValue("@ExpID", lsID)
-                    l_Cmd.Parameters.AddWithValue("@XGID", X(ix))
+                    l_Cmd.Parameters.AddWithValue("@XGID", xNotselected(ix))
                     l_Cmd.ExecuteNonQuery()
                     l_Cmd.Dispose()
                 Next
@@ -425,9 +424,9 @@ Partial Class ExpenseGroup
             Else
                 p_strdate = " #" & MakeUSDATE(System.DateTime.UtcNow, True) & "# "
             End If
-            If xNotselected.Length - 1 >= 1 Then
-                For ix = 0 To (xNotselected.Length - 1) - 1 Step 1
-                    If fp_CheckDuplicate(lsID, xNotselected(ix)) = False Then
+            If xSelected.Length - 1 >= 1 Then
+                For ix = 0 To (xSelected.Length - 1) - 1 Step 1
+                    If fp_CheckDuplicate(lsID, xSelected(ix)) = False Then
                         'Generating the GUID.
                         lsguid = Guid.NewGuid()
                         'GExpGroupDetailAppne GUID to the Emp_GrouID
@@ -436,7 +435,7 @@ Partial Class ExpenseGroup
                         ' Each inserted link gets a new GUID string as its detail key.
                         l_Cmd.Parameters.AddWithValue("@XGDetailID", lsguid.ToString())
                         l_Cmd.Parameters.AddWithValue("@ExpID", lsID)
-                        l_Cmd.Parameters.AddWithValue("@XGID", xNotselected(ix))
+                        l_Cmd.Parameters.AddWithValue("@XGID", xSelected(ix))
                         l_Cmd.ExecuteNonQuery()
                         l_Cmd.Dispose()
                     End If
