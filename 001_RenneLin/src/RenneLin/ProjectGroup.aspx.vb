@@ -134,7 +134,7 @@ Public Class ProjectGroup
     ''' To populate grid with existing records
     ''' </summary>
     Private Sub fp_GridRecords()
-        Dim FieldObjectID As Integer
+        Dim iRecordCount As Integer
         Dim GrpCommand As OleDbCommand
         'Immediate Updations of record level and object level security changes
         'Allow user based on their login access.
@@ -144,13 +144,13 @@ Public Class ProjectGroup
 
         GrpCommand = New OleDbCommand("Select COUNT(PGID) FROM ProjectGroupDetail;", CType(Session.Item("cnGlobal"), OleDbConnection))
         If Not IsDBNull(GrpCommand.ExecuteScalar) Then
-            FieldObjectID = CType(GrpCommand.ExecuteScalar(), Integer)
+            iRecordCount = CType(GrpCommand.ExecuteScalar(), Integer)
         Else
-            FieldObjectID = 1
+            iRecordCount = 1
         End If
         GrpCommand.Dispose()
 
-        Me.gridProject.VirtualItemCount = FieldObjectID
+        Me.gridProject.VirtualItemCount = iRecordCount
 
         Dim strsql As String = "SELECT PGID,PGName FROM ProjectGroup where IsInActive=0 ORDER BY PGID;"
         dt = gf_GetDataTable(CType(Session.Item("cnGlobal"), OleDbConnection), strsql, 0, 100, CType(Session.Item("MaximumRecords"), Integer), False)
