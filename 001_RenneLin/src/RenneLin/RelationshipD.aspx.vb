@@ -161,12 +161,12 @@ Partial Public Class EmployeeClone
             Dim bldr As New OleDbCommandBuilder(da)
             da.Fill(dt)
 
-            Dim oldRow As DataRow
-            oldRow = dt.NewRow
-            oldRow.ItemArray = dt.Rows(0).ItemArray
-            oldRow("EmployeeID") = txtCloneID.Text
-            oldRow("BQUser") = False
-            dt.Rows.Add(oldRow)
+            Dim cloneRow As DataRow
+            cloneRow = dt.NewRow
+            cloneRow.ItemArray = dt.Rows(0).ItemArray
+            cloneRow("EmployeeID") = txtCloneID.Text
+            cloneRow("BQUser") = False
+            dt.Rows.Add(cloneRow)
             da.Update(dt)
 
             da.Dispose()
@@ -174,7 +174,7 @@ Partial Public Class EmployeeClone
             dt = Nothing
             bldr.Dispose()
             bldr = Nothing
-            oldRow = Nothing
+            cloneRow = Nothing
 
 
             gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), txtCloneID.Text.Trim, "Employee", Session("gs_DataProvider"), "")
