@@ -107,9 +107,9 @@ Public Class NamedSecuritySettingsPage
 
             Do While dr.Read
 
-                Dim RowId() As DataRow = oleDbDatTbl.Select("ModuleID=" & dr("ModuleId") & " and SettingName='" & Replace(cmdTemplate.Text.Trim(), "'", "''") & "'")
-                If RowId.Length > 0 Then
-                    RowId(0)("Settings") = dr("Settings")
+                Dim drFound() As DataRow = oleDbDatTbl.Select("ModuleID=" & dr("ModuleId") & " and SettingName='" & Replace(cmdTemplate.Text.Trim(), "'", "''") & "'")
+                If drFound.Length > 0 Then
+                    drFound(0)("Settings") = dr("Settings")
                 Else
                     Dim NewRow As DataRow
                     NewRow = oleDbDatTbl.NewRow()
@@ -166,13 +166,13 @@ Public Class NamedSecuritySettingsPage
             OleDbDatAdap.Fill(oleDbDatTbl)
 
             Do While dr.Read
-                Dim RowId() As DataRow = oleDbDatTbl.Select("ModuleID=" & dr("ModuleId") & " and EmployeeID='" & Replace(l_user, "'", "''") & "'")
-                If RowId.Length > 0 Then
+                Dim drFound() As DataRow = oleDbDatTbl.Select("ModuleID=" & dr("ModuleId") & " and EmployeeID='" & Replace(l_user, "'", "''") & "'")
+                If drFound.Length > 0 Then
                     If dr("ModuleId") = 0 Then
 
-                        If RowId(0)("Settings") <> "" Then
+                        If drFound(0)("Settings") <> "" Then
 
-                            Npart = RowId(0)("Settings").Substring(0, RowId(0)("Settings").IndexOf("|"))
+                            Npart = drFound(0)("Settings").Substring(0, drFound(0)("Settings").IndexOf("|"))
                         End If
 
 
@@ -182,10 +182,10 @@ Public Class NamedSecuritySettingsPage
                             Opart = Opart.Remove(0, Opart.IndexOf("|"))
                         End If
 
-                        RowId(0)("Settings") = Npart & Opart
+                        drFound(0)("Settings") = Npart & Opart
 
                     Else
-                        RowId(0)("Settings") = dr("Settings")
+                        drFound(0)("Settings") = dr("Settings")
                     End If
                 Else
                     Dim NewRow As DataRow
