@@ -104,7 +104,7 @@ Partial Public Class VendorGroup
 
     Private Sub fp_LoadGroups(Optional ByVal IsSession As Boolean = False, Optional ByVal PageNumber As String = "")
         Dim li_FromSession As Boolean = True
-        Dim ls_PageNumber As String = String.Empty
+        Dim ls_RowNum As String = String.Empty
         Try
             If IsSession = True Then
                 If Session("EmpGroupPageList") <> "" Then
@@ -135,16 +135,16 @@ Partial Public Class VendorGroup
                 For li_GridCtr As Integer = 0 To li_GridCount - 1
                     'Get ID from Session List has Vendor Name so
                     If li_GridCtr < 8 Then
-                        ls_PageNumber = 0 & li_GridCtr + 2
+                        ls_RowNum = 0 & li_GridCtr + 2
                     Else
-                        ls_PageNumber = li_GridCtr + 2
+                        ls_RowNum = li_GridCtr + 2
                     End If
                     Dim ls_OtherItem As String = gridGroup.Items(li_GridCtr).Cells(1).Text & ""
 
 
                     If ls_OtherItem <> "" Then
                         If ls_List.IndexOf(ls_OtherItem) >= 0 Then
-                            Dim lo_CheckBox As CheckBox = FindControl("gridGroup$ctl" & ls_PageNumber & "$chkSel")
+                            Dim lo_CheckBox As CheckBox = FindControl("gridGroup$ctl" & ls_RowNum & "$chkSel")
                             If lo_CheckBox IsNot Nothing Then
                                 lo_CheckBox.Checked = True
                             End If
@@ -193,7 +193,7 @@ Partial Public Class VendorGroup
         Dim lo_gridreader As OleDbDataReader = Nothing
         Dim lo_Command As OleDbCommand = Nothing
         Dim Endlooping As Int16 = CType(gridGroup.Items.Count - 1, Int16)
-        Dim ls_PageNumber As String = String.Empty
+        Dim ls_RowNum As String = String.Empty
 
         Dim ls_UserId As String = txtEmpGrp.Text
         ls_SQL = "SELECT EmpFName, EmployeeID FROM Employee WHERE EmployeeID = ?;"
@@ -211,12 +211,12 @@ Partial Public Class VendorGroup
                 End If
                 For li_GridCtr = 0 To Endlooping 'clear the check-boxes before loading the user's groups
                     If li_GridCtr < 8 Then
-                        ls_PageNumber = 0 & li_GridCtr + 2
+                        ls_RowNum = 0 & li_GridCtr + 2
                     Else
-                        ls_PageNumber = li_GridCtr + 2
+                        ls_RowNum = li_GridCtr + 2
                     End If
 
-                    lo_CheckBox = FindControl("gridGroup$ctl" & ls_PageNumber & "$chkSel")
+                    lo_CheckBox = FindControl("gridGroup$ctl" & ls_RowNum & "$chkSel")
                     If lo_CheckBox IsNot Nothing Then
                         If lo_CheckBox.Checked = True Then
                             lo_CheckBox.Checked = False
@@ -244,7 +244,7 @@ Partial Public Class VendorGroup
         Dim lo_Command As OleDbCommand = Nothing
         Dim lo_gridreader As OleDbDataReader = Nothing
         Dim Endlooping As Int16 = CType(gridGroup.Items.Count - 1, Int16)
-        Dim ls_PageNumber As String = String.Empty
+        Dim ls_RowNum As String = String.Empty
 
         ls_SQL = "Select EGID FROM EmployeeGroupDetail WHERE EmployeeID = ?;"
         Dim li_GridCtr As Int16
@@ -258,11 +258,11 @@ Partial Public Class VendorGroup
 
                     For li_GridCtr = 0 To Endlooping 'check check-boxes depending on the user
                         If li_GridCtr < 8 Then
-                            ls_PageNumber = 0 & li_GridCtr + 2
+                            ls_RowNum = 0 & li_GridCtr + 2
                         Else
-                            ls_PageNumber = li_GridCtr + 2
+                            ls_RowNum = li_GridCtr + 2
                         End If
-                        lo_CheckBox = FindControl("gridGroup$ctl" & ls_PageNumber & "$chkSel")
+                        lo_CheckBox = FindControl("gridGroup$ctl" & ls_RowNum & "$chkSel")
                         If lo_CheckBox IsNot Nothing Then
                             If lo_gridreader.Item("EGID") = gridGroup.Items(li_GridCtr).Cells(1).Text Then
                                 lo_CheckBox.Checked = True
@@ -273,11 +273,11 @@ Partial Public Class VendorGroup
             Else
                 For li_GridCtr = 0 To Endlooping
                     If li_GridCtr < 8 Then
-                        ls_PageNumber = 0 & li_GridCtr + 2
+                        ls_RowNum = 0 & li_GridCtr + 2
                     Else
-                        ls_PageNumber = li_GridCtr + 2
+                        ls_RowNum = li_GridCtr + 2
                     End If
-                    lo_CheckBox = FindControl("gridGroup$ctl" & ls_PageNumber & "$chkSel")
+                    lo_CheckBox = FindControl("gridGroup$ctl" & ls_RowNum & "$chkSel")
                     If lo_CheckBox IsNot Nothing Then
                         lo_CheckBox.Checked = False
                     End If
@@ -302,7 +302,7 @@ Partial Public Class VendorGroup
         Dim ls_SQLDelete As String = String.Empty
         Dim ls_SQLInsert As String = String.Empty
         Dim ls_Group As String = String.Empty
-        Dim ls_PageNumber As String = String.Empty
+        Dim ls_RowNum As String = String.Empty
         Dim li_GridCount As Integer = gridGroup.Items.Count
         ls_Group = txtEmpGrp.Text
         Dim li_GridCtr As Integer
@@ -313,11 +313,11 @@ Partial Public Class VendorGroup
         Try
             For li_GridCtr = 0 To li_GridCount - 1 'check the checkbox of current items
                 If li_GridCtr < 8 Then
-                    ls_PageNumber = 0 & li_GridCtr + 2
+                    ls_RowNum = 0 & li_GridCtr + 2
                 Else
-                    ls_PageNumber = li_GridCtr + 2
+                    ls_RowNum = li_GridCtr + 2
                 End If
-                lo_CheckBox = FindControl("gridGroup$ctl" & ls_PageNumber & "$chkSel")
+                lo_CheckBox = FindControl("gridGroup$ctl" & ls_RowNum & "$chkSel")
                 If lo_CheckBox IsNot Nothing Then
                     If lo_CheckBox.Checked = True Then
                         If ls_SQLfalse = "" Then
@@ -412,12 +412,12 @@ Partial Public Class VendorGroup
 
     Protected Sub gridGroup_ItemDataBound(ByVal sender As Object, ByVal e As DataGridItemEventArgs) Handles gridGroup.ItemDataBound
         If e.Item.Cells(1).Text.Trim = "ALL V" Then
-            Dim ls_PageNumber As String = String.Empty
+            Dim ls_RowNum As String = String.Empty
             Dim li_GridCtr As Int16 = e.Item.ItemIndex
             Dim lo_CheckBox As CheckBox
             If li_GridCtr < 8 Then
-                ls_PageNumber = 0 & li_GridCtr + 2
-                lo_CheckBox = FindControl("gridGroup$ctl" & ls_PageNumber & "$chkSel")
+                ls_RowNum = 0 & li_GridCtr + 2
+                lo_CheckBox = FindControl("gridGroup$ctl" & ls_RowNum & "$chkSel")
             Else
                 lo_CheckBox = FindControl("gridGroup$ctl" & li_GridCtr + 2 & "$chkSel")
             End If
