@@ -103,28 +103,28 @@ Partial Public Class VendorGroup
     End Sub
 
     Private Sub fp_LoadGroups(Optional ByVal IsSession As Boolean = False, Optional ByVal PageNumber As String = "")
-        Dim li_FromSession As Boolean = True
+        Dim lb_LoadSettings As Boolean = True
         Dim ls_RowNum As String = String.Empty
         Try
             If IsSession = True Then
                 If Session("EmpGroupPageList") <> "" Then
                     If Session("EmpGroupPageList").IndexOf(PageNumber) >= 0 Then
-                        li_FromSession = False
+                        lb_LoadSettings = False
                     Else
-                        li_FromSession = True
+                        lb_LoadSettings = True
                     End If
                 Else
-                    li_FromSession = True
+                    lb_LoadSettings = True
                 End If
             Else
-                li_FromSession = True
+                lb_LoadSettings = True
             End If
             Dim li_GridCount As Integer = gridGroup.Items.Count
             Dim lo_ConnObj As OleDbConnection
             Dim lo_GrpField As String
             Dim ls_List As String
 
-            If li_FromSession = True Then
+            If lb_LoadSettings = True Then
                 lo_ConnObj = Session("cnGlobal")
                 lo_GrpField = "EMP_GROUP"
                 ls_List = gf_GetGroupSettings(lo_ConnObj, UCase(Session("gs_UserID")), lo_GrpField, "")
@@ -162,7 +162,7 @@ Partial Public Class VendorGroup
             Dim ls_OtherItem As String = Nothing
             Dim ls_List As String = Nothing
             Dim lo_CheckBox As CheckBox = Nothing
-            li_FromSession = Nothing
+            lb_LoadSettings = Nothing
 
         End Try
 
