@@ -298,13 +298,13 @@ Partial Public Class VendorGroup
 
 
     Private Sub fp_SaveGroup()
-        Dim ls_SQLfalse As String = String.Empty
-        Dim ls_SQLDelete As String = String.Empty
+        Dim ls_CheckedIDs As String = String.Empty
+        Dim ls_UncheckedIDs As String = String.Empty
         Dim ls_SQLInsert As String = String.Empty
-        Dim ls_Group As String = String.Empty
+        Dim ls_EmpID As String = String.Empty
         Dim ls_RowNum As String = String.Empty
         Dim li_GridCount As Integer = gridGroup.Items.Count
-        ls_Group = txtEmpGrp.Text
+        ls_EmpID = txtEmpGrp.Text
         Dim li_GridCtr As Integer
         Dim lo_CheckBox As CheckBox
         Dim lo_Command As OleDbCommand
@@ -320,44 +320,44 @@ Partial Public Class VendorGroup
                 lo_CheckBox = FindControl("gridGroup$ctl" & ls_RowNum & "$chkSel")
                 If lo_CheckBox IsNot Nothing Then
                     If lo_CheckBox.Checked = True Then
-                        If ls_SQLfalse = "" Then
-                            ls_SQLfalse = gridGroup.Items(li_GridCtr).Cells(1).Text
+                        If ls_CheckedIDs = "" Then
+                            ls_CheckedIDs = gridGroup.Items(li_GridCtr).Cells(1).Text
                         Else
-                            ls_SQLfalse = ls_SQLfalse & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
+                            ls_CheckedIDs = ls_CheckedIDs & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
                         End If
                     ElseIf lo_CheckBox.Checked = False Then
-                        If ls_SQLDelete = "" Then
-                            ls_SQLDelete = gridGroup.Items(li_GridCtr).Cells(1).Text
+                        If ls_UncheckedIDs = "" Then
+                            ls_UncheckedIDs = gridGroup.Items(li_GridCtr).Cells(1).Text
                         Else
-                            ls_SQLDelete = ls_SQLDelete & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
+                            ls_UncheckedIDs = ls_UncheckedIDs & "," & gridGroup.Items(li_GridCtr).Cells(1).Text
                         End If
                     End If
                 End If
             Next
-            Dim lsTrue As String() = Split(ls_SQLfalse, ",")
-            Dim lsFalse As String() = Split(ls_SQLDelete, ",")
+            Dim lsTrue As String() = Split(ls_CheckedIDs, ",")
+            Dim lsFalse As String() = Split(ls_UncheckedIDs, ",")
             Dim lirecCount As Integer
             lirecCount = lsFalse.Length
-            If ls_SQLDelete <> "" Then
+            If ls_UncheckedIDs <> "" Then
                 For li_GridCtr = 0 To lirecCount - 1
                     ls_SQLInsert = "DELETE FROM " & "EmployeeGroupDetail" & " WHERE (EmployeeID = ? AND EGID = ?);"
                     lo_Command = New OleDbCommand(ls_SQLInsert, Session("cnGlobal"))
-                    lo_Command.Parameters.AddWithValue("@EmployeeID", ls_Group)
+                    lo_Command.Parameters.AddWithValue("@EmployeeID", ls_EmpID)
                     lo_Command.Parameters.AddWithValue("@EGID", lsFalse(li_GridCtr))
                     lo_Command.ExecuteNonQuery()
                     lo_Command.Dispose()
                 Next
             End If
             lirecCount = lsTrue.Length
-            If ls_SQLfalse <> "" Then
+            If ls_CheckedIDs <> "" Then
 
                 For li_GridCtr = 0 To lirecCount - 1
-                    If ff_ChechDupe(ls_Group, lsTrue(li_GridCtr)) = False Then
+                    If ff_ChechDupe(ls_EmpID, lsTrue(li_GridCtr)) = False Then
                         newguid = Guid.NewGuid()
                         ls_SQLInsert = "INSERT INTO EmployeeGroupDetail(EGDetailID, EmployeeID, EGID) VALUES(? , ?, ?);"
                         lo_Command = New OleDbCommand(ls_SQLInsert, Session("cnGlobal"))
                         lo_Command.Parameters.AddWithValue("@EGDetailID", newguid.ToString())
-                        lo_Command.Parameters.AddWithValue("@EmployeeID", ls_Group)
+                        lo_Command.Parameters.AddWithValue("@EmployeeID", ls_EmpID)
                         lo_Command.Parameters.AddWithValue("@EGID", lsTrue(li_GridCtr))
                         lo_Command.ExecuteNonQuery()
                         lo_Command.Dispose()
@@ -369,10 +369,10 @@ Partial Public Class VendorGroup
             lo_Command = Nothing
             li_GridCount = Nothing
             li_GridCtr = Nothing
-            ls_SQLfalse = Nothing
-            ls_SQLDelete = Nothing
+            ls_CheckedIDs = Nothing
+            ls_UncheckedIDs = Nothing
             ls_SQLInsert = Nothing
-            ls_Group = Nothing
+            ls_EmpID = Nothing
             lo_CheckBox = Nothing
             newguid = Nothing
 
