@@ -273,7 +273,7 @@ Public Class ClientGroup
                         If lstrActiveIndex.IndexOf(lstrGroupID) >= 0 Then
                             Dim strID As String
                             ' Each row's checkbox is found by its generated ID, "ctl" plus k+2,
-                            ' with a leading zero added while k is below 7. Because + binds
+                            ' with a leading zero added while k is below 8. Because + binds
                             ' tighter than &, k = 3 gives "0" & 5 = "05", so the lookup is
                             ' gridGroup$ctl05$chkSel. The same scheme is repeated in
                             ' fp_RefreshGrid, fp_DisplaySelectedGroupValues and fp_SaveGroup.
