@@ -1383,7 +1383,7 @@ Partial Class Grouping
 
     Protected Sub cmdDelete_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDelete.Click
 
-        Dim clientSQL As String
+        Dim deleteSQL As String
 
         If txtGrpID.Text.Trim = "ALL" Or txtGrpID.Text.Trim = "ALL V" Then
             Exit Sub
@@ -1397,10 +1397,10 @@ Partial Class Grouping
 
         Dim ls_GrpID As String = Trim(txtGrpID.Text)
 
-        clientSQL = "DELETE  FROM " & fs_GrpTbl
-        clientSQL = clientSQL & " WHERE " & fs_GID & " = ?; "
+        deleteSQL = "DELETE  FROM " & fs_GrpTbl
+        deleteSQL = deleteSQL & " WHERE " & fs_GID & " = ?; "
 
-        Dim objCommand As New OleDbCommand(clientSQL, Session("CnGlobal"))
+        Dim objCommand As New OleDbCommand(deleteSQL, Session("CnGlobal"))
         objCommand.Parameters.AddWithValue("@GrpID", ls_GrpID)
 
         objCommand.ExecuteNonQuery()
@@ -1583,7 +1583,7 @@ Partial Class Grouping
 
     Protected Sub lnkDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkDelete.Click
 
-        Dim clientSQL As String
+        Dim deleteSQL As String
 
         If txtGrpID.Text.Trim = "ALL" Or txtGrpID.Text.Trim = "ALL V" Then
             Exit Sub
@@ -1597,10 +1597,10 @@ Partial Class Grouping
 
         Dim ls_GrpID As String = Trim(txtGrpID.Text)
 
-        clientSQL = "DELETE  FROM " & fs_GrpTbl
-        clientSQL = clientSQL & " WHERE " & fs_GID & " = ?; "
+        deleteSQL = "DELETE  FROM " & fs_GrpTbl
+        deleteSQL = deleteSQL & " WHERE " & fs_GID & " = ?; "
 
-        Dim objCommand As New OleDbCommand(clientSQL, Session("CnGlobal"))
+        Dim objCommand As New OleDbCommand(deleteSQL, Session("CnGlobal"))
         objCommand.Parameters.AddWithValue("@GrpID", ls_GrpID)
 
         objCommand.ExecuteNonQuery()
