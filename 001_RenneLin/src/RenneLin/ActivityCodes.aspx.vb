@@ -867,21 +867,21 @@ Public Class ActivityCodes
 
             ' Variables
 
-            Dim gridTransaction As Integer
+            Dim iTimeEntryCount As Integer
             Dim strSQL As String
             Dim objCmd As OleDbCommand
             strSQL = "Select COUNT(ActivityID) FROM TimeEntry " & " where ActivityID='" & gridActivity.SelectedItem.Cells(1).Text.Trim.Replace("'", "''") & "';"
             objCmd = New OleDbCommand(strSQL, CType(Session("cnGlobal"), OleDbConnection))
             Try
                 If Not IsDBNull(objCmd.ExecuteScalar) Then
-                    gridTransaction = CInt(objCmd.ExecuteScalar)
+                    iTimeEntryCount = CInt(objCmd.ExecuteScalar)
                 End If
             Catch objExcept As Exception
 
             Finally
                 objCmd.Dispose()
             End Try
-            If gridTransaction > 0 Then
+            If iTimeEntryCount > 0 Then
                 lblTextDesc.Text = "The " & Session("Activity_CustomLabel") & " is being used in " & Session("TECustomLabel") & ". " & vbCrLf & "Are you sure you want to delete the selected record?"
             Else
                 lblTextDesc.Text = "Are you sure you want to delete the selected record?"
