@@ -382,7 +382,7 @@ Partial Class PTO_PTOReview
         lstrAllowedFields = lstrAllowedFields.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
         liIndex = 0
-        For liRowCount = CInt(0) To CInt(Len(Trim(lstrAllowedFields)) - 1) Step CInt(2)
+        For liRowCount = 0 To Len(Trim(lstrAllowedFields)) - 1 Step 2
             Try
                 larrAllowedFields(liIndex) = CByte(lstrAllowedFields.Substring(liRowCount, 1))
             Catch
