@@ -224,7 +224,7 @@ Partial Public Class Mobile_Default
                 aryTCsec(k) = "1"
             Next
 
-            ls_SecuritySettings = gf_GetSecuritySettings(CByte(8), CStr(UID), Session("cnGlobal"), True)
+            ls_SecuritySettings = gf_GetSecuritySettings(CByte(8), UID, Session("cnGlobal"), True)
             ' An empty value between separators counts as 1 (allowed). Replace does not overlap
             ' matches, so one pass turns "|||" into "|1||". The repeated passes fill longer runs
             ' of empty values.
@@ -289,7 +289,7 @@ Partial Public Class Mobile_Default
                 aryReportsSec(k) = "1"
             Next
 
-            ls_SecuritySettings = gf_GetSecuritySettings(CByte(31), CStr(UID), Session("cnGlobal"), True)
+            ls_SecuritySettings = gf_GetSecuritySettings(CByte(31), UID, Session("cnGlobal"), True)
             ls_SecuritySettings = ls_SecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
             If Left(ls_SecuritySettings, 1) = "|" Then
@@ -368,7 +368,7 @@ Partial Public Class Mobile_Default
             Next
 
             ' As in the timesheet parse, a leading separator is stripped before offsets are read.
-            ls_SecuritySettings = gf_GetSecuritySettings(CByte(10), CStr(UID), Session("cnGlobal"), True)
+            ls_SecuritySettings = gf_GetSecuritySettings(CByte(10), UID, Session("cnGlobal"), True)
             ls_SecuritySettings = ls_SecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
             If Left(ls_SecuritySettings, 1) = "|" Then
