@@ -87,7 +87,7 @@ Partial Public Class PTO_PTORequest
             ldt_end_date = DateAdd(DateInterval.Day, -1, ldt_end_date)
         ElseIf ls_PTOPeriod = "THIS YEAR TO DATE" Then
             ldt_start_date = DateAdd(DateInterval.Day, 0 - Today.DayOfYear + 1, Today)
-            ldt_end_date = CStr(Now.ToShortDateString)
+            ldt_end_date = Now.ToShortDateString
         ElseIf ls_PTOPeriod = "LAST 2 MONTHS" Then
             ldt_current_date = DateAdd(DateInterval.Month, -1, Now).ToString
             ldt_start_date = DateAdd(DateInterval.Month, -1, Now).ToString
