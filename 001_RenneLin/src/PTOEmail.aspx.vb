@@ -27,7 +27,7 @@ Partial Class PTO_PTOEmail
             Dim lpStrMailTo As String
             If Request.QueryString("to") IsNot Nothing Then
                 lpStrMailTo = gf_ExecuteQueryScalar("SELECT EmpEmail FROM Employee WHERE EmployeeID = '" & _
-                                             CType(Request.QueryString("to"), String).Replace("$$", "&").Trim.Replace("'", "''") & "';", _
+                                             Request.QueryString("to").Replace("$$", "&").Trim.Replace("'", "''") & "';", _
                                              Session("cnGlobal"))
 
                 txtTo.Text = lpStrMailTo
