@@ -203,7 +203,7 @@ Partial Public Class Message_MessageCompose
             Dim arr_allIDS() As String = Split(Session("pSubmittedBy"), ",")
             For i As Integer = 0 To arr_allIDS.Length - 1
                 For j As Integer = 0 To gridEmployee.Items.Count - 1
-                    If CType(gridEmployee.Items(j).Cells(1).Text, String).Trim.ToUpper = arr_allIDS(i).ToUpper Then
+                    If gridEmployee.Items(j).Cells(1).Text.Trim.ToUpper = arr_allIDS(i).ToUpper Then
                         If CType(gridEmployee.Items(j).Cells(1).FindControl("chkSelect"), CheckBox).Checked = False Then
                             txtCheckCount = txtCheckCount + 1
                         End If
@@ -228,7 +228,7 @@ Partial Public Class Message_MessageCompose
             txtMessage.Text = System.Environment.NewLine & System.Environment.NewLine & System.Environment.NewLine & "Re:" & System.Environment.NewLine & "-------------------------------------" & System.Environment.NewLine & Request.Form("txtMessage")
 
             For j As Integer = 0 To gridEmployee.Items.Count - 1
-                If CType(gridEmployee.Items(j).Cells(1).Text, String).Trim.ToUpper = Request.Form("txtFromID").ToUpper Then
+                If gridEmployee.Items(j).Cells(1).Text.Trim.ToUpper = Request.Form("txtFromID").ToUpper Then
                     CType(gridEmployee.Items(j).Cells(1).FindControl("chkSelect"), CheckBox).Checked = True
                     txtEmployeeIDS.Text = "1 Selected"
                     Exit For
