@@ -511,7 +511,7 @@ Namespace RenneLin
             End If
 
             lrstWebUserList = Session("EmpDT")
-            itxtNoOfAssignedUsers.Text = CType(lrstWebUserList, DataTable).Select("IsRenneLinUser=-1").Length
+            itxtNoOfAssignedUsers.Text = lrstWebUserList.Select("IsRenneLinUser=-1").Length
             ' An empty text box is stored as 0.
             Session("IntAssignedUsers") = IIf(itxtNoOfAssignedUsers.Text = "", 0, itxtNoOfAssignedUsers.Text)
 
