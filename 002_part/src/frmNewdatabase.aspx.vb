@@ -874,7 +874,7 @@ Public Class frmNewdatabase
                     DBVerReq &= "cannot open this file."
                     DBVerReq &= "You need to update your data file using BillQuick 2010. " & "<BR>"
 
-                    Return (CStr(DBVerReq))
+                    Return (DBVerReq)
                 End If
             End If
 
