@@ -30,7 +30,7 @@ Partial Class Message_MessageView
         Dim l_Script As String
         l_Script = "<script language=Javascript> var Wnd=window.open(" & _
                 "'../FileAttach/FileAttach.aspx?ID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request("MessageID")))
-        l_Script = l_Script & "&Type=" & 16
+        l_Script = l_Script & "&Type=" & FileAttachmentEntryType.Messaging
         l_Script = l_Script & "'"
         If ID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(Message_MessageView), "MyWin", l_Script & ",'FileAttach'," & _
@@ -177,7 +177,7 @@ Partial Class Message_MessageView
         Dim l_Script As String
         l_Script = "<script language=Javascript> var Wnd=window.open(" & _
                 "'../FileAttach/FileAttach.aspx?ID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request("MessageID")))
-        l_Script = l_Script & "&Type=" & 16
+        l_Script = l_Script & "&Type=" & FileAttachmentEntryType.Messaging
         l_Script = l_Script & "'"
         If ID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(Message_MessageView), "MyWin", l_Script & ",'FileAttach'," & _
