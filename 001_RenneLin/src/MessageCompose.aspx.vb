@@ -364,7 +364,7 @@ Partial Public Class Message_MessageCompose
                         sInsertSQL = sInsertSQL & "VALUES ("
                         sInsertSQL = sInsertSQL & gf_AppendSQLInsertString(System.Guid.NewGuid.ToString, "GUID", Session("gs_DataProvider")) & ","
                         sInsertSQL = sInsertSQL & gf_AppendSQLInsertString(gID.ToString, "GUID", Session("gs_DataProvider")) & ","
-                        sInsertSQL = sInsertSQL & gf_AppendSQLInsertString(16, "Number", Session("gs_DataProvider")) & ","   'Form Type Number
+                        sInsertSQL = sInsertSQL & gf_AppendSQLInsertString(FileAttachmentEntryType.Messaging, "Number", Session("gs_DataProvider")) & ","   'Form Type Number
                         sInsertSQL = sInsertSQL & gf_AppendSQLInsertString(drValue("FileURL"), "String", Session("gs_DataProvider")) & ","
                         sInsertSQL = sInsertSQL & gf_AppendSQLInsertString(drValue("Description"), "String", Session("gs_DataProvider")) & ","
                         sInsertSQL = sInsertSQL & gf_AppendSQLInsertString(drValue("LastUpdated"), "Date", Session("gs_DataProvider")) & ","
@@ -479,7 +479,7 @@ Partial Public Class Message_MessageCompose
         End If
         Dim strtmp As String
         strtmp = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & ViewState("Temp_MessageID").ToString()
-        strtmp = strtmp & "&Type=" & 16 & "'"
+        strtmp = strtmp & "&Type=" & FileAttachmentEntryType.Messaging & "'"
         If ID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(Message_MessageCompose), "MyWin", strtmp & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
         End If
