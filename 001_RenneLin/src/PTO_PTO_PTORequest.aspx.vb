@@ -133,9 +133,7 @@ Partial Public Class PTO_PTORequest
                 SQLstring = "SELECT EmployeeID, EmployeeID & "" |. "" & EmpFName  as ID "
             End If
             SQLstring &= " FROM Employee WHERE Status = 'Active';"
-            Dim lo_dt As DataTable
-            lo_dt = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), SQLstring, 1, 10, CInt(Session("MaximumRecords")), True)
-            Session("PTOTableAjax") = lo_dt
+            Session("PTOTableAjax") = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), SQLstring, 1, 10, CInt(Session("MaximumRecords")), True)
         Catch ex As Exception
 
         End Try
