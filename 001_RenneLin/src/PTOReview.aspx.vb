@@ -227,9 +227,7 @@ Partial Class PTO_PTOReview
             End Select
             imgListFrom.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=" & lintObjectType & "&ReqObj=" & lintTextBoxNo & "&reqtextbxName=txtFrom&flts=True','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();")
             imgListTo.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=" & lintObjectType & "&ReqObj=" & lintTextBoxNo & "&reqtextbxName=txtTo&flts=True','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();")
-            Dim mdtTable As DataTable
-            mdtTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lstrSelect, 1, 10, CInt(Session("MaximumRecords")), True)
-            Session("PTOReviewTableAjax") = mdtTable
+            Session("PTOReviewTableAjax") = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lstrSelect, 1, 10, CInt(Session("MaximumRecords")), True)
 
         Catch ex As Exception
         Finally
