@@ -96,8 +96,7 @@ Partial Class FileAttach_UploadFile
             PostedFile.SaveAs(lsFullName)
             If ViewState("EntryType") <> "EMAIL" Then
 
-                Dim myGUID As System.Guid = System.Guid.NewGuid()
-                Dim lsGuid As String = myGUID.ToString()
+                Dim lsGuid As String = System.Guid.NewGuid().ToString()
                 Dim lsProvider As String = CStr(Session("gs_DataProvider"))
                 Dim lsLinkedRecordID As String = CStr(ViewState("LinkedRecordID"))
                 Dim lsLinkedTypeID As String = CStr(ViewState("EntryType"))
