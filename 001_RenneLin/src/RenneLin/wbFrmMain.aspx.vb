@@ -193,9 +193,7 @@ Public Class wbFrmMain
 
             ElseIf Request("pageLink") = "" And Request("pageName") <> "" Then
                 pnliFrame.Height = 550
-                Dim pHTab As String
-                pHTab = fp_BuildJavaScript(Request("pageName"))
-                Me.Page.ClientScript.RegisterStartupScript(GetType(Object), "SelectTabScript", pHTab)
+                Me.Page.ClientScript.RegisterStartupScript(GetType(Object), "SelectTabScript", fp_BuildJavaScript(Request("pageName")))
 
             ElseIf Request("pageLink") Is Nothing And Request("pageName") Is Nothing Then 'DEFAULT LINKS
                 pnliFrame.Height = 550
