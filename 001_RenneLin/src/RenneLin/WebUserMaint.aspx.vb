@@ -609,13 +609,12 @@ Namespace RenneLin
             fp_AddCheckboxControl(3)
             fp_BindGridCheckBox(lrstWebUserList, igridWebUsers, "ichkWebUsers", "IsRenneLinUser", igridWebUsers.CurrentPageIndex * igridWebUsers.PageSize, Page, 3, -1)
             itxtNoOfAssignedUsers.Text = lrstWebUserList.Select("IsRenneLinUser=-1").Length
-            Dim dtEmpDt As DataTable = lrstWebUserList
             itxtnoOfLicense.Text = Session("gvi_NumOfPaidWebUsers")
             ' Available is computed from the stored Session("IntAssignedUsers"), not from the
             ' count shown just above.
             itxtNoOfAvailableLicense.Text = CInt(Session("gvi_NumOfPaidWebUsers") - Session("IntAssignedUsers"))
 
-            Return dtEmpDt
+            Return lrstWebUserList
         End Function
 
         ''' <summary>
