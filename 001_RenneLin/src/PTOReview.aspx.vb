@@ -454,7 +454,7 @@ Partial Class PTO_PTOReview
 
             Dim lstrEmpEmail As String
             Dim strEmailAddress As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpOutGoingEmailAdd", "", False, "")
-            Dim EmployeeId As String
+            Dim lstrNotifySetting As String
             lstrCreateSQl = ""
 
             For lintCount As Integer = 0 To gridPTOReview.Items.Count - 1
@@ -467,8 +467,8 @@ Partial Class PTO_PTOReview
                     End If
                     gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lstrCreateSQl)
 
-                    EmployeeId = gridPTOReview.Items.Item(lintCount).Cells(4).Text.Trim().ToUpper() & "_NOTIFY_PTOAPPREJ_VIA_EMAIL"
-                    If CType(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), EmployeeId, "0", False, ""), Boolean) Then
+                    lstrNotifySetting = gridPTOReview.Items.Item(lintCount).Cells(4).Text.Trim().ToUpper() & "_NOTIFY_PTOAPPREJ_VIA_EMAIL"
+                    If CType(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), lstrNotifySetting, "0", False, ""), Boolean) Then
                         lstrEmpEmail = gf_ExecuteQueryScalar("SELECT EmpEmail FROM Employee WHERE EmployeeID = '" & gridPTOReview.Items.Item(lintCount).Cells(4).Text.Trim() & "';", CType(Session("cnGlobal"), OleDbConnection))
                         If lstrEmpEmail <> "" Then
                             Dim retMail As Object
@@ -568,7 +568,7 @@ Partial Class PTO_PTOReview
 
         Dim lstrCreateSQL As String
         Dim StrManagerEmail As String
-        Dim EmpEmailId As String
+        Dim lstrNotifySetting As String
         lstrCreateSQL = ""
         StrManagerEmail = ""
         Dim lstrEmpEmail As String
@@ -588,8 +588,8 @@ Partial Class PTO_PTOReview
                         End If
                         gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lstrCreateSQL)
 
-                        EmpEmailId = gridPTOReview.Items.Item(intCount).Cells(4).Text.Trim().ToUpper() & "_NOTIFY_PTOAPPREJ_VIA_EMAIL"
-                        If CType(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), EmpEmailId, "0", False, ""), Boolean) Then
+                        lstrNotifySetting = gridPTOReview.Items.Item(intCount).Cells(4).Text.Trim().ToUpper() & "_NOTIFY_PTOAPPREJ_VIA_EMAIL"
+                        If CType(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), lstrNotifySetting, "0", False, ""), Boolean) Then
                             lstrEmpEmail = gf_ExecuteQueryScalar("SELECT EmpEmail FROM Employee WHERE EmployeeID = '" & gridPTOReview.Items.Item(intCount).Cells(4).Text.Trim() & "';", CType(Session("cnGlobal"), OleDbConnection))
                             If lstrEmpEmail <> "" Then
                                 Dim retMail As Object
