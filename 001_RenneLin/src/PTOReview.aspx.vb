@@ -567,17 +567,17 @@ Partial Class PTO_PTOReview
     Protected Sub fp_RejectPTORequest()
 
         Dim lstrCreateSQL As String
-        Dim StrManagerEmail As String
+        Dim StrSubmittedBy As String
         Dim lstrNotifySetting As String
         lstrCreateSQL = ""
-        StrManagerEmail = ""
+        StrSubmittedBy = ""
         Dim lstrEmpEmail As String
         Dim strEmailAddress As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "smtpOutGoingEmailAdd", "", False, "")
 
         Try
             For intCount As Integer = 0 To gridPTOReview.Items.Count - 1
                 If (CType(gridPTOReview.Items.Item(intCount).Cells(1).FindControl("chkSelect"), CheckBox).Checked AndAlso Not IsDBNull(gridPTOReview.Items.Item(intCount).Cells(12).Text.Trim())) Then
-                    StrManagerEmail = StrManagerEmail & gridPTOReview.Items.Item(intCount).Cells(4).Text.Trim() & ","
+                    StrSubmittedBy = StrSubmittedBy & gridPTOReview.Items.Item(intCount).Cells(4).Text.Trim() & ","
 
                     If (gridPTOReview.Items.Item(intCount).Cells(12).Text.Trim() = 1 Or gridPTOReview.Items.Item(intCount).Cells(12).Text.Trim() = 3) Then
                         lstrCreateSQL = "UPDATE PTORequests SET ApprovalStatus = 4, ApprovedBy='" & Session("gs_UserID") & "'"
@@ -602,10 +602,10 @@ Partial Class PTO_PTOReview
 
             If HiddenMessage.Value = 1 Then
                 HiddenMessage.Value = 0
-                If StrManagerEmail <> "" Then
-                    StrManagerEmail = StrManagerEmail.Remove(StrManagerEmail.Length - 1, 1)
+                If StrSubmittedBy <> "" Then
+                    StrSubmittedBy = StrSubmittedBy.Remove(StrSubmittedBy.Length - 1, 1)
                     Me.Page.ClientScript.RegisterClientScriptBlock(GetType(PTO_PTOReview), "MyWin", "<SCRIPT LANGUAGE=JAVASCRIPT>parent.location.href='../wbFrmMain.aspx?pageLink=Message/MessageCompose.aspx?CalledFrm=PTOREVIEW&currentTabStrip=ts_home&pagetitle=Message&currentBtn=btnhome&currentTabButton=tab_message';</SCRIPT>")
-                    Session("pSubmittedBy") = StrManagerEmail
+                    Session("pSubmittedBy") = StrSubmittedBy
                 End If
             End If
         Catch ex As Exception
