@@ -282,22 +282,22 @@ Partial Public Class Message_MessageCompose
                 Return False
             End If
             Dim ObjReader As OleDbDataReader = Nothing
-            Dim ObjOleDbConnection As OleDbCommand = Nothing
+            Dim ObjOleDbCommand As OleDbCommand = Nothing
 
 #Region " select ex: all employyes in one group  "
 
             sSQL = "SELECT WebUsers.EmployeeID FROM WebUsers INNER JOIN (EmployeeGroup INNER JOIN EmployeeGroupDetail ON EmployeeGroup.EGID = EmployeeGroupDetail.EGID) ON WebUsers.EmployeeID = EmployeeGroupDetail.EmployeeID WHERE EmployeeGroup.EGID=?"
 
-            ObjOleDbConnection = New OleDbCommand(sSQL, HttpContext.Current.Session("cnGlobal"))
-            ObjOleDbConnection.Parameters.AddWithValue("@EGID", ddEmployeeGroup.Text.Trim)
-            ObjReader = ObjOleDbConnection.ExecuteReader
+            ObjOleDbCommand = New OleDbCommand(sSQL, HttpContext.Current.Session("cnGlobal"))
+            ObjOleDbCommand.Parameters.AddWithValue("@EGID", ddEmployeeGroup.Text.Trim)
+            ObjReader = ObjOleDbCommand.ExecuteReader
             bIsGroup = ObjReader.HasRows
             While ObjReader.Read()
                 sMessageTo.Append(ObjReader("EmployeeID") & ",")
             End While
 
             ObjReader.Close()
-            ObjOleDbConnection.Dispose()
+            ObjOleDbCommand.Dispose()
 
 #End Region
 
