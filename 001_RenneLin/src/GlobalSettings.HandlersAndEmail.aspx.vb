@@ -170,10 +170,10 @@ Partial Public Class GlobalSettings
 
         Try
             If pToAddress = "" Then Exit Try
-            Dim sSQL As String = "SMTPOUTGOINGMAILSERVER"
+            Dim sSettingName As String = "SMTPOUTGOINGMAILSERVER"
             ' The server address is looked up per user, with the upper-cased user ID, on conn. The
             ' other SMTP settings use the session connection with no user.
-            Dim strSMTPServer As String = gf_GetSettings(conn, sSQL, "", False, UCase(strSenderName))
+            Dim strSMTPServer As String = gf_GetSettings(conn, sSettingName, "", False, UCase(strSenderName))
             If (strSMTPServer.Trim <> "") Then
                 objMail.Host = strSMTPServer
             Else
@@ -184,8 +184,8 @@ Partial Public Class GlobalSettings
 
             ' Default credentials stay off unless auth type 3 turns them on.
             objMail.UseDefaultCredentials = False
-            sSQL = "SMTPUSEAUTHENTICATION"
-            Dim strSMTPUseAuth As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+            sSettingName = "SMTPUSEAUTHENTICATION"
+            Dim strSMTPUseAuth As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
             If (strSMTPUseAuth.Trim = "") Or (strSMTPUseAuth.Trim = "0") Then
                 strSMTPUseAuth = True
             End If
@@ -193,15 +193,15 @@ Partial Public Class GlobalSettings
             ' throws, and the outer Catch then returns the failure text.
             If strSMTPUseAuth <> "" Then
                 If (CBool(strSMTPUseAuth) = True) Then
-                    sSQL = "SMTPOUTGOINGMAILSERVER"
-                    strSMTPServer = gf_GetSettings(conn, sSQL, "", False, UCase(strSenderName))
+                    sSettingName = "SMTPOUTGOINGMAILSERVER"
+                    strSMTPServer = gf_GetSettings(conn, sSettingName, "", False, UCase(strSenderName))
                     If (strSMTPServer <> "") Then
                         objMail.Host = strSMTPServer
                         sMailHost = strSMTPServer
                     End If
                     'Port number
-                    sSQL = "SMTPPORTNO"
-                    Dim strPortNo As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                    sSettingName = "SMTPPORTNO"
+                    Dim strPortNo As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                     If (strPortNo <> "") Then
                         ' A non-numeric port makes CInt throw into the outer Catch.
                         objMail.Port = CInt(strPortNo)
@@ -210,8 +210,8 @@ Partial Public Class GlobalSettings
                         ' With no port stored, SmtpClient keeps its default port.
                         strSearch = "Please specify SMTP Server Port Number."
                     End If
-                    sSQL = "SMTPDELIVERYMETHOD"
-                    Dim strDeliveryMethod As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                    sSettingName = "SMTPDELIVERYMETHOD"
+                    Dim strDeliveryMethod As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                     If (strDeliveryMethod <> "") Then
                         ' 1 sends over the network, 2 uses the stored pickup folder, and 3 or any
                         ' other code uses the IIS pickup folder.
@@ -230,8 +230,8 @@ Partial Public Class GlobalSettings
 
                     End If
 
-                    sSQL = "SMTPAUTHTYPE"
-                    Dim strSMTPAuthType As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                    sSettingName = "SMTPAUTHTYPE"
+                    Dim strSMTPAuthType As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                     If (strSMTPAuthType <> "") Then
                         Dim objCredentials As New System.Net.NetworkCredential
                         ' 1 sends without credentials and 3 uses the stored user name and password, or
@@ -242,13 +242,13 @@ Partial Public Class GlobalSettings
                                 objMail.UseDefaultCredentials = False
                             Case "3"
                                 objMail.UseDefaultCredentials = True
-                                sSQL = "SMTPUSERNAME"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                                sSettingName = "SMTPUSERNAME"
+                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                                 If (sMecheanism <> "") Then
                                     objCredentials.UserName = sMecheanism
                                 End If
-                                sSQL = "SMTPUSERPASSWORD"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                                sSettingName = "SMTPUSERPASSWORD"
+                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                                 If (sMecheanism <> "") Then
                                     ' The stored password is passed through DoDecrypt before use.
                                     objCredentials.Password = DoDecrypt(sMecheanism)
@@ -258,13 +258,13 @@ Partial Public Class GlobalSettings
                                 End If
                             Case Else
                                 objMail.UseDefaultCredentials = False
-                                sSQL = "SMTPUSERNAME"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                                sSettingName = "SMTPUSERNAME"
+                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                                 If (sMecheanism <> "") Then
                                     objCredentials.UserName = sMecheanism
                                 End If
-                                sSQL = "SMTPUSERPASSWORD"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                                sSettingName = "SMTPUSERPASSWORD"
+                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                                 If (sMecheanism <> "") Then
                                     objCredentials.Password = DoDecrypt(sMecheanism)
                                 End If
@@ -277,8 +277,8 @@ Partial Public Class GlobalSettings
             ' connection-failed text instead of Nothing.
             Try
                 'Enable SSL
-                sSQL = "SMTPUSESSL"
-                Dim strSSL As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSQL, "", False, "")
+                sSettingName = "SMTPUSESSL"
+                Dim strSSL As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
                 If strSSL <> "" Then
                     objMail.EnableSsl = CBool(strSSL)
                 End If
