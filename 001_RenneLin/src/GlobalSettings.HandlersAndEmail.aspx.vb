@@ -165,7 +165,7 @@ Partial Public Class GlobalSettings
         Dim objMail As New System.Net.Mail.SmtpClient
         Dim objMailMessage As New System.Net.Mail.MailMessage
         Dim strSenderName As String = Session("gs_UserID")
-        Dim strSearch As String = ""
+        Dim strResult As String = ""
         Dim sMailHost, sPortNo, sMecheanism As String
 
         Try
@@ -179,7 +179,7 @@ Partial Public Class GlobalSettings
             Else
                 ' This note is kept and only surfaces through the generic failure message after
                 ' Send fails.
-                strSearch = "Please specify SMTP Server Address."
+                strResult = "Please specify SMTP Server Address."
             End If
 
             ' Default credentials stay off unless auth type 3 turns them on.
@@ -208,7 +208,7 @@ Partial Public Class GlobalSettings
                         sPortNo = strPortNo
                     Else
                         ' With no port stored, SmtpClient keeps its default port.
-                        strSearch = "Please specify SMTP Server Port Number."
+                        strResult = "Please specify SMTP Server Port Number."
                     End If
                     sSettingName = "SMTPDELIVERYMETHOD"
                     Dim strDeliveryMethod As String = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
@@ -283,9 +283,9 @@ Partial Public Class GlobalSettings
                     objMail.EnableSsl = CBool(strSSL)
                 End If
             Catch objEx As Exception
-                strSearch = "Test Connection Failed <br>"
-                strSearch = strSearch + "Check SMTP Settings and Internet Connection."
-                Return strSearch
+                strResult = "Test Connection Failed <br>"
+                strResult = strResult + "Check SMTP Settings and Internet Connection."
+                Return strResult
             End Try
 
             ' Malformed To or From addresses throw here or at MailAddress and end in the outer
@@ -303,28 +303,28 @@ Partial Public Class GlobalSettings
             'Send the Mail
             Try
                 objMail.Send(objMailMessage)
-                strSearch = " Testing successful, Settings OK"
-                Return strSearch
+                strResult = " Testing successful, Settings OK"
+                Return strResult
             Catch ex As Exception
                 ' Matched on the exact message text. Any other wording, such as another language,
                 ' falls to the generic branch.
                 If ex.Message = "Syntax error, command unrecognized. The server response was: Syntax error, command unrecognised." Then
-                    strSearch = "Test Connection Failed <br>"
-                    strSearch = strSearch + "Check the Credentials in SMTP Settings."
+                    strResult = "Test Connection Failed <br>"
+                    strResult = strResult + "Check the Credentials in SMTP Settings."
                 ElseIf ex.Message = "The SMTP host was not specified." Then
-                    strSearch = "Test Connection Failed <br>"
-                    strSearch = strSearch + "Please specify SMTP Server Address."
+                    strResult = "Test Connection Failed <br>"
+                    strResult = strResult + "Please specify SMTP Server Address."
                 Else
                     ' Prefixes any earlier host or port note to the generic failure.
-                    strSearch = "Test Connection Failed <br>" & strSearch
-                    strSearch = strSearch + "<br>Change the settings and try again."
+                    strResult = "Test Connection Failed <br>" & strResult
+                    strResult = strResult + "<br>Change the settings and try again."
                 End If
-                Return strSearch
+                Return strResult
             End Try
         Catch ex As Exception
-            strSearch = "Test Connection Failed <br>"
-            strSearch = strSearch + "Check SMTP Settings and try again."
-            Return strSearch
+            strResult = "Test Connection Failed <br>"
+            strResult = strResult + "Check SMTP Settings and try again."
+            Return strResult
         End Try
     End Function
 
