@@ -166,7 +166,7 @@ Partial Public Class GlobalSettings
         Dim objMailMessage As New System.Net.Mail.MailMessage
         Dim strSenderName As String = Session("gs_UserID")
         Dim strResult As String = ""
-        Dim sMailHost, sPortNo, sMecheanism As String
+        Dim sMailHost, sPortNo, sCredential As String
 
         Try
             If pToAddress = "" Then Exit Try
@@ -243,15 +243,15 @@ Partial Public Class GlobalSettings
                             Case "3"
                                 objMail.UseDefaultCredentials = True
                                 sSettingName = "SMTPUSERNAME"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
-                                If (sMecheanism <> "") Then
-                                    objCredentials.UserName = sMecheanism
+                                sCredential = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
+                                If (sCredential <> "") Then
+                                    objCredentials.UserName = sCredential
                                 End If
                                 sSettingName = "SMTPUSERPASSWORD"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
-                                If (sMecheanism <> "") Then
+                                sCredential = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
+                                If (sCredential <> "") Then
                                     ' The stored password is passed through DoDecrypt before use.
-                                    objCredentials.Password = DoDecrypt(sMecheanism)
+                                    objCredentials.Password = DoDecrypt(sCredential)
                                 End If
                                 If objCredentials.UserName <> "" Then
                                     objMail.Credentials = objCredentials
@@ -259,14 +259,14 @@ Partial Public Class GlobalSettings
                             Case Else
                                 objMail.UseDefaultCredentials = False
                                 sSettingName = "SMTPUSERNAME"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
-                                If (sMecheanism <> "") Then
-                                    objCredentials.UserName = sMecheanism
+                                sCredential = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
+                                If (sCredential <> "") Then
+                                    objCredentials.UserName = sCredential
                                 End If
                                 sSettingName = "SMTPUSERPASSWORD"
-                                sMecheanism = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
-                                If (sMecheanism <> "") Then
-                                    objCredentials.Password = DoDecrypt(sMecheanism)
+                                sCredential = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), sSettingName, "", False, "")
+                                If (sCredential <> "") Then
+                                    objCredentials.Password = DoDecrypt(sCredential)
                                 End If
                                 objMail.Credentials = objCredentials
                         End Select
