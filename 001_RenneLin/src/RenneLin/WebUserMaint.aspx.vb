@@ -368,7 +368,7 @@ Namespace RenneLin
             Dim _intNoOfAssignedUsers As Integer = Session("IntAssignedUsers")
             Dim Row As DataRow
             Dim intY As Integer = 0
-            Dim lstrCopyLintUnChecked() As String = Nothing
+            Dim lstrUsersToAdd() As String = Nothing
             Dim intZ As Integer = 0
             Dim lstrDeletedUsers() As String = Nothing
             Dim lrstWebUserList As DataTable
@@ -378,7 +378,7 @@ Namespace RenneLin
             ' The arrays are sized to the page's row count and trimmed after the loop.
             ReDim lintNewChecked(Grid.Items.Count - 1)
             ReDim lintUnChecked(Grid.Items.Count - 1)
-            ReDim lstrCopyLintUnChecked(Grid.Items.Count - 1)
+            ReDim lstrUsersToAdd(Grid.Items.Count - 1)
             ReDim lstrDeletedUsers(Grid.Items.Count - 1)
             'Looking for all the UI new checked users
             For Each LookForNewCheckedUsers As DataGridItem In Grid.Items
@@ -471,24 +471,24 @@ Namespace RenneLin
                         lstrSelectsql = "EmployeeID='" & fp_SqlText(lintNewChecked(intX)) & "'"
                         drows = ldtCheckNewCheckedUser.Select(lstrSelectsql)
                         If drows.Length = 0 Then
-                            lstrCopyLintUnChecked(intB) = lintNewChecked(intX)
+                            lstrUsersToAdd(intB) = lintNewChecked(intX)
                             intB = intB + 1
                             Exit For
                         End If
                     Next
                 Next
-                ReDim Preserve lstrCopyLintUnChecked(intB - 1)
+                ReDim Preserve lstrUsersToAdd(intB - 1)
             Else
                 ' When the product has no rows yet, every checked ID is inserted.
-                lstrCopyLintUnChecked = lintNewChecked
+                lstrUsersToAdd = lintNewChecked
             End If
             'this loops is to insert new users to the dqtabase
-            For intB = 0 To lstrCopyLintUnChecked.Length() - 1
+            For intB = 0 To lstrUsersToAdd.Length() - 1
                 lstrNewSql = "INSERT INTO WebUsers (EmployeeID,Misc1) VALUES (?,?);"
                 ' Clearing removes the delete parameters so each insert binds exactly EmployeeID
                 ' and ProdCode, in that order.
                 _objOleDbCommand.Parameters.Clear()
-                _objOleDbCommand.Parameters.AddWithValue("@EmployeeID", lstrCopyLintUnChecked(intB))
+                _objOleDbCommand.Parameters.AddWithValue("@EmployeeID", lstrUsersToAdd(intB))
                 _objOleDbCommand.Parameters.AddWithValue("@ProdCode", Convert.ToString(Session("ProdCode")))
                 _objOleDbCommand.CommandText = lstrNewSql
                 _objOleDbCommand.ExecuteScalar()
@@ -518,7 +518,7 @@ Namespace RenneLin
             itxtNoOfAvailableLicense.Text = IIf(itxtnoOfLicense.Text = "", 0, itxtnoOfLicense.Text) - IIf(itxtNoOfAssignedUsers.Text = "", 0, itxtNoOfAssignedUsers.Text)
             lintNewChecked = Nothing
             lintUnChecked = Nothing
-            lstrCopyLintUnChecked = Nothing
+            lstrUsersToAdd = Nothing
             lstrNewSql = Nothing
             chkBxControl = Nothing
             Row = Nothing
