@@ -81,11 +81,11 @@ Partial Class WebiReports_frmGlobalEmail
         If txtTo.Text.Trim = "" And txtCC.Text.Trim = "" Then
             Exit Sub
         Else
-            Dim arrNewID(4) As String
-            arrNewID(0) = txtTo.Text.Trim
-            arrNewID(1) = txtCC.Text.Trim
-            arrNewID(2) = txtSubject.Text.Trim
-            arrNewID(3) = txtMessage.Text
+            Dim arrMailFields(4) As String
+            arrMailFields(0) = txtTo.Text.Trim
+            arrMailFields(1) = txtCC.Text.Trim
+            arrMailFields(2) = txtSubject.Text.Trim
+            arrMailFields(3) = txtMessage.Text
             Dim lstrTemp As String
 
             lstrTemp = GF_GETSETTINGS(CType(Session("cnGlobal"), OleDbConnection), "SMTPOUTGOINGMAILSERVER", "", False, "")
@@ -152,16 +152,16 @@ Partial Class WebiReports_frmGlobalEmail
                 Dim objMessage As New System.Net.Mail.MailMessage
                 Dim files As New System.Net.Mail.Attachment(lstrExportFile)
                 Try
-                    If arrNewID(0) <> "" Then
-                        objMessage.To.Add(arrNewID(0))
+                    If arrMailFields(0) <> "" Then
+                        objMessage.To.Add(arrMailFields(0))
                     End If
-                    If arrNewID(1) <> "" Then
-                        objMessage.CC.Add(arrNewID(1))
+                    If arrMailFields(1) <> "" Then
+                        objMessage.CC.Add(arrMailFields(1))
                     End If
-                    If arrNewID(2) <> "" Then
-                        objMessage.Subject = arrNewID(2)
+                    If arrMailFields(2) <> "" Then
+                        objMessage.Subject = arrMailFields(2)
                     End If
-                    objMessage.Body = arrNewID(3) ' an empty body too: Mono's SmtpClient fails on a message with attachments and no body
+                    objMessage.Body = arrMailFields(3) ' an empty body too: Mono's SmtpClient fails on a message with attachments and no body
                     objMessage.Attachments.Add(files)
 
 
