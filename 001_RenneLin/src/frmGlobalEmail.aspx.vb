@@ -194,13 +194,13 @@ Partial Class WebiReports_frmGlobalEmail
                     End If
 
                     Dim LSTRCMDLOGIN As String
-                    Dim lstrName As String
+                    Dim lstrEmpEmail As String
                     LSTRCMDLOGIN = "SELECT EmpEmail FROM Employee WHERE EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "';"
-                    lstrName = GF_ExecuteQueryScalar(LSTRCMDLOGIN, CType(Session("cnGlobal"), OleDbConnection))
+                    lstrEmpEmail = GF_ExecuteQueryScalar(LSTRCMDLOGIN, CType(Session("cnGlobal"), OleDbConnection))
                     Dim strSMTPServer As String
                     Dim intSMTPPort As String
-                    If lstrName <> "" Then
-                        lstrTemp = lstrName
+                    If lstrEmpEmail <> "" Then
+                        lstrTemp = lstrEmpEmail
                     End If
 
                     objMessage.From = New System.Net.Mail.MailAddress(lstrTemp)
