@@ -199,14 +199,14 @@ Public Class wbFrmMain
                 pnliFrame.Height = 550
 
                 'SETTING THE DEFAULT PAGE
-                Dim pHTab As String = ""
+                Dim sScript As String = ""
                 If gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("gs_UserID").ToString.ToUpper & "_REMEMBER_MY_LAST_VISITED_PAGE", "0", False, "") Then 'USER OPTION ON REMEMBER MY LAST VISITED PAGE
-                    pHTab = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("gs_UserID").ToString.ToUpper & "_MY_LAST_VISITED_PAGE", "pageLoad('Home.aspx');", False, "")
-                    pHTab = "<script language='Javascript'>" & pHTab & "</script>"
+                    sScript = gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), Session("gs_UserID").ToString.ToUpper & "_MY_LAST_VISITED_PAGE", "pageLoad('Home.aspx');", False, "")
+                    sScript = "<script language='Javascript'>" & sScript & "</script>"
                 Else 'LOADING THE DEFAULT PAGE
-                    pHTab = "<script language='Javascript'>pageLoad('Home.aspx');</script>"
+                    sScript = "<script language='Javascript'>pageLoad('Home.aspx');</script>"
                 End If
-                Me.Page.ClientScript.RegisterStartupScript(GetType(Object), "SelectTabScript", pHTab)
+                Me.Page.ClientScript.RegisterStartupScript(GetType(Object), "SelectTabScript", sScript)
 
             End If
 
