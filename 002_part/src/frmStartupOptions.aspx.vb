@@ -64,11 +64,11 @@ Public Class frmStartupOptions
             cmdHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/introduction/billquick_web_suite_admin_options.htm',false);return false;")
 
             If Request.QueryString.Count > 0 Then
-                Dim strCompName As String
+                Dim strReturnURL As String
                 Dim strPath As String
-                strCompName = Request.QueryString("ReturnURL").ToString()
+                strReturnURL = Request.QueryString("ReturnURL").ToString()
                 strPath = Request.QueryString("ReturnPath").ToString()
-                Session("strRequestReturnURL") = strCompName
+                Session("strRequestReturnURL") = strReturnURL
                 Session("strRequestReturnPath") = strPath.Replace("/", "\")
 
                 If Session("gs_SettingPath") Is Nothing Then
