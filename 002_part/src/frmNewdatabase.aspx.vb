@@ -1148,12 +1148,12 @@ Public Class frmNewdatabase
         Dim lsSQLStr As String = ""
         Dim lsTmp As String = ""
         Dim lrsResult As OleDb.OleDbDataReader = Nothing
-        Dim lcmdCostPlus As OleDb.OleDbCommand = Nothing
+        Dim lcmdFilterSettings As OleDb.OleDbCommand = Nothing
         Dim lsNewPName As String = ""
 
         Try
-            lcmdCostPlus = New OleDb.OleDbCommand("SELECT ParamName FROM BQSTable WHERE ParamName LIKE '" & pLastyearPName & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
-            lrsResult = lcmdCostPlus.ExecuteReader()
+            lcmdFilterSettings = New OleDb.OleDbCommand("SELECT ParamName FROM BQSTable WHERE ParamName LIKE '" & pLastyearPName & "';", CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection))
+            lrsResult = lcmdFilterSettings.ExecuteReader()
             If lrsResult.HasRows = True Then
                 While lrsResult.Read
                     lsNewPName = Replace(lrsResult.Item("ParamName"), pCurrentYear - 1, pCurrentYear)
