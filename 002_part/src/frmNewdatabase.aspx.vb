@@ -460,14 +460,14 @@ Public Class frmNewdatabase
             If Session("DBMode").ToString.ToUpper <> "NEW" Then
                 If chkMigratePreviousFilterSettings.Checked = True Then
                     Dim lsCurrentYear As String = ""
-                    Dim liLastyear As Integer
+                    Dim liCurrentYear As Integer
 
                     lsCurrentYear = gf_ExecuteQueryScalar("SELECT VersionNum FROM Miscellaneous;", Session("cnGlobal"))
                     If lsCurrentYear <> "" Then
                         lsCurrentYear = lsCurrentYear.Substring(0, lsCurrentYear.IndexOf("."))
-                        liLastyear = 2000 + CInt(lsCurrentYear) - 1
+                        liCurrentYear = 2000 + CInt(lsCurrentYear) - 1
                     End If
-                    fp_MigrateFilterSettings("DORVEDOR" & (liLastyear - 1).ToString & "_%_%_FILTERS", liLastyear)
+                    fp_MigrateFilterSettings("DORVEDOR" & (liCurrentYear - 1).ToString & "_%_%_FILTERS", liCurrentYear)
 
                 End If
             End If
