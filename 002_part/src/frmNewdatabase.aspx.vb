@@ -459,13 +459,13 @@ Public Class frmNewdatabase
         Try
             If Session("DBMode").ToString.ToUpper <> "NEW" Then
                 If chkMigratePreviousFilterSettings.Checked = True Then
-                    Dim lsCurrentYear As String = ""
+                    Dim lsVersionNum As String = ""
                     Dim liCurrentYear As Integer
 
-                    lsCurrentYear = gf_ExecuteQueryScalar("SELECT VersionNum FROM Miscellaneous;", Session("cnGlobal"))
-                    If lsCurrentYear <> "" Then
-                        lsCurrentYear = lsCurrentYear.Substring(0, lsCurrentYear.IndexOf("."))
-                        liCurrentYear = 2000 + CInt(lsCurrentYear) - 1
+                    lsVersionNum = gf_ExecuteQueryScalar("SELECT VersionNum FROM Miscellaneous;", Session("cnGlobal"))
+                    If lsVersionNum <> "" Then
+                        lsVersionNum = lsVersionNum.Substring(0, lsVersionNum.IndexOf("."))
+                        liCurrentYear = 2000 + CInt(lsVersionNum) - 1
                     End If
                     fp_MigrateFilterSettings("DORVEDOR" & (liCurrentYear - 1).ToString & "_%_%_FILTERS", liCurrentYear)
 
