@@ -480,16 +480,16 @@ Public Class frmNewdatabase
     Private Sub fp_MigratePreviousVersionWebUsers()
 
         Try
-            Dim lsFilter As String = ""
+            Dim lsSQL As String = ""
 
-            lsFilter = "UPDATE WebUsers SET WebUsers.Misc1='WS2010E' WHERE WebUsers.Misc1 = 'WS09E';"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsFilter)
+            lsSQL = "UPDATE WebUsers SET WebUsers.Misc1='WS2010E' WHERE WebUsers.Misc1 = 'WS09E';"
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
 
-            lsFilter = "UPDATE WebUsers SET WebUsers.Misc1='WS2010P' WHERE WebUsers.Misc1 = 'WS09P';"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsFilter)
+            lsSQL = "UPDATE WebUsers SET WebUsers.Misc1='WS2010P' WHERE WebUsers.Misc1 = 'WS09P';"
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
 
-            lsFilter = "UPDATE WebUsers SET WebUsers.Misc1='WS2010B' WHERE WebUsers.Misc1 = 'WS09B';"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsFilter)
+            lsSQL = "UPDATE WebUsers SET WebUsers.Misc1='WS2010B' WHERE WebUsers.Misc1 = 'WS09B';"
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
 
         Catch ex As Exception
 
@@ -587,9 +587,9 @@ Public Class frmNewdatabase
         Try
 
             'first remove all report reports before importing new list
-            Dim lsFilter As String = "DELETE FROM ReportList WHERE isSystemReport = -1;"
+            Dim lsSQL As String = "DELETE FROM ReportList WHERE isSystemReport = -1;"
 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsFilter)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lsSQL)
 
             Dim llAdminData As DataSet = New DataSet
 
