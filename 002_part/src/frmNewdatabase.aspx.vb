@@ -499,79 +499,79 @@ Public Class frmNewdatabase
     End Sub
 
     Private Sub fp_SetDefaultInvoiceTemplates()
-        Dim lsFilter As String = ""
+        Dim lsTemplate As String = ""
         If RegionInfo.CurrentRegion.DisplayName.ToString.ToUpper = "UNITED STATES" Then
             Try
-                lsFilter = "Fixed Invoices\Fixed Invoice.rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_FIXEDINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice.rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_FIXEDINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HOURLYINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HOURLYINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HNTEINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HNTEINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MARKETINGINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MARKETINGINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_OVERHEADINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(acc sum).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_OVERHEADINV", lsTemplate, False, "")
 
-                lsFilter = "Fixed Invoices\Fixed Invoice.rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_PERCENTAGEINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice.rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_PERCENTAGEINV", lsTemplate, False, "")
 
-                lsFilter = "Fixed Invoices\Fixed Invoice.rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RECURRINGINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice.rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RECURRINGINV", lsTemplate, False, "")
 
-                lsFilter = "Fixed Invoices\Fixed Invoice.rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RNTEINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice.rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RNTEINV", lsTemplate, False, "")
 
-                lsFilter = "Manual Invoices\Manual Invoice.rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MANUALINV", lsFilter, False, "")
+                lsTemplate = "Manual Invoices\Manual Invoice.rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MANUALINV", lsTemplate, False, "")
 
-                lsFilter = "Joint Invoices\Joint Invoice.rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_JOINTINV", lsFilter, False, "")
+                lsTemplate = "Joint Invoices\Joint Invoice.rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_JOINTINV", lsTemplate, False, "")
 
-                lsFilter = "Cost Plus Invoices\Cost Plus(by emp title).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_COSTPLUSINV", lsFilter, False, "")
+                lsTemplate = "Cost Plus Invoices\Cost Plus(by emp title).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_COSTPLUSINV", lsTemplate, False, "")
 
             Catch ex As Exception
 
             End Try
         Else
             Try
-                lsFilter = "Fixed Invoices\Fixed Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_FIXEDINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_FIXEDINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HOURLYINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HOURLYINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HNTEINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_HNTEINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MARKETINGINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MARKETINGINV", lsTemplate, False, "")
 
-                lsFilter = "Hourly Invoices\Hourly Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_OVERHEADINV", lsFilter, False, "")
+                lsTemplate = "Hourly Invoices\Hourly Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_OVERHEADINV", lsTemplate, False, "")
 
-                lsFilter = "Fixed Invoices\Fixed Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_PERCENTAGEINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_PERCENTAGEINV", lsTemplate, False, "")
 
-                lsFilter = "Fixed Invoices\Fixed Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RECURRINGINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RECURRINGINV", lsTemplate, False, "")
 
-                lsFilter = "Fixed Invoices\Fixed Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RNTEINV", lsFilter, False, "")
+                lsTemplate = "Fixed Invoices\Fixed Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_RNTEINV", lsTemplate, False, "")
 
-                lsFilter = "Manual Invoices\Manual Invoice(GST).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MANUALINV", lsFilter, False, "")
+                lsTemplate = "Manual Invoices\Manual Invoice(GST).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_MANUALINV", lsTemplate, False, "")
 
-                lsFilter = "Joint Invoices\Joint Invoice.rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_JOINTINV", lsFilter, False, "")
+                lsTemplate = "Joint Invoices\Joint Invoice.rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_JOINTINV", lsTemplate, False, "")
 
-                lsFilter = "Cost Plus Invoices\Cost Plus(by emp title).rpc"
-                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_COSTPLUSINV", lsFilter, False, "")
+                lsTemplate = "Cost Plus Invoices\Cost Plus(by emp title).rpc"
+                gf_WriteSettingsMain(CType(Session("cnGlobal"), OleDb.OleDbConnection), "REPORTS_COSTPLUSINV", lsTemplate, False, "")
 
             Catch ex As Exception
 
