@@ -101,7 +101,7 @@ Partial Public Module ControlHoursChecker
                             strMessage = "Web Suite encountered problem when trying to open your database.<BR><BR>"
                             strDesc = ""
                             If HttpContext.Current.Session("gs_ConnectString") <> "" Then
-                                If CType(HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper(), String) = "JET" Then
+                                If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper() = "JET" Then
                                     If HttpContext.Current.Session("Password") <> "" Then
                                         strDesc = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
                                     End If
@@ -132,7 +132,7 @@ Partial Public Module ControlHoursChecker
                         strMessage = "Web Suite encountered problem when trying to open your database.<BR><BR>"
                         strDesc = ""
                         If HttpContext.Current.Session("gs_ConnectString") <> "" Then
-                            If CType(HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper(), String) = "JET" Then
+                            If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper() = "JET" Then
                                 If HttpContext.Current.Session("Password") <> "" Then
                                     strDesc = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
                                 End If
@@ -209,7 +209,7 @@ Partial Public Module ControlHoursChecker
                     strMessage = "Web Suite encountered problem when trying to open your database.<BR><BR>"
                     strDesc = ""
                     If HttpContext.Current.Session("gs_ConnectString") <> "" Then
-                        If CType(HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper(), String) = "JET" Then
+                        If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper() = "JET" Then
                             If HttpContext.Current.Session("Password") <> "" Then
                                 strDesc = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
                             End If
@@ -231,7 +231,7 @@ Partial Public Module ControlHoursChecker
                     strMessage = "Web Suite encountered problem when trying to open your database.<BR><BR>"
                     strDesc = ""
                     If HttpContext.Current.Session("gs_ConnectString") <> "" Then
-                        If CType(HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper(), String) = "JET" Then
+                        If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper() = "JET" Then
                             If HttpContext.Current.Session("Password") <> "" Then
                                 strDesc = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
                             End If

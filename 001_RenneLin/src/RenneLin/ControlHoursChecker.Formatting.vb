@@ -340,14 +340,14 @@ Partial Public Module ControlHoursChecker
 
         ' Example: with "." and 2 currency digits, NumberFormat becomes "0.00", and with a "$"
         ' symbol CurrencyFormat becomes "$0.00".
-        HttpContext.Current.Session("NumberFormat") = CType("0", [String]) & HttpContext.Current.Session("currencyDecimalSeparator")
+        HttpContext.Current.Session("NumberFormat") = "0" & HttpContext.Current.Session("currencyDecimalSeparator")
 
         For I As Short = 0 To CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits - 1
             HttpContext.Current.Session("NumberFormat") &= "0"
         Next
 
 
-        HttpContext.Current.Session("CurrencyFormat") = CType(CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol, [String]) & HttpContext.Current.Session("NumberFormat")
+        HttpContext.Current.Session("CurrencyFormat") = CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol & HttpContext.Current.Session("NumberFormat")
 
         ''//Add the Short Date and Short Time formats to the Short DateTimePattern
         ''//so that they can be used to set the Date Textboxes.
