@@ -22,8 +22,7 @@ Partial Public Module ControlHoursChecker
 
             Dim oleData As OleDbCommand = Nothing
             If pDate = "" Then
-                Dim WorkingDate As Date = Today
-                pDate = WorkingDate.ToString
+                pDate = Today.ToString
             End If
 
             Dim SQLText As String = "SELECT SUM(Units) as Hours, Min(StartDate) as mStartDate, " & _
