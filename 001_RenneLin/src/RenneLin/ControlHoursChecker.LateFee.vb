@@ -31,7 +31,7 @@ Namespace RenneLin
 
             Dim lProject As String = ""
             Dim lSQLStmt As String = ""
-            Dim lDraft As String = ""
+            Dim lIsLateFeeInvoice As String = ""
             Dim lLastInvNum As String
 
             'get invoice date  from pTransactionID
@@ -73,9 +73,9 @@ Namespace RenneLin
                     lInvoiceNum = lTrans.Rows(0).Item("TransactionInvNum") & ""
                     lProject = lTrans.Rows(0).Item("ProjectID") & ""
                     If Not IsDBNull(lTrans.Rows(0).Item("IsLateFeeInvoice")) Then
-                        lDraft = CInt(lTrans.Rows(0).Item("IsLateFeeInvoice"))
+                        lIsLateFeeInvoice = CInt(lTrans.Rows(0).Item("IsLateFeeInvoice"))
                     Else
-                        lDraft = "0"
+                        lIsLateFeeInvoice = "0"
                     End If
                 End If
             End If
@@ -85,7 +85,7 @@ Namespace RenneLin
 
             ' A transaction that is itself a late-fee invoice (nonzero IsLateFeeInvoice) gets no
             ' fee, so fees are never charged on fees.
-            If lDraft <> "0" Then
+            If lIsLateFeeInvoice <> "0" Then
                 Return "0"
 
             ElseIf lDate = "01/01/1900" Or lInvoiceNum = "" Or lProject = "" Then
