@@ -31,16 +31,14 @@ Namespace RenneLin
                 Dim ls_tmpDDtop As String = ddDay.Style("top")
                 Dim ls_tmpMMleft As String = ddMonth.Style("left")
                 Dim ls_tmpMMtop As String = ddMonth.Style("top")
-                ' This holds the month list's tab index and the next line holds the day list's.
-                ' The assignments below therefore exchange the two indexes.
-                Dim ls_tmpDDTabIndex As String = ddMonth.TabIndex
-                Dim ls_tmpMMTabIndex As String = ddDay.TabIndex
+                Dim ls_tmpMMTabIndex As String = ddMonth.TabIndex
+                Dim ls_tmpDDTabIndex As String = ddDay.TabIndex
                 ddDay.Style("left") = ls_tmpMMleft
                 ddDay.Style("top") = ls_tmpMMtop
                 ddMonth.Style("left") = ls_tmpDDLeft
                 ddMonth.Style("top") = ls_tmpDDtop
-                ddMonth.TabIndex = ls_tmpMMTabIndex
-                ddDay.TabIndex = ls_tmpDDTabIndex
+                ddMonth.TabIndex = ls_tmpDDTabIndex
+                ddDay.TabIndex = ls_tmpMMTabIndex
             End If
         End Sub
         ''' <summary>
