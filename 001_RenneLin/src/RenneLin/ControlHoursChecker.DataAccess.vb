@@ -254,10 +254,10 @@ Partial Public Module ControlHoursChecker
     End Sub
 
     Public Sub gp_DeleteAttachedFiles(ByVal pLinkRecordID As String, ByVal pModuleName As String, ByVal pEntryType As FileAttachmentEntryType)
-        'Removes the record's links from LinkedFiles; entry types 1, 2, 7-10, 16-18 link by GUID (see gf_GetLinkFilesCount)
+        'Removes the record's links from LinkedFiles; the entry types listed link by GUID (see gf_GetLinkFilesCount)
         Dim oID As Object = pLinkRecordID
         Dim guidID As Guid
-        If Array.IndexOf(New Integer() {1, 2, 7, 8, 9, 10, 16, 17, 18}, CInt(pEntryType)) >= 0 AndAlso Guid.TryParse(pLinkRecordID, guidID) Then oID = guidID
+        If Array.IndexOf(New Integer() {FileAttachmentEntryType.ExpenseLog, FileAttachmentEntryType.TimeEntry, FileAttachmentEntryType.VendorBill, FileAttachmentEntryType.Purchase_Order, FileAttachmentEntryType.Invoice, FileAttachmentEntryType.Payment, FileAttachmentEntryType.Messaging, FileAttachmentEntryType.ProjectJournal, FileAttachmentEntryType.PTO}, CInt(pEntryType)) >= 0 AndAlso Guid.TryParse(pLinkRecordID, guidID) Then oID = guidID
         Using cmd As OleDbCommand = lf_Command(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "DELETE FROM LinkedFiles WHERE EntryType = ? AND LinkedRecordID = ?", CInt(pEntryType), oID)
             cmd.ExecuteNonQuery()
         End Using

@@ -44,10 +44,9 @@ Partial Public Module ControlHoursChecker
         Try
             If pLinkRecordID.Trim() <> "" Then
                 Select Case pEntryType
-                    ' These entry types (ExpenseLog, TimeEntry, VendorBill, Purchase_Order,
-                    ' Invoice, Payment, Messaging, ProjectJournal, PTO) link by GUID. Jet needs a
-                    ' {guid {...}} literal, while other providers compare braced text.
-                    Case 1, 2, 7, 8, 9, 10, 16, 17, 18
+                    ' These entry types link by GUID. Jet needs a {guid {...}} literal, while
+                    ' other providers compare braced text.
+                    Case FileAttachmentEntryType.ExpenseLog, FileAttachmentEntryType.TimeEntry, FileAttachmentEntryType.VendorBill, FileAttachmentEntryType.Purchase_Order, FileAttachmentEntryType.Invoice, FileAttachmentEntryType.Payment, FileAttachmentEntryType.Messaging, FileAttachmentEntryType.ProjectJournal, FileAttachmentEntryType.PTO
                         If UCase(HttpContext.Current.Session("gs_DataProvider")) = "JET" Then
                             Dim guidLinkRecordID As Guid
                             If Not Guid.TryParse(pLinkRecordID.Trim(), guidLinkRecordID) Then
