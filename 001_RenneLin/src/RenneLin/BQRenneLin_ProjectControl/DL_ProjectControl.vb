@@ -40,22 +40,22 @@ Public Class DL_ProjectControl : Inherits Variables_ProjectControl
     Public WriteOnly Property ControlType() As RenneLin.BQENUMS.DORVEDOR_ProjectControlType
         Set(ByVal value As RenneLin.BQENUMS.DORVEDOR_ProjectControlType)
             If (value = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Employee) Then
-                _ControlType = 1
+                _ControlType = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Employee
             ElseIf (value = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Activity) Then
-                _ControlType = 2
+                _ControlType = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Activity
             ElseIf (value = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Expense) Then
-                _ControlType = 3
+                _ControlType = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Expense
             End If
         End Set
     End Property
     Public WriteOnly Property EControlType() As RenneLin.BQENUMS.DORVEDOR_EmployeeControlType
         Set(ByVal value As RenneLin.BQENUMS.DORVEDOR_EmployeeControlType)
             If (value = RenneLin.BQENUMS.DORVEDOR_EmployeeControlType.Project) Then
-                _EControlType = 1
+                _EControlType = RenneLin.BQENUMS.DORVEDOR_EmployeeControlType.Project
             ElseIf (value = RenneLin.BQENUMS.DORVEDOR_EmployeeControlType.Activity) Then
-                _EControlType = 2
+                _EControlType = RenneLin.BQENUMS.DORVEDOR_EmployeeControlType.Activity
             ElseIf (value = RenneLin.BQENUMS.DORVEDOR_EmployeeControlType.Expense) Then
-                _EControlType = 3
+                _EControlType = RenneLin.BQENUMS.DORVEDOR_EmployeeControlType.Expense
             End If
         End Set
     End Property
