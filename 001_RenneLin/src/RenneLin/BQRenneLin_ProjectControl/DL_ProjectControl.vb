@@ -425,7 +425,7 @@ ByVal pSecurityItem As Int16, ByVal pValue As Int16, ByVal EmpID As String) As B
             Dim dtSecurity As New DataTable
             Dim sql_sec = "SELECT * FROM SecurityTable Where EmployeeID = '" & Replace(EmpID, "'", "''") & "';"
             dtSecurity = ControlHoursChecker.gf_GetDataTable2(pcnGlobal, sql_sec)
-            Dim lTotalSecurityModulesAllowed As Int16 = 54
+            Dim lTotalSecurityModulesAllowed As Int16 = GI_TOTAL_SEC_MODULES
 
             Dim rows() As DataRow = (dtSecurity.Select("ModuleID=" & pModuleID))
             If rows.Length > 0 Then
@@ -469,7 +469,7 @@ ByVal pSecurityItem As Int16, ByVal pValue As Int16, ByVal EmpID As String) As B
 
             itucatuDataAdapter.Fill(itucatuDataSet, "Security")
 
-            Dim lTotalSecurityModulesAllowed As Int16 = 54
+            Dim lTotalSecurityModulesAllowed As Int16 = GI_TOTAL_SEC_MODULES
 
             Dim rows() As DataRow = (itucatuDataSet.Tables("Security").Select("ModuleID=" & pModuleID))
             If rows.Length > 0 Then
