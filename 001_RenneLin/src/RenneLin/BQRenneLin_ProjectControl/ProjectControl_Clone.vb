@@ -194,7 +194,7 @@ Public Class ProjectControl_Clone
         Dim lb_result As Boolean
 
         ' The count query filters on _EControlType, so the type is set before counting.
-        _EControlType = 1
+        _EControlType = BQENUMS.DORVEDOR_EmployeeControlType.Project
         Dim li_num As Integer = EmployeeHasEmployeeControlItems()
         If li_num <= 0 Then Exit Function
 
@@ -256,7 +256,7 @@ Public Class ProjectControl_Clone
 
         Dim lb_result As Boolean
 
-        _ControlType = 1
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Employee
         Dim li_num As Integer = ProjectHasProjectControlItems()
         If li_num <= 0 Then Exit Function
 
@@ -296,7 +296,7 @@ Public Class ProjectControl_Clone
 
         Dim lb_result As Boolean
 
-        _ControlType = 2
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Activity
         Dim li_num As Integer = ProjectHasProjectControlItems()
         If li_num <= 0 Then Exit Function
 
@@ -340,7 +340,7 @@ Public Class ProjectControl_Clone
 
         Dim lb_result As Boolean
 
-        _EControlType = 2
+        _EControlType = BQENUMS.DORVEDOR_EmployeeControlType.Activity
         Dim li_num As Integer = EmployeeHasEmployeeControlItems()
         If li_num <= 0 Then Exit Function
 
@@ -383,7 +383,7 @@ Public Class ProjectControl_Clone
 
         Dim lb_result As Boolean
 
-        _ControlType = 3
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Expense
         Dim li_num As Integer = ProjectHasProjectControlItems()
         If li_num <= 0 Then Exit Function
 
@@ -426,7 +426,7 @@ Public Class ProjectControl_Clone
 
         Dim lb_result As Boolean
 
-        _EControlType = 3
+        _EControlType = BQENUMS.DORVEDOR_EmployeeControlType.Expense
         Dim li_num As Integer = EmployeeHasEmployeeControlItems()
         If li_num <= 0 Then Exit Function
 
@@ -493,7 +493,7 @@ Public Class ProjectControl_Clone
         End If
 
 
-        _ControlType = 1                'Employees
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Employee
         Dim li_num As Integer = ProjectHasProjectControlItems()
         Dim li_TotalItems As Integer
 
@@ -530,7 +530,7 @@ Public Class ProjectControl_Clone
         End If
 
         _ProjectID = m_ProjID
-        _ControlType = 2                'Activities
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Activity
         li_num = ProjectHasProjectControlItems()
         If li_num > 0 Then
             If Me.GetProjectControlActivities Then
@@ -553,7 +553,7 @@ Public Class ProjectControl_Clone
         End If
 
         _ProjectID = m_ProjID
-        _ControlType = 3
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Expense
         li_num = ProjectHasProjectControlItems()
         ' Expenses are the last section, so leaving here only skips the expense copy.
         If li_num <= 0 Then Exit Sub
@@ -599,7 +599,7 @@ Public Class ProjectControl_Clone
         End If
 
 
-        _EControlType = 1
+        _EControlType = BQENUMS.DORVEDOR_EmployeeControlType.Project
         Dim li_num As Integer = EmployeeHasEmployeeControlItems()
         Dim li_TotalItems As Integer
 
@@ -634,7 +634,7 @@ Public Class ProjectControl_Clone
         End If
 
         _EmployeeID = m_EmployeeID
-        _ControlType = 2
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Activity
         li_num = EmployeeHasEmployeeControlItems()
         If li_num >= 0 Then
             ' GetEmployeeControlActivities sets _EControlType to 2 itself and returns False when
@@ -654,8 +654,8 @@ Public Class ProjectControl_Clone
         End If
 
         _EmployeeID = m_EmployeeID
-        _ControlType = 3
-        _EControlType = 3
+        _ControlType = BQENUMS.DORVEDOR_ProjectControlType.Expense
+        _EControlType = BQENUMS.DORVEDOR_EmployeeControlType.Expense
         li_num = EmployeeHasEmployeeControlItems()
         If li_num > 0 Then
             If Me.GetEmployeeControlExpenses Then

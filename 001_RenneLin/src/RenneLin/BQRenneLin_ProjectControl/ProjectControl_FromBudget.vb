@@ -277,7 +277,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
                     ' When the array is Nothing, count stays 0 and the loop runs zero times.
                     For i = 0 To count - 1
                         MyBase._ProjectID = MyBase._ProjectID
-                        MyBase._ControlType = 1
+                        MyBase._ControlType = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Employee
                         MyBase._ControlID = arrEmployees(i)
                         ' InsertPCItem reads the base fields set just above, so they must be
                         ' assigned before each call.
@@ -306,7 +306,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
                     End If
                     For i = 0 To count - 1
                         MyBase._ProjectID = MyBase._ProjectID
-                        MyBase._ControlType = 2
+                        MyBase._ControlType = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Activity
                         MyBase._ControlID = arrActivities(i, 0)
                         MyBase._Billable = arrActivities(i, 1)
                         MyBase.InsertPCItem()
@@ -330,7 +330,7 @@ Namespace RenneLin.BQRenneLin_ProjectControl
                     End If
                     For i = 0 To count - 1
                         MyBase._ProjectID = MyBase._ProjectID
-                        MyBase._ControlType = 3
+                        MyBase._ControlType = RenneLin.BQENUMS.DORVEDOR_ProjectControlType.Expense
                         MyBase._ControlID = arrExpenses(i, 0)
                         MyBase._Billable = arrExpenses(i, 1)
                         MyBase.InsertPCItem()
