@@ -187,7 +187,7 @@ Public Class ProjectControl_Clone
 
     End Function
 
-    Private Function GetEmployeeControlEmployees() As Boolean
+    Private Function GetEmployeeControlProjects() As Boolean
 
         Dim li_Count As Integer
 
@@ -201,7 +201,7 @@ Public Class ProjectControl_Clone
         ' The array gets exactly one slot per counted row.
         ReDim m_PcEmployees(li_num - 1)
 
-        m_Query = "SELECT ControlID FROM EmployeeControl WHERE (EmployeeID='" & Replace(_EmployeeID, "'", "''") & "' AND ControlType=" & _EControlType & ")"    'Employees
+        m_Query = "SELECT ControlID FROM EmployeeControl WHERE (EmployeeID='" & Replace(_EmployeeID, "'", "''") & "' AND ControlType=" & _EControlType & ")"    'Projects
         oledbCmd.CommandText = m_Query
 
         Dim objReader As OleDbDataReader
@@ -605,7 +605,7 @@ Public Class ProjectControl_Clone
 
         ' EmployeeHasEmployeeControlItems never returns a negative value, so this block always
         ' runs. A requested overwrite delete therefore happens even when the source has no
-        ' employee items. In that case GetEmployeeControlEmployees returns False and nothing is
+        ' project items. In that case GetEmployeeControlProjects returns False and nothing is
         ' inserted.
         If li_num >= 0 Then
             'Delete all project items for this group
@@ -616,7 +616,7 @@ Public Class ProjectControl_Clone
                 Next
             End If
 
-            If Me.GetEmployeeControlEmployees Then
+            If Me.GetEmployeeControlProjects Then
                 li_TotalItems = m_PcEmployees.Length
 
                 Dim li_TotalItemsCurrent As Integer
