@@ -233,7 +233,7 @@ Partial Public Class Budget
                     ' decides the values.
                     sSql = "Select ExpID,ExpCost,Amount,EmployeeID,FSExpMarkup,EGID,XGID,Tax1_Rate,Tax2_Rate,Tax3_Rate from FeeScheduleDetailExp where FSExpID = '" & ddEFS.SelectedValue.Replace("'", "''") & "' order by ExpID desc"
                     _dataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), sSql, 1, 10, Session("MaximumRecords"), True)
-                    Dim expID, SFS, EFS, EmpID, ExpMarkup, EGID, XGid, tax1, tax2, tax3 As String
+                    Dim expID, ExpCost, Amount, EmpID, ExpMarkup, EGID, XGid, tax1, tax2, tax3 As String
 
                     Dim rowcount As Integer
                     rowcount = _dataTable.Rows.Count
@@ -242,10 +242,9 @@ Partial Public Class Budget
                         iRowCount = 0
                         While iRowCount < rowcount
                             expID = _dataTable.Rows(iRowCount)(0).ToString.Trim
-                            ' SFS holds the schedule's ExpCost column, which becomes the line
-                            ' cost. EFS holds its Amount column.
-                            SFS = _dataTable.Rows(iRowCount)(1).ToString
-                            EFS = _dataTable.Rows(iRowCount)(2).ToString
+                            ' The schedule's ExpCost becomes the line cost.
+                            ExpCost = _dataTable.Rows(iRowCount)(1).ToString
+                            Amount = _dataTable.Rows(iRowCount)(2).ToString
                             EmpID = _dataTable.Rows(iRowCount)(3).ToString.Trim
                             ExpMarkup = _dataTable.Rows(iRowCount)(4).ToString
                             EGID = _dataTable.Rows(iRowCount)(5).ToString.Trim
@@ -272,7 +271,7 @@ Partial Public Class Budget
                             ' Same matching rule as for activities, with ExpenseGroupDetail
                             ' standing in for the activity group.
                             If (IIf((EmpID = "") = True, bLabExpFeeExists, bEmpExpFeeExists) And (expID = txtExp.Text.Trim Or gf_ExecuteQueryScalar("Select count(*) from ExpenseGroupDetail where XGID= '" & XGid.Replace("'", "''") & "' and ExpID='" & txtExp.Text.Trim.Replace("'", "''") & "'", Session("cnGlobal")) > 0)) Or (EGID = ddEmpGroupId.SelectedValue And (Not EGID = "") And expID = txtExp.Text.Trim) Then
-                                txtCost.Text = SFS
+                                txtCost.Text = ExpCost
                                 txtMU.Text = ExpMarkup
                                 txtTax1.Text = tax1
                                 txtTax2.Text = tax2
