@@ -505,7 +505,7 @@ Partial Public Class Budget
             Dim iFileCount As Integer = 0
 
             'check the file linking n throw msg
-            ControlHoursChecker.gf_GetLinkFilesCount(13, Me.ViewState("budgIdSelItem"), iFileCount)
+            ControlHoursChecker.gf_GetLinkFilesCount(FileAttachmentEntryType.Budget, Me.ViewState("budgIdSelItem"), iFileCount)
 
             ' The warning is shown only when at least one file is linked to the budget's display
             ' text.

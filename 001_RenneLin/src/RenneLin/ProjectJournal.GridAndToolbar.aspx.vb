@@ -245,7 +245,7 @@ Partial Public Class ProjectJournal
             Dim lscount As String
             Dim LinkedFiles As Integer
 
-            lscount = gf_GetLinkFilesCount(17, CStr(grdProjectJournal.SelectedItem.Cells(1).Text), LinkedFiles)
+            lscount = gf_GetLinkFilesCount(FileAttachmentEntryType.ProjectJournal, CStr(grdProjectJournal.SelectedItem.Cells(1).Text), LinkedFiles)
             cmdLinkFile.ToolTip = lscount
             lnkLinkFile.ToolTip = lscount
 
