@@ -135,11 +135,11 @@ Partial Public Class Budget
         ' The choice is read from CommandArgument, not CommandName, so the row buttons must carry
         ' "SelectRow" or "DeleteRow" as their argument. DataGrid raises ItemCommand before
         ' SelectedIndexChanged, so this flag is set before the selected row is loaded.
-        Dim commandName As String = e.CommandArgument.ToString()
-        If commandName = "SelectRow" Then
+        Dim commandArgument As String = e.CommandArgument.ToString()
+        If commandArgument = "SelectRow" Then
             ' The flag stays in ViewState across postbacks until another row command replaces it.
             ViewState("ActionSrvc") = "Select"
-        ElseIf commandName = "DeleteRow" Then
+        ElseIf commandArgument = "DeleteRow" Then
             ViewState("ActionSrvc") = "Delete"
         End If
 
