@@ -54,8 +54,7 @@ Namespace RenneLin
                         'Check to see that any custom validated fields have content
                         If gf_ValidateCustomFields(TxtOther1, TxtOther2, TxtOther3, ViewState("Other1TypeBudgetActivity"), ViewState("Other2TypeBudgetActivity"), ViewState("Other3TypeBudgetActivity"), Page, False) = False Then Exit Sub
 
-                        Dim BAGuid As Guid = Guid.NewGuid()
-                        Dim BAGuidString As String = BAGuid.ToString()
+                        Dim BAGuidString As String = Guid.NewGuid().ToString()
 
                         'If any of the cost rate text box has no values, fill it with a 0
                         If txtTax1.Text = "" Then
@@ -139,8 +138,7 @@ Namespace RenneLin
                         'Check to see that any custom validated fields have content
                         If gf_ValidateCustomFields(TxtOther1, TxtOther2, TxtOther3, ViewState("Other1TypeBudgetExpense"), ViewState("Other2TypeBudgetExpense"), ViewState("Other3TypeBudgetExpense"), Page, False) = False Then Exit Sub
 
-                        Dim BEGuid As Guid = Guid.NewGuid()
-                        Dim BEGuidString As String = BEGuid.ToString()
+                        Dim BEGuidString As String = Guid.NewGuid().ToString()
 
                         Try
                             'If any of the cost rate text box has no values, fill it with a 0

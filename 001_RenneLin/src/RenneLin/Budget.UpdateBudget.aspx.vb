@@ -296,8 +296,7 @@ Partial Public Class Budget
 
             ' The sum is taken after both grids are reloaded. Example: labour 1200 + misc 50 +
             ' expense 300 = 1550, shown in currency format.
-            Dim totalSum As Double = totalLab + CDbl(txtMiscAmt.Text) + totalExp
-            txtTotal.Text = Format(totalSum, "currency")
+            txtTotal.Text = Format(totalLab + CDbl(txtMiscAmt.Text) + totalExp, "currency")
 
             txtMiscAmt.Text = Format(txtMiscAmt.Text, "currency")
 
