@@ -385,7 +385,7 @@ Partial Public Class Budget
                         Dim iIndex As Short
 
                         Dim sEmpID As String
-                        Dim sActID As String
+                        Dim sExpID As String
                         Dim sCost As String
                         Dim sAmount As String
                         Dim sAGID As String
@@ -400,9 +400,8 @@ Partial Public Class Budget
 
 
                             ' The columns are read by position, so the SELECT list order above
-                            ' must not change. The first column is ExpID even though it lands in
-                            ' sActID.
-                            sActID = _dataTable.Rows(iIndex)(0).ToString.Trim
+                            ' must not change.
+                            sExpID = _dataTable.Rows(iIndex)(0).ToString.Trim
                             sCost = _dataTable.Rows(iIndex)(1).ToString
                             sAmount = _dataTable.Rows(iIndex)(2).ToString
                             sEmpID = _dataTable.Rows(iIndex)(3).ToString.Trim
