@@ -74,10 +74,10 @@ Partial Public Class Budget
                         Exit Sub
                     End If
 
-                    Dim ActivityId As String
+                    Dim BAID As String
                     ' Requires a selected row in gridService. With no selection, SelectedItem is
                     ' Nothing and the method ends in the outer Catch without saving the line.
-                    ActivityId = gridService.SelectedItem.Cells(0).Text
+                    BAID = gridService.SelectedItem.Cells(0).Text
 
                     ' Blank tax boxes are written back as 0, so the value is converted as a number
                     ' and the page shows 0 after the postback.
@@ -175,7 +175,7 @@ Partial Public Class Budget
                     cmd.Parameters.AddWithValue("@BAMemo", ControlHoursChecker.gf_CleanString(txtBudget_ItemMemo.Text.Trim))
                     ' The key is sent in braces, "{" + id + "}", the string form of a GUID. The
                     ' first cell of the selected row holds the bare id.
-                    cmd.Parameters.AddWithValue("@BAID", "{" & ActivityId & "}")
+                    cmd.Parameters.AddWithValue("@BAID", "{" & BAID & "}")
                     cmd.ExecuteNonQuery()
 
                 ElseIf Session("BudgetMode") = "Edit Expense" Then
@@ -185,10 +185,10 @@ Partial Public Class Budget
                         Exit Sub
                     End If
 
-                    Dim ExpId As String
+                    Dim BEID As String
                     ' Same rule for GridExpense: a row must be selected and its first cell is the
                     ' BEID.
-                    ExpId = GridExpense.SelectedItem.Cells(0).Text
+                    BEID = GridExpense.SelectedItem.Cells(0).Text
 
                     If txtExp.Text.Trim = "" And ddXGID.SelectedValue = "" Then
                         sErrorText = "You must enter a value for either " & Session("EC_CustomLabel") & "ID or " & Session("EC_CustomLabel") & " GroupID"
@@ -281,7 +281,7 @@ Partial Public Class Budget
                         cmd.Parameters.AddWithValue("@PercentComplete", fp_ToUSNumber(txtDone.Text))
                     End If
                     cmd.Parameters.AddWithValue("@BEMemo", ControlHoursChecker.gf_CleanString(txtBudget_ItemMemo.Text.Trim))
-                    cmd.Parameters.AddWithValue("@BEID", "{" & ExpId & "}")
+                    cmd.Parameters.AddWithValue("@BEID", "{" & BEID & "}")
                     cmd.ExecuteNonQuery()
 
                 End If
