@@ -245,7 +245,7 @@ Partial Public Class ProjectJournal
             Dim lscount As String
             Dim LinkedFiles As Integer
 
-            lscount = gf_GetLinkFilesCount(FileAttachmentEntryType.ProjectJournal, CStr(grdProjectJournal.SelectedItem.Cells(1).Text), LinkedFiles)
+            lscount = gf_GetLinkFilesCount(FileAttachmentEntryType.ProjectJournal, grdProjectJournal.SelectedItem.Cells(1).Text, LinkedFiles)
             cmdLinkFile.ToolTip = lscount
             lnkLinkFile.ToolTip = lscount
 
@@ -287,7 +287,7 @@ Partial Public Class ProjectJournal
 
             cmdSave.Enabled = Session("AllowAddNew_ProjectJournal")
             lnkSave.Enabled = Session("AllowAddNew_ProjectJournal")
-            If CStr(ddViewBy.SelectedValue.ToUpper) = "PROJECT" Then
+            If ddViewBy.SelectedValue.ToUpper = "PROJECT" Then
                 txtProjID.Text = txtProjectID.Text.Trim
             End If
 

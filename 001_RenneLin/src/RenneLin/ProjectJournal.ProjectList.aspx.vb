@@ -285,7 +285,7 @@ Partial Public Class ProjectJournal
             ' view-by index. Anything shorter, including the "0" default, leaves every control as
             ' it is. Because of this format, a saved project ID cannot contain a comma.
             If UBound(astr) > 6 Then
-                Me.txtProjectID.Text = CType(astr(0), String)
+                Me.txtProjectID.Text = astr(0)
                 Me.ddJournalType.SelectedIndex = CType(astr(1), Integer)
                 Me.ddPeriod.SelectedIndex = CType(astr(2), Integer)
                 Me.ddRows.SelectedIndex = CType(astr(3), Integer)

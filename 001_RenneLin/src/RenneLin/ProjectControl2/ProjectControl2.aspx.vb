@@ -380,7 +380,7 @@ Partial Class Project_ProjectControl2
     Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
 
         If txtProject.Text <> "" Then
-            Session("UseProjectCtrl") = gf_IsProjectControlON(CStr(txtProject.Text.Trim), CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            Session("UseProjectCtrl") = gf_IsProjectControlON(txtProject.Text.Trim, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         End If
 
         txtEmployee.Attributes.Add("onkeyup", "javascript:GetItemsPC(this,event,'ProjCtrl2EV',true)")
@@ -867,7 +867,7 @@ Partial Class Project_ProjectControl2
         Dim prjctrl2EVCountQuery, prjctrl2EVQuery As String
         prjctrl2EVCountQuery = "" : prjctrl2EVQuery = ""
 
-        If txtProject.Text.Trim <> String.Empty AndAlso gf_IsProjectControlON(CStr(txtProject.Text.Trim), CType(Session("cnGlobal"), OleDb.OleDbConnection)) Then
+        If txtProject.Text.Trim <> String.Empty AndAlso gf_IsProjectControlON(txtProject.Text.Trim, CType(Session("cnGlobal"), OleDb.OleDbConnection)) Then
             prjctrl2EVCountQuery = "SELECT Count(*) FROM ProjectControl WHERE ControlType= 1 AND ProjectID ='" & txtProject.Text.Trim.Replace("'", "''") & "'"
             prjctrl2EVCount = gf_ExecuteQueryScalar(prjctrl2EVCountQuery, CType(Session("cnGlobal"), OleDb.OleDbConnection))
         Else
