@@ -169,7 +169,7 @@ Partial Public Class MoreReports
             End If
         End If
         Dim ls_DateFilter As String = "PV"
-        Dim ls_ErrorMsg As String = gp_PrintReportNET(ls_DateFilter, ls_ReportFile, filterString, CShort(0), lsa_GroupFField, lsa_DescGroupFField, "", lb_Append, "", False, lo_Filters)
+        Dim ls_ErrorMsg As String = gp_PrintReportNET(ls_DateFilter, ls_ReportFile, filterString, 0, lsa_GroupFField, lsa_DescGroupFField, "", lb_Append, "", False, lo_Filters)
         If Not ls_ErrorMsg = "" Then
             If Not ls_ErrorMsg = "False" Then
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & ls_ErrorMsg & "' ); </script>")
@@ -198,7 +198,7 @@ Partial Public Class MoreReports
                 Else
                     ls_FinalStr = ls_FilterStr
                 End If
-                fs_DateField = CShort(-1)
+                fs_DateField = -1
             End If
         End If
         'Filter by Date (2)
@@ -211,7 +211,7 @@ Partial Public Class MoreReports
                 Else
                     ls_FinalStr = ls_FilterStr
                 End If
-                fs_DateField = CShort(-1)
+                fs_DateField = -1
             End If
         End If
 
@@ -226,7 +226,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 3
@@ -237,7 +237,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatables
@@ -256,7 +256,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 4
@@ -267,7 +267,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable
@@ -286,7 +286,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 5
@@ -297,7 +297,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable 
@@ -316,7 +316,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 6
@@ -327,7 +327,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable 
@@ -348,7 +348,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             Else '- the discrete option is set, create temporary datatable
                 fp_MakeGroupDiscreteDataTable("Discrete", "7")
@@ -360,7 +360,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable
@@ -380,7 +380,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             Else '- the discrete option is set, create temporary datatable
                 fp_MakeGroupDiscreteDataTable("Discrete", "8")
@@ -392,7 +392,7 @@ Partial Public Class MoreReports
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = CShort(-1)
+                    fs_DateField = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable
