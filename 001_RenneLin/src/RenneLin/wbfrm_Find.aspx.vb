@@ -613,7 +613,6 @@ Partial Public Class Wbfrm_Find
     End Sub
     Private Function ff_FilterAll(ByVal tablewanted As String, ByVal ValToFind As String, ByVal matchtype As String) As String
         Dim ls_criteria As String = String.Empty
-        Dim ls_WhereClause As String = String.Empty
         Dim sSQL As String = String.Empty
         Dim tblName As String = ""
         Dim colType As Type
@@ -764,11 +763,9 @@ Partial Public Class Wbfrm_Find
             'Test for more than 1150 characters
             If Len(ls_mySearch) > 1149 Then Exit For
         Next
-        ls_WhereClause = ls_mySearch
-        Return ls_WhereClause
+        Return ls_mySearch
     End Function
     Private Function ff_MakeSQLCompatible(ByVal tablewanted As String, ByVal FieldName As String, ByVal ValToFind As String, ByVal matchtype As String) As String
-        Dim ls_FullClause As String = String.Empty
         Dim strName As String = String.Empty
         Dim colType As Type = Nothing
         '*********
@@ -945,8 +942,7 @@ Partial Public Class Wbfrm_Find
                     ls_mySearch = Trim(FieldName) + " LIKE '" + ValToFind + "%'"
             End Select
         End If
-        ls_FullClause = ls_mySearch
-        Return ls_FullClause
+        Return ls_mySearch
     End Function
     Private Sub cmdClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClear.Click
         fp_clearValues()
