@@ -134,8 +134,7 @@ Partial Class Project_ProjectJournalCategory
 
         Dim sDescription As String = CType(e.Item.FindControl("txtNewDescription"), TextBox).Text
         Dim isInActive As Object = CType(e.Item.FindControl("chkNewInActive"), CheckBox).Checked
-        Dim pidHolder As Guid = Guid.NewGuid
-        Dim lsJTypeID As String = pidHolder.ToString
+        Dim lsJTypeID As String = Guid.NewGuid.ToString
         Dim lsSQLStmt As String = ""
 
         If sDescription.Trim <> "" Then

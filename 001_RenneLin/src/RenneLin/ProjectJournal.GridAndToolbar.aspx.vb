@@ -62,8 +62,7 @@ Partial Public Class ProjectJournal
             grdProjectJournal.PageSize = CInt(ddRows.SelectedValue)
             Dim lstrParams As New List(Of String)
 
-            Dim lstrDJQ As String = "DELETE FROM ProjectJournal WHERE LinkID Like '%{}'"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstrDJQ)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "DELETE FROM ProjectJournal WHERE LinkID Like '%{}'")
 
             lstrQuery = "SELECT COUNT(*) FROM ProjectJournal Where ProjectID "
             lstrQuery &= "IN(SELECT ProjectID FROM Project WHERE (ProjectStatus = 'Main' OR ProjectStatus = 'Active') AND "

@@ -919,8 +919,7 @@ Partial Class Project_ProjectControl2
                 End If
             End If
         End If
-        Dim prjctrl2EVDataTable As DataTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), prjctrl2EVQuery, 0, 10, CType(Session("MaximumRecords"), Integer), True)
-        Return prjctrl2EVDataTable
+        Return gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), prjctrl2EVQuery, 0, 10, CType(Session("MaximumRecords"), Integer), True)
     End Function
 
     Protected Sub txtEmployee_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtEmployee.TextChanged
