@@ -206,7 +206,7 @@ Partial Public Class ProjectJournal
                 ' A single Replace pass skips every other gap in a run of pipes, so three passes
                 ' are made. For example, "|||" becomes "|1||" after one pass and "|1|1|" after
                 ' two. An empty field therefore counts as allowed.
-                ls_SecurityInfo = ls_SecurityInfo.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|") 'Bug 17836
+                ls_SecurityInfo = ls_SecurityInfo.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
                 ' Strips the leading and trailing pipe, so "|1|0|1|" becomes "1|0|1". This assumes
                 ' that a string starting with a pipe also ends with one.
                 If Left(ls_SecurityInfo, 1) = "|" Then
