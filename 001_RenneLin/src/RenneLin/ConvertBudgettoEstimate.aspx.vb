@@ -21,7 +21,7 @@ Partial Public Class ConvertBudgettoEstimate
     Dim cmd As OleDbCommand
     Dim sSql As String
     Dim dt As DataTable
-    Dim BudgetName As String
+    Dim BudgetID As String
 #Region " Web Form Designer Generated Code "
 
     'This call is required by the Web Form Designer.
@@ -47,7 +47,7 @@ Partial Public Class ConvertBudgettoEstimate
             Response.End()
         End If
         ' Source budget ID. An empty value is rejected when saving.
-        BudgetName = Request.QueryString("Budgetid")
+        BudgetID = Request.QueryString("Budgetid")
         gp_AddGlobalClientVar(Me.Page)
         If Not IsPostBack Then
             cmdEstimateHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/convert_budget_to_estimate.htm',false)")
@@ -152,7 +152,7 @@ Partial Public Class ConvertBudgettoEstimate
         Dim lsSQL As String
         Dim lrw As DataRow
         Dim Currdate As DateTime = System.DateTime.Now
-        If BudgetName = "" Then
+        If BudgetID = "" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ConvertBudgettoEstimate), "Alert Message", "<script language=Javascript> alert('There is no " & Session("Budget_CustomLabel") & " to convert')</script>")
         ElseIf txtEstimateID.Text = "" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ConvertBudgettoEstimate), "Alert Message", "<script language=Javascript> alert('you must enter an " & Session("Estimate_CustomLabel") & " ID first.')</script>")
@@ -163,7 +163,7 @@ Partial Public Class ConvertBudgettoEstimate
                 sSql = "SELECT Budget.* FROM Budget WHERE BudgetID=?;"
 
                 Dim DualAdapt As New OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
-                DualAdapt.SelectCommand.Parameters.AddWithValue("BudgetID", BudgetName)
+                DualAdapt.SelectCommand.Parameters.AddWithValue("BudgetID", BudgetID)
                 dt = New DataTable
                 Dim builder As New OleDbCommandBuilder(DualAdapt)
                 DualAdapt.Fill(dt)
@@ -230,7 +230,7 @@ Partial Public Class ConvertBudgettoEstimate
         Dim builder As OleDbCommandBuilder
         Dim i As Integer
         DualAdapt = New OleDbDataAdapter(sSql, CType(Session("cnGlobal"), OleDbConnection))
-        DualAdapt.SelectCommand.Parameters.AddWithValue("BudgetID", BudgetName)
+        DualAdapt.SelectCommand.Parameters.AddWithValue("BudgetID", BudgetID)
         dt = New DataTable
         builder = New OleDbCommandBuilder(DualAdapt)
         DualAdapt.Fill(dt)
