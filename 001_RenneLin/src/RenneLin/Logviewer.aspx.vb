@@ -899,7 +899,7 @@ Partial Public Class Logviewer
     End Sub
 
     'this function populates the data based on the drop down lists
-    Protected Sub DDAssignFS_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbAction.SelectedIndexChanged
+    Protected Sub cmbAction_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbAction.SelectedIndexChanged
         HiddenField1.Value = "True"
         fp_PopulateGrid()
     End Sub
