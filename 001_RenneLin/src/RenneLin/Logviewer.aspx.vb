@@ -1066,8 +1066,8 @@ Partial Public Class Logviewer
         ' Controls(0) is the table the DataGrid renders, and its last row is the pager. Its single
         ' cell is widened to span as many columns as the first row after the header.
         Dim grid As Table = gridLogviewer.Controls(0)
-        Dim newRow As TableRow = grid.Rows(grid.Rows.Count - 1)
-        newRow.Cells(0).Attributes.Add("colspan", grid.Rows(1).Cells.Count.ToString())
+        Dim pagerRow As TableRow = grid.Rows(grid.Rows.Count - 1)
+        pagerRow.Cells(0).Attributes.Add("colspan", grid.Rows(1).Cells.Count.ToString())
 
     End Sub
 
