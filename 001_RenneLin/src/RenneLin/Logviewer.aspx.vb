@@ -480,7 +480,6 @@ Partial Public Class Logviewer
 
     Private Sub lp_ReadFromFile()
         Dim sSaveString As Object
-        Dim s_TempStream As Object
         Dim sAllData As Object
         Dim sPathString As String
         Dim sDBName As String
@@ -587,8 +586,7 @@ Partial Public Class Logviewer
 
             If sAllData.Trim <> "" Then
 
-                s_TempStream = sAllData
-                sSaveString = s_TempStream
+                sSaveString = sAllData
 
                 If sSaveString.Trim <> "" Then
                     ' Each entry is five fields separated by "~ö~": date and time, user, module,
