@@ -239,7 +239,7 @@ Partial Class Project_ProjectControl2
         btnSave.Attributes.Add("onclick", "javascript:return formValidation();")
     End Sub
 
-    Protected Sub grdEmployeeProjectData_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles gridEmpControlData.SelectedIndexChanged
+    Protected Sub gridEmpControlData_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles gridEmpControlData.SelectedIndexChanged
         If Not IsDBNull(gridEmpControlData.SelectedItem.Cells(9).Text) AndAlso gridEmpControlData.SelectedItem.Cells(9).Text.Trim <> "&nbsp;" Then
 
             Dim myDateTime As DateTime = CDate(gridEmpControlData.SelectedItem.Cells(9).Text)
