@@ -337,7 +337,7 @@ Partial Class Project_ProjectControl2
             Session("ProjIdSelecte") = String.Empty
         End If
 
-        If gf_GetProjectCtrlItems(1, Session("ProjIdSelecte").ToString.Trim, CType(Session("cnGlobal"), OleDb.OleDbConnection)).Trim <> "" Then
+        If gf_GetProjectCtrlItems(DORVEDOR_ProjectControlType.Employee, Session("ProjIdSelecte").ToString.Trim, CType(Session("cnGlobal"), OleDb.OleDbConnection)).Trim <> "" Then
             obj_GetDT.ProjectControl = True
         Else
             obj_GetDT.ProjectControl = False
@@ -702,7 +702,7 @@ Partial Class Project_ProjectControl2
 
             obj_GetDT.CurrentProjectID = txtProject.Text.Trim
 
-            If gf_GetProjectCtrlItems(1, txtProject.Text.Trim, CType(Session("cnGlobal"), OleDb.OleDbConnection)).Trim <> "" Then
+            If gf_GetProjectCtrlItems(DORVEDOR_ProjectControlType.Employee, txtProject.Text.Trim, CType(Session("cnGlobal"), OleDb.OleDbConnection)).Trim <> "" Then
                 obj_GetDT.ProjectControl = True
             Else
                 obj_GetDT.ProjectControl = False
