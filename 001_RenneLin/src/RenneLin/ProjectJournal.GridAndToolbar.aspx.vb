@@ -261,9 +261,9 @@ Partial Public Class ProjectJournal
             lnkSave.Enabled = False
         End Try
     End Sub
-    Function fp_setSelectedIndex(ByVal grdpagesize As Integer, ByVal CliID As String) As Integer
+    Function fp_setSelectedIndex(ByVal grdpagesize As Integer, ByVal JournalID As String) As Integer
         For iCount As Integer = 0 To grdpagesize - 1
-            If CliID = grdProjectJournal.Items(iCount).Cells(1).Text Then
+            If JournalID = grdProjectJournal.Items(iCount).Cells(1).Text Then
                 fp_setSelectedIndex = iCount
                 Exit Function
             End If
