@@ -316,11 +316,9 @@ Partial Public Class ProjectJournal
         If Session("PJOpenedFrom") Is Nothing = False Then
             Session.Remove("PJOpenedFrom")
 
-            Dim strLogoutNav As String = "<script language=Javascript> LogoutNavigator(true); </script>"
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", strLogoutNav)
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(true); </script>")
         Else
-            Dim strLogoutNav As String = "<script language=Javascript> LogoutNavigator(); </script>"
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", strLogoutNav)
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
         End If
     End Sub
 
