@@ -317,7 +317,7 @@ Partial Public Class ProjectJournal
 
         If grdProjectJournal.SelectedIndex <> -1 Then
             ls_Str = ("<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" + grdProjectJournal.SelectedItem.Cells(1).Text)
-            ls_Str = ls_Str + ("&Type=" & 17)
+            ls_Str = ls_Str + ("&Type=" & FileAttachmentEntryType.ProjectJournal)
             ls_Str = ls_Str + "'"
             If ID <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", (ls_Str + ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>"))
@@ -365,7 +365,7 @@ Partial Public Class ProjectJournal
         Dim ls_Str As String
         If ViewState("fo_NewlyAddedUpdatedID") <> Nothing Then
             ls_Str = ("<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" + ViewState("fo_NewlyAddedUpdatedID").ToString)
-            ls_Str = ls_Str + ("&Type=" & 17)
+            ls_Str = ls_Str + ("&Type=" & FileAttachmentEntryType.ProjectJournal)
             ls_Str = ls_Str + "'"
             If ID <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", (ls_Str + ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>"))
