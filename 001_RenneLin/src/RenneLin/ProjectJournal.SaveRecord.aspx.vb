@@ -303,8 +303,7 @@ Partial Public Class ProjectJournal
                     dr = oCmd1.ExecuteReader
                     'Check if there are transactions for the Joint Invoice
                     Do While dr.Read()
-                        Dim lo_transID As Guid = Guid.NewGuid
-                        Dim ls_transaction As String = lo_transID.ToString
+                        Dim ls_transaction As String = Guid.NewGuid.ToString
 
                         txtProjID.Text = dr("ProjectID") & ""
                         ls_sql = "INSERT INTO ProjectJournal(JournalID,ProjectID,JDate,EmployeeID,Notes,Status,JType,"
@@ -337,8 +336,7 @@ Partial Public Class ProjectJournal
                     Loop
                     Session("ls_JournalID") = ""
                 Else
-                    Dim lo_transID As Guid = Guid.NewGuid
-                    Dim ls_transaction As String = lo_transID.ToString
+                    Dim ls_transaction As String = Guid.NewGuid.ToString
                     ls_sql = "INSERT INTO ProjectJournal(JournalID,ProjectID,JDate,EmployeeID,Notes,Status,JType,"
                     ls_sql &= "LinkID,LastUpdated) VALUES("
                     If UCase(Session(("gs_DataProvider" & ""))) = "JET" Then
