@@ -216,9 +216,9 @@ Partial Public Class ProjectJournal
         Try
             Dim dr As OleDbDataReader
             Dim ls_sql As String = ""
-            Dim strTransID As String = String.Empty
+            Dim strJournalID As String = String.Empty
             Dim ls_New As String
-            Dim ls_ProjID As String = String.Concat(Request.QueryString("jLinkID"), "").Replace("'", "''")
+            Dim ls_LinkID As String = String.Concat(Request.QueryString("jLinkID"), "").Replace("'", "''")
             'Set the date to today if empty data comes from the user
             If cmbMonth.SelectedValue.Trim = "MM" Or cmbDay.SelectedValue.Trim = "DD" Or cmbYear.SelectedValue.Trim = "YYYY" Then
                 cmbMonth.SelectedValue = Today.Month
@@ -235,23 +235,23 @@ Partial Public Class ProjectJournal
             If lb_update = True Then
                 If fb_isNewUpdate = False Then
 
-                    strTransID = grdProjectJournal.SelectedItem.Cells(1).Text & ""
+                    strJournalID = grdProjectJournal.SelectedItem.Cells(1).Text & ""
                     ls_sql = "UPDATE ProjectJournal SET Notes='" & gf_CleanString(txtJournalNotes.Text) & "',"
                     ls_sql &= "Status=" & CType(chkEditJournalActive.Checked, Integer)
                     If UCase(Session(("gs_DataProvider" & ""))) = "JET" Then
                         ls_sql &= ", LastUpdated =#" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#"
 
 
-                        ls_sql &= " WHERE (JournalID = {guid {" & strTransID & "}})"
+                        ls_sql &= " WHERE (JournalID = {guid {" & strJournalID & "}})"
                     Else
                         ls_sql &= ", LastUpdated ='" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
 
 
-                        ls_sql &= " WHERE (JournalID = '{" & strTransID & "}')"
+                        ls_sql &= " WHERE (JournalID = '{" & strJournalID & "}')"
 
                     End If
                     gf_ExecuteQuery(CType(Session(("cnGlobal")), OleDbConnection), ls_sql)
-                    Me.ViewState("fo_NewlyAddedUpdatedID") = strTransID
+                    Me.ViewState("fo_NewlyAddedUpdatedID") = strJournalID
                 Else
 
                     ls_sql = "UPDATE ProjectJournal Set Notes='" & gf_CleanString(txtNewJournalNote.Text) & "',"
@@ -269,7 +269,7 @@ Partial Public Class ProjectJournal
 
 
                     End If
-                    If ls_ProjID.Trim = "" Then
+                    If ls_LinkID.Trim = "" Then
                         If Not Session("ls_JournalID") Is Nothing Then
                             If UCase(Session(("gs_DataProvider" & ""))) = "JET" Then
                                 ls_sql &= " WHERE JournalID = {guid {" & Session("ls_JournalID").ToString() & "}}"
@@ -279,7 +279,7 @@ Partial Public Class ProjectJournal
                         End If
 
                     Else
-                        ls_sql &= " WHERE  LinkID='" & ls_ProjID & "' AND JType="
+                        ls_sql &= " WHERE  LinkID='" & ls_LinkID & "' AND JType="
                         ls_sql &= CInt(ddJournalType.SelectedValue)
                     End If
                     gf_ExecuteQuery(CType(Session(("cnGlobal")), OleDbConnection), ls_sql)
@@ -296,22 +296,22 @@ Partial Public Class ProjectJournal
                 If UCase(txtProjID.Text.Trim()) = "JOINT INV" Then
                     'Fill the Project IDs 
                     ls_sql = "SELECT ProjectID FROM TransactionTable WHERE TransactionInvNum='"
-                    ls_sql = ls_sql & ls_ProjID & "' AND (PAYID IS NULL)"
+                    ls_sql = ls_sql & ls_LinkID & "' AND (PAYID IS NULL)"
 
                     Dim oCmd1 As New OleDbCommand
                     oCmd1 = New OleDbCommand(ls_sql, Session("CnGlobal"))
                     dr = oCmd1.ExecuteReader
                     'Check if there are transactions for the Joint Invoice
                     Do While dr.Read()
-                        Dim ls_transaction As String = Guid.NewGuid.ToString
+                        Dim ls_NewJournalID As String = Guid.NewGuid.ToString
 
                         txtProjID.Text = dr("ProjectID") & ""
                         ls_sql = "INSERT INTO ProjectJournal(JournalID,ProjectID,JDate,EmployeeID,Notes,Status,JType,"
                         ls_sql &= "LinkID,LastUpdated) VALUES("
                         If UCase(Session(("gs_DataProvider" & ""))) = "JET" Then
-                            ls_sql = ls_sql & " {guid {" & ls_transaction & "}},'"
+                            ls_sql = ls_sql & " {guid {" & ls_NewJournalID & "}},'"
                         Else
-                            ls_sql = ls_sql & " '{" & ls_transaction & "}','"
+                            ls_sql = ls_sql & " '{" & ls_NewJournalID & "}','"
                         End If
                         ls_sql = ls_sql & txtProjID.Text.Trim.Replace("'", "''") & "',"
 
@@ -324,7 +324,7 @@ Partial Public Class ProjectJournal
                         ls_sql = ls_sql & gf_CleanString(txtNewJournalNote.Text) & "',"
                         ls_sql = ls_sql & CType(chkNewJournalActive.Checked, Integer) & ","
                         ls_sql = ls_sql & CInt(ddJournalType.SelectedValue) & ",'"
-                        ls_sql = ls_sql & ls_ProjID & "',"
+                        ls_sql = ls_sql & ls_LinkID & "',"
                         If UCase(Session(("gs_DataProvider" & ""))) = "SQL" Then
                             ls_sql = ls_sql & "'" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "')"
                         Else
@@ -336,13 +336,13 @@ Partial Public Class ProjectJournal
                     Loop
                     Session("ls_JournalID") = ""
                 Else
-                    Dim ls_transaction As String = Guid.NewGuid.ToString
+                    Dim ls_NewJournalID As String = Guid.NewGuid.ToString
                     ls_sql = "INSERT INTO ProjectJournal(JournalID,ProjectID,JDate,EmployeeID,Notes,Status,JType,"
                     ls_sql &= "LinkID,LastUpdated) VALUES("
                     If UCase(Session(("gs_DataProvider" & ""))) = "JET" Then
-                        ls_sql = ls_sql & " {guid {" & ls_transaction & "}},'"
+                        ls_sql = ls_sql & " {guid {" & ls_NewJournalID & "}},'"
                     Else
-                        ls_sql = ls_sql & " '{" & ls_transaction & "}','"
+                        ls_sql = ls_sql & " '{" & ls_NewJournalID & "}','"
                     End If
                     ls_sql = ls_sql & txtProjID.Text.Trim.Replace("'", "''") & "',"
 
@@ -355,7 +355,7 @@ Partial Public Class ProjectJournal
                     ls_sql = ls_sql & gf_CleanString(txtNewJournalNote.Text) & "',"
                     ls_sql = ls_sql & CType(chkNewJournalActive.Checked, Integer) & ","
                     ls_sql = ls_sql & CInt(ddJournalType.SelectedValue) & ",'"
-                    ls_sql = ls_sql & ls_ProjID & "',"
+                    ls_sql = ls_sql & ls_LinkID & "',"
                     If UCase(Session(("gs_DataProvider" & ""))) = "SQL" Then
                         ls_sql = ls_sql & "'" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "')"
                     Else
@@ -364,8 +364,8 @@ Partial Public Class ProjectJournal
 
                     gf_ExecuteQuery(CType(Session(("cnGlobal")), OleDbConnection), ls_sql)
                     WriteToEventLogFile(Session("gs_UserID").ToString, "Project Journal", "New", txtProjectID.Text)
-                    Me.ViewState("fo_NewlyAddedUpdatedID") = ls_transaction
-                    Session("ls_JournalID") = ls_transaction
+                    Me.ViewState("fo_NewlyAddedUpdatedID") = ls_NewJournalID
+                    Session("ls_JournalID") = ls_NewJournalID
                 End If
                 fb_isNewUpdate = True
             End If
