@@ -55,14 +55,14 @@ Partial Class Project_ProjectJournalCategory
 
     Protected Sub gridJournalCategory_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridJournalCategory.DeleteCommand
         Try
-            Dim llActive As Object
-            Dim llEmpNo As Object
+            Dim llJournalCount As Object
+            Dim llJType As Object
             Dim lsSQL As String
 
-            llEmpNo = CType(e.Item.FindControl("JType"), Label).Text
-            lsSQL = "SELECT COUNT(*) FROM ProjectJournal WHERE JType = " & llEmpNo & ";"
-            llActive = gf_ExecuteQueryScalar(lsSQL, Session("cnGlobal"))
-            If llActive > 0 Then
+            llJType = CType(e.Item.FindControl("JType"), Label).Text
+            lsSQL = "SELECT COUNT(*) FROM ProjectJournal WHERE JType = " & llJType & ";"
+            llJournalCount = gf_ExecuteQueryScalar(lsSQL, Session("cnGlobal"))
+            If llJournalCount > 0 Then
                 Alert.Show("Categories used in Journal cannot be deleted, you may make them inactive.")
                 Exit Sub
             End If
