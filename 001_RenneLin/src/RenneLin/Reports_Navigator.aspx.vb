@@ -230,68 +230,68 @@ Partial Class ReportsNavigator
         Page.ClientScript.RegisterClientScriptBlock(GetType(ControlHoursChecker), "MyWebIRpts", "<script language=Javascript>if( window.opener=='Opener'){ var NWnd=window.open('WebiReports/MoreReports.aspx','RptsWindow','toolbar=0,scrollbars=1,resizable=1,status=1');NWnd.history.go();NWnd.focus();} else { var NWnd=window.open('WebiReports/MoreReports.aspx','RptsWindow','toolbar=0,scrollbars=1,resizable=1,status=1,width=1101px,height=600px');window.opener='Opener';NWnd.focus();NWnd.location.reload();}</script>")
     End Sub
 
-    Private Sub LinkButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkStaffPerf.Click
+    Private Sub LinkStaffPerf_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkStaffPerf.Click
 
         fp_OpenReport("Company\Staff Performance Report(dd).rpt")
 
     End Sub
 
-    Private Sub LinkButton3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkWorkInHand.Click
+    Private Sub LinkWorkInHand_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkWorkInHand.Click
 
         fp_OpenReport("Billing\Work In Hand(dd).rpt")
 
     End Sub
 
 
-    Private Sub Linkbutton28_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkAgingSummary.Click
+    Private Sub LinkAgingSummary_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkAgingSummary.Click
 
         fp_OpenReport("Aging\Aging Report(Summary)(dd).rpt")
 
     End Sub
 
-    Private Sub Linkbutton30_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkAgingNormal.Click
+    Private Sub LinkAgingNormal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkAgingNormal.Click
 
         fp_OpenReport("Aging\Aging Report.rpt")
 
     End Sub
 
-    Private Sub Linkbutton20_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkPMBilling.Click
+    Private Sub LinkPMBilling_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkPMBilling.Click
 
         fp_OpenReport("Project\Project Manager Billing Analysis.rpt")
 
     End Sub
 
-    Private Sub Linkbutton23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkAgingCredits.Click
+    Private Sub LinkAgingCredits_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkAgingCredits.Click
 
         fp_OpenReport("Aging\Aging Summary with Credits.rpt")
 
     End Sub
 
-    Private Sub Linkbutton21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkWUD.Click
+    Private Sub LinkWUD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkWUD.Click
 
         fp_OpenReport("Billing\WriteUpWriteDown by Project (Summary).rpt")
 
     End Sub
 
-    Private Sub Linkbutton49_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkPMFull.Click
+    Private Sub LinkPMFull_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkPMFull.Click
 
         fp_OpenReport("Project\Project Management(active).rpt")
 
     End Sub
 
-    Private Sub Linkbutton43_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkWIP.Click
+    Private Sub LinkWIP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkWIP.Click
 
         fp_OpenReport("Billing\Work In Progress(dd).rpt")
 
     End Sub
 
-    Private Sub Linkbutton57_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkCashReceipt.Click
+    Private Sub LinkCashReceipt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkCashReceipt.Click
 
         fp_OpenReport("Payment\Cash Receipt Journal.rpt")
 
     End Sub
 
-    Private Sub Linkbutton58_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkCashReceiptMonthly.Click
+    Private Sub LinkCashReceiptMonthly_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LinkCashReceiptMonthly.Click
 
         fp_OpenReport("Payment\Cash Receipt Journal by Client.rpt")
 
