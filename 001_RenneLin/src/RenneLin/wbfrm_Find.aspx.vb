@@ -614,7 +614,7 @@ Partial Public Class Wbfrm_Find
     Private Function ff_FilterAll(ByVal tablewanted As String, ByVal ValToFind As String, ByVal matchtype As String) As String
         Dim ls_criteria As String = String.Empty
         Dim sSQL As String = String.Empty
-        Dim tblName As String = ""
+        Dim ls_FieldCondition As String = ""
         Dim colType As Type
         ValToFind = ValToFind.Replace("'", "''")
         Select Case tablewanted
@@ -729,17 +729,17 @@ Partial Public Class Wbfrm_Find
                             If Not ls_mySearch = "" Then
                                 ls_mySearch = ls_mySearch & " OR "
                             End If
-                            tblName = dtCmbFields.Columns(I).Caption
-                            tblName = "CONVERT(char(20),[" & Trim(tblName) & "])"
+                            ls_FieldCondition = dtCmbFields.Columns(I).Caption
+                            ls_FieldCondition = "CONVERT(char(20),[" & Trim(ls_FieldCondition) & "])"
                             Select Case matchtype
                                 Case "Any Part of Field"
-                                    tblName = tblName + " LIKE '%" + ValToFind + "%'"
+                                    ls_FieldCondition = ls_FieldCondition + " LIKE '%" + ValToFind + "%'"
                                 Case "Whole Field"
-                                    tblName = tblName + " = '" + ValToFind + "'"
+                                    ls_FieldCondition = ls_FieldCondition + " = '" + ValToFind + "'"
                                 Case "Start of Field"
-                                    tblName = tblName + " LIKE '" + ValToFind + "%'"
+                                    ls_FieldCondition = ls_FieldCondition + " LIKE '" + ValToFind + "%'"
                             End Select
-                            ls_mySearch = ls_mySearch & tblName
+                            ls_mySearch = ls_mySearch & ls_FieldCondition
                             If Len(ls_mySearch) > 1149 Then Exit For
                             Continue For
                         End If
@@ -749,17 +749,17 @@ Partial Public Class Wbfrm_Find
             If Not ls_mySearch = "" Then
                 ls_mySearch = ls_mySearch & " OR "
             End If
-            tblName = dtCmbFields.Columns(I).Caption
-            tblName = Trim(tblName) & " "
+            ls_FieldCondition = dtCmbFields.Columns(I).Caption
+            ls_FieldCondition = Trim(ls_FieldCondition) & " "
             Select Case matchtype
                 Case "Any Part of Field"
-                    tblName = tblName + " LIKE '%" + ValToFind + "%'"
+                    ls_FieldCondition = ls_FieldCondition + " LIKE '%" + ValToFind + "%'"
                 Case "Whole Field"
-                    tblName = tblName + " LIKE '" + ValToFind + "'"
+                    ls_FieldCondition = ls_FieldCondition + " LIKE '" + ValToFind + "'"
                 Case "Start of Field"
-                    tblName = tblName + " LIKE '" + ValToFind + "%'"
+                    ls_FieldCondition = ls_FieldCondition + " LIKE '" + ValToFind + "%'"
             End Select
-            ls_mySearch = ls_mySearch & tblName
+            ls_mySearch = ls_mySearch & ls_FieldCondition
             'Test for more than 1150 characters
             If Len(ls_mySearch) > 1149 Then Exit For
         Next
@@ -770,7 +770,7 @@ Partial Public Class Wbfrm_Find
         Dim colType As Type = Nothing
         '*********
         Dim sSQL As String = String.Empty
-        Dim tblName As String = ""
+        Dim ls_FieldCondition As String = ""
         ValToFind = ValToFind.Replace("'", "''")
         Select Case tablewanted
             Case "Activity"
@@ -886,23 +886,23 @@ Partial Public Class Wbfrm_Find
                                     If Not ls_mySearch = "" Then
                                         ls_mySearch = ls_mySearch & " OR "
                                     End If
-                                    tblName = dtCmbFields.Columns(I).Caption
+                                    ls_FieldCondition = dtCmbFields.Columns(I).Caption
                                     Select Case matchtype
                                         Case "Any Part of Field"
-                                            tblName = "CONVERT(char(20),[" & Trim(tblName) & "])"
-                                            tblName = tblName + " LIKE '%" + ValToFind + "%'"
+                                            ls_FieldCondition = "CONVERT(char(20),[" & Trim(ls_FieldCondition) & "])"
+                                            ls_FieldCondition = ls_FieldCondition + " LIKE '%" + ValToFind + "%'"
                                         Case "Whole Field"
                                             If colType Is Type.GetType("System.Decimal") Then
-                                                tblName = tblName & " = '" & ValToFind & "'"
+                                                ls_FieldCondition = ls_FieldCondition & " = '" & ValToFind & "'"
                                             Else
-                                                tblName = "CONVERT(char(20),[" & Trim(tblName) & "])"
-                                                tblName = tblName + " = '" + ValToFind + "'"
+                                                ls_FieldCondition = "CONVERT(char(20),[" & Trim(ls_FieldCondition) & "])"
+                                                ls_FieldCondition = ls_FieldCondition + " = '" + ValToFind + "'"
                                             End If
                                         Case "Start of Field"
-                                            tblName = "CONVERT(char(20),[" & Trim(tblName) & "])"
-                                            tblName = tblName + " LIKE '" + ValToFind + "%'"
+                                            ls_FieldCondition = "CONVERT(char(20),[" & Trim(ls_FieldCondition) & "])"
+                                            ls_FieldCondition = ls_FieldCondition + " LIKE '" + ValToFind + "%'"
                                     End Select
-                                    ls_mySearch = ls_mySearch & tblName
+                                    ls_mySearch = ls_mySearch & ls_FieldCondition
                                     If Len(ls_mySearch) > 1149 Then Exit For
                                     Continue For
                                 End If
@@ -912,21 +912,21 @@ Partial Public Class Wbfrm_Find
                     If Not ls_mySearch = "" Then
                         ls_mySearch = ls_mySearch & " OR "
                     End If
-                    tblName = dtCmbFields.Columns(I).Caption
-                    tblName = Trim(tblName) & " "
+                    ls_FieldCondition = dtCmbFields.Columns(I).Caption
+                    ls_FieldCondition = Trim(ls_FieldCondition) & " "
                     Select Case matchtype
                         Case "Any Part of Field"
-                            tblName = tblName + " LIKE '%" + ValToFind + "%'"
+                            ls_FieldCondition = ls_FieldCondition + " LIKE '%" + ValToFind + "%'"
                         Case "Whole Field"
                             If colType Is Type.GetType("System.Decimal") Then
-                                tblName = tblName & " = " & ValToFind & ""
+                                ls_FieldCondition = ls_FieldCondition & " = " & ValToFind & ""
                             Else
-                                tblName = tblName + " = '" + ValToFind + "'"
+                                ls_FieldCondition = ls_FieldCondition + " = '" + ValToFind + "'"
                             End If
                         Case "Start of Field"
-                            tblName = tblName + " LIKE '" + ValToFind + "%'"
+                            ls_FieldCondition = ls_FieldCondition + " LIKE '" + ValToFind + "%'"
                     End Select
-                    ls_mySearch = ls_mySearch & tblName
+                    ls_mySearch = ls_mySearch & ls_FieldCondition
                     'Test for more than 1150 characters
                     If Len(ls_mySearch) > 1149 Then Exit For
 
