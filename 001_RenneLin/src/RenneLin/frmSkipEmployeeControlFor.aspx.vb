@@ -89,9 +89,9 @@ Partial Class Project_frmSkipEmployeeControlFor
                     If Session("ProjIdSelecte") <> "" And Not Session("ProjIdSelecte") Is Nothing Then
 
                         If obj.fp_GetSpecificSecurity(CType(Session("cnGlobal"), OleDbConnection), CShort(ArrOption(0)), CShort(ArrOption(1)), 1, Session("ProjIdSelecte").ToString) = True Then
-                            CType(chk, CheckBox).Checked = True
+                            chk.Checked = True
                         Else
-                            CType(chk, CheckBox).Checked = False
+                            chk.Checked = False
                         End If
                     End If
                 End If
