@@ -169,16 +169,16 @@ Partial Public Class MoreReports
     Protected Sub tv_TreeNodePopulate(ByVal sender As Object, ByVal e As TreeNodeEventArgs) Handles tv.TreeNodePopulate
         gs_ReportDir = Server.MapPath("..\Reports")
         Try
-            Dim rptName As String
+            Dim rptDir As String
             Dim childNode As TreeNode
             Dim TP As New TreeNode
             TP = e.Node
-            rptName = gs_ReportDir + "\" + e.Node.Value
-            If Directory.Exists(rptName) Then
+            rptDir = gs_ReportDir + "\" + e.Node.Value
+            If Directory.Exists(rptDir) Then
                 Dim files As String()
                 ' The wildcard also matches extensions that start with rpt. TEMPLATE.RPT, in any
                 ' case, is skipped below.
-                files = Directory.GetFiles(rptName + "\", "*.rpt")
+                files = Directory.GetFiles(rptDir + "\", "*.rpt")
                 For Each rptFile As String In files
                     childNode = New TreeNode
                     childNode.SelectAction = TreeNodeSelectAction.Select
