@@ -1238,17 +1238,14 @@ Partial Public Class MoreReports
             Session("FilterComboTableAjax") = Nothing
             ' Session keys are case-insensitive, so "CnGlobal" reads the same connection stored as
             ' "cnGlobal" and used earlier in this method.
-            Dim FilterComboTableAjaxTable As DataTable = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), sSQL, 1, 50, Session("MaximumRecords"), True)
-            Session("FilterComboTableAjax") = FilterComboTableAjaxTable
+            Session("FilterComboTableAjax") = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), sSQL, 1, 50, Session("MaximumRecords"), True)
 
             Dim sDetailFieldName As String
             ' The values of cmbField7 and cmbField8 carry extra text after a '^', and only the
             ' part before the first '^' names the field. For example "Name^x" gives "Name", and a
             ' value with no '^' is used whole.
             If comboname.ID = "cmbField7" OrElse comboname.ID = "cmbField8" Then
-                Dim str As String = comboname.Text
-                Dim str1 As String = str.Split("^")(0)
-                sDetailFieldName = gf_GetReportFieldAjaxName(str1)
+                sDetailFieldName = gf_GetReportFieldAjaxName(comboname.Text.Split("^")(0))
             Else
                 sDetailFieldName = gf_GetReportFieldAjaxName(comboname.Text)
             End If
