@@ -25,66 +25,66 @@ Partial Public Class MoreReports
         li_CtrInteger = 0
         ls_ReturnString = ""
         ls_InnerString = ""
-        Dim DateFields(48) As String
+        Dim ComboFields(48) As String
 
 
         ' Fields listed here take their from/to values from the cmbFrom/cmbTo dropdowns; every
         ' other field uses the TxtFrom/TxtTo text boxes. A Session label that is Nothing
         ' concatenates as "", so the entry becomes just the suffix, such as " Billable". Duplicate
         ' entries do no harm, since the list is only used for membership tests.
-        DateFields(0) = "Payment Method"
-        DateFields(1) = Session("Activity_CustomLabel") & " Billable"
-        DateFields(2) = Session("ELCustomLabel") & " Billable"
-        DateFields(3) = Session("ELCustomLabel") & " Billed"
-        DateFields(4) = Session("TECustomLabel") & " Bill Status"
-        DateFields(5) = Session("TECustomLabel") & " Extra Work"
-        DateFields(6) = Session("TECustomLabel") & " Bill"
-        DateFields(7) = Session("TECustomLabel") & " OT"
-        DateFields(8) = Session("TECustomLabel") & " Approved"
-        DateFields(9) = "Time Expense Overtime"
-        DateFields(10) = "Time Expense Billable"
-        DateFields(11) = "Time Expense is Vendor"
-        DateFields(12) = "Time Expense Extra"
-        DateFields(13) = Session("TECustomLabel") & " " & Session("TECustomLabelFlag1")
-        DateFields(14) = Session("TECustomLabel") & " " & Session("TECustomLabelFlag2")
-        DateFields(15) = Session("TECustomLabel") & " " & Session("TECustomLabelFlag3")
-        DateFields(16) = "Time Expense Memo Exists"
-        DateFields(17) = "Time Expense Reimbursable"
-        DateFields(18) = Session("EC_CustomLabel") & " Paid to Employee"
-        DateFields(19) = Session("EC_CustomLabel") & " is Product"
-        DateFields(20) = "Time Expense Approved"
-        DateFields(21) = "Time Expense Billable"
-        DateFields(22) = "Time Expense Bill Status"
-        DateFields(23) = "Time Expense Approved"
-        DateFields(24) = "Time Expense Overtime"
-        DateFields(25) = "Time Expense is Vendor"
-        DateFields(26) = "Time Expense Extra"
-        DateFields(27) = "Time Expense Flag 1"
-        DateFields(28) = "Time Expense Flag 2"
-        DateFields(29) = "Time Expense Flag 3"
-        DateFields(30) = "Time Expense Approval Status"
-        DateFields(31) = "Time Expense Memo Exists"
-        DateFields(32) = "Time Expense Reimbursable"
-        DateFields(33) = Session("EC_CustomLabel") & " Paid to Employee"
-        DateFields(34) = Session("EC_CustomLabel") & " is Product"
-        DateFields(35) = Session("Activity_CustomLabel") & " Is Inactive"
-        DateFields(36) = Session("EC_CustomLabel") & " Billable"
-        DateFields(37) = Session("EC_CustomLabel") & " Is Inactive"
-        DateFields(38) = "Time Expense Item"
-        DateFields(39) = Session("ELCustomLabel") & " Approved"
-        DateFields(40) = "Payment Retainer"
-        DateFields(41) = Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag1")
-        DateFields(42) = Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag2")
-        DateFields(43) = Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag3")
-        DateFields(44) = "Journal Type"
-        DateFields(45) = "Account Type"
-        DateFields(46) = "Account Is Inactive"
-        DateFields(47) = Session("VNDRCustonLabel") & " Records"
-        DateFields(48) = "Late Fee Invoices"
+        ComboFields(0) = "Payment Method"
+        ComboFields(1) = Session("Activity_CustomLabel") & " Billable"
+        ComboFields(2) = Session("ELCustomLabel") & " Billable"
+        ComboFields(3) = Session("ELCustomLabel") & " Billed"
+        ComboFields(4) = Session("TECustomLabel") & " Bill Status"
+        ComboFields(5) = Session("TECustomLabel") & " Extra Work"
+        ComboFields(6) = Session("TECustomLabel") & " Bill"
+        ComboFields(7) = Session("TECustomLabel") & " OT"
+        ComboFields(8) = Session("TECustomLabel") & " Approved"
+        ComboFields(9) = "Time Expense Overtime"
+        ComboFields(10) = "Time Expense Billable"
+        ComboFields(11) = "Time Expense is Vendor"
+        ComboFields(12) = "Time Expense Extra"
+        ComboFields(13) = Session("TECustomLabel") & " " & Session("TECustomLabelFlag1")
+        ComboFields(14) = Session("TECustomLabel") & " " & Session("TECustomLabelFlag2")
+        ComboFields(15) = Session("TECustomLabel") & " " & Session("TECustomLabelFlag3")
+        ComboFields(16) = "Time Expense Memo Exists"
+        ComboFields(17) = "Time Expense Reimbursable"
+        ComboFields(18) = Session("EC_CustomLabel") & " Paid to Employee"
+        ComboFields(19) = Session("EC_CustomLabel") & " is Product"
+        ComboFields(20) = "Time Expense Approved"
+        ComboFields(21) = "Time Expense Billable"
+        ComboFields(22) = "Time Expense Bill Status"
+        ComboFields(23) = "Time Expense Approved"
+        ComboFields(24) = "Time Expense Overtime"
+        ComboFields(25) = "Time Expense is Vendor"
+        ComboFields(26) = "Time Expense Extra"
+        ComboFields(27) = "Time Expense Flag 1"
+        ComboFields(28) = "Time Expense Flag 2"
+        ComboFields(29) = "Time Expense Flag 3"
+        ComboFields(30) = "Time Expense Approval Status"
+        ComboFields(31) = "Time Expense Memo Exists"
+        ComboFields(32) = "Time Expense Reimbursable"
+        ComboFields(33) = Session("EC_CustomLabel") & " Paid to Employee"
+        ComboFields(34) = Session("EC_CustomLabel") & " is Product"
+        ComboFields(35) = Session("Activity_CustomLabel") & " Is Inactive"
+        ComboFields(36) = Session("EC_CustomLabel") & " Billable"
+        ComboFields(37) = Session("EC_CustomLabel") & " Is Inactive"
+        ComboFields(38) = "Time Expense Item"
+        ComboFields(39) = Session("ELCustomLabel") & " Approved"
+        ComboFields(40) = "Payment Retainer"
+        ComboFields(41) = Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag1")
+        ComboFields(42) = Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag2")
+        ComboFields(43) = Session("ELCustomLabel") & " " & Session("ELCustomLabelFlag3")
+        ComboFields(44) = "Journal Type"
+        ComboFields(45) = "Account Type"
+        ComboFields(46) = "Account Is Inactive"
+        ComboFields(47) = Session("VNDRCustonLabel") & " Records"
+        ComboFields(48) = "Late Fee Invoices"
         ' BinarySearch below needs a sorted array; without this sort, lookups miss listed fields
         ' and read the text boxes instead. Sort and BinarySearch use the same default comparer, so
         ' they agree on order.
-        Array.Sort(DateFields)
+        Array.Sort(ComboFields)
         Select Case FilterNum
             Case 1
                 ls_TempField1 = Trim(cmbField1.SelectedItem.Text) & ""
@@ -113,7 +113,7 @@ Partial Public Class MoreReports
                 ls_TempField1 = Trim(cmbField3.SelectedItem.Text) & ""
                 ' A negative result means the field is not listed, so the range comes from the
                 ' text boxes.
-                If Array.BinarySearch(DateFields, ls_TempField1) < 0 Then ' Do not remove
+                If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then ' Do not remove
                     ls_TempField2 = Trim(TxtFrom1.Text) & ""
                     ls_TempOperator = Trim(TxtTo1.Text) & ""
                 Else
@@ -126,7 +126,7 @@ Partial Public Class MoreReports
                 End If
             Case 4
                 ls_TempField1 = Trim(cmbField4.SelectedItem.Text) & ""
-                If Array.BinarySearch(DateFields, ls_TempField1) < 0 Then
+                If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then
                     ls_TempField2 = Trim(TxtFrom2.Text) & ""
                     ls_TempOperator = Trim(TxtTo2.Text) & ""
                 Else
@@ -139,7 +139,7 @@ Partial Public Class MoreReports
                 End If
             Case 5
                 ls_TempField1 = Trim(cmbField5.SelectedItem.Text) & ""
-                If Array.BinarySearch(DateFields, ls_TempField1) < 0 Then
+                If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then
                     ls_TempField2 = Trim(TxtFrom3.Text) & ""
                     ls_TempOperator = Trim(TxtTo3.Text) & ""
                 Else
@@ -152,7 +152,7 @@ Partial Public Class MoreReports
                 End If
             Case 6
                 ls_TempField1 = Trim(cmbField6.SelectedItem.Text) & ""
-                If Array.BinarySearch(DateFields, ls_TempField1) < 0 Then
+                If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then
                     ls_TempField2 = Trim(TxtFrom4.Text) & ""
                     ls_TempOperator = Trim(TxtTo4.Text) & ""
                 Else
