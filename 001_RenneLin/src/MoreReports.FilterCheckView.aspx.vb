@@ -16,8 +16,8 @@ Partial Public Class MoreReports
         Dim ls_BindString As String
         Dim ls_InnerString As String
         Dim ls_TempField1 As String
-        Dim ls_TempField2 As String
-        Dim ls_TempOperator As String
+        Dim ls_TempFrom As String
+        Dim ls_TempTo As String
         Dim ls_DataType As String
         Dim li_CheckValue As Int16
         Dim ll_IsValidReportField As Int16
@@ -88,10 +88,10 @@ Partial Public Class MoreReports
         Select Case FilterNum
             Case 1
                 ls_TempField1 = Trim(cmbField1.SelectedItem.Text) & ""
-                ls_TempField2 = ControlHoursChecker.gf_ConvertDateToString(ddFromDay1.SelectedValue, _
+                ls_TempFrom = ControlHoursChecker.gf_ConvertDateToString(ddFromDay1.SelectedValue, _
                                                     ddFromMonth1.SelectedValue, _
                                                     ddFromYear1.SelectedValue)
-                ls_TempOperator = ControlHoursChecker.gf_ConvertDateToString(ddToDay1.SelectedValue, _
+                ls_TempTo = ControlHoursChecker.gf_ConvertDateToString(ddToDay1.SelectedValue, _
                                                     ddToMonth1.SelectedValue, _
                                                     ddToYear1.SelectedValue)
                 ' Assigning a Boolean to Int16 stores True as -1 and False as 0, which the later
@@ -99,14 +99,14 @@ Partial Public Class MoreReports
                 li_CheckValue = opt1a.Checked
             Case 2
                 ls_TempField1 = Trim(cmbField2.SelectedItem.Text) & ""
-                ls_TempField2 = ControlHoursChecker.gf_ConvertDateToString(ddFromDay2.SelectedValue, _
+                ls_TempFrom = ControlHoursChecker.gf_ConvertDateToString(ddFromDay2.SelectedValue, _
                                                     ddFromMonth2.SelectedValue, _
                                                     ddFromYear2.SelectedValue)
-                ls_TempOperator = ControlHoursChecker.gf_ConvertDateToString(ddToDay2.SelectedValue, _
+                ls_TempTo = ControlHoursChecker.gf_ConvertDateToString(ddToDay2.SelectedValue, _
                                                     ddToMonth2.SelectedValue, _
                                                     ddToYear2.SelectedValue)
                 li_CheckValue = opt2a.Checked
-                If ls_TempField1 = "" Or ls_TempField2 = "" Or ls_TempOperator = "" Then
+                If ls_TempField1 = "" Or ls_TempFrom = "" Or ls_TempTo = "" Then
                     Return ls_ReturnString
                 End If
             Case 3
@@ -114,53 +114,53 @@ Partial Public Class MoreReports
                 ' A negative result means the field is not listed, so the range comes from the
                 ' text boxes.
                 If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then ' Do not remove
-                    ls_TempField2 = Trim(TxtFrom1.Text) & ""
-                    ls_TempOperator = Trim(TxtTo1.Text) & ""
+                    ls_TempFrom = Trim(TxtFrom1.Text) & ""
+                    ls_TempTo = Trim(TxtTo1.Text) & ""
                 Else
-                    ls_TempField2 = Trim(cmbFrom3.SelectedValue) & ""
-                    ls_TempOperator = Trim(cmbTo3.SelectedValue) & ""
+                    ls_TempFrom = Trim(cmbFrom3.SelectedValue) & ""
+                    ls_TempTo = Trim(cmbTo3.SelectedValue) & ""
                 End If
                 li_CheckValue = Opt3a.Checked
-                If ls_TempField1 = "" Or ls_TempField2 = "" Or ls_TempOperator = "" Then
+                If ls_TempField1 = "" Or ls_TempFrom = "" Or ls_TempTo = "" Then
                     Return ls_ReturnString
                 End If
             Case 4
                 ls_TempField1 = Trim(cmbField4.SelectedItem.Text) & ""
                 If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then
-                    ls_TempField2 = Trim(TxtFrom2.Text) & ""
-                    ls_TempOperator = Trim(TxtTo2.Text) & ""
+                    ls_TempFrom = Trim(TxtFrom2.Text) & ""
+                    ls_TempTo = Trim(TxtTo2.Text) & ""
                 Else
-                    ls_TempField2 = Trim(cmbFrom4.SelectedValue) & ""
-                    ls_TempOperator = Trim(cmbTo4.SelectedValue) & ""
+                    ls_TempFrom = Trim(cmbFrom4.SelectedValue) & ""
+                    ls_TempTo = Trim(cmbTo4.SelectedValue) & ""
                 End If
                 li_CheckValue = Opt4a.Checked
-                If ls_TempField1 = "" Or ls_TempField2 = "" Or ls_TempOperator = "" Then
+                If ls_TempField1 = "" Or ls_TempFrom = "" Or ls_TempTo = "" Then
                     Return ls_ReturnString
                 End If
             Case 5
                 ls_TempField1 = Trim(cmbField5.SelectedItem.Text) & ""
                 If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then
-                    ls_TempField2 = Trim(TxtFrom3.Text) & ""
-                    ls_TempOperator = Trim(TxtTo3.Text) & ""
+                    ls_TempFrom = Trim(TxtFrom3.Text) & ""
+                    ls_TempTo = Trim(TxtTo3.Text) & ""
                 Else
-                    ls_TempField2 = Trim(cmbFrom5.SelectedValue) & ""
-                    ls_TempOperator = Trim(cmbTo5.SelectedValue) & ""
+                    ls_TempFrom = Trim(cmbFrom5.SelectedValue) & ""
+                    ls_TempTo = Trim(cmbTo5.SelectedValue) & ""
                 End If
                 li_CheckValue = Opt5a.Checked
-                If ls_TempField1 = "" Or ls_TempField2 = "" Or ls_TempOperator = "" Then
+                If ls_TempField1 = "" Or ls_TempFrom = "" Or ls_TempTo = "" Then
                     Return ls_ReturnString
                 End If
             Case 6
                 ls_TempField1 = Trim(cmbField6.SelectedItem.Text) & ""
                 If Array.BinarySearch(ComboFields, ls_TempField1) < 0 Then
-                    ls_TempField2 = Trim(TxtFrom4.Text) & ""
-                    ls_TempOperator = Trim(TxtTo4.Text) & ""
+                    ls_TempFrom = Trim(TxtFrom4.Text) & ""
+                    ls_TempTo = Trim(TxtTo4.Text) & ""
                 Else
-                    ls_TempField2 = Trim(cmbFrom6.SelectedValue) & ""
-                    ls_TempOperator = Trim(cmbTo6.SelectedValue) & ""
+                    ls_TempFrom = Trim(cmbFrom6.SelectedValue) & ""
+                    ls_TempTo = Trim(cmbTo6.SelectedValue) & ""
                 End If
                 li_CheckValue = Opt6a.Checked
-                If ls_TempField1 = "" Or ls_TempField2 = "" Or ls_TempOperator = "" Then
+                If ls_TempField1 = "" Or ls_TempFrom = "" Or ls_TempTo = "" Then
                     Return ls_ReturnString
                 End If
             Case Else
@@ -175,8 +175,8 @@ Partial Public Class MoreReports
             ' CDate throws on a string that is not a date. The click handlers check IsDate first,
             ' but only for filters whose checkbox is ticked. Parts are written without leading
             ' zeros, as Date(Year, Month, Day).
-            ls_InnerString += ls_BindString & " >= Date(" & CDate(ls_TempField2).Year & ", " & CDate(ls_TempField2).Month & ", " & CDate(ls_TempField2).Day & ") "
-            ls_InnerString += "AND " & ls_BindString & " <= Date(" & CDate(ls_TempOperator).Year & ", " & CDate(ls_TempOperator).Month & ", " & CDate(ls_TempOperator).Day & ")"
+            ls_InnerString += ls_BindString & " >= Date(" & CDate(ls_TempFrom).Year & ", " & CDate(ls_TempFrom).Month & ", " & CDate(ls_TempFrom).Day & ") "
+            ls_InnerString += "AND " & ls_BindString & " <= Date(" & CDate(ls_TempTo).Year & ", " & CDate(ls_TempTo).Month & ", " & CDate(ls_TempTo).Day & ")"
             ls_InnerString += ")"
 
             ' The formula has to be built before this call. FieldName is passed ByRef, and the
@@ -217,8 +217,8 @@ Partial Public Class MoreReports
                     ' Doubling single quotes keeps the value inside the string literal; for
                     ' example, it's becomes 'it''s'. Bounds are compared as text in the order
                     ' entered, so a from value above the to value matches no records.
-                    ls_InnerString += ls_BindString & " >= '" & Replace(ls_TempField2, "'", "''") & "' "
-                    ls_InnerString += "AND " & ls_BindString & " <= '" & Replace(ls_TempOperator, "'", "''") & "'"
+                    ls_InnerString += ls_BindString & " >= '" & Replace(ls_TempFrom, "'", "''") & "' "
+                    ls_InnerString += "AND " & ls_BindString & " <= '" & Replace(ls_TempTo, "'", "''") & "'"
                     ls_InnerString += ")"
                 Else
 
@@ -228,8 +228,8 @@ Partial Public Class MoreReports
                         ls_InnerString += "("
                     End If
 
-                    ls_InnerString += ls_BindString & " >= " & CInt(ls_TempField2) & " "
-                    ls_InnerString += "AND " & ls_BindString & " <= " & CInt(ls_TempOperator) & ""
+                    ls_InnerString += ls_BindString & " >= " & CInt(ls_TempFrom) & " "
+                    ls_InnerString += "AND " & ls_BindString & " <= " & CInt(ls_TempTo) & ""
                     ls_InnerString += ")"
                 End If
             Else
@@ -237,12 +237,12 @@ Partial Public Class MoreReports
                 Dim tempInt2 As String
                 ' CInt throws on non-numeric input. Swapping puts the smaller bound first; for
                 ' example, from 1 to 0 gives >= 0 AND <= 1.
-                If CInt(ls_TempField2) <= CInt(ls_TempOperator) Then
-                    tempInt1 = ls_TempField2
-                    tempInt2 = ls_TempOperator
+                If CInt(ls_TempFrom) <= CInt(ls_TempTo) Then
+                    tempInt1 = ls_TempFrom
+                    tempInt2 = ls_TempTo
                 Else
-                    tempInt2 = ls_TempField2
-                    tempInt1 = ls_TempOperator
+                    tempInt2 = ls_TempFrom
+                    tempInt1 = ls_TempTo
                 End If
                 ls_InnerString = "("
                 ls_InnerString += ls_BindString & " >= " & CInt(tempInt1)
