@@ -420,7 +420,7 @@ Partial Public Class MoreReports
             FilterField = ""
             ' FilterFieldstr is read after this call to tell whether the field is Boolean or
             ' Integer.
-            FilterField = CStr(RenneLin.mdlReports.gf_GetReportFieldName(FilterFieldName, FilterFieldstr))
+            FilterField = RenneLin.mdlReports.gf_GetReportFieldName(FilterFieldName, FilterFieldstr)
             ' This is Crystal parameter syntax. For example, FilterNum 4 gives "{?PARAM4}".
             SubFilterField = "{?PARAM" + FilterNum.ToString + "}"
             If FilterFieldstr = "Boolean" Then
