@@ -186,32 +186,32 @@ Partial Public Class MoreReports
         Dim ls_FinalFilterString As String = ""
         Dim ls_FilterStr As String = ""
         Dim ls_FinalStr As String = ""
-        Dim fs_DateField As Short = 0
+        Dim fs_FirstFilled As Short = 0
         Dim fs_FilterNum As Short
         'Filter by Date (1)
         If FilterCheck1.Checked = True Then '- Filter is activated and have been set
             fs_FilterNum = 1
-            ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_DateField, ls_ReportFile)
+            ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
             If ls_FilterStr <> "" Then
                 If ls_FinalStr <> "" Then
                     ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                 Else
                     ls_FinalStr = ls_FilterStr
                 End If
-                fs_DateField = -1
+                fs_FirstFilled = -1
             End If
         End If
         'Filter by Date (2)
         If FilterCheck2.Checked = True Then '- Filter is activated and have been set
             fs_FilterNum = 2
-            ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_DateField, ls_ReportFile)
+            ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
             If ls_FilterStr <> "" Then
                 If ls_FinalStr <> "" Then
                     ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                 Else
                     ls_FinalStr = ls_FilterStr
                 End If
-                fs_DateField = -1
+                fs_FirstFilled = -1
             End If
         End If
 
@@ -219,25 +219,25 @@ Partial Public Class MoreReports
         If FilterCheck3.Checked = True Then '- Filter is activated and have been set
             If OptRange1.Checked = True Then '- the filter is set as a Range
                 fs_FilterNum = 3
-                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 3
-                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatables
@@ -249,25 +249,25 @@ Partial Public Class MoreReports
         If FilterCheck4.Checked = True Then '- Filter is activated and have been set
             If OptRange2.Checked = True Then '- the filter is set as a Range
                 fs_FilterNum = 4
-                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 4
-                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable
@@ -279,25 +279,25 @@ Partial Public Class MoreReports
         If FilterCheck5.Checked = True Then '- Filter is activated and have been set
             If OptRange3.Checked = True Then '- the filter is set as a Range
                 fs_FilterNum = 5
-                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 5
-                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable 
@@ -309,25 +309,25 @@ Partial Public Class MoreReports
         If FilterCheck6.Checked = True Then '- Filter is activated and have been set
             If OptRange4.Checked = True Then '- the filter is set as a Range
                 fs_FilterNum = 6
-                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringNET(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             Else '- the filter is set as a discrete field
                 fs_FilterNum = 6
-                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_DateField, ls_ReportFile)
+                ls_FilterStr = ff_CheckFilterStringParam(fs_FilterNum, fs_FirstFilled, ls_ReportFile)
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable 
@@ -341,26 +341,26 @@ Partial Public Class MoreReports
             If OptRange5.Checked = True Then '- the range option is set, create temporary datatable
                 fp_MakeGroupDiscreteDataTable("Range", "7")
                 fs_FilterNum = 7
-                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_DateField, ls_ReportFile, "Range")
+                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_FirstFilled, ls_ReportFile, "Range")
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             Else '- the discrete option is set, create temporary datatable
                 fp_MakeGroupDiscreteDataTable("Discrete", "7")
                 fs_FilterNum = 7
-                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_DateField, ls_ReportFile, "Discrete")
+                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_FirstFilled, ls_ReportFile, "Discrete")
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable
@@ -373,26 +373,26 @@ Partial Public Class MoreReports
             If OptRange6.Checked = True Then '- the range option is set, create temporary datatable
                 fp_MakeGroupDiscreteDataTable("Range", "8")
                 fs_FilterNum = 8
-                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_DateField, ls_ReportFile, "Range")
+                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_FirstFilled, ls_ReportFile, "Range")
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             Else '- the discrete option is set, create temporary datatable
                 fp_MakeGroupDiscreteDataTable("Discrete", "8")
                 fs_FilterNum = 8
-                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_DateField, ls_ReportFile, "Discrete")
+                ls_FilterStr = ff_CheckFilterStringParam_GROUP(fs_FilterNum, fs_FirstFilled, ls_ReportFile, "Discrete")
                 If ls_FilterStr <> "" Then
                     If ls_FinalStr <> "" Then
                         ls_FinalStr = ls_FinalStr + " " + ls_FilterStr
                     Else
                         ls_FinalStr = ls_FilterStr
                     End If
-                    fs_DateField = -1
+                    fs_FirstFilled = -1
                 End If
             End If
         Else '- Filter is not activated so remove temporary datatable
