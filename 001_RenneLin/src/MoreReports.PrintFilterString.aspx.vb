@@ -168,8 +168,7 @@ Partial Public Class MoreReports
                 End If
             End If
         End If
-        Dim ls_DateFilter As String = "PV"
-        Dim ls_ErrorMsg As String = gp_PrintReportNET(ls_DateFilter, ls_ReportFile, filterString, 0, lsa_GroupFField, lsa_DescGroupFField, "", lb_Append, "", False, lo_Filters)
+        Dim ls_ErrorMsg As String = gp_PrintReportNET("PV", ls_ReportFile, filterString, 0, lsa_GroupFField, lsa_DescGroupFField, "", lb_Append, "", False, lo_Filters)
         If Not ls_ErrorMsg = "" Then
             If Not ls_ErrorMsg = "False" Then
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & ls_ErrorMsg & "' ); </script>")
