@@ -315,7 +315,6 @@ Partial Public Class MoreReports
                     p_To = cmbTo6
             End Select
 
-            '26760b
             p_From.Enabled = False
             p_To.Enabled = False
 
