@@ -221,7 +221,7 @@ Partial Public Class WebiTimer
                 obj_GetDataTable.MaximumRecords = 1000
             End If
 
-            If gf_GetProjectCtrlItems(1, txtempProj.Text.Trim, CType(Session("cnGlobal"), OleDbConnection)).Trim <> "" Then
+            If gf_GetProjectCtrlItems(DORVEDOR_ProjectControlType.Employee, txtempProj.Text.Trim, CType(Session("cnGlobal"), OleDbConnection)).Trim <> "" Then
                 obj_GetDataTable.ProjectControl = True
             Else
                 obj_GetDataTable.ProjectControl = False
