@@ -62,7 +62,7 @@
 <asp:Label ID="lblOther1" runat="server" /> <asp:TextBox ID="txtOther1" runat="server" /> <asp:Label ID="lblOther2" runat="server" /> <asp:TextBox ID="txtOther2" runat="server" /> <asp:Label ID="lblOther3" runat="server" /> <asp:TextBox ID="txtOther3" runat="server" /><br />
 <asp:TextBox ID="txtTEMemo" runat="server" TextMode="MultiLine" />
 <asp:CheckBox ID="chkMemoOnInvoice" runat="server" Text="Show memo on invoice" /> <asp:CheckBox ID="chkMemoOnJournal" runat="server" Text="Show memo on journal" />
-<asp:Label ID="VisualBasicLabel" runat="server" Text="Vendor bill" /> <asp:Image ID="imgVB" runat="server" />
+<asp:Label ID="lblVB" runat="server" Text="Vendor bill" /> <asp:Image ID="imgVB" runat="server" />
 <asp:Label ID="Label3" runat="server" /> <asp:Label ID="Label4" runat="server" />
 </asp:Panel>
 <div id="MessageText" runat="server">No time entries for this selection.</div>

@@ -236,7 +236,7 @@ Partial Public Class TC1_AJAX
                 End If
                 If CInt(resultVB) > 0 Then
                     cExceptionNo = 1
-                    VisualBasicLabel.Visible = True
+                    lblVB.Visible = True
                     imgVB.Visible = True
                     imgVB.ImageUrl = "~/Images/Buttons/VendorBills.png"
                     ' The value is URL-encoded first and then JavaScript-string-encoded, because
@@ -247,7 +247,7 @@ Partial Public Class TC1_AJAX
                 Else
                     imgVB.ImageUrl = ""
                     imgVB.Attributes.Remove("onclick")
-                    VisualBasicLabel.Visible = False
+                    lblVB.Visible = False
                     imgVB.Visible = False
 
                 End If

@@ -285,7 +285,7 @@ Partial Public Class TC1_AJAX
         ' The click handler is removed so the hidden image no longer runs the previous entry's
         ' script.
         imgVB.Attributes.Remove("onclick")
-        VisualBasicLabel.Visible = False
+        lblVB.Visible = False
         imgVB.Visible = False
 
         ' These session values are cleared so a new entry does not inherit the previous activity's

@@ -661,13 +661,13 @@ Partial Public Class TC1_AJAX
     Protected WithEvents lblOther1 As Global.System.Web.UI.WebControls.Label
 
     '''<summary>
-    '''VisualBasicLabel control.
+    '''lblVB control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents VisualBasicLabel As Global.System.Web.UI.WebControls.Label
+    Protected WithEvents lblVB As Global.System.Web.UI.WebControls.Label
 
     '''<summary>
     '''txtOther1 control.
