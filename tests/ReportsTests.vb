@@ -71,8 +71,8 @@ Public Class ReportsTests
         b.PostBack("cmbField4", "", Fields("cmbField4", "{Activity.ActivityID}", "cmbFrom3", "-1", "cmbTo3", "0"))
         b.PostBack("OptDiscrete2", "", Fields("Mode2", "OptDiscrete2"))
         b.Post(Fields("btnSelectItems2.x", "1", "btnSelectItems2.y", "1"))
-        Dim boxes = Regex.Matches(b.Html, "name=""(gridSI\$\w+\$chkSel)""")
-        b.Post(Fields("btnSelectItems2.x", "1", "btnSelectItems2.y", "1", boxes(0).Groups(1).Value, "on", boxes(2).Groups(1).Value, "on"))
+        Dim box = Function(id As String) Regex.Match(b.Html, "name=""(gridSI\$\w+\$chkSel)""(?:(?!<tr).)*?<td>" & id & "<", RegexOptions.Singleline).Groups(1).Value
+        b.Post(Fields("btnSelectItems2.x", "1", "btnSelectItems2.y", "1", box("GEN:COMP"), "on", box("GEN:SICK"), "on"))
         Assert.Contains("2 Items Selected", b.Html)
         b.Post(Fields("cmdViewReports.x", "1", "cmdViewReports.y", "1", "txtQuery", ""))
 
