@@ -299,6 +299,18 @@ Public Class MastersListsTests
         Assert.Equal("MLP:11", Value("SELECT group_concat(ActivityID) FROM ActivityGroupDetail WHERE AGID = 'MLAC'"))
     End Sub
 
+    ' A user denied reading vendor groups (vendor module 29, flag 5, as the grouping page reads it) gets the permission
+    ' message on both groups pages in vendor mode: they looked up no rights for vendors and let every user in.
+    <Fact>
+    Public Sub GroupsPagesInVendorModeKeepToTheVendorGroupRights()
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('MLVR', 'Vera', 'Active', 0)")
+        Site.Query(Session.SecurityRows("MLVR", 29, 5))
+        Dim b = Session.LoginWithSecurityOn(Site, "MLVR")
+        Assert.StartsWith("<center><font face=Arial><b>You do not have permission to access this page.", b.Get("Groups.aspx?VWBY=Vendor"))
+        Assert.StartsWith("<center><font face=Arial><b>You do not have permission to access this page.", b.Get("Groups/Groups.aspx?VWBY=Vendor"))
+    End Sub
+
     <Fact>
     Public Sub GroupingAddsAndRemovesTheItemsOfAGroup()
         Dim b = Login()

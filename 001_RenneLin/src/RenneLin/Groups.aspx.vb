@@ -237,6 +237,7 @@ Partial Public Class Groups
             Case "Employee"
                 Call fp_GetSecurity(9, 5, 6, 7, 8)
             Case "Vendor"
+                Call fp_GetSecurity(29, 5, 6, 7, 8)
             Case "Project"
                 Call fp_GetSecurity(16, 5, 6, 7, 8)
             Case "Activity"
