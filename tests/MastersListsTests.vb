@@ -220,6 +220,19 @@ Public Class MastersListsTests
         Assert.Equal("0", Value("SELECT (SELECT count(*) FROM SecurityTable WHERE EmployeeID = 'MLZ') + (SELECT count(*) FROM EmployeeGroupDetail WHERE EmployeeID = 'MLZ')"))
     End Sub
 
+    ' A user who may see only self and the employees they manage (employee module 9, flag 4 denied) finds one of them:
+    ' the search held for the user's own row alone, and every managed employee was listed.
+    <Fact>
+    Public Sub EmployeeListFindOfAManagerShowsOnlyTheFoundEmployee()
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub, EmpManager) VALUES ('MLM', 'Mia', 'Active', 0, NULL), ('MLM1', 'Ida', 'Active', 0, 'MLM'), ('MLM2', 'Joe', 'Active', 0, 'MLM')")
+        Site.Query(Session.SecurityRows("MLM", 9, 4))
+        Dim b = Session.LoginWithSecurityOn(Site, "MLM")
+        b.Get("Employee/Employee.aspx")
+        Find(b, "MLM1")
+        Assert.Equal({"MLM1"}, Column(b, "gridEmp", 1).Where(Function(c) c <> "").ToArray())
+    End Sub
+
     <Fact>
     Public Sub ExpenseAndEmployeeListsSortEveryRowWhenReopenedAfterAFind()
         Dim b = Login()

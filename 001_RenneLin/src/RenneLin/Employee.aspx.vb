@@ -363,10 +363,10 @@ Partial Public Class Employee_Employee
                 If Session("AllowReadUpdate_Emp_whomIManage") = True And Session("AllowReadUpdateDeleteAll_Emp") = False Then
                     If chk_Status.Checked Then
                         ls_Query = "SELECT Employee.EmployeeID,Employee.EmpFName,Employee.EmpLName,Employee.EmpDepartment,Employee.EmpTitle,Employee.Status" & _
-                    " FROM Employee WHERE IsSub <> -1 AND Status = 'Active' AND  EmpManager='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' OR Employee.EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "'"
+                    " FROM Employee WHERE IsSub <> -1 AND Status = 'Active' AND  (EmpManager='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' OR Employee.EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "')"
                     Else
                         ls_Query = "SELECT Employee.EmployeeID,Employee.EmpFName,Employee.EmpLName,Employee.EmpDepartment,Employee.EmpTitle,Employee.Status" & _
-                   " FROM Employee WHERE IsSub <> -1 AND EmpManager='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' OR Employee.EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "'"
+                   " FROM Employee WHERE IsSub <> -1 AND (EmpManager='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' OR Employee.EmployeeID ='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "')"
                     End If
                 End If
 
