@@ -553,6 +553,19 @@ Public Class SettingsTests
         Assert.Contains("<tr><td>Today</td><td align='center'>0.00</td><td align='center'>0.00</td>", b.Html)
     End Sub
 
+    ' As the home page's quick summary offers: a user sees the summary of an employee they manage, not that of another
+    ' employee, whose ID the page took from the request unchecked.
+    <Fact>
+    Public Sub Workspace_ShowsAUserOnlyTheirOwnOrAManagedEmployeesSummary()
+        Login()
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub, EmpManager) VALUES ('WS3', 'Wes', 'Active', 0, NULL), ('WS4', 'Val', 'Active', 0, 'WS3'), ('WS5', 'Una', 'Active', 0, NULL)")
+        Site.Query(Session.SecurityRows("WS3"))
+        Site.Query("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, aHours, TEBillStatus) VALUES ('{B0000000-0000-0000-0000-000000000005}', 'WS4', date('now'), 2, 'N'), ('{B0000000-0000-0000-0000-000000000006}', 'WS5', date('now'), 5, 'N')")
+        Dim b = Session.LoginWithSecurityOn(Site, "WS3")
+        Assert.Contains("<td>Month</td><td align='center'>0.00</td><td align='center'>2.00</td>", b.Get("WS_Workspace.aspx?path=WS4"))
+        Assert.StartsWith("<center><font face=Arial><b>You do not have permission to access this page.", b.Get("WS_Workspace.aspx?path=WS5"))
+    End Sub
+
     <Fact>
     Public Sub GlobalSettings_FolderPickerListsTheFilesOfANestedFolder()
         Dim b = Login()

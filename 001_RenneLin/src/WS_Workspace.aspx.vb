@@ -23,6 +23,12 @@ Public Class GetSummary
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
+        ' As the home page's quick summary offers: SUPERVISOR any employee, another user self or an employee they manage
+        If UCase(Session("gs_UserID") & "") <> "SUPERVISOR" AndAlso UCase(Request("path") & "") <> UCase(Session("gs_UserID") & "") _
+            AndAlso (Session("cnGlobal") Is Nothing OrElse lf_Command(Session("cnGlobal"), "SELECT COUNT(*) FROM Employee WHERE EmployeeID = ? AND EmpManager = ?", Request("path") & "", Session("gs_UserID") & "").ExecuteScalar() = 0) Then
+            Response.Write(gs_SecurityPermissionMessage)
+            Response.End()
+        End If
         fp_GetQuickSummary()
 
     End Sub
