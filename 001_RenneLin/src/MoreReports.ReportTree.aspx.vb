@@ -102,12 +102,16 @@ Partial Public Class MoreReports
                     End If
                 End If
             Catch
-                ' Any failure here, or in the security parsing above, leaves employee control
-                ' skipped.
+                ' Any failure here leaves employee control skipped.
                 Session("fb_SkipEmployeeControl") = True
             End Try
         Catch ex As Exception
-            Session("fb_SkipEmployeeControl") = True
+            ' A failure in the security lookup or parsing leaves the rights denied and employee control on.
+            Session("AllowToUse_MoreReport") = False
+            Session("AllowUpdate_MoreReport") = False
+            Session("AllowDelete_MoreReport") = False
+            Session("AllowAddNew_MoreReport") = False
+            Session("fb_SkipEmployeeControl") = False
         End Try
     End Sub
     Private Sub fp_subFillReportGrps(ByVal strReportDir As String)
