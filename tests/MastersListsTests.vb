@@ -183,6 +183,19 @@ Public Class MastersListsTests
     End Sub
 
     <Fact>
+    Public Sub ExpenseCodeAttachFilesOpensTheFilesOfACodeWithAnApostrophe()
+        Dim b = Login()
+        b.Get("ExpenseCode.aspx")
+        b.PostBack("lnkNew")
+        b.PostBack("lnkSave", "", Fields("txtExpCode", "MLO'B", "txtExpSub", "", "txtExpDesc", "Dinner"))
+        Find(b, "MLO'B")
+        b.PostBack(RowLink(b, "MLO'B:", "ctl00"))
+        b.PostBack("lnkAttachFiles")
+        Dim id = Regex.Match(b.Html, "window\.open\('FileAttach/FileAttach\.aspx\?ID=([^']*)&Type=20',").Groups(1).Value
+        Assert.Equal("MLO'B:", Uri.UnescapeDataString(id))
+    End Sub
+
+    <Fact>
     Public Sub ExpenseCodeDeleteAsksFirst()
         Dim b = Login()
         b.Get("ExpenseCode.aspx")

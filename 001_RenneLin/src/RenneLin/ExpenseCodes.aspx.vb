@@ -1623,7 +1623,7 @@ Partial Class ExpenseCodes
    Private Sub fp_AttachFiles()
       If gridExp.SelectedIndex <> -1 Then
          Dim strHeader As String = ""
-         strHeader = "<script language=Javascript> var Wnd=window.open('FileAttach/FileAttach.aspx?ID=" & gridExp.SelectedItem.Cells(1).Text
+         strHeader = "<script language=Javascript> var Wnd=window.open('FileAttach/FileAttach.aspx?ID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(gridExp.SelectedItem.Cells(1).Text))
          strHeader += "&Type=" & FileAttachmentEntryType.Expense & "'"
          If ID <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(ExpenseCodes), "MyWin", strHeader & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
