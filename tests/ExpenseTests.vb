@@ -82,6 +82,19 @@ Public Class ExpenseTests
     End Sub
 
     <Fact>
+    Public Sub MobileEditNeitherShowsNorSavesAnotherEmployeesEntry()
+        Login("ELOWN")
+        Site.Query("INSERT OR IGNORE INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkup, ELChgAmt, ELDescription, ELBillable, ELPosted) VALUES ('{7E100000-0000-0000-0000-0000000000E7}', 'BOSS', 'P1', 'MEAL', '" & Today.ToString("yyyy-MM-dd") & " 00:00:00', 2, 25, 10, 55, 'Boss dinner', -1, 0)")
+        Dim m = Site.NewClient()
+        m.Get("Mobile/Default.aspx")
+        m.Click("bn_login", Fields("Txt_Userid", "ELOWN", "Txt_Passcode", "elown"))
+        m.Get("Mobile/mAddEditEL.aspx?ELID=7E100000-0000-0000-0000-0000000000E7")
+        Assert.DoesNotContain("Boss dinner", m.Html)
+        m.Click("cmdSave", Fields("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "9"))
+        Assert.Equal({"BOSS|2"}, Rows("SELECT EmployeeID, ELUnits FROM ExpenseLog WHERE ELDescription = 'Boss dinner'"))
+    End Sub
+
+    <Fact>
     Public Sub ReviewerApprovesTheTickedRowsShowsMoreColumnsAndGroups()
         Dim b = Login("EL3")
         SaveWeek(b, "EL3", "1", "2")

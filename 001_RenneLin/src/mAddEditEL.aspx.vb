@@ -136,6 +136,8 @@ Partial Public Class mAddEditEL
             strSQL = "SELECT Project.ProjectName, ELID, ELDate,ELMarkup,ELMemo,Reimbursable, ExpenseLog.ProjectID, ExpenseLog.EmployeeID, ExpID, ELUnits, ELCost, ELDescription, ELChgAmt, ELBillable, ELPosted, ELBilled, ELMemoFlag FROM ExpenseLog INNER JOIN Project ON ExpenseLog.ProjectID = Project.ProjectID WHERE ExpenseLog.ELID='{" & strELID & "}';"
             dt_ExpenseLog = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), strSQL, 0, 10, CType(Session("MaximumRecords"), Integer), False)
         End If
+        '   Only the user's own entries, as the expense list shows them.
+        If dt_ExpenseLog Is Nothing OrElse dt_ExpenseLog.Rows.Count = 0 OrElse UCase(dt_ExpenseLog.Rows(0)("EmployeeID") & "") <> UCase(Session("gs_UserID")) Then Exit Sub
 
         Dim dt_ELDate As DateTime = CType(dt_ExpenseLog.Rows(0)("ELDate"), DateTime)
         ddMonth.SelectedValue = CType(gf_ConvertMonthNumberToName(dt_ELDate.Month.ToString), String)
@@ -917,6 +919,7 @@ Proc_Exit:
         'load the old expense into expl object
         expl.ELID = pELID
         expl.GetExpenseEntryDetails("")
+        If UCase(expl.EmployeeID) <> UCase(pEmployee) Then Return False
         expl.EmployeeTable = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Employee WHERE EmployeeID='" & Replace(pEmployee, "'", "''") & "'", 0, 10, 10, False)
         expl.ProjectTable = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Project WHERE ProjectID='" & Replace(pProject, "'", "''") & "'", 0, 10, 10, False)
         'Get the previous hour entry ans assign to variable "ELHoursOld" so later on the program 
