@@ -95,6 +95,25 @@ Public Class ExpenseTests
     End Sub
 
     <Fact>
+    Public Sub MobileExpenseIsRefusedOnABudgetProjectWhoseGroupLeavesTheUserOut()
+        Login("ELBUD")
+        For Each statement In {
+            "INSERT OR IGNORE INTO Project (ProjectID, ProjectName, ProjectStatus, EmployeeID, BudgetID, Use_EmpfromBudgetOnly) VALUES ('ELBP', 'Budgeted', 'Active', 'BOSS', 'ELBB', -1)",
+            "INSERT OR IGNORE INTO Budget (BudgetID) VALUES ('ELBB')",
+            "INSERT OR IGNORE INTO EmployeeGroup (EGID, EGName, IsInactive, IsVendorGroup) VALUES ('ELBG', 'Budget crew', 0, 0)",
+            "INSERT OR IGNORE INTO EmployeeGroupDetail (EGDetailID, EmployeeID, EGID) VALUES ('{7E100000-0000-0000-0000-0000000000B1}', 'BOSS', 'ELBG')",
+            "INSERT OR IGNORE INTO BudgetExpense (BEID, BudgetID, EGID, ExpID) VALUES ('{7E100000-0000-0000-0000-0000000000B2}', 'ELBB', 'ELBG', 'MEAL')"}
+            Site.Query(statement)
+        Next
+        Dim m = Site.NewClient()
+        m.Get("Mobile/Default.aspx")
+        m.Click("bn_login", Fields("Txt_Userid", "ELBUD", "Txt_Passcode", "elbud"))
+        m.Get("Mobile/mAddEditEL.aspx")
+        m.Click("cmdSave", Fields("ddProjID", "ELBP |. Budgeted", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "1"))
+        Assert.Empty(Rows("SELECT ELUnits FROM ExpenseLog WHERE EmployeeID = 'ELBUD'"))
+    End Sub
+
+    <Fact>
     Public Sub ReviewerApprovesTheTickedRowsShowsMoreColumnsAndGroups()
         Dim b = Login("EL3")
         SaveWeek(b, "EL3", "1", "2")

@@ -770,8 +770,9 @@ Proc_Exit:
                 '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
                 strBudCmd = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail "
                 strBudCmd &= "ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE "
-                strBudCmd = String.Concat(strBudCmd, "((BudgetExpense.BudgetID = '", Replace(strBudgetID, "'", "''"), "'));")
+                strBudCmd = String.Concat(strBudCmd, "((BudgetExpense.BudgetID = '", Replace(strBudgetID, "'", "''"), "') AND (EmployeeGroupDetail.EmployeeID = ?));")
                 cmdBudgetCommand2.CommandText = strBudCmd
+                cmdBudgetCommand2.Parameters.AddWithValue("@EmployeeID", expl.EmployeeID & "")
                 objBudgetReader = cmdBudgetCommand2.ExecuteReader()
                 If Not objBudgetReader.Read Then
                     If Not objBudgetReader.IsClosed Then
