@@ -183,6 +183,19 @@ Public Class MastersListsTests
     End Sub
 
     <Fact>
+    Public Sub ExpenseCodeSaveAndUpdateKeepAnApostropheAsTyped()
+        Dim b = Login()
+        b.Get("ExpenseCode.aspx")
+        b.PostBack("lnkNew")
+        b.PostBack("lnkSave", "", Fields("txtExpCode", "MLQ", "txtExpSub", "", "txtExpDesc", "Dinner", "TxtOther1", "Joe's"))
+        Assert.Equal("Joe's", Value("SELECT Other1 FROM Expense WHERE ExpID = 'MLQ:'"))
+        Find(b, "MLQ:")
+        b.PostBack(RowLink(b, "MLQ:", "ctl00"))
+        b.PostBack("lnkUpdate", "", Fields("txtExpDesc", "Driver's mileage", "txtExpMemo", "Owner's car"))
+        Assert.Equal("Driver's mileage|Owner's car|Joe's", Value("SELECT ExpDescription || '|' || Exp_Memo || '|' || Other1 FROM Expense WHERE ExpID = 'MLQ:'"))
+    End Sub
+
+    <Fact>
     Public Sub ExpenseCodeAttachFilesOpensTheFilesOfACodeWithAnApostrophe()
         Dim b = Login()
         b.Get("ExpenseCode.aspx")
