@@ -82,6 +82,17 @@ Public Class ExpenseTests
     End Sub
 
     <Fact>
+    Public Sub MobileExpenseKeepsAnApostropheInTheDescriptionAndMemo()
+        Login("ELAPO")
+        Dim m = Site.NewClient()
+        m.Get("Mobile/Default.aspx")
+        m.Click("bn_login", Fields("Txt_Userid", "ELAPO", "Txt_Passcode", "elapo"))
+        m.Get("Mobile/mAddEditEL.aspx")
+        m.Click("cmdSave", Fields("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "1", "txtELDescription", "Driver's taxi", "txtELMemo", "Joe's ride"))
+        Assert.Equal({"Driver's taxi|Joe's ride"}, Rows("SELECT ELDescription, ELMemo FROM ExpenseLog WHERE EmployeeID = 'ELAPO'"))
+    End Sub
+
+    <Fact>
     Public Sub MobileEditNeitherShowsNorSavesAnotherEmployeesEntry()
         Login("ELOWN")
         Site.Query("INSERT OR IGNORE INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkup, ELChgAmt, ELDescription, ELBillable, ELPosted) VALUES ('{7E100000-0000-0000-0000-0000000000E7}', 'BOSS', 'P1', 'MEAL', '" & Today.ToString("yyyy-MM-dd") & " 00:00:00', 2, 25, 10, 55, 'Boss dinner', -1, 0)")

@@ -507,7 +507,7 @@ Partial Public Class mAddEditEL
                 If strELDescription.Length > 100 Then
                     strELDescription = strELDescription.Substring(0, 100)
                 End If
-                strELDescription = gf_CleanString(strELDescription)                          '   Handle Single Qoute when inserted into database
+                strELDescription = gf_CleanString2(strELDescription)                          '   The expense entry saves it as a parameter, as typed
             Else
                 Dim AEDCommand As String = "SELECT ExpDescription FROM Expense WHERE ExpID = '" & Replace(strExpense, "'", "''") & "';"
                 strELDescription = gf_ExecuteQueryScalar(AEDCommand, DirectCast(Session("CnGlobal"), OleDb.OleDbConnection))
@@ -565,13 +565,13 @@ Partial Public Class mAddEditEL
                 memoUpdated = False
                 If memoText <> "" Then     'if not empty update memo
                     MemoEmpty = False
-                    memo = gf_CleanString(memoText)
+                    memo = gf_CleanString2(memoText)
                 Else
                     Dim expMemo As String = "SELECT Exp_Memo FROM Expense WHERE ExpID = '" & Replace(strExpense, "'", "''") & "';"
                     Dim expenseMemo As String = gf_ExecuteQueryScalar(expMemo, DirectCast(Session("cnGlobal"), OleDb.OleDbConnection))
                     If expenseMemo <> "" Then
                         MemoEmpty = False
-                        memo = gf_CleanString(expenseMemo)
+                        memo = gf_CleanString2(expenseMemo)
                     Else
                         MemoEmpty = True
                         memo = ""
@@ -589,7 +589,7 @@ Partial Public Class mAddEditEL
                 End If
                 If memoText <> "" Then     'if not empty update memo
                     MemoEmpty = False
-                    memo = gf_CleanString(memoText)
+                    memo = gf_CleanString2(memoText)
                 Else
                     MemoEmpty = True
                     memo = ""
