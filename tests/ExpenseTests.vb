@@ -173,6 +173,19 @@ Public Class ExpenseTests
         Assert.Equal({"4"}, Rows("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'EL5'"))
     End Sub
 
+    ' An employee ID with an apostrophe ended the script's quoted PTOEmail address early: the e-mail window never opened.
+    <Fact>
+    Public Sub TimeOffMailOpensForAnIdWithAnApostrophe()
+        Dim b = Login("EL15")
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status, IsSub) VALUES ('EL15-O''NEIL', 'Pat', 'Active', 0)")
+        b.Get("PTO/PTORequest.aspx")
+        b.PostBack("txtEmpFrom", "", Fields("txtEmpFrom", "EL15-O'NEIL"))
+        b.PostBack("lnkSend", "", Fields("txtEmpTo", "BOSS"))
+        b.Click("btnYesConfirm")
+        b.Get("PTO/" & Regex.Unescape(Regex.Match(b.Html, "window.open\('(PTOEmail.aspx[^']*)','PTOEmail'").Groups(1).Value))
+        Assert.Contains("EL15-O&#39;NEIL has requested Personal Time off", b.Html)
+    End Sub
+
     <Fact>
     Public Sub AFileIsAttachedToAnEntryOpenedAndDeleted()
         Dim b = Login("EL6")

@@ -263,7 +263,7 @@ Partial Public Class PTO_PTORequest
             ls_statement &= "0, " 'no read
             ls_statement &= "'" & ls_comment.Replace("'", "''") & "')"
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_statement)
-            lblConfirm.Text = "Would you like to notify " + Me.txtEmpTo.Text.Trim + " via email about your time off request?"
+            lblConfirm.Text = "Would you like to notify " + HttpUtility.HtmlEncode(Me.txtEmpTo.Text.Trim) + " via email about your time off request?"
             PnlConfirmPanel.Visible = True
             pnlMain.Enabled = False
             pnlBottom.Enabled = False
@@ -494,8 +494,8 @@ Partial Public Class PTO_PTORequest
         Dim ls_date_to As String
         ls_date_from = gf_ConvertDateToString(Me.ddTimeOffDayFrom.SelectedItem.Text, Me.ddTimeOffMonthFrom.SelectedItem.Text, Me.ddTimeOffYearFrom.SelectedItem.Text)
         ls_date_to = gf_ConvertDateToString(Me.ddTimeOffDayTo.SelectedItem.Text, Me.ddTimeOffMonthTo.SelectedItem.Text, Me.ddTimeOffYearTo.SelectedItem.Text)
-        Dim ls_allparameter As String = "from=" & Me.txtEmpFrom.Text.Trim.Replace("&", "$$") & "&to=" & Me.txtEmpTo.Text.Trim.Replace("&", "$$") & "&hours=" & txtTOPHours.Text & "&dateFrom=" & ls_date_from & "&dateTo=" & ls_date_to
-        Page.ClientScript.RegisterClientScriptBlock(GetType(PTO_PTORequest), "MyWin", "<script language=Javascript> var Wnd=window.open('PTOEmail.aspx?" & ls_allparameter & "','PTOEmail','status=0,top=200,left=300,toolbar=0,height=480,scrollbars=1,resizable=0, width=720');Wnd.focus()</script>")
+        Dim ls_allparameter As String = "from=" & HttpUtility.UrlEncode(Me.txtEmpFrom.Text.Trim.Replace("&", "$$")) & "&to=" & HttpUtility.UrlEncode(Me.txtEmpTo.Text.Trim.Replace("&", "$$")) & "&hours=" & HttpUtility.UrlEncode(txtTOPHours.Text) & "&dateFrom=" & ls_date_from & "&dateTo=" & ls_date_to
+        Page.ClientScript.RegisterClientScriptBlock(GetType(PTO_PTORequest), "MyWin", "<script language=Javascript> var Wnd=window.open('PTOEmail.aspx?" & HttpUtility.JavaScriptStringEncode(ls_allparameter) & "','PTOEmail','status=0,top=200,left=300,toolbar=0,height=480,scrollbars=1,resizable=0, width=720');Wnd.focus()</script>")
     End Sub
 
     Private Sub fp_PrintReport(Optional ByVal ls_report As String = "")
