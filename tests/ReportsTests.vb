@@ -149,6 +149,21 @@ Public Class ReportsTests
         Assert.Contains("Selection: {PTORequests.EmployeeID} >= 'RPE1' AND {PTORequests.EmployeeID} <= 'RPE9'", report)
     End Sub
 
+    ' A user whose time off rights deny Print (module 49, third flag) had only the Print buttons disabled: the report
+    ' list's event still opened the report.
+    <Fact>
+    Public Sub TimeOffPagesPrintNothingWithoutThePrintRight()
+        LoginAndSeed(Site, "INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('RPNP', 'No print', 'Active');" & Session.SecurityRows("RPNP") & ";" &
+            "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('RPNP', 49, '1|1|0|1|1|1|')")
+        Dim b = Session.LoginWithSecurityOn(Site, "RPNP")
+        For Each report In {"PTO Request", "PTO Review"}
+            b.Get("PTO/" & report.Replace(" ", "") & ".aspx")
+            b.PostBack("lstReporttypes", report)
+            b.PostBack("lstReporttypes", report)
+            Assert.DoesNotContain("Report_View.aspx", b.Html)
+        Next
+    End Sub
+
     <Fact>
     Public Sub ProjectJournalPrintsTheProjectsJournal()
         Dim b = Login()

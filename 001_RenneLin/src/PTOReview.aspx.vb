@@ -749,6 +749,7 @@ Partial Class PTO_PTOReview
         fp_BindGrid(gridPTOReview.CurrentPageIndex, 15, lstrSortSQL)
     End Sub
     Private Sub fp_PrintReport(Optional ByVal ls_report As String = "")
+        If ViewState("giPTO_AllowPrint") = False Then Exit Sub
 
         If ls_report = "" Then ls_report = lstReporttypes.SelectedValue.Trim()
 

@@ -499,6 +499,7 @@ Partial Public Class PTO_PTORequest
     End Sub
 
     Private Sub fp_PrintReport(Optional ByVal ls_report As String = "")
+        If Me.ViewState("giPTO_AllowPrint") = False Then Exit Sub
         If ls_report = "" Then ls_report = Me.lstReporttypes.SelectedValue.Trim
         If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then
             Session("PTORequestFromID") = Session("gs_UserID")
