@@ -173,6 +173,21 @@ Public Class ExpenseTests
         Assert.Equal({"4"}, Rows("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'EL5'"))
     End Sub
 
+    ' A user whose time off rights deny all employees' data (module 49, fifth flag) could type another employee's ID,
+    ' see that employee's time off usage and send the request in his name.
+    <Fact>
+    Public Sub TimeOffWithoutAllEmployeesRightIsTheUsersOwn()
+        Login("EL16X")
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('EL16', 'Own', 'Active');" & Session.SecurityRows("EL16"))
+        Site.Query("INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('EL16', 49, '1|1|1|1|0|1|')")
+        Dim b = Session.LoginWithSecurityOn(Site, "EL16")
+        b.Get("PTO/PTORequest.aspx")
+        b.PostBack("txtEmpFrom", "", Fields("txtEmpFrom", "EL16X"))
+        Assert.Contains("value=""EL16"" onkeypress", b.Html)
+        b.PostBack("lnkSend", "", Fields("txtEmpFrom", "EL16X", "txtEmpTo", "BOSS"))
+        Assert.Equal({"EL16"}, Rows("SELECT EmployeeID FROM PTORequests WHERE EmployeeID LIKE 'EL16%'"))
+    End Sub
+
     ' An employee ID with an apostrophe ended the script's quoted PTOEmail address early: the e-mail window never opened.
     <Fact>
     Public Sub TimeOffMailOpensForAnIdWithAnApostrophe()

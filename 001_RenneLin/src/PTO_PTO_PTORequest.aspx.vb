@@ -182,6 +182,7 @@ Partial Public Class PTO_PTORequest
     End Sub
     Private Sub fp_save()
         Try
+            If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then Me.txtEmpFrom.Text = Session("gs_UserID")
             If (Me.txtEmpFrom.Text.Trim = String.Empty) Then
                 Alert.Show("Please select the requested employee ID.")
                 Me.txtEmpFrom.Focus()
@@ -290,6 +291,7 @@ Partial Public Class PTO_PTORequest
         Dim ls_CompTime As String = String.Empty
         Dim ls_Vacation As String = String.Empty
         Try
+            If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then Me.txtEmpFrom.Text = Session("gs_UserID")
             If Me.txtEmpFrom.Text.Trim <> "" Then
                 ls_Sick = gf_ExecuteQueryScalar("Select ParamValue from BQStable where ParamName='ACTIVITY_SICK'", CType(Session("CnGlobal"), OleDbConnection))
                 If ls_Sick.Trim = String.Empty Then
