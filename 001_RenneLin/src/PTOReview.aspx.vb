@@ -678,7 +678,11 @@ Partial Class PTO_PTOReview
         lintDeleteCount = 0
         For lintCount = 0 To gridPTOReview.Items.Count - 1
             If CType(gridPTOReview.Items.Item(lintCount).Cells(2).FindControl("chkSelect"), CheckBox).Checked Then
-                lstrPTOIDS = lstrPTOIDS & "'" & gridPTOReview.Items.Item(lintCount).Cells(0).Text.Trim & "', "
+                If (Session("gs_DataProvider").ToString.ToUpper = "JET") Then
+                    lstrPTOIDS = lstrPTOIDS & "{guid {" & gridPTOReview.Items.Item(lintCount).Cells(0).Text.Trim & "}}, "
+                Else
+                    lstrPTOIDS = lstrPTOIDS & "'" & gridPTOReview.Items.Item(lintCount).Cells(0).Text.Trim & "', "
+                End If
                 lintDeleteCount = lintDeleteCount + 1
                 gp_DeleteAttachedFiles(gridPTOReview.Items.Item(lintCount).Cells(0).Text.Trim, "PTORequests", ControlHoursChecker.FileAttachmentEntryType.PTO)
             End If
