@@ -188,6 +188,19 @@ Public Class ExpenseTests
         Assert.Equal({"EL16"}, Rows("SELECT EmployeeID FROM PTORequests WHERE EmployeeID LIKE 'EL16%'"))
     End Sub
 
+    ' A reviewer whose ID has an apostrophe: the approval's SQL took the ID unquoted and failed, and nothing was approved.
+    <Fact>
+    Public Sub TimeOffIsApprovedByAReviewerWithAnApostropheInHisId()
+        Login("EL18")
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('EL18-O''BOSS', 'Pat', 'Active');" & Session.SecurityRows("EL18-O''BOSS"))
+        Site.Query("INSERT INTO PTORequests (PTOID, EmployeeID, ApprovedBy, ApprovalStatus, RequestMemo, DateRequested) VALUES ('{6A0E1B2C-0000-4000-8000-000000000018}', 'EL18', 'EL18-O''BOSS', 1, 'EL18 trip', strftime('%Y-%m-%d 00:00:00', 'now'))")
+        Dim b = Session.LoginWithSecurityOn(Site, "EL18-O'BOSS")
+        b.Get("PTO/PTOReview.aspx")
+        Dim row = Regex.Match(b.Html, "gridPTOReview\$ctl\d+\$chkSelect(?=[^<]*>(?:(?!<tr).)*EL18 trip)", RegexOptions.Singleline).Value
+        b.PostBack("lnkApprove", "", Fields(row, "on"))
+        Assert.Equal({"2|EL18-O'BOSS"}, Rows("SELECT ApprovalStatus, ApprovedBy FROM PTORequests WHERE EmployeeID = 'EL18'"))
+    End Sub
+
     ' An employee ID with an apostrophe ended the script's quoted PTOEmail address early: the e-mail window never opened.
     <Fact>
     Public Sub TimeOffMailOpensForAnIdWithAnApostrophe()

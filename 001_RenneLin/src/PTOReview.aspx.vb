@@ -281,9 +281,9 @@ Partial Class PTO_PTOReview
 
             If ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then
                 If ViewState("giPTO_AllowReadUpdateEmployeeIManage") = True Then
-                    lstrSelectSQL = lstrSelectSQL + ("AND ((PTORequests.EmployeeID = '" & Session("gs_UserID") & "') OR PTORequests.EmployeeID in (Select EmployeeID from Employee where EmpManager='" & Session("gs_UserID") & "')) ")
+                    lstrSelectSQL = lstrSelectSQL + ("AND ((PTORequests.EmployeeID = '" & Replace(Session("gs_UserID"), "'", "''") & "') OR PTORequests.EmployeeID in (Select EmployeeID from Employee where EmpManager='" & Replace(Session("gs_UserID"), "'", "''") & "')) ")
                 Else
-                    lstrSelectSQL = lstrSelectSQL + ("AND (PTORequests.EmployeeID = '" & Session("gs_UserID") & "') ")
+                    lstrSelectSQL = lstrSelectSQL + ("AND (PTORequests.EmployeeID = '" & Replace(Session("gs_UserID"), "'", "''") & "') ")
                 End If
             Else
                 lstrSelectSQL = lstrSelectSQL + "AND (PTORequests.EmployeeID IN (" & ff_GetEmpQuery() & ") or PTORequests.EmployeeID='SUPERVISOR') "
@@ -459,7 +459,7 @@ Partial Class PTO_PTOReview
 
             For lintCount As Integer = 0 To gridPTOReview.Items.Count - 1
                 If CType(gridPTOReview.Items.Item(lintCount).Cells(1).FindControl("chkSelect"), CheckBox).Checked Then
-                    lstrCreateSQl = "UPDATE PTORequests SET ApprovalStatus = 2, ApprovedBy='" & Session("gs_UserID") & "'"
+                    lstrCreateSQl = "UPDATE PTORequests SET ApprovalStatus = 2, ApprovedBy='" & Replace(Session("gs_UserID"), "'", "''") & "'"
                     If (Session("gs_DataProvider").ToString.ToUpper = "SQL") Then
                         lstrCreateSQl = lstrCreateSQl + " WHERE PTOID ='{" + gridPTOReview.Items.Item(lintCount).Cells(0).Text.Trim() + "}'"
                     Else
@@ -580,7 +580,7 @@ Partial Class PTO_PTOReview
                     StrSubmittedBy = StrSubmittedBy & gridPTOReview.Items.Item(intCount).Cells(4).Text.Trim() & ","
 
                     If (gridPTOReview.Items.Item(intCount).Cells(12).Text.Trim() = 1 Or gridPTOReview.Items.Item(intCount).Cells(12).Text.Trim() = 3) Then
-                        lstrCreateSQL = "UPDATE PTORequests SET ApprovalStatus = 4, ApprovedBy='" & Session("gs_UserID") & "'"
+                        lstrCreateSQL = "UPDATE PTORequests SET ApprovalStatus = 4, ApprovedBy='" & Replace(Session("gs_UserID"), "'", "''") & "'"
                         If (Session("gs_DataProvider").ToString.ToUpper = "SQL") Then
                             lstrCreateSQL = lstrCreateSQL + " WHERE PTOID ='{" + gridPTOReview.Items.Item(intCount).Cells(0).Text.Trim() + "}'"
                         Else
@@ -625,7 +625,7 @@ Partial Class PTO_PTOReview
         Try
             For lintCount As Integer = 0 To gridPTOReview.Items.Count - 1
                 If CType(gridPTOReview.Items.Item(lintCount).Cells(1).FindControl("chkSelect"), CheckBox).Checked Then
-                    lstrCreateSQL = "UPDATE PTORequests SET ApprovalStatus = 1, ApprovedBy='" & Session("gs_UserID") & "'"
+                    lstrCreateSQL = "UPDATE PTORequests SET ApprovalStatus = 1, ApprovedBy='" & Replace(Session("gs_UserID"), "'", "''") & "'"
                     If (Session("gs_DataProvider").ToString.ToUpper = "SQL") Then
                         lstrCreateSQL = lstrCreateSQL + " WHERE PTOID ='{" + gridPTOReview.Items.Item(lintCount).Cells(0).Text.Trim() + "}'"
 
