@@ -142,13 +142,11 @@ Public Class StartupTests
     End Sub
 
     <Fact>
-    Public Sub FolderPickerListsTheServerFoldersAndHandsBackTheChosenOne()
+    Public Sub FolderPickerListsTheSiteFoldersAndHandsBackTheChosenOne()
         Dim b = Site.NewClient()
         b.Get("Admin/folderlist.aspx?frm=frmNewDatabase&txtBox=txtLogPath&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
-        b.PostBack("tv", "ec|" & Regex.Match(b.Html, "sel\|([0-9_]+)&#39;\)"" style=""text-decoration:none;"">tmp<").Groups(1).Value)
-        Dim name = Path.GetFileName(Site.Root)
-        b.PostBack("tv", Regex.Match(b.Html, "(sel\|[0-9_]+)&#39;\)"" style=""text-decoration:none;"">" & name & "<").Groups(1).Value)
-        Assert.Contains("updateWin('\\tmp\\" & name & "','txtLogPath')", b.Html)
+        b.PostBack("tv", Regex.Match(b.Html, "(sel\|[0-9_]+)&#39;\)"" style=""text-decoration:none;"">Setting<").Groups(1).Value)
+        Assert.Contains("updateWin('" & Site.Root.Replace("/", "\\") & "\\Setting','txtLogPath')", b.Html)
     End Sub
 
     <Fact>

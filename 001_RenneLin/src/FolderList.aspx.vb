@@ -32,6 +32,10 @@ Partial Public Class FolderList
         Else
             Session("pRootFolder") = Server.MapPath(".\" & Session("pRootFolder"))
         End If
+        ' The pickers browse this site's folder: a root outside it gives way to the site's folder.
+        If Not (Path.GetFullPath(CStr(Session("pRootFolder")).Replace("\"c, Path.DirectorySeparatorChar)) & Path.DirectorySeparatorChar).StartsWith(Request.PhysicalApplicationPath, StringComparison.OrdinalIgnoreCase) Then
+            Session("pRootFolder") = Request.PhysicalApplicationPath.TrimEnd("\"c, "/"c)
+        End If
 
         If Not Page.IsPostBack Then
             'Set bg ReportGroups
