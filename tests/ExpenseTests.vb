@@ -265,6 +265,21 @@ Public Class ExpenseTests
         Assert.Contains("filename=notes.txt", sent)
     End Sub
 
+    <Fact>
+    Public Sub AReportMailTakesTheUsersAttachmentFromTheUploadFolderOnly()
+        Dim b = Login("EL14")
+        b.Get("ExpenseCode.aspx")
+        b.PostBack("lnkPrint")
+        Upload(b, "FileAttach/UploadFile.aspx?ID=&Type=EMAIL", "plan.txt", "the plan")
+        Dim temp = Regex.Unescape(Regex.Match(b.Html, "AttachmentTempName'\)\.value='([^']*)'").Groups(1).Value)
+        Dim name = temp.Substring(temp.LastIndexOf("%2F") + 3)
+        IO.File.WriteAllText(IO.Path.Combine(Site.Root, name), "another file") ' a file of the same name in another folder
+        b.Get("WebiReports/frmGlobalEmail.aspx?EasyName=Expense%20Codes&FullFileName=Lists%5CExpense%20Codes.rpt&EmailType=0&FileName=ExpenseCodes")
+        b.Post(Fields("AttachmentTempName", Site.Root & "%2F" & name))
+        b.PostBack("lnkSend", "", Fields("txtTo", "dave@example.com", "txtMessage", "The plan."))
+        Assert.Contains(Convert.ToBase64String(Encoding.ASCII.GetBytes("the plan")), Mail.WaitFor("dave@example.com"))
+    End Sub
+
     ''' <summary>Posts a file to an upload page as its form does.</summary>
     Private Sub Upload(b As Browser, path As String, name As String, content As String)
         b.Get(path)

@@ -329,8 +329,9 @@ Partial Class WebiReports_frmGlobalEmail
 
     Private Sub fp_AddAttachments(ByVal pFilePath As String)
         Dim FileCheck As CheckBox = New CheckBox()
-        FileCheck.Text = pFilePath.Substring(pFilePath.LastIndexOf("%2F") + 3)
-        pFilePath = pFilePath.Replace("%2F", "\")
+        FileCheck.Text = Path.GetFileName(pFilePath.Substring(pFilePath.LastIndexOf("%2F") + 3))
+        ' The upload page saves the file in the linked-files folder: only its name is taken from the form.
+        pFilePath = CStr(Session("LinkedFilePath")).TrimEnd("\"c) & "\" & FileCheck.Text
         FileCheck.ToolTip = pFilePath
         FileCheck.Checked = True
         FileCheck.BackColor = System.Drawing.Color.AliceBlue
