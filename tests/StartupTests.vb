@@ -61,6 +61,15 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub StartupOptionsKeepTheSettingsInTheSiteWhicheverFolderTheReturnPathNames()
+        Session.LoginAsSupervisor(Site)
+        Dim other = Session.DataFolder(Site) & "Other"
+        Directory.CreateDirectory(Path.Combine(other, "Setting"))
+        Site.NewClient().Get("Admin/frmStartupOptions.aspx?ReturnURL=" & Site.BaseUrl & "default.aspx&ReturnPath=" & other)
+        Assert.False(File.Exists(Path.Combine(other, "Setting/BQWEBIS2010.ini")))
+    End Sub
+
+    <Fact>
     Public Sub SampleDataFilePrintFindsItsReport()
         Using fresh As New Site()
             Dim b = fresh.NewClient()

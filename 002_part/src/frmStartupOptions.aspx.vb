@@ -68,6 +68,8 @@ Public Class frmStartupOptions
                 Dim strPath As String
                 strReturnURL = Request.QueryString("ReturnURL").ToString()
                 strPath = Request.QueryString("ReturnPath").ToString()
+                ' The return path is the calling page's folder: one outside this site's folder gives way to the site's folder.
+                If Not (Path.GetFullPath(Path.Combine(Request.PhysicalApplicationPath, strPath.Replace("\"c, Path.DirectorySeparatorChar))) & Path.DirectorySeparatorChar).StartsWith(Request.PhysicalApplicationPath, StringComparison.OrdinalIgnoreCase) Then strPath = Request.PhysicalApplicationPath.TrimEnd("\"c, "/"c)
                 Session("strRequestReturnURL") = strReturnURL
                 Session("strRequestReturnPath") = strPath.Replace("/", "\")
 
