@@ -70,6 +70,16 @@ Public Class StartupTests
     End Sub
 
     <Fact>
+    Public Sub StartupOptionsOpenTheSampleAndReturnOnlyToAPageOfThisSite()
+        Using fresh As New Site()
+            Dim b = fresh.NewClient()
+            b.Get("Admin/frmStartupOptions.aspx?ReturnURL=" & fresh.BaseUrl.Replace("127.0.0.1", "localhost") & "default.aspx&ReturnPath=" & fresh.Root)
+            b.Click("cmdOK", Fields("radCompanyFileOptions", "2"))
+            Assert.StartsWith(fresh.BaseUrl, b.Url)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SampleDataFilePrintFindsItsReport()
         Using fresh As New Site()
             Dim b = fresh.NewClient()

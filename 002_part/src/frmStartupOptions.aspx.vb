@@ -67,6 +67,9 @@ Public Class frmStartupOptions
                 Dim strReturnURL As String
                 Dim strPath As String
                 strReturnURL = Request.QueryString("ReturnURL").ToString()
+                ' The return URL is a page of this site: one on another host is not kept, so no redirect goes there.
+                Dim lReturnUri As Uri = Nothing
+                If Not (Uri.TryCreate(Request.Url, strReturnURL, lReturnUri) AndAlso lReturnUri.Authority = Request.Url.Authority) Then strReturnURL = ""
                 strPath = Request.QueryString("ReturnPath").ToString()
                 ' The return path is the calling page's folder: one outside this site's folder gives way to the site's folder.
                 If Not (Path.GetFullPath(Path.Combine(Request.PhysicalApplicationPath, strPath.Replace("\"c, Path.DirectorySeparatorChar))) & Path.DirectorySeparatorChar).StartsWith(Request.PhysicalApplicationPath, StringComparison.OrdinalIgnoreCase) Then strPath = Request.PhysicalApplicationPath.TrimEnd("\"c, "/"c)
