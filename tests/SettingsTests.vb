@@ -578,6 +578,17 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub GlobalSettings_FolderPickerHandsBackAFileWhoseNameHasAnApostrophe()
+        Dim b = Login()
+        Directory.CreateDirectory(Path.Combine(Site.Root, "PickQuote/A"))
+        File.WriteAllText(Path.Combine(Site.Root, "PickQuote/A/Client's.rpt"), "")
+        b.Get("folderlist.aspx?frm=GlobalSettings&txtBox=txtDSFixed&RootFolder=PickQuote&FileType=rpt&SelMode=File&IsAbsolutePath=False")
+        b.PostBack("tv", "ec|0_0")
+        b.PostBack("tv", "sel|0_0_0")
+        Assert.Contains("updateWin('A\\Client\u0027s.rpt','txtDSFixed')", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub WebUsers_RefreshListsAnEmployeeWhoUsesAnotherProduct()
         Dim b = Login()
         Site.Query("INSERT INTO Employee (EmployeeID, EmpLName, IsSub) VALUES ('WP1', 'Other', 0)")

@@ -118,16 +118,16 @@ Partial Public Class FolderList
 
             nFn = nFn.Replace("/", "\")
             nFn = nFn.Replace("\\", "\")
-            nFn = nFn.Replace("\", "\\")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" & nFn & "','" & Session("srcTextBox") & "');window.close(); </script>")
+            nFn = HttpUtility.JavaScriptStringEncode(nFn)
+            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" & nFn & "','" & HttpUtility.JavaScriptStringEncode(CStr(Session("srcTextBox"))) & "');window.close(); </script>")
         Else
             Dim nFn As String = inode.ValuePath
 
             nFn = nFn.Substring(Path.GetDirectoryName(Session("pRootFolder")).Length + 1)
             nFn = nFn.Substring(nFn.IndexOf("/") + 1)
             nFn = nFn.Replace("/", "\")
-            nFn = nFn.Replace("\", "\\")
-            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" & nFn & "','" & Session("srcTextBox") & "');window.close(); </script>")
+            nFn = HttpUtility.JavaScriptStringEncode(nFn)
+            Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" & nFn & "','" & HttpUtility.JavaScriptStringEncode(CStr(Session("srcTextBox"))) & "');window.close(); </script>")
         End If
     End Sub
 
