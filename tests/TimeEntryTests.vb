@@ -175,6 +175,20 @@ Public Class TimeEntryTests
     End Sub
 
     <Fact>
+    Public Sub MobileEditNeitherShowsNorSavesAnotherEmployeesEntry()
+        Login()
+        Site.Query("INSERT OR IGNORE INTO Employee (EmployeeID, EmpFName, Status, EmpBillRate, EmpCostRate, StandardDayHours, StandardHours) VALUES ('TEOWN', 'Own', 'Active', 100, 50, 8, 40)")
+        Site.Query("INSERT OR IGNORE INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, TEDescription) VALUES ('{7E200000-0000-0000-0000-0000000000E7}', 'TEBOSS', 'TEP2', 'TEA2', '" & Today.ToString("yyyy-MM-dd") & " 00:00:00', 2, 2, 100, 50, 'Boss review')")
+        Dim b = Site.NewClient()
+        b.Get("Mobile/Default.aspx")
+        b.Click("bn_login", Fields("Txt_Userid", "TEOWN", "Txt_Passcode", "TEOWN"))
+        b.Get("Mobile/mAddEditTE.aspx?TEID=7E200000-0000-0000-0000-0000000000E7")
+        Assert.DoesNotContain("Boss review", b.Html)
+        b.Click("cmdSave", Fields("ddProjID", "TEP2 |. TE Beta", "ddActID", "TEA2 |. Admin |. NB |. 0.0", "txtTEHours", "9"))
+        Assert.Equal("TEBOSS|2", String.Join("|", Site.Query("SELECT EmployeeID, aHours * 1 FROM TimeEntry WHERE TEDescription = 'Boss review'").Rows(0).ItemArray))
+    End Sub
+
+    <Fact>
     Public Sub SimpleTimeCardCountsTheWeeksOvertimeOnce()
         Dim b = OpenWeek("TE6")
         b.PostBack("lnkSave", "", Fields(Row1 & "txtProjectID", "TEP2", Row1 & "txtActivityID", "TEA1", Row1 & "H1", "9", Row1 & "H2", "9", Row1 & "H3", "9", Row1 & "H4", "9", Row1 & "H5", "9"))

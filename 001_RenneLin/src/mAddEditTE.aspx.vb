@@ -121,7 +121,8 @@ Partial Public Class mAddEditTE
             objTimeEntry = New DORVEDOR_TimeEntry.TimeEntry(CType(Session("cnGlobal"), OleDb.OleDbConnection), BQENUMS.DORVEDOR_DataBaseType.SQL)
         End If
         objTimeEntry.TEID = Request("TEID").ToString
-        If objTimeEntry.GetTimeEntryDetails("") = False Then
+        '   Only the user's own entries, as the time viewer lists them.
+        If objTimeEntry.GetTimeEntryDetails("") = False OrElse UCase(objTimeEntry.EmployeeID) <> UCase(Session("gs_UserID")) Then
             Exit Sub
         End If
 
@@ -365,6 +366,7 @@ Partial Public Class mAddEditTE
         End If
         obj_TimeEntry.TEID = Request.QueryString.Get("TEID")
         obj_TimeEntry.GetTimeEntryDetails("")
+        If UCase(obj_TimeEntry.EmployeeID) <> UCase(Session("gs_UserID")) Then Return False
         Dim dblTempAHourHolder As Double = obj_TimeEntry.aHours
         If obj_TimeEntry.ActivityID = ddActID.SelectedValue Then
             obj_TimeEntry.ActivityTable = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), "Select * FROM Activity WHERE ActivityID='" & fp_SqlQuote(Split(ddActID.SelectedValue, " |. ")(0)) & "'", 0, 10, 10, False)
