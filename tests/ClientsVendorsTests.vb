@@ -106,6 +106,26 @@ Public Class ClientsVendorsTests
         Assert.Equal("CVE|Elm Co|SUPERVISOR", Value("SELECT ClientID || '|' || ProjectName || '|' || EmployeeID FROM Project WHERE ProjectID='CVE:'"))
     End Sub
 
+    ''' <summary>
+    ''' Auto-add ticked on a page opened before the right to add projects was taken (the page opened again in another tab
+    ''' reads the rights anew): the box and the new project's fields go back.
+    ''' </summary>
+    <Fact>
+    Public Sub ClientAutoAddRefusedHidesTheNewProjectFields()
+        Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO Employee (EmployeeID, EmpFName, Status) VALUES ('CVNP', 'No projects', 'Active')")
+        Site.Query(Session.SecurityRows("CVNP"))
+        Dim u = Session.LoginWithSecurityOn(Site, "CVNP")
+        Dim opened = u.Get("Client/Client_Edit.aspx")
+        Site.Query("DELETE FROM SecurityTable WHERE EmployeeID = 'CVNP'")
+        Site.Query(Session.SecurityRows("CVNP", 6, 13))
+        u.Get("Client/Client_Edit.aspx")
+        u.Html = opened
+        u.PostBack("chkAutoAdd", "", Fields("chkAutoAdd", "on", "txtCliID", "CVNP", "txtCliCo", "Nop Co"))
+        Assert.Contains("You do not have Permission to Add new project", u.Html)
+        Assert.DoesNotContain("id=""txtProjCode""", u.Html)
+    End Sub
+
     <Fact>
     Public Sub ClientAccountShowsItsHours()
         Dim b = Session.LoginAsSupervisor(Site)

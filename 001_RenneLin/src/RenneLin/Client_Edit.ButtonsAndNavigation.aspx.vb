@@ -185,11 +185,13 @@ Partial Public Class Client_Edit
             pnlAddNewProj.Visible = False
         End If
 
-        ' Runs after the panel has been shown or hidden, so the layout changes above apply even
-        ' when permission is refused.
+        ' Runs after the panel has been shown or hidden. A refusal unticks the box and puts the
+        ' layout back as the unticked branch above leaves it.
         If Session.Item("AllowAutoAddProject") = False Then
             Page.ClientScript.RegisterStartupScript(GetType(Client_Edit), "Alert Message", "<script language=Javascript>alert('You do not have Permission to Add new project'); </script>")
             chkAutoAdd.Checked = False
+            chkAutoAdd.Style.Add("top", "61px")
+            pnlAddNewProj.Visible = False
             Exit Sub
         End If
 
