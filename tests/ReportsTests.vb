@@ -94,6 +94,16 @@ Public Class ReportsTests
         Assert.Contains("PARAM7: GEN:COMP, GEN:HOL, GEN:SICK, GEN:VAC", report)
     End Sub
 
+    ''' <summary>A field picked in filter row 5 leaves row 4's From/To lists as they were.</summary>
+    <Fact>
+    Public Sub MoreReportsRowFiveFieldKeepsRowFourLists()
+        Dim b = OpenReport("Row lists", "Activity.ActivityID", "Activity.ActivityBillable")
+        b.PostBack("cmbField6", "", Fields("cmbField6", "{Activity.ActivityBillable} "))
+        Assert.Contains("id=""cmbFrom6""", b.Html)
+        b.PostBack("cmbField7", "", Fields("cmbField7", "{ActivityGroup.AGID}^Activity ID"))
+        Assert.Contains("id=""cmbFrom6""", b.Html)
+    End Sub
+
     <Fact>
     Public Sub NavigatorPrintsACannedReport()
         Dim b = Session.LoginAsSupervisor(Site)

@@ -1117,8 +1117,11 @@ Partial Public Class MoreReports
                 ImgFrom = ImgListFrom4
                 ImgTo = ImgListTo4
             Case "CMBFIELD7"
-                cmbfrom = cmbFrom6
-                cmbTo = cmbTo6
+                ' Rows 5 and 6 have no from/to lists on the page, as their group fields are
+                ' looked up in the pop-up. Lists of their own take the reset below, so row 4's
+                ' lists stay as they are.
+                cmbfrom = New WebControls.DropDownList
+                cmbTo = New WebControls.DropDownList
                 OptRange = OptRange5
                 OptDiscrete = OptDiscrete5
                 txtDiscrete = txtDiscrete5
@@ -1130,8 +1133,8 @@ Partial Public Class MoreReports
                 ImgFrom = ImgListFrom5
                 ImgTo = ImgListTo5
             Case "CMBFIELD8"
-                cmbfrom = cmbFrom6
-                cmbTo = cmbTo6
+                cmbfrom = New WebControls.DropDownList
+                cmbTo = New WebControls.DropDownList
                 OptRange = OptRange6
                 OptDiscrete = OptDiscrete6
                 txtDiscrete = txtDiscrete6
