@@ -63,6 +63,13 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub GlobalSettings_RecurringInvoiceAndRetainerPickersFillTheirOwnBoxes()
+        Dim html = Login().Get("GlobalSettings.aspx")
+        Assert.Matches("id=""cmdBrowseRecurring""[^>]*txtBox=txtRecurring&", html)
+        Assert.Matches("id=""cmdBrowseRetainer""[^>]*txtBox=txtDSRetainer&", html)
+    End Sub
+
+    <Fact>
     Public Sub GlobalSettings_SavesTheNumberingAndTheEncryptedSmtpPassword()
         Dim b = Login()
         b.Get("GlobalSettings.aspx")
