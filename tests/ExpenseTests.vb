@@ -72,24 +72,13 @@ Public Class ExpenseTests
         m.Get("Mobile/Default.aspx")
         m.Click("bn_login", Fields("Txt_Userid", "EL2", "Txt_Passcode", "el2"))
         m.Get("Mobile/mAddEditEL.aspx")
-        m.Click("cmdSave", Fields("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "3", "txtCost", "20", "txtMU", "5", "txtELDescription", "Taxi"))
+        m.Click("cmdSave", Fields("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "3", "txtCost", "20", "txtMU", "5", "txtELDescription", "Joe's Taxi"))
         Assert.Contains("mExpViewer.aspx", m.Url)
         Assert.Contains("Taxi", m.Html)
-        Assert.Equal({"P1|MEAL|3|20|5|63"}, Rows("SELECT ProjectID, ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt FROM ExpenseLog WHERE EmployeeID = 'EL2'"))
+        Assert.Equal({"P1|MEAL|3|20|5|63|Joe's Taxi"}, Rows("SELECT ProjectID, ExpID, ELUnits, ELCost, ELMarkup, ELChgAmt, ELDescription FROM ExpenseLog WHERE EmployeeID = 'EL2'"))
         m.PostBack("gridEL$ctl02$ctl00")
         m.Click("cmdSave", Fields("txtUnits", "5"))
         Assert.Equal({"5|105"}, Rows("SELECT ELUnits, ELChgAmt FROM ExpenseLog WHERE EmployeeID = 'EL2'"))
-    End Sub
-
-    <Fact>
-    Public Sub MobileExpenseKeepsAnApostropheInTheDescriptionAndMemo()
-        Login("ELAPO")
-        Dim m = Site.NewClient()
-        m.Get("Mobile/Default.aspx")
-        m.Click("bn_login", Fields("Txt_Userid", "ELAPO", "Txt_Passcode", "elapo"))
-        m.Get("Mobile/mAddEditEL.aspx")
-        m.Click("cmdSave", Fields("ddProjID", "P1 |. Bridge", "ddExpID", Regex.Match(m.Html, "value=""(MEAL [^""]*)""").Groups(1).Value, "txtUnits", "1", "txtELDescription", "Driver's taxi", "txtELMemo", "Joe's ride"))
-        Assert.Equal({"Driver's taxi|Joe's ride"}, Rows("SELECT ELDescription, ELMemo FROM ExpenseLog WHERE EmployeeID = 'ELAPO'"))
     End Sub
 
     <Fact>

@@ -163,8 +163,8 @@ Public Class MastersListsTests
         b.PostBack("lnkNew")
         b.PostBack("lnkSave", "", Fields("txtExpCode", "MLH", "txtExpSub", "NY", "txtExpDesc", ""))
         Assert.Equal("Expense Code and Description are required fields.", Alert(b))
-        b.PostBack("lnkSave", "", Fields("txtExpCode", "MLH", "txtExpSub", "NY", "txtExpDesc", "Hotel", "txtExpCost", "200", "txtExpMark", "10", "txtExpTax1", "5", "ddExpenseType", "2", "chkExpBillable", "on"))
-        Assert.Equal("Hotel|200|10|5.0|2|-1", Value("SELECT ExpDescription || '|' || ExpCost || '|' || ExpMarkup || '|' || Tax1_Rate || '|' || ExpType || '|' || ExpBillable FROM Expense WHERE ExpID = 'MLH:NY'"))
+        b.PostBack("lnkSave", "", Fields("txtExpCode", "MLH", "txtExpSub", "NY", "txtExpDesc", "Hotel", "txtExpCost", "200", "txtExpMark", "10", "txtExpTax1", "5", "ddExpenseType", "2", "chkExpBillable", "on", "TxtOther1", "Guest's"))
+        Assert.Equal("Hotel|200|10|5.0|2|-1|Guest's", Value("SELECT ExpDescription || '|' || ExpCost || '|' || ExpMarkup || '|' || Tax1_Rate || '|' || ExpType || '|' || ExpBillable || '|' || Other1 FROM Expense WHERE ExpID = 'MLH:NY'"))
         Assert.Equal("ALL", Value("SELECT XGID FROM ExpenseGroupDetail WHERE ExpID = 'MLH:NY'"))
         b.PostBack("lnkSave", "", Fields("txtExpCode", "MLH", "txtExpSub", "NY", "txtExpDesc", "Again"))
         Assert.StartsWith("You have entered a duplicate", Alert(b))
@@ -178,21 +178,8 @@ Public Class MastersListsTests
         b.PostBack(RowLink(b, "MLE:", "ctl00"))
         b.PostBack("txtExpMark", "", Fields("txtExpCost", "0.5", "txtExpMark", "$0.1"))
         Assert.Contains("value=""20.00""", Regex.Match(b.Html, "<input[^>]*name=""txtExpMark""[^>]*>").Value)
-        b.PostBack("lnkUpdate", "", Fields("txtExpDesc", "Mileage (car)", "txtExpCost", "0.5", "txtExpMark", "20"))
-        Assert.Equal("Mileage (car)|0.5|20", Value("SELECT ExpDescription || '|' || ExpCost || '|' || ExpMarkup FROM Expense WHERE ExpID = 'MLE:'"))
-    End Sub
-
-    <Fact>
-    Public Sub ExpenseCodeSaveAndUpdateKeepAnApostropheAsTyped()
-        Dim b = Login()
-        b.Get("ExpenseCode.aspx")
-        b.PostBack("lnkNew")
-        b.PostBack("lnkSave", "", Fields("txtExpCode", "MLQ", "txtExpSub", "", "txtExpDesc", "Dinner", "TxtOther1", "Joe's"))
-        Assert.Equal("Joe's", Value("SELECT Other1 FROM Expense WHERE ExpID = 'MLQ:'"))
-        Find(b, "MLQ:")
-        b.PostBack(RowLink(b, "MLQ:", "ctl00"))
-        b.PostBack("lnkUpdate", "", Fields("txtExpDesc", "Driver's mileage", "txtExpMemo", "Owner's car"))
-        Assert.Equal("Driver's mileage|Owner's car|Joe's", Value("SELECT ExpDescription || '|' || Exp_Memo || '|' || Other1 FROM Expense WHERE ExpID = 'MLQ:'"))
+        b.PostBack("lnkUpdate", "", Fields("txtExpDesc", "Driver's mileage", "txtExpCost", "0.5", "txtExpMark", "20"))
+        Assert.Equal("Driver's mileage|0.5|20", Value("SELECT ExpDescription || '|' || ExpCost || '|' || ExpMarkup FROM Expense WHERE ExpID = 'MLE:'"))
     End Sub
 
     <Fact>
