@@ -13,6 +13,14 @@ Public Class global_asax
         
     End Sub
 
+    ''' <summary>
+    ''' Under Mono a Response.Redirect or Response.End that a page's own Catch takes may leave the thread's abort
+    ''' pending when the request ends; a later request on that thread would then fail. It is released here.
+    ''' </summary>
+    Sub Application_EndRequest(ByVal sender As Object, ByVal e As EventArgs)
+        If (Threading.Thread.CurrentThread.ThreadState And Threading.ThreadState.AbortRequested) <> 0 Then Threading.Thread.ResetAbort()
+    End Sub
+
     Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the application ends
         
