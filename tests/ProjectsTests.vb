@@ -161,6 +161,15 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub ProjectCloneWithPhasesKeepsSubPhasesUnderTheirClonedPhase()
+        Dim b = Login()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectCode, ProjectPhase, ProjectName, ProjectStatus, ProjectIsPhase, ParentProjectID) VALUES ('PJS1:', 'PJS1', NULL, 'Nested', 'Active', 0, NULL), ('PJS1:1', 'PJS1', '1', 'Phase', 'Active', -1, 'PJS1:'), ('PJS1:11', 'PJS1', '11', 'Sub one', 'Active', -1, 'PJS1:1'), ('PJS1:12', 'PJS1', '12', 'Sub two', 'Active', -1, 'PJS1:1')")
+        b.Get("Project/ProjectClone.aspx")
+        b.PostBack("lnkSave", "", Fields("txtProjClone", "PJS1:", "chkClonePhase", "on", "txtCloneCode", "PJSC", "txtClonePhase", ""))
+        Assert.Equal("PJSC:1>PJSC:,PJSC:11>PJSC:1,PJSC:12>PJSC:1", Scalar("SELECT group_concat(ProjectID || '>' || ParentProjectID) FROM (SELECT * FROM Project WHERE ProjectCode='PJSC' AND ParentProjectID IS NOT NULL ORDER BY ProjectID)"))
+    End Sub
+
+    <Fact>
     Public Sub ProjectGroupSavesTheTickedGroups()
         Dim b = Login()
         b.Get("Project/Project.aspx")

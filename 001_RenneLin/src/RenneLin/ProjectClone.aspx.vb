@@ -231,7 +231,7 @@ Public Class ProjectClone
                     dr = dt.NewRow()
                     dr.ItemArray = dt.Rows(i).ItemArray
 
-                    dr(0) = txtCloneCode.Text + ":" + CType(i + 1, String)
+                    dr(0) = txtCloneCode.Text + ":" + Mid(dt.Rows(i)("ProjectID").ToString, InStr(dt.Rows(i)("ProjectID").ToString, ":") + 1)
                     dr(1) = txtCloneCode.Text
 
                     Dim lsParentProjRetained As String = dt.Rows(i)("ParentProjectID").ToString
@@ -249,8 +249,7 @@ Public Class ProjectClone
                     If rtn = 1 Then
                         dr("ParentProjectID") = lsParentProjOriginal & ":"
                     Else
-                        dr("ParentProjectID") = txtCloneCode.Text & ":" & CType(rtn, String)
-                        dr(0) = txtCloneCode.Text & ":" & CType(rtn, String) & CType(1, String)
+                        dr("ParentProjectID") = txtCloneCode.Text & ":" & Mid(lsParentProjRetained, InStr(lsParentProjRetained, ":") + 1)
                     End If
                     rtn = 0
 
