@@ -223,6 +223,14 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub JournalNewNoteIsSavedByTheToolbarSave()
+        Dim b = OpenJournal("PJJ1:")
+        b.PostBack("lnkNew")
+        b.PostBack("lnkSave", "", Fields("txtNewJournalNote", "Site visit"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID='PJJ1:' AND Notes='Site visit'"))
+    End Sub
+
+    <Fact>
     Public Sub JournalSavesTheEditedNoteOfTheSelectedRow()
         Dim b = OpenJournal("PJJ2:")
         b.PostBack(Row(b, "Draft plan") & "ctl00")

@@ -398,7 +398,7 @@ Partial Public Class ProjectJournal
     Protected Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click
         Try
 
-            If txtJournalNotes.Text.Trim = "" Then
+            If If(fb_isNew, txtNewJournalNote, txtJournalNotes).Text.Trim = "" Then
                 Alert.Show("Journal Note is required field")
                 Exit Sub
             End If

@@ -62,7 +62,7 @@ Partial Public Class ProjectJournal
     'RETURNS:       none
     Protected Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click
         Try
-            If txtJournalNotes.Text.Trim = "" Then
+            If If(fb_isNew, txtNewJournalNote, txtJournalNotes).Text.Trim = "" Then
                 Alert.Show("Journal Note is required field")
                 Exit Sub
             End If
