@@ -222,6 +222,7 @@ Partial Public Class frmVendorBills
                     CostRate = rateReader.Item("FSCostRate")
                     Return True
                 End While
+                rateReader.Close()
             End If
             qSFS = "Select AC_CostRate, AC_BillRate from Activity where ActivityID='" & Replace(ActivityId, "'", "''") & "'"
             selectCommand = New OleDbCommand(qSFS, Session("cnGlobal"))
@@ -235,6 +236,8 @@ Partial Public Class frmVendorBills
             Return False
         Catch ex As Exception
 
+        Finally
+            If rateReader IsNot Nothing Then rateReader.Close()
         End Try
     End Function
 
@@ -286,6 +289,7 @@ Partial Public Class frmVendorBills
                     Reimbur = rateReader.Item("Reimbursable")
                     Return True
                 End While
+                rateReader.Close()
             End If
             qSFS = "Select ExpCost, ExpMarkup, Tax1_Rate, Tax2_Rate, Tax3_Rate from Expense where ExpID='" & Replace(ExpenseId, "'", "''") & "'"
             selectCommand = New OleDbCommand(qSFS, Session("cnGlobal"))
@@ -301,6 +305,8 @@ Partial Public Class frmVendorBills
             Return False
         Catch ex As Exception
 
+        Finally
+            If rateReader IsNot Nothing Then rateReader.Close()
         End Try
     End Function
 #End Region
