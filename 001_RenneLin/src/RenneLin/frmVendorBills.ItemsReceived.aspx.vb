@@ -104,10 +104,11 @@ Namespace RenneLin
                                 strSql = "Update PurchaseOrderReceived set VendorBillID='{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" + Replace(txtBillNo.Text, "'", "''") + "';", CType(Session("cnGlobal"), OleDbConnection)) & "}' Where PODetailID=" & mystrPODetailIDs & " AND VendorBillID is NULL"
                             End If
 
-                            ' An error while linking is caught and ignored. The line added above
-                            ' stays on the bill even if its receipts were not linked.
-                            gf_ExecuteQuery(CType(Session("CnGlobal"), OleDbConnection), strSql)
+                            ' An error while linking is caught and shown in an alert. The line added
+                            ' above stays on the bill even if its receipts were not linked.
+                            If gf_ExecuteQuery(CType(Session("CnGlobal"), OleDbConnection), strSql) = -1 Then Throw New Exception("Receipts not linked")
                         Catch ex As Exception
+                            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('Unable to link the received items to the vendor bill.'); </script>")
                         Finally
                         End Try
                     ElseIf (TypeID = 1) Then
@@ -140,8 +141,9 @@ Namespace RenneLin
                                 strSql = "Update PurchaseOrderReceived set VendorBillID='{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" + Replace(txtBillNo.Text, "'", "''") + "';", CType(Session("cnGlobal"), OleDbConnection)) & "}' Where PODetailID=" & mystrPODetailIDs & " AND VendorBillID is  NULL"
                             End If
 
-                            gf_ExecuteQuery(CType(Session("CnGlobal"), OleDbConnection), strSql)
+                            If gf_ExecuteQuery(CType(Session("CnGlobal"), OleDbConnection), strSql) = -1 Then Throw New Exception("Receipts not linked")
                         Catch ex As Exception
+                            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('Unable to link the received items to the vendor bill.'); </script>")
                         Finally
                         End Try
                     End If
