@@ -192,7 +192,7 @@ Public Class AddNewEFS
             Next
             da_ExpScheduleDetails.Update(dt_ExpScheduleDetails)
         Catch ex As Exception
-           
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(RenneLin.AddNewEFS), "Message", "<script language=Javascript> alert('The schedule was saved, but the rates of the schedule it is based on could not be copied.'); </script>")
         End Try
     End Sub
     Private Function ff_chechkDupeID(ByVal id As String) As Boolean
