@@ -1160,6 +1160,7 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
                     flagCheckRates = True
                     GoTo B
                 End While
+                ObjLDR.Close()
             End If
 
             lsSQLcmd = "Select AC_CostRate, AC_BillRate from Activity where ActivityID='" & ActivityId & "'"
@@ -1172,6 +1173,8 @@ Partial Class PurchaseOrder_RecieveItemsCreateVendorBill
             flagCheckRates = False
 
         Catch exc As Exception
+        Finally
+            If ObjLDR IsNot Nothing Then ObjLDR.Close()
         End Try
 B:      Return flagCheckRates
     End Function
@@ -1218,6 +1221,7 @@ B:      Return flagCheckRates
                     flagCheckRates = True
                     GoTo B
                 End While
+                ObjLDR.Close()
             End If
 
             lsSQLcmd = "Select ExpCost, ExpMarkup, Tax1_Rate, Tax2_Rate, Tax3_Rate from Expense where ExpID='" & ExpenseId & "'"
@@ -1233,6 +1237,8 @@ B:      Return flagCheckRates
             flagCheckRates = False
 
         Catch exc As Exception
+        Finally
+            If ObjLDR IsNot Nothing Then ObjLDR.Close()
         End Try
 B:      Return flagCheckRates
     End Function
