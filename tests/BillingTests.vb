@@ -216,6 +216,18 @@ Public Class BillingTests
         Assert.Equal({"Design", "Prints"}, Q("SELECT ManInvDetailDesc FROM ManInvDetail JOIN TransactionTable USING (TransactionID) WHERE TransactionInvNum = '" & number & "' ORDER BY ManInvLineNum").Cast(Of DataRow).Select(Function(d) d(0).ToString()))
     End Sub
 
+    ' The project leaves the expense lines' own taxes out of its main expense tax (10%), not out of its service tax.
+    <Fact>
+    Public Sub ManualInvoiceMainExpenseTaxLeavesOutTheExpenseLineTaxesWhenTheProjectSaysSo()
+        Dim b = Login()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID, MainExpenseTax, METNoItemTax, MSTNoItemTax) VALUES ('BLPMET', 'Met', 'Active', 'Hourly', 'BLC6', 'BLE1', 10, -1, 0)")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLPMET"))
+        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Prints", row & "txtNewUnits", "1", row & "txtNewRate", "100", row & "txtNewAmount", "100", row & "txtNewTaxPerc", "10", row & "chkNewIsExpense", "on"))
+        Assert.Equal("$10.00", Box(b, "txtMET"))
+    End Sub
+
     <Fact>
     Public Sub ManualInvoiceBillsTheApprovedTimeOfItsPeriod()
         Dim b = Login()
