@@ -297,6 +297,24 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub ManualInvoiceDeletedLineLeavesTheNextLineItsOwnUnitsAndRate()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
+        For Each line In {"Survey 2 40", "Plans 3 10"}
+            Dim v = line.Split(" "c)
+            Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+            b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", v(0), row & "txtNewUnits", v(1), row & "txtNewRate", v(2), row & "txtNewAmount", CStr(CDec(v(1)) * CDec(v(2))), row & "txtNewTaxPerc", "0"))
+        Next
+        Dim survey = Regex.Matches(b.Html, "name=""(grdManualInv\$ctl\d+\$)btnDel""").Cast(Of Match).Last(Function(m) m.Index < b.Html.IndexOf(">Survey<")).Groups(1).Value
+        b.Post(Fields(survey & "btnDel.x", "1", survey & "btnDel.y", "1"))
+        Dim number = Box(b, "txtInv")
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Assert.Equal({"Plans", "3", "10"}, Q("SELECT ManInvDetailDesc, ItemUnits, ItemRate FROM ManInvDetail JOIN TransactionTable USING (TransactionID) WHERE TransactionInvNum = '" & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
+    <Fact>
     Public Sub ManualInvoiceStoresItsToDateFigures()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")

@@ -295,6 +295,8 @@ Partial Public Class ManualInvoice
             fd_MIPercentCompleteToTal.RemoveAt(liRowNumber)
             fb_ExpFlag.RemoveAt(liRowNumber)
             fb_Memo.RemoveAt(liRowNumber)
+            fd_Units.RemoveAt(liRowNumber)
+            fd_Rate.RemoveAt(liRowNumber)
 
             ' Deleting the first row leaves both counters at -1.
             fi_LastRowNum = liRowNumber - 1 'the minus 1 is cuz we remove this row from the array above
