@@ -229,6 +229,16 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub ManualInvoiceTotalsThatCannotBeWorkedOutAreReported()
+        Dim b = Login()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
+        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Design", row & "txtNewUnits", "1", row & "txtNewRate", "50", row & "txtNewAmount", "50", row & "txtNewTaxPerc", "0", "txtRetainage", "10%"))
+        Assert.Contains("alert('The invoice totals could not be calculated.", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub ManualInvoiceBillsTheApprovedTimeOfItsPeriod()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")

@@ -290,7 +290,7 @@ Partial Public Class ManualInvoice
             lblsubtotal.Text = FormatCurrency(CDbl(myArrayPercentCompleteToTal), -1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
             lblTaxTot.Text = FormatCurrency(myTaxTotal, -1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
             ' Blank fields are set to 0 before the CDbl calls below, because CDbl on an empty
-            ' string throws and the outer Catch would silently skip the rest.
+            ' string throws and the outer Catch would skip the rest.
             If mskMisc.Text.Trim() = "" Then mskMisc.Text = 0
             mskMisc.Text = FormatCurrency(mskMisc.Text, -1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
             If mskDisc.Text.Trim = "" Then mskDisc.Text = 0
@@ -395,6 +395,7 @@ Partial Public Class ManualInvoice
             ' Balance due is the total less the amount paid today and the retainage.
             lblBalDue.Text = FormatCurrency(CDbl(lblTotal.Text) - CDbl(mskPaidToday.Text) - CDbl(txtRetainage.Text), Session("No_Decimals"), TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "TotalsError", "<script language=Javascript> alert('The invoice totals could not be calculated. Please check the amounts entered.') </script>")
         End Try
     End Sub
 #End Region
