@@ -303,6 +303,7 @@ Partial Public Class ManualInvoice
         ' pstrTransactionID must be text in a GUID format.
         Dim lgTransID As New System.Guid(pstrTransactionID)
         fp_GetOldInv(lgTransID)                                 'Purpose: Get Old Invoice
+        If Err.Number <> 0 Then Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(Err.Description) & "'); </script>")
 
     End Sub
 
