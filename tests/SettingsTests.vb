@@ -389,6 +389,21 @@ Public Class SettingsTests
         Assert.DoesNotContain("<td>" & stamp & "</td>", b.Html)
     End Sub
 
+    <Fact>
+    Public Sub Logviewer_SaysSoWhenTheLogCannotBeWritten()
+        Dim b = LoginWithEventLog()
+        b.Get("Logviewer.aspx")
+        Dim log = Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single()
+        Process.Start("chattr", "+i """ & log & """").WaitForExit() ' the file can be read but not written, as under a lock
+        Try
+            Img(b, Named(b, "imgDelete"))
+        Finally
+            Process.Start("chattr", "-i """ & log & """").WaitForExit()
+        End Try
+        Assert.Contains("alert('The log entry was not deleted: the log file cannot be written.')", b.Html)
+        Assert.Contains("~", File.ReadAllText(log))
+    End Sub
+
     ' ---- frmComp.aspx, frmCompanyLogo.aspx
 
     <Fact>

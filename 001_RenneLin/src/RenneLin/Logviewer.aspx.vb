@@ -1007,18 +1007,18 @@ Partial Public Class Logviewer
             sAllData = lo_Process.ReadToEnd()
             lo_Process.Close()
             If sAllData.Trim <> "" Then
-                'erase the current file
-                File.Delete(sTempPath)
                 s_TempStream = sAllData
                 If s_TempStream.Trim <> "" Then
                     MyArray = Split(s_TempStream, "~ö~")
                 End If
                 sAllData = ""
-                'open file and write it to file minus the record that was deleted
+                'erase the current file as it is opened and write it to file minus the record that was deleted
                 Try
-                    lo_File = New StreamWriter(sTempPath, True, System.Text.Encoding.Default)
+                    lo_File = New StreamWriter(sTempPath, False, System.Text.Encoding.Default)
                 Catch ex As Exception
-                    'file access error - probably means no disk access or too many open files
+                    'file access error - probably means no disk access or too many open files; the file is left as it was
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Logviewer), "Alert Message", "<script language=Javascript>alert('The log entry was not deleted: the log file cannot be written.');<" + "/script>")
+                    Throw
                 End Try
                 For J = 0 To UBound(MyArray) - 1 Step 5
                     'Check if current row is the same as the one selected by the user
