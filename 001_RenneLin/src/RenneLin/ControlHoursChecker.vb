@@ -474,7 +474,7 @@ Partial Public Module ControlHoursChecker
             End If
             ControlHoursUnitsPresent = False
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 #End Region
