@@ -404,6 +404,22 @@ Public Class SettingsTests
         Assert.Contains("~", File.ReadAllText(log))
     End Sub
 
+    <Fact>
+    Public Sub Logviewer_WeekShowsEveryDayOfTheWeek()
+        Dim b = LoginWithEventLog()
+        Dim log = Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single()
+        Dim january = Regex.Replace(log, "_\d+\.txt$", "_12025.txt") ' the log of January 2025: Monday 13 to Friday 17 of one week
+        File.WriteAllText(january, "1/13/2025 9:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON MONDAY~ö~" & vbLf & "1/17/2025 10:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON FRIDAY~ö~" & vbLf)
+        Try
+            b.Get("Logviewer.aspx")
+            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Week", "ddFromMonth", "1", "ddFromDay", "13", "ddFromYear", "2025"))
+        Finally
+            File.Delete(january)
+        End Try
+        Assert.Contains("<td>ON MONDAY</td>", b.Html)
+        Assert.Contains("<td>ON FRIDAY</td>", b.Html)
+    End Sub
+
     ' ---- frmComp.aspx, frmCompanyLogo.aspx
 
     <Fact>

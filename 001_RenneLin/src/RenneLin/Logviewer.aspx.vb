@@ -693,7 +693,7 @@ Partial Public Class Logviewer
                 ' The week bounds are recomputed from the "from" date for each entry before the
                 ' comparison.
                 Call lp_weekSettings()
-                If MyDataArray(I) >= weekdayStart And MyDataArray(I) <= weekdayEnd Then
+                If MyDataArray(I) >= weekdayStart And MyDataArray(I) < weekdayEnd Then
                     Call lp_addToDataTable(MyDataArray, I)
                 End If
 
@@ -745,10 +745,10 @@ Partial Public Class Logviewer
                 iBeginingWeekDay = 1
         End Select
 
-        ' Weekday with Sunday first returns 1 to 7, and the start is the date minus (weekday -
-        ' begin day). For example, a Wednesday (4) gives the Sunday 3 days before when the begin
-        ' day is 1, or the Monday 2 days before when it is 2.
-        weekdayStart = DateAdd("d", -Weekday(dSessionDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) + iBeginingWeekDay, dSessionDate)
+        ' Weekday counted from the begin day returns 1 to 7, and the start is the date minus
+        ' (weekday - 1). For example, a Wednesday gives the Sunday 3 days before when the begin
+        ' day is 1, or the Monday 2 days before when it is 2; a Sunday gives the Monday 6 days before.
+        weekdayStart = DateAdd("d", -Weekday(dSessionDate, iBeginingWeekDay) + 1, dSessionDate)
 
         Select Case sBeginningDayOfWeek
             Case "2"
@@ -757,10 +757,9 @@ Partial Public Class Logviewer
                 iBeginingWeekDay = 1
         End Select
 
-        ' The end is the date plus (weekday - 1) days, or plus the full weekday when the week
-        ' begins on Monday. For example, a Wednesday gives the following Saturday, or the
-        ' following Sunday.
-        weekdayEnd = DateAdd(DateInterval.Day, Weekday(dSessionDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - iBeginingWeekDay, dSessionDate)
+        ' The end is the start of the next week, seven days after the start; entries before it
+        ' belong to the week.
+        weekdayEnd = DateAdd(DateInterval.Day, 7, weekdayStart)
     End Sub
 
     Private Sub lp_addToDataTable(ByRef myDataArray As Object, ByRef i As Integer)
