@@ -420,6 +420,20 @@ Public Class SettingsTests
         Assert.Contains("<td>ON FRIDAY</td>", b.Html)
     End Sub
 
+    <Fact>
+    Public Sub Logviewer_YearShowsItsLastDay()
+        Dim b = LoginWithEventLog()
+        Dim december = Regex.Replace(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single(), "_\d+\.txt$", "_122025.txt")
+        File.WriteAllText(december, "12/31/2025 3:00:00 PM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON NEW YEARS EVE~ö~" & vbLf)
+        Try
+            b.Get("Logviewer.aspx")
+            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Year", "ddFromYear", "2025"))
+        Finally
+            File.Delete(december)
+        End Try
+        Assert.Contains("<td>ON NEW YEARS EVE</td>", b.Html)
+    End Sub
+
     ' ---- frmComp.aspx, frmCompanyLogo.aspx
 
     <Fact>

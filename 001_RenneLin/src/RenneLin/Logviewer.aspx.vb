@@ -713,14 +713,15 @@ Partial Public Class Logviewer
             Case "Year"
 
                 ' CDate reads text in the current culture's order. The Jan 1 and Dec 31 bounds are
-                ' therefore built day-first or month-first to match the short date pattern.
+                ' therefore built day-first or month-first to match the short date pattern; the Dec
+                ' 31 bound is compared by calendar date, as the custom range is.
                 If DateTimeFormatInfo.CurrentInfo.ShortDatePattern = dateStr2 Or DateTimeFormatInfo.CurrentInfo.ShortDatePattern = dateStr3 _
                     Or DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "d" & strDs & "M" & strDs & "yyyy" Then
-                    If MyDataArray(I) >= CDate("01" & strDs & "01" & strDs & ddFromYear.Text) And MyDataArray(I) <= CDate("31" & strDs & "12" & strDs & ddFromYear.Text) Then
+                    If MyDataArray(I) >= CDate("01" & strDs & "01" & strDs & ddFromYear.Text) And CDate(CDate(MyDataArray(I).Trim).ToShortDateString) <= CDate("31" & strDs & "12" & strDs & ddFromYear.Text) Then
                         Call lp_addToDataTable(MyDataArray, I)
                     End If
                 Else
-                    If MyDataArray(I) >= CDate("01" & strDs & "01" & strDs & ddFromYear.Text) And MyDataArray(I) <= CDate("12" & strDs & "31" & strDs & ddFromYear.Text) Then
+                    If MyDataArray(I) >= CDate("01" & strDs & "01" & strDs & ddFromYear.Text) And CDate(CDate(MyDataArray(I).Trim).ToShortDateString) <= CDate("12" & strDs & "31" & strDs & ddFromYear.Text) Then
                         Call lp_addToDataTable(MyDataArray, I)
                     End If
                 End If
