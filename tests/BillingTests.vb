@@ -196,15 +196,24 @@ Public Class BillingTests
         Assert.Equal("200", Box(b, "gridBR$ctl02$txtAmtNextDue"))
     End Sub
 
+    ''' <summary>Adds a line in the manual invoice grid's new-line row (the amount is units times rate), with more form fields if given.</summary>
+    Private Shared Sub AddLine(b As Browser, description As String, units As Integer, rate As Integer, taxPercent As Integer, expense As Boolean, ParamArray more() As String)
+        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
+        Dim f = Fields(row & "txtNewDescription", description, row & "txtNewUnits", CStr(units), row & "txtNewRate", CStr(rate), row & "txtNewAmount", CStr(units * rate), row & "txtNewTaxPerc", CStr(taxPercent))
+        If expense Then f(row & "chkNewIsExpense") = "on"
+        For i = 0 To more.Length - 1 Step 2
+            f(more(i)) = more(i + 1)
+        Next
+        b.PostBack(row & "lnkInsert", "", f)
+    End Sub
+
     <Fact>
     Public Sub ManualInvoiceSavesItsLinesWithTaxAndDiscount()
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
         b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
-        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Design", row & "txtNewUnits", "2", row & "txtNewRate", "100", row & "txtNewAmount", "200", row & "txtNewTaxPerc", "10"))
-        row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Prints", row & "txtNewUnits", "1", row & "txtNewRate", "50", row & "txtNewAmount", "50", row & "txtNewTaxPerc", "0", row & "chkNewIsExpense", "on"))
+        AddLine(b, "Design", 2, 100, 10, False)
+        AddLine(b, "Prints", 1, 50, 0, True)
         b.PostBack("calTotalAmt_Disc", "", Fields("mskDisc", "25"))
         Assert.Equal("$245.00", Box(b, "lblBalDue"))
         Dim number = Box(b, "txtInv")
@@ -223,8 +232,7 @@ Public Class BillingTests
         Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID, MainExpenseTax, METNoItemTax, MSTNoItemTax) VALUES ('BLPMET', 'Met', 'Active', 'Hourly', 'BLC6', 'BLE1', 10, -1, 0)")
         b.Get("Billing/ManualInvoice.aspx")
         b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLPMET"))
-        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Prints", row & "txtNewUnits", "1", row & "txtNewRate", "100", row & "txtNewAmount", "100", row & "txtNewTaxPerc", "10", row & "chkNewIsExpense", "on"))
+        AddLine(b, "Prints", 1, 100, 10, True)
         Assert.Equal("$10.00", Box(b, "txtMET"))
     End Sub
 
@@ -233,8 +241,7 @@ Public Class BillingTests
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
         b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
-        Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-        b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", "Design", row & "txtNewUnits", "1", row & "txtNewRate", "50", row & "txtNewAmount", "50", row & "txtNewTaxPerc", "0", "txtRetainage", "10%"))
+        AddLine(b, "Design", 1, 50, 0, False, "txtRetainage", "10%")
         Assert.Contains("alert('The invoice totals could not be calculated.", b.Html)
     End Sub
 
@@ -311,11 +318,8 @@ Public Class BillingTests
         Dim b = Login()
         b.Get("Billing/ManualInvoice.aspx")
         b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLP8"))
-        For Each line In {"Survey 2 40", "Plans 3 10"}
-            Dim v = line.Split(" "c)
-            Dim row = Regex.Match(b.Html, "name=""(grdManualInv\$ctl\d+\$)txtNewDescription""").Groups(1).Value
-            b.PostBack(row & "lnkInsert", "", Fields(row & "txtNewDescription", v(0), row & "txtNewUnits", v(1), row & "txtNewRate", v(2), row & "txtNewAmount", CStr(CDec(v(1)) * CDec(v(2))), row & "txtNewTaxPerc", "0"))
-        Next
+        AddLine(b, "Survey", 2, 40, 0, False)
+        AddLine(b, "Plans", 3, 10, 0, False)
         Dim survey = Regex.Matches(b.Html, "name=""(grdManualInv\$ctl\d+\$)btnDel""").Cast(Of Match).Last(Function(m) m.Index < b.Html.IndexOf(">Survey<")).Groups(1).Value
         b.Post(Fields(survey & "btnDel.x", "1", survey & "btnDel.y", "1"))
         Dim number = Box(b, "txtInv")

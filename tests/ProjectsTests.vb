@@ -75,6 +75,7 @@ Public Class ProjectsTests
         Dim b = Login()
         b.Get("Project/Project.aspx")
         b.Post(Fields("__EVENTTARGET", "ddRows", "ddRows", "50"))
+        ClickImage(b, "cmdFind", Fields("txtFind", "PJL")) ' the list projects alone, however many projects other tests add
         Return b
     End Function
 
