@@ -751,13 +751,6 @@ Partial Public Class Logviewer
         ' day is 1, or the Monday 2 days before when it is 2; a Sunday gives the Monday 6 days before.
         weekdayStart = DateAdd("d", -Weekday(dSessionDate, iBeginingWeekDay) + 1, dSessionDate)
 
-        Select Case sBeginningDayOfWeek
-            Case "2"
-                iBeginingWeekDay = 0
-            Case Else
-                iBeginingWeekDay = 1
-        End Select
-
         ' The end is the start of the next week, seven days after the start; entries before it
         ' belong to the week.
         weekdayEnd = DateAdd(DateInterval.Day, 7, weekdayStart)
