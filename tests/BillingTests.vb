@@ -449,6 +449,21 @@ Public Class BillingTests
         Assert.NotEqual("0", Q("SELECT ProcessCounter FROM RecurringSchedules WHERE RecurringName = 'BL monthly " & number & "'")(0)(0).ToString())
     End Sub
 
+    ' The copy made from a memorized invoice stores the project's to-date figures, as a manual invoice does.
+    <Fact>
+    Public Sub MemorizedInvoiceCopyStoresItsToDateFigures()
+        Dim b = Login()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID) VALUES ('BLPMEM', 'Memo', 'Active', 'Hourly', 'BLC6', 'BLE1')")
+        Dim number = ManualInvoice(b, "BLPMEM", "2", "50", "0")
+        Dim id = Q("SELECT TransactionID FROM TransactionTable WHERE TransactionInvNum = '" & number & "'")(0)(0).ToString().Trim("{"c, "}"c)
+        b.Get("Billing/MemorizedInvoicesMain.aspx?TransactionID=" & id & "&TransactionInvNum=" & number & "&TransactionInvBillAmt=100&CalledFrom=MI")
+        b.PostBack("lnkSave", "", Fields("txtName", "BL totals " & number, "ddFrequency", "Monthly", "ddStartMonth", "3", "ddStartDay", "1", "ddStartYear", "2025", "txtProcessedByEmp", "SUPERVISOR"))
+        b.Get("Billing/MemorizedInvoicesList.aspx")
+        Dim box = Regex.Match(b.Html, "name=""(gridMI\$ctl\d+\$)chkB""[^>]*>(?:(?!</tr>).)*BL totals " & number, RegexOptions.Singleline).Groups(1).Value
+        b.PostBack("lnkProcess", "", Fields(box & "chkB", "on"))
+        Assert.Equal({"100", "100", number}, Q("SELECT TransactionInvBillAmt * 1, calcAmtBilledtoDate * 1, calcLastBillInvNum FROM TransactionTable WHERE ProjectID = 'BLPMEM' AND TransactionInvNum <> '" & number & "'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
     <Fact>
     Public Sub InvoiceTemplatePickHandsTheFileToTheOpener()
         Dim b = Login()

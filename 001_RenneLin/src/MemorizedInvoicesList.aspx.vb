@@ -492,7 +492,7 @@ Partial Public Class Billing_MemorizedInvoicesList
             fds_TransactionTable = New DataSet()
             Dim lcmdb_builder As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(fda_TransactionTable)
 
-            Dim lcmd_UpdateTrans As New OleDbCommand
+            Dim lcmd_UpdateTrans As OleDbCommand = lcmdb_builder.GetUpdateCommand()
             lcmd_UpdateTrans.Connection = fcn_Connection
             fda_TransactionTable.UpdateCommand = lcmd_UpdateTrans
 
