@@ -329,6 +329,17 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub VendorBillExpenseLineEditedKeepsTheTaxOfAnExpenseWithoutMarkup()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("CVBT", "Taxed vendor")
+        Site.Query("INSERT INTO Expense (ExpID, ExpDescription, ExpCost, ExpMarkup, ExpBillable, IsInactive, Tax1_Rate) VALUES ('CVTAX', 'Permit', 10, NULL, -1, 0, 10)")
+        NewBill(b, "CVBT", {"CVTAX", "2", "E"})
+        b.PostBack(RowLink(b, "gridVendorBills", "CVTAX", "Select"))
+        ClickImage(b, "cmdSave", "txtUnits", "3")
+        Assert.Equal("3|10|33.00", Value("SELECT printf('%g|%g|%.2f', ELUnits, ELTax1, ELChgAmt) FROM ExpenseLog WHERE EmployeeID='CVBT'"))
+    End Sub
+
+    <Fact>
     Public Sub VendorBillNeedsAProjectAndItemForALine()
         Dim b = Session.LoginAsSupervisor(Site)
         Vendor("CVB2", "Lineless")

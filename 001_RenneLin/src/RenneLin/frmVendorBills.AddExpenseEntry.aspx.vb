@@ -122,9 +122,9 @@ Partial Public Class frmVendorBills
                 Else
                     lde_TotMarkup1 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
                     li_Reimbursable = fp_getReimbStatus("Reimbursable", "Expense", "ExpID", txtActivity.Text)
-                    lde_Tax1 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
-                    lde_Tax2 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
-                    lde_Tax3 = fp_getELMarkup("ExpMarkup", "Expense", "ExpID", txtActivity.Text)
+                    lde_Tax1 = fp_getELMarkup("Tax1_Rate", "Expense", "ExpID", txtActivity.Text)
+                    lde_Tax2 = fp_getELMarkup("Tax2_Rate", "Expense", "ExpID", txtActivity.Text)
+                    lde_Tax3 = fp_getELMarkup("Tax3_Rate", "Expense", "ExpID", txtActivity.Text)
                 End If
 
                 lde_TotMarkup1 = lde_TotMarkup1
@@ -147,11 +147,7 @@ Partial Public Class frmVendorBills
                     lde_finalCharge = lde_rate1 * lde_units1 * lde_TotMarkup1
                     lb_isTaxedExempted = True
                 Else
-                    ' In this branch the taxes come from the values filled by fp_getRatesfromEFS,
-                    ' whichever source was chosen above.
-                    lde_Tax1 = lde_Tax11
-                    lde_Tax2 = lde_Tax21
-                    lde_Tax3 = lde_Tax31
+                    ' In this branch the taxes are those of the source chosen above.
                     lde_grandmarkup = lde_Tax1 + lde_Tax2 + lde_Tax3
                     lde_grandmarkup = 1 + (lde_grandmarkup / 100)
 
