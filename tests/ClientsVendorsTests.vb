@@ -459,6 +459,15 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub VendorBillIsDeletedWithItsBillDateMonthOnThePlaceholder()
+        Dim b = Session.LoginAsSupervisor(Site)
+        LinesData() : Vendor("CVBX", "Undated delete vendor")
+        NewBill(b, "CVBX", {"CVDES", "2", "S"})
+        ClickImage(b, "cmdDelete", "ddMonth", "MM")
+        Assert.Equal("0", Value("SELECT COUNT(*) FROM VendorBill WHERE VendorID='CVBX'"))
+    End Sub
+
+    <Fact>
     Public Sub VendorBillOfAUserWithoutAddNewRightIsRefusedAndNoLineIsSaved()
         Dim b = Session.LoginAsSupervisor(Site)
         LinesData() : Vendor("CVB8", "Unadded vendor")

@@ -181,7 +181,7 @@ Partial Public Class frmVendorBills
         '*  Created     :   8/8/04
         '**************************************************************************
 
-        If (CDate(VBill_Date().Replace("'", "").Replace(",", "")) <= Session("gs_ClosingDate")) Then
+        If (CDate(Session("ls_VBdate")) <= Session("gs_ClosingDate")) Then
             Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), _
                                 "Alert Message", "<script language=Javascript> alert('Vendor Bill with date prior to the closing date cannot be deleted..'); </script>")
         Else
