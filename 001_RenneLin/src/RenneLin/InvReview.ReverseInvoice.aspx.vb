@@ -238,8 +238,9 @@ Partial Public Class InvReview
 
     Private Function ff_Reverse(ByVal CheckPayment As Integer, ByVal InvNum As String, ByVal TransactionID As String, ByVal Joint As Boolean, ByVal IsManualInv As Boolean, ByVal ProjectID As String) As Boolean
 
-        ' Any error jumps to L0 and returns False. Statements already run before the error stay
-        ' applied, because each one executes on its own with no surrounding transaction.
+        ' Any error jumps to L0, which tells the user and returns False. Statements already run
+        ' before the error stay applied, because each one executes on its own with no surrounding
+        ' transaction.
         On Error GoTo L0
 
         Dim sSql As String = String.Empty
@@ -474,9 +475,10 @@ Partial Public Class InvReview
         Return reversed
 L0:
         On Error Resume Next
-        ' Resume Next stops a second error here, such as from an unset reader, from escaping the
-        ' function.
-        If Not wrkReader.IsClosed Then wrkReader.Close()
+        ' Inside the handler Resume Next does not hold a second error, which would escape the
+        ' function as a server error page; so the reader is closed only while it is still set.
+        If Not wrkReader Is Nothing AndAlso Not wrkReader.IsClosed Then wrkReader.Close()
+        Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('An error stopped the reversal of the invoice. Changes made before the error were kept: please check the invoice and its time and expense entries.'); </script>")
 
         Return reversed
     End Function
