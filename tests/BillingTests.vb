@@ -379,6 +379,20 @@ Public Class BillingTests
         Assert.Equal(0, Q("SELECT * FROM TransactionTable WHERE TransactionInvNum = 'X" & number & "'").Count)
     End Sub
 
+    ' A project numbering its own invoices, with no number stored yet: posting its draft starts at 1.
+    <Fact>
+    Public Sub InvoiceReviewPostedDraftOfACustomNumberedProjectStartsAtOne()
+        Dim b = Login()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID, UseCustomInvNum, InvPrefix, InvPostFix) VALUES ('BLP22', 'Twenty-two', 'Active', 'Hourly', 'BLC6', 'BLE1', -1, 'BLQ-', '-A')")
+        Site.Query("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, IsDraft, IsLateFeeInvoice, TransactionInvSendBillFlag) VALUES ('{BBBBBBBB-4444-0000-0000-000000000022}', 'BLP22', 'BLC6', '<BL22>', '2025-03-01 00:00:00', 80, -1, 0, 'Y')")
+        b.Get("Billing/InvReview.aspx")
+        b.PostBack("chkDraftInv", "", Fields("chkDraftInv", "on"))
+        b.PostBack("lnkRefresh", "", Fields("chkInv", "on", "lbInvNo", "<BL22>"))
+        b.PostBack("gridIR$ctl02$lnkSelect")
+        b.PostBack("lnkMarkPrinted")
+        Assert.Equal({"BLQ-1-A", "0", "1"}, Q("SELECT TransactionInvNum, IsDraft * 1, InvNum FROM TransactionTable JOIN Project USING (ProjectID) WHERE ProjectID = 'BLP22'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
     <Fact>
     Public Sub InvoiceReviewReverseDeletesTheInvoiceAndReleasesItsTime()
         Dim b = Login()
