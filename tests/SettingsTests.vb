@@ -390,6 +390,25 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub Logviewer_DeleteKeepsTheEntriesAfterADayFirstDate()
+        Dim b = LoginWithEventLog()
+        Dim january = Regex.Replace(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single(), "_\d+\.txt$", "_12025.txt")
+        File.WriteAllText(january, "1/14/2025 9:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON TUESDAY~ö~" & vbLf & "15/1/2025 10:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~DAY FIRST~ö~" & vbLf & "1/16/2025 11:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON THURSDAY~ö~" & vbLf)
+        Dim log As String
+        Try
+            b.Get("Logviewer.aspx")
+            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Custom", "ddFromMonth", "1", "ddFromDay", "1", "ddFromYear", "2025", "ddToMonth", "1", "ddToDay", "31", "ddToYear", "2025"))
+            Img(b, Named(b, "imgDelete")) ' the first row: Thursday, newest first
+            log = File.ReadAllText(january)
+        Finally
+            File.Delete(january)
+        End Try
+        Assert.DoesNotContain("ON THURSDAY", log)
+        Assert.Contains("ON TUESDAY", log)
+        Assert.Contains("DAY FIRST", log)
+    End Sub
+
+    <Fact>
     Public Sub Logviewer_SaysSoWhenTheLogCannotBeWritten()
         Dim b = LoginWithEventLog()
         b.Get("Logviewer.aspx")

@@ -1014,8 +1014,19 @@ Partial Public Class Logviewer
                     Throw
                 End Try
                 For J = 0 To UBound(MyArray) - 1 Step 5
+                    ' A date that does not parse as written is read with its first two parts
+                    ' swapped, as the reader shows it (lp_AddToLogView); the entry itself is
+                    ' written back as it stands.
+                    Dim sEntryDate As String = MyArray(J).Trim
+                    If IsDate(sEntryDate) = False Then
+                        Dim MyDateArr() As String = sEntryDate.Split(CChar(DateTimeFormatInfo.CurrentInfo.DateSeparator))
+                        Dim MyDateArrTemp As String = MyDateArr(0)
+                        MyDateArr(0) = MyDateArr(1)
+                        MyDateArr(1) = MyDateArrTemp
+                        sEntryDate = Join(MyDateArr, DateTimeFormatInfo.CurrentInfo.DateSeparator)
+                    End If
                     'Check if current row is the same as the one selected by the user
-                    If CDate(MyArray(J).Trim) <> dt_LogDate Then
+                    If CDate(sEntryDate) <> dt_LogDate Then
                         ' Every entry written back keeps its trailing separator, and WriteLine
                         ' adds a line break after it. The reader trims each field, so the break
                         ' never reaches the date field of the next entry.
