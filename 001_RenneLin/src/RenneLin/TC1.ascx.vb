@@ -198,7 +198,7 @@ Partial Public Class TC1_AJAX
             If lf_TotalHours >= lf_StandardHours And (pActivityID <> Session("gs_DefaultGENVAC") And pActivityID <> Session("gs_DefaultGENSICK") And pActivityID <> Session("gs_DefaultGENHOL") And pActivityID <> Session("gs_DefaultGENCOMP")) Then
                 '--------------------------------------------------------------------
                 ' In week leave time added to this week put user over max hours
-                If lf_TotalHours - pHours >= lf_StandardHours Then
+                If lf_TotalHours > lf_StandardHours Then
                     fi_isComp = True
                 End If
             End If
