@@ -382,11 +382,12 @@ Public Class SettingsTests
     Public Sub Logviewer_DeletesAnEntry()
         Dim b = LoginWithEventLog()
         b.Get("Logviewer.aspx")
-        Dim stamp = Regex.Match(b.Html, "Status""[^>]*/></td><td>([^<]*)</td>").Groups(1).Value
+        Dim row = Regex.Match(b.Html, "Status""[^>]*/></td><td>([^<]*)</td>(?:<td>[^<]*</td>){3}<td>([^<]*)</td>") ' its time and entry: another entry may share the second
+        Dim stamp = row.Groups(1).Value
         Img(b, Named(b, "imgDelete"))
         Dim log = File.ReadAllText(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single())
-        Assert.DoesNotContain(stamp & "~", log)
-        Assert.DoesNotContain("<td>" & stamp & "</td>", b.Html)
+        Assert.DoesNotMatch(Regex.Escape(stamp & "~") & ".*" & Regex.Escape("~" & WebUtility.HtmlDecode(row.Groups(2).Value) & "~"), log)
+        Assert.DoesNotMatch(Regex.Escape("<td>" & stamp & "</td>") & "(?:<td>[^<]*</td>){3}" & Regex.Escape("<td>" & row.Groups(2).Value & "</td>"), b.Html)
     End Sub
 
     <Fact>
@@ -406,6 +407,24 @@ Public Class SettingsTests
         Assert.DoesNotContain("ON THURSDAY", log)
         Assert.Contains("ON TUESDAY", log)
         Assert.Contains("DAY FIRST", log)
+    End Sub
+
+    <Fact>
+    Public Sub Logviewer_DeleteKeepsAnotherEntryOfTheSameSecond()
+        Dim b = LoginWithEventLog()
+        Dim february = Regex.Replace(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single(), "_\d+\.txt$", "_22025.txt")
+        File.WriteAllText(february, "2/3/2025 9:00:00 AM~ö~SUPERVISOR~ö~Project~ö~Delete~ö~PROJ ONE~ö~" & vbLf & "2/3/2025 9:00:00 AM~ö~SUPERVISOR~ö~Project~ö~Delete~ö~PROJ TWO~ö~" & vbLf)
+        Dim log As String
+        Try
+            b.Get("Logviewer.aspx")
+            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Custom", "ddFromMonth", "2", "ddFromDay", "1", "ddFromYear", "2025", "ddToMonth", "2", "ddToDay", "28", "ddToYear", "2025"))
+            Img(b, Regex.Match(b.Html, "<td>PROJ TWO</td>.*?(\w+\$ctl\d+\$imgDelete)", RegexOptions.Singleline).Groups(1).Value)
+            log = File.ReadAllText(february)
+        Finally
+            File.Delete(february)
+        End Try
+        Assert.DoesNotContain("PROJ TWO", log)
+        Assert.Contains("PROJ ONE", log)
     End Sub
 
     <Fact>

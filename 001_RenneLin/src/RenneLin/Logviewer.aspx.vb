@@ -1025,8 +1025,8 @@ Partial Public Class Logviewer
                         MyDateArr(1) = MyDateArrTemp
                         sEntryDate = Join(MyDateArr, DateTimeFormatInfo.CurrentInfo.DateSeparator)
                     End If
-                    'Check if current row is the same as the one selected by the user
-                    If CDate(sEntryDate) <> dt_LogDate Then
+                    'Check if current row is the same as the one selected by the user; entries of the same second are told apart by their entry
+                    If CDate(sEntryDate) <> dt_LogDate OrElse MyArray(J + 4).Trim <> Server.HtmlDecode(gridLogviewer.SelectedItem.Cells(5).Text).Trim Then
                         ' Every entry written back keeps its trailing separator, and WriteLine
                         ' adds a line break after it. The reader trims each field, so the break
                         ' never reaches the date field of the next entry.
