@@ -40,7 +40,7 @@ Partial Public Class ChangeID
                         sSQL = sSQL & "SET ActivityCode = '" & gf_CleanString(fs_Left) & "', "
                         sSQL = sSQL & "ActivitySub = '" & gf_CleanString(fs_Right) & "' "
                         sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                        If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Activity could not be changed")
                     End If
                     'OR if a colon (:) is found and is the last character, put data into ActivityCode only and put BLANK into AcitivitySub to overwrite any info there.
                 ElseIf fi_Pos <> 0 And fi_Pos = fi_Act Then
@@ -55,14 +55,14 @@ Partial Public Class ChangeID
                         sSQL = sSQL & "SET ActivityCode = '" & gf_CleanString(fs_Left) & "', "
                         sSQL = sSQL & "ActivitySub = Null "
                         sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                        If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Activity could not be changed")
                     End If
                 End If
 
                 sSQL = "UPDATE Activity "
                 sSQL = sSQL & "SET ActivityID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
                 sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Activity could not be changed")
 
                 sBQTableName = "Activity"
             End If
@@ -71,31 +71,31 @@ Partial Public Class ChangeID
             sSQL = "UPDATE ActivityGroupDetail "
             sSQL = sSQL & "SET ActivityID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("ActivityGroupDetail could not be changed")
 
             'Update the BudgetActivity table.
             sSQL = "UPDATE BudgetActivity "
             sSQL = sSQL & "SET ActivityID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("BudgetActivity could not be changed")
 
             'Update the FeeScheduleDetail table.
             sSQL = "UPDATE FeeScheduleDetail "
             sSQL = sSQL & "SET ActivityID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("FeeScheduleDetail could not be changed")
 
             'Update the TimeEntry table.
             sSQL = "UPDATE TimeEntry "
             sSQL = sSQL & "SET ActivityID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("TimeEntry could not be changed")
 
             'Update the ProjectControl table.
             sSQL = "UPDATE ProjectControl "
             sSQL = sSQL & "SET ControlID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE (ControlID = '" & gf_CleanString(Trim(txtOldID.Text)) & "') AND (ControlType = 2);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("ProjectControl could not be changed")
 
             'Delete all duplicates in ProjectControl table.
             sSQL = "DELETE FROM ProjectControl WHERE ProjectControlID IN (SELECT "
@@ -111,14 +111,14 @@ Partial Public Class ChangeID
             sSQL = "UPDATE EmployeeProjectData "
             sSQL = sSQL & "SET ID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE (ID = '" & gf_CleanString(Trim(txtOldID.Text)) & "') AND (IsExpense = 0 or IsExpense IS NULL);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("EmployeeProjectData could not be changed")
 
             'Update the EmployeeControl table.
             sSQL = "UPDATE EmployeeControl "
             sSQL = sSQL & "SET ControlID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ControlID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
             sSQL = sSQL & "AND (ControlType = 2);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("EmployeeControl could not be changed")
 
             'Delete all duplicates in EmployeeControl table.
             sSQL = "DELETE FROM EmployeeControl WHERE EmployeeControlID IN (SELECT "
@@ -135,27 +135,28 @@ Partial Public Class ChangeID
             sSQL = sSQL & "SET ItemID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ItemID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
             sSQL = sSQL & "AND (ItemType = 1);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("PurchaseOrderDetail could not be changed")
 
             'Update the ManInvDetail table.
             sSQL = "UPDATE ManInvDetail "
             sSQL = sSQL & "SET ManInvItemID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ManInvItemID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
             sSQL = sSQL & "AND (ManInvItemType = 1);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("ManInvDetail could not be changed")
 
             'Lastly after all the cross tables have been merged, delete the main one in the Activity table.
             If chkMerge.Checked = True Then
                 sSQL = "DELETE FROM Activity "
                 sSQL = sSQL & "WHERE ActivityID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
                 sBQTableName = "Activity"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Activity could not be changed")
             End If
             fs_UpdateQueryTable("ActivityID", gf_CleanString(Trim(txtOldID.Text)), Trim(txtNewID.Text))
 
             Alert.Show(Session("Activity_CustomLabel") & " ID has been changed successfully.")
 
         Catch ex As Exception
+            Alert.Show("The ID change stopped: " & ex.Message)
             gp_ExceptionHandler(ex)
         Finally
         End Try
@@ -193,7 +194,7 @@ Partial Public Class ChangeID
                         sSQL = sSQL & "SET ExpCode = '" & gf_CleanString(fs_Left) & "', "
                         sSQL = sSQL & "ExpSub = '" & gf_CleanString(fs_Right) & "' "
                         sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                        If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Expense could not be changed")
                     End If
                     'OR if a colon (:) is found and is the last character, put data into ExpCode only and put BLANK into ExpSub to overwrite any info there.
                 ElseIf fi_Pos <> 0 And fi_Pos = fi_Exp Then
@@ -208,14 +209,14 @@ Partial Public Class ChangeID
                         sSQL = sSQL & "SET ExpCode = '" & gf_CleanString(fs_Left) & "', "
                         sSQL = sSQL & "ExpSub = Null "
                         sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                        If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Expense could not be changed")
                     End If
                 End If
 
                 sSQL = "UPDATE Expense "
                 sSQL = sSQL & "SET ExpID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
                 sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Expense could not be changed")
 
                 sBQTableName = "Expense"
             End If
@@ -224,31 +225,31 @@ Partial Public Class ChangeID
             sSQL = "UPDATE ExpenseGroupDetail "
             sSQL = sSQL & "SET ExpID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("ExpenseGroupDetail could not be changed")
 
             'Update the BudgetExpense table.
             sSQL = "UPDATE BudgetExpense "
             sSQL = sSQL & "SET ExpID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("BudgetExpense could not be changed")
 
             'Update the FeeScheduleDetailExp table.
             sSQL = "UPDATE FeeScheduleDetailExp "
             sSQL = sSQL & "SET ExpID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("FeeScheduleDetailExp could not be changed")
 
             'Update the ExpenseLog table.
             sSQL = "UPDATE ExpenseLog "
             sSQL = sSQL & "SET ExpID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("ExpenseLog could not be changed")
 
             'Update the ProjectControl table.
             sSQL = "UPDATE ProjectControl "
             sSQL = sSQL & "SET ControlID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE (ControlID = '" & gf_CleanString(Trim(txtOldID.Text)) & "') AND (ControlType = 3);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("ProjectControl could not be changed")
 
             'Delete all duplicates in ProjectControl table.
             sSQL = "DELETE FROM ProjectControl WHERE ProjectControlID IN (SELECT "
@@ -264,14 +265,14 @@ Partial Public Class ChangeID
             sSQL = "UPDATE EmployeeProjectData "
             sSQL = sSQL & "SET ID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE (ID = '" & gf_CleanString(Trim(txtOldID.Text)) & "') AND (IsExpense = -1);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("EmployeeProjectData could not be changed")
 
             'Update the EmployeeControl table.
             sSQL = "UPDATE EmployeeControl "
             sSQL = sSQL & "SET ControlID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ControlID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
             sSQL = sSQL & "AND (ControlType = 3);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("EmployeeControl could not be changed")
 
             'Delete all duplicated in EmployeeControl table.
             sSQL = "DELETE FROM EmployeeControl WHERE EmployeeControlID IN (SELECT "
@@ -288,27 +289,28 @@ Partial Public Class ChangeID
             sSQL = sSQL & "SET ItemID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ItemID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
             sSQL = sSQL & "AND (ItemType = 0);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("PurchaseOrderDetail could not be changed")
 
             'Update the ManInvDetail table.
             sSQL = "UPDATE ManInvDetail "
             sSQL = sSQL & "SET ManInvItemID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
             sSQL = sSQL & "WHERE ManInvItemID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
             sSQL = sSQL & "AND (ManInvItemType = 0);"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("ManInvDetail could not be changed")
 
             'Lastly after all the cross tables have been merged, delete the main one in the Expense table.
             If chkMerge.Checked = True Then
                 sSQL = "DELETE FROM Expense "
                 sSQL = sSQL & "WHERE ExpID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
                 sBQTableName = "Expense"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL)
+                If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), sSQL) = -1 Then Throw New Exception("Expense could not be changed")
             End If
             fs_UpdateQueryTable("ExpID", Trim(txtOldID.Text), Trim(txtNewID.Text))
 
             Alert.Show(Session("EC_CustomLabel") & " ID has been changed successfully.")
 
         Catch ex As Exception
+            Alert.Show("The ID change stopped: " & ex.Message)
             gp_ExceptionHandler(ex)
         Finally
         End Try
