@@ -76,6 +76,19 @@ Public Class ClientsVendorsTests
         Assert.Equal("0", Value("SELECT COUNT(*) FROM Client WHERE ClientCompany='No ID Inc'"))
     End Sub
 
+    ''' <summary>A new client saved with no term while another tab has opened a client with a term: the new client has none.</summary>
+    <Fact>
+    Public Sub ClientSavedWithNoTermTakesNoneFromAClientOpenedInAnotherTab()
+        Dim b = Session.LoginAsSupervisor(Site)
+        Site.Query("INSERT INTO TermsTable (TermID, Name, GraceDays) VALUES ('{11111111-1111-1111-1111-1111111111D1}', 'CV Net 30', 30)")
+        Site.Query("INSERT INTO Client (ClientID, ClientCompany, Status, TermID) VALUES ('CVT1', 'Termed', 'Active', '{11111111-1111-1111-1111-1111111111D1}')")
+        Dim opened = b.Get("Client/Client_Edit.aspx")
+        b.Get("Client/Client_Edit.aspx?ClientID=CVT1")
+        b.Html = opened
+        ClickImage(b, "cmdSave", "txtCliID", "CVT2", "txtCliCo", "No term")
+        Assert.Equal("|No term", Value("SELECT IFNULL(TermID, '') || '|' || ClientCompany FROM Client WHERE ClientID='CVT2'"))
+    End Sub
+
     <Fact>
     Public Sub ClientIsShownAndUpdated()
         Dim b = Session.LoginAsSupervisor(Site)

@@ -180,10 +180,12 @@ Partial Public Class Client_Edit
             oDr("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())
             Session("Clie_TermName") = ddClientTerm.SelectedValue.ToString 'term
             Session("Clie_CurrencyCountry") = ddClientCurrency.SelectedValue.ToString 'Currency
+            Session("Clie_TermID") = DBNull.Value
+            Session("Clie_CurrencyID") = DBNull.Value
 
             Dim tempcmd As OleDbCommand = Nothing
-            ' A failed lookup is swallowed and leaves Session("Clie_TermID") as it was before this
-            ' save. An empty selection skips the lookup entirely.
+            ' A failed lookup is swallowed and leaves Session("Clie_TermID") empty, so no term is
+            ' saved. An empty selection skips the lookup entirely.
             If Session("Clie_TermName") <> "" Then
                 Try
                     lstrSQL = "Select TermID from TermsTable where Name = ?"
@@ -200,7 +202,7 @@ Partial Public Class Client_Edit
                 End Try
             End If
             ' The currency lookup follows the same rule: errors are swallowed and an empty
-            ' selection leaves Session("Clie_CurrencyID") untouched.
+            ' selection leaves Session("Clie_CurrencyID") empty.
             If Session("Clie_CurrencyCountry") <> "" Then
 
                 Try
