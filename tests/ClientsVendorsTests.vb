@@ -101,6 +101,15 @@ Public Class ClientsVendorsTests
     End Sub
 
     <Fact>
+    Public Sub ClientWithApostrophesIsSavedAndUpdatedAsTyped()
+        Dim b = Session.LoginAsSupervisor(Site)
+        b.Get("Client/Client_Edit.aspx")
+        ClickImage(b, "cmdSave", "txtCliID", "CV'O", "txtCliCo", "O'Brien Ltd", "txtMsgOnInvoice", "Don't wait")
+        ClickImage(b, "cmdUpdate", "txtCliCity", "Cork", "txtcClientManager", "O'NEIL")
+        Assert.Equal("O'Brien Ltd|Don't wait|O'NEIL|Cork", Value("SELECT ClientCompany || '|' || MessageOnInvoice || '|' || EmployeeID || '|' || ClientCity FROM Client WHERE ClientID='CV''O'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientUpdateKeepsADateTypedInACustomFieldAsTyped()
         Dim b = Session.LoginAsSupervisor(Site)
         b.Get("Client/Client_Edit.aspx")

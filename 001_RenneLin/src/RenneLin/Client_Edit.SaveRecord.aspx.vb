@@ -174,7 +174,7 @@ Partial Public Class Client_Edit
                 txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 255)
             End If
 
-            oDr("MessageOnInvoice") = gf_ValidateConstraints(gf_CleanString(txtMsgOnInvoice.Text), "String")
+            oDr("MessageOnInvoice") = gf_ValidateConstraints(txtMsgOnInvoice.Text, "String")
             oDr("ClientSince") = lstrClientSince
             ' LastUpdated is stored in UTC, while ClientSince uses the local date.
             oDr("LastUpdated") = System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())

@@ -55,28 +55,28 @@ Partial Public Class Client_Edit
                 sCmd = sCmd & "ClientSince = '" & MakeUSDATE(dtClientSince, False) & "',"
                 sCmd = sCmd & "LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "',"
             End If
-            sCmd += gf_AppendSQLUpdateString("ClientCompany", gf_CleanString(txtCliCo.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientStreet", gf_CleanString(txtCliSt.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientStreet2", gf_CleanString(txtStreet2.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientCity", gf_CleanString(txtCliCity.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientState", gf_CleanString(txtCliState.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientCountry", gf_CleanString(txtCliCountry.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientEmail", gf_CleanString(txtCliEmail.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientURL", gf_CleanString(txtCliWeb.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientOther1", gf_CleanString(txtOther1.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientOther2", gf_CleanString(txtOther2.Text.Replace("'", "")), "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientCompany", txtCliCo.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientStreet", txtCliSt.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientStreet2", txtStreet2.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientCity", txtCliCity.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientState", txtCliState.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientCountry", txtCliCountry.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientEmail", txtCliEmail.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientURL", txtCliWeb.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientOther1", txtOther1.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientOther2", txtOther2.Text, "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("ClientZip", gf_CleanPhoneNumber(txtCliZip.Text.Replace("'", "")), "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("ClientPhone", gf_CleanPhoneNumber(txtCliPhone.Text.Replace("'", "")), "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("ClientFax", gf_CleanPhoneNumber(txtCliFax.Text.Replace("'", "")), "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("ClientFedID", gf_CleanPhoneNumber(txtCliFedId.Text.Replace("'", "")), "String", "JET") & ","
             sCmd = sCmd & "ClientMemo = ?, "
             sCmd += gf_AppendSQLUpdateString("Status", gf_CleanString(cmbClientStatus.SelectedValue), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("EmployeeID", gf_CleanString(txtcClientManager.Text), "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("EmployeeID", txtcClientManager.Text, "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("ClientMainSalt", gf_CleanString(ddClientSalute.SelectedValue), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientFName", gf_CleanString(txtFName.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientMI", gf_CleanString(txtMI.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientLName", gf_CleanString(txtLastName.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientMainExt", gf_CleanString(txtExt.Text.Replace("'", "")), "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientFName", txtFName.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientMI", txtMI.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientLName", txtLastName.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientMainExt", txtExt.Text, "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("ClientMainPhone", gf_CleanPhoneNumber(txtPhone.Text.Replace("'", "")), "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("MobileNumber", gf_CleanPhoneNumber(txtMobile.Text.Replace("'", "")), "String", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("ClientMainFax", gf_CleanPhoneNumber(txtFax.Text.Replace("'", "")), "String", "JET") & ","
@@ -140,9 +140,9 @@ Partial Public Class Client_Edit
 
             End If
 
-            sCmd += gf_AppendSQLUpdateString("ClientOther3", gf_CleanString(txtOther3.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientOther4", gf_CleanString(txtOther4.Text.Replace("'", "")), "String", "JET") & ","
-            sCmd += gf_AppendSQLUpdateString("ClientOther5", gf_CleanString(txtOther5.Text.Replace("'", "")), "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientOther3", txtOther3.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientOther4", txtOther4.Text, "String", "JET") & ","
+            sCmd += gf_AppendSQLUpdateString("ClientOther5", txtOther5.Text, "String", "JET") & ","
 
             sCmd += gf_AppendSQLUpdateString("MainServiceTax", fp_NumberForSQL(MainServiceTax.Text), "number", "JET") & ","
             sCmd += gf_AppendSQLUpdateString("MainExpenseTax", fp_NumberForSQL(MainExpenseTax.Text), "number", "JET") & ","
@@ -154,11 +154,12 @@ Partial Public Class Client_Edit
             sCmd = sCmd & "Email_Invoice = " & CShort(chkEmailInvoice.Checked) & ", "
 
             If txtMsgOnInvoice.Text.Length > 255 Then txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 255)
-            sCmd += gf_AppendSQLUpdateString("MessageOnInvoice", gf_CleanString(txtMsgOnInvoice.Text.Replace("'", "")), "String", "JET") & ""
-            sCmd += " WHERE ClientID = '" & Session("cClientID") & "';"
+            sCmd += gf_AppendSQLUpdateString("MessageOnInvoice", txtMsgOnInvoice.Text, "String", "JET") & ""
+            sCmd += " WHERE ClientID = ?;"
 
             cmdClient = New OleDbCommand(sCmd, Session("cnGlobal"))
             cmdClient.Parameters.Add("@ClientMemo", OleDbType.LongVarWChar).Value = txtCliMemo.Text
+            cmdClient.Parameters.AddWithValue("@ClientID", Session("cClientID"))
 
             cmdClient.ExecuteNonQuery()
             Try
