@@ -476,7 +476,8 @@ Public Class ClientGroup
     End Sub
     ''' <summary>
     ''' Deletes the client's membership for every unchecked row and inserts one row with a new GUID
-    ''' for every checked row. It then stores the checked list as the user's CLI_GROUP setting.
+    ''' for every checked row the client is not in yet. It then stores the checked list as the
+    ''' user's CLI_GROUP setting.
     ''' Exceptions are swallowed with no transaction, so statements already run stay applied.
     ''' </summary>
     Private Sub fp_SaveGroup()
