@@ -225,6 +225,15 @@ Public Class BillingTests
         Assert.Equal({"Design", "Prints"}, Q("SELECT ManInvDetailDesc FROM ManInvDetail JOIN TransactionTable USING (TransactionID) WHERE TransactionInvNum = '" & number & "' ORDER BY ManInvLineNum").Cast(Of DataRow).Select(Function(d) d(0).ToString()))
     End Sub
 
+    ' A project numbering its own invoices (and putting its memo on them): the manual invoice takes the project's next number and advances it.
+    <Fact>
+    Public Sub ManualInvoiceOfACustomNumberedProjectTakesTheProjectsNextNumber()
+        Dim b = Login()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID, UseCustomInvNum, InvPrefix, InvNum, InvPostFix, UseProjectMemoOnInv, ProjectMemo) VALUES ('BLPCN', 'Custom', 'Active', 'Hourly', 'BLC6', 'BLE1', -1, 'BLN-', '7', '-M', -1, 'Monthly work')")
+        Assert.Equal("BLN-8-M", ManualInvoice(b, "BLPCN", "1", "50", "0"))
+        Assert.Equal({"50", "Monthly work", "8"}, Q("SELECT TransactionInvBillAmt * 1, TransactionMemo, InvNum FROM TransactionTable JOIN Project USING (ProjectID) WHERE ProjectID = 'BLPCN'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
     ' The project leaves the expense lines' own taxes out of its main expense tax (10%), not out of its service tax.
     <Fact>
     Public Sub ManualInvoiceMainExpenseTaxLeavesOutTheExpenseLineTaxesWhenTheProjectSaysSo()

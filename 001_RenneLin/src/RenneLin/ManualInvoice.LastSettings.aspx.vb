@@ -185,9 +185,9 @@ Partial Public Class ManualInvoice
             drProject = gf_GetDataTable(Session("cnGlobal"), "SELECT UseCustomInvNum, InvPrefix, InvNum, InvPostFix, UseProjectMemoOnInv, ProjectMemo " & _
                                                               " FROM Project WHERE ProjectID = '" & Replace(txtProjectID.Text.Trim, "'", "''") & "'").Rows(0)
 
-            ' The flag is compared as the text "-1", which is a True boolean converted to a
-            ' string.
-            If drProject("UseCustomInvNum").ToString.Trim = "-1" Then
+            ' The flag reads as the text "-1" where it is stored as a number, and as "True" where
+            ' the provider gives a Yes/No column as a Boolean (as Jet does).
+            If drProject("UseCustomInvNum").ToString.Trim = "-1" OrElse drProject("UseCustomInvNum").ToString.Trim = "True" Then
                 'Getcustom Inv No
                 Dim ls_CustNum As String = drProject("InvNum") & ""
                 If ls_CustNum.Trim = "" Then ls_CustNum = "0"
@@ -203,7 +203,7 @@ Partial Public Class ManualInvoice
                 Session("CustomInvoiceNumber") = True
             End If
 
-            If drProject("UseProjectMemoOnInv").ToString.Trim = "-1" Then
+            If drProject("UseProjectMemoOnInv").ToString.Trim = "-1" OrElse drProject("UseProjectMemoOnInv").ToString.Trim = "True" Then
                 txtMemo.Text = CRTF2Text(drProject("ProjectMemo").ToString & "")
                 ' An "&nbsp;" result is treated as an empty memo.
                 If txtMemo.Text = "&nbsp;" Then txtMemo.Text = ""
