@@ -234,6 +234,22 @@ Public Class BillingTests
         Assert.Equal({"50", "Monthly work", "8"}, Q("SELECT TransactionInvBillAmt * 1, TransactionMemo, InvNum FROM TransactionTable JOIN Project USING (ProjectID) WHERE ProjectID = 'BLPCN'")(0).ItemArray.Select(Function(v) v.ToString()))
     End Sub
 
+    ' Back from the time details (as the details page returns), the project's next number is still the one it advances to.
+    <Fact>
+    Public Sub ManualInvoiceOfACustomNumberedProjectKeepsItsNumberAcrossTheTimeDetails()
+        Dim b = Login()
+        Site.Query("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectConType, ClientID, EmployeeID, UseCustomInvNum, InvPrefix, InvNum, InvPostFix) VALUES ('BLPCT', 'Custom two', 'Active', 'Hourly', 'BLC6', 'BLE1', -1, 'BLT-', '3', '')")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("txtProjectID", "", Fields("txtProjectID", "BLPCT"))
+        b.PostBack("lnkTD")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.PostBack("lnkRefreshTE")
+        AddLine(b, "Work", 1, 50, 0, False)
+        b.PostBack("lnkProcess")
+        b.Click("btnYes")
+        Assert.Equal({"BLT-4", "4"}, Q("SELECT TransactionInvNum, InvNum FROM TransactionTable JOIN Project USING (ProjectID) WHERE ProjectID = 'BLPCT'")(0).ItemArray.Select(Function(v) v.ToString()))
+    End Sub
+
     ' The project leaves the expense lines' own taxes out of its main expense tax (10%), not out of its service tax.
     <Fact>
     Public Sub ManualInvoiceMainExpenseTaxLeavesOutTheExpenseLineTaxesWhenTheProjectSaysSo()

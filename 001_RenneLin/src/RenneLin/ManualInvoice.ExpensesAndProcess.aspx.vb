@@ -346,6 +346,7 @@ Partial Public Class ManualInvoice
                 Session("TEProjID") = txtProjectID.Text.Trim
                 Session("TEInvNO") = txtInv.Text.Trim
                 Session("TEInvNoBraces") = txtInv.Attributes("InvNoWithBraces")
+                Session("TECustomInvNo") = txtInv.Attributes("CustomInvoiceNumber")
                 Dim dtTEStart, dtTEEnd As String
                 dtTEStart = gf_ConvertDateToString(ddTEDayFrom.SelectedValue, ddTEMonthFrom.SelectedValue, ddTEYearFrom.SelectedValue)
                 dtTEEnd = gf_ConvertDateToString(ddTEDayTo.SelectedValue, ddTEMonthTo.SelectedValue, ddTEYearTo.SelectedValue)
@@ -386,6 +387,7 @@ L0:
                 Session("TEProjID") = txtProjectID.Text.Trim
                 Session("TEInvNO") = txtInv.Text.Trim
                 Session("TEInvNoBraces") = txtInv.Attributes("InvNoWithBraces")
+                Session("TECustomInvNo") = txtInv.Attributes("CustomInvoiceNumber")
                 Dim dtTEStart, dtTEEnd As String
                 dtTEStart = gf_ConvertDateToString(ddTEDayFrom.SelectedValue, ddTEMonthFrom.SelectedValue, ddTEYearFrom.SelectedValue)
                 dtTEEnd = gf_ConvertDateToString(ddTEDayTo.SelectedValue, ddTEMonthTo.SelectedValue, ddTEYearTo.SelectedValue)

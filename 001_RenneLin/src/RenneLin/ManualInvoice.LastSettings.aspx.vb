@@ -44,6 +44,7 @@ Partial Public Class ManualInvoice
             txtInv.Text = Session("TEInvNO")
             ddInvNum.SelectedValue = Session("TransID")
             txtInv.Attributes("InvNoWithBraces") = Session("TEInvNoBraces")
+            txtInv.Attributes("CustomInvoiceNumber") = Session("TECustomInvNo")
 
             ' Each checkbox is restored in its own Try, so a session value that CBool cannot
             ' convert leaves that box unchanged and the later steps still run.
