@@ -653,6 +653,24 @@ Partial Public Class Logviewer
         ddYY.SelectedValue = Today.Year
     End Sub
 
+    ''' <summary>
+    ''' A date that does not parse in the current culture has its first two parts swapped,
+    ''' turning day-first into month-first or the reverse.
+    ''' </summary>
+    Private Function lf_ReadableDate(ByVal dateStr As String) As String
+        If IsDate(dateStr) = False Then
+            Dim strDs As String = DateTimeFormatInfo.CurrentInfo.DateSeparator
+            Dim MyDateArr() As String
+            Dim MyDateArrTemp As String
+            MyDateArr = dateStr.Split(CChar(strDs))
+            MyDateArrTemp = MyDateArr(0)
+            MyDateArr(0) = MyDateArr(1)
+            MyDateArr(1) = MyDateArrTemp
+            dateStr = Join(MyDateArr, strDs)
+        End If
+        Return dateStr
+    End Function
+
     Private Sub lp_AddToLogView(ByRef MyDataArray As Object, ByRef I As Integer)
         'Add Data to LogTable
         Dim dToDate As Date
@@ -670,19 +688,10 @@ Partial Public Class Logviewer
         dateStr2 = "d" & strDs & "MM" & strDs & "yyyy"
         dateStr3 = "dd" & strDs & "MM" & strDs & "yyyy"
 
-        ' A date that does not parse in the current culture has its first two parts swapped,
-        ' turning day-first into month-first or the reverse. The corrected text is written back
-        ' into the array, so the filters and the table row below both use it.
-        If IsDate(dateStr) = False Then
-            Dim MyDateArr() As String
-            Dim MyDateArrTemp As String
-            MyDateArr = dateStr.Split(CChar(strDs))
-            MyDateArrTemp = MyDateArr(0)
-            MyDateArr(0) = MyDateArr(1)
-            MyDateArr(1) = MyDateArrTemp
-            dateStr = Join(MyDateArr, strDs)
-            MyDataArray(I) = dateStr
-        End If
+        ' The date as it reads in the current culture is written back into the array, so the
+        ' filters and the table row below both use it.
+        dateStr = lf_ReadableDate(dateStr)
+        MyDataArray(I) = dateStr
 
         Select Case cmbPeriod.Text.Trim
             Case "Month"
@@ -1014,19 +1023,10 @@ Partial Public Class Logviewer
                     Throw
                 End Try
                 For J = 0 To UBound(MyArray) - 1 Step 5
-                    ' A date that does not parse as written is read with its first two parts
-                    ' swapped, as the reader shows it (lp_AddToLogView); the entry itself is
-                    ' written back as it stands.
-                    Dim sEntryDate As String = MyArray(J).Trim
-                    If IsDate(sEntryDate) = False Then
-                        Dim MyDateArr() As String = sEntryDate.Split(CChar(DateTimeFormatInfo.CurrentInfo.DateSeparator))
-                        Dim MyDateArrTemp As String = MyDateArr(0)
-                        MyDateArr(0) = MyDateArr(1)
-                        MyDateArr(1) = MyDateArrTemp
-                        sEntryDate = Join(MyDateArr, DateTimeFormatInfo.CurrentInfo.DateSeparator)
-                    End If
-                    'Check if current row is the same as the one selected by the user; entries of the same second are told apart by their entry
-                    If CDate(sEntryDate) <> dt_LogDate OrElse MyArray(J + 4).Trim <> Server.HtmlDecode(gridLogviewer.SelectedItem.Cells(5).Text).Trim Then
+                    'Check if current row is the same as the one selected by the user: its date read as the
+                    'view reads it, and its entry, as entries of the same second share a date. A kept entry
+                    'is written back as it stands.
+                    If CDate(lf_ReadableDate(MyArray(J).Trim)) <> dt_LogDate OrElse MyArray(J + 4).Trim <> Server.HtmlDecode(gridLogviewer.SelectedItem.Cells(5).Text).Trim Then
                         ' Every entry written back keeps its trailing separator, and WriteLine
                         ' adds a line break after it. The reader trims each field, so the break
                         ' never reaches the date field of the next entry.
