@@ -186,9 +186,9 @@ Partial Public Class ManualInvoice
             drProject = gf_GetDataTable(Session("cnGlobal"), "SELECT UseCustomInvNum, InvPrefix, InvNum, InvPostFix, UseProjectMemoOnInv, ProjectMemo " & _
                                                               " FROM Project WHERE ProjectID = '" & Replace(txtProjectID.Text.Trim, "'", "''") & "'").Rows(0)
 
-            ' The flag reads as the text "-1" where it is stored as a number, and as "True" where
-            ' the provider gives a Yes/No column as a Boolean (as Jet does).
-            If drProject("UseCustomInvNum").ToString.Trim = "-1" OrElse drProject("UseCustomInvNum").ToString.Trim = "True" Then
+            ' The flag is compared with -1 as the billing review compares it: a Yes/No column that
+            ' the provider gives as a Boolean (as Jet does) reads True, which equals -1.
+            If drProject("UseCustomInvNum") = -1 Then
                 'Getcustom Inv No
                 Dim ls_CustNum As String = drProject("InvNum") & ""
                 If ls_CustNum.Trim = "" Then ls_CustNum = "0"
@@ -204,7 +204,7 @@ Partial Public Class ManualInvoice
                 Session("CustomInvoiceNumber") = True
             End If
 
-            If drProject("UseProjectMemoOnInv").ToString.Trim = "-1" OrElse drProject("UseProjectMemoOnInv").ToString.Trim = "True" Then
+            If drProject("UseProjectMemoOnInv") = -1 Then
                 txtMemo.Text = CRTF2Text(drProject("ProjectMemo").ToString & "")
                 ' An "&nbsp;" result is treated as an empty memo.
                 If txtMemo.Text = "&nbsp;" Then txtMemo.Text = ""
