@@ -378,6 +378,21 @@ Public Class SettingsTests
         Assert.DoesNotContain("Logged In", b.Html)
     End Sub
 
+    ''' <summary>Writes the log of a month of 2025 (its entries one a line), shows the period the fields choose, does
+    ''' what act does on that page and gives back the month's log as it is then; the month's file is removed after.</summary>
+    Private Function WithLogOf2025(b As Browser, month As Integer, entries As String(), period As Dictionary(Of String, String), Optional act As Action = Nothing) As String
+        Dim monthLog = Regex.Replace(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single(), "_\d+\.txt$", "_" & month & "2025.txt")
+        File.WriteAllText(monthLog, String.Join(vbLf, entries) & vbLf)
+        Try
+            b.Get("Logviewer.aspx")
+            b.PostBack("cmbPeriod", fields:=period)
+            If act IsNot Nothing Then act()
+            Return File.ReadAllText(monthLog)
+        Finally
+            File.Delete(monthLog)
+        End Try
+    End Function
+
     <Fact>
     Public Sub Logviewer_DeletesAnEntry()
         Dim b = LoginWithEventLog()
@@ -393,17 +408,9 @@ Public Class SettingsTests
     <Fact>
     Public Sub Logviewer_DeleteKeepsTheEntriesAfterADayFirstDate()
         Dim b = LoginWithEventLog()
-        Dim january = Regex.Replace(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single(), "_\d+\.txt$", "_12025.txt")
-        File.WriteAllText(january, "1/14/2025 9:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON TUESDAY~ö~" & vbLf & "15/1/2025 10:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~DAY FIRST~ö~" & vbLf & "1/16/2025 11:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON THURSDAY~ö~" & vbLf)
-        Dim log As String
-        Try
-            b.Get("Logviewer.aspx")
-            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Custom", "ddFromMonth", "1", "ddFromDay", "1", "ddFromYear", "2025", "ddToMonth", "1", "ddToDay", "31", "ddToYear", "2025"))
-            Img(b, Named(b, "imgDelete")) ' the first row: Thursday, newest first
-            log = File.ReadAllText(january)
-        Finally
-            File.Delete(january)
-        End Try
+        Dim log = WithLogOf2025(b, 1, {"1/14/2025 9:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON TUESDAY~ö~", "15/1/2025 10:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~DAY FIRST~ö~", "1/16/2025 11:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON THURSDAY~ö~"},
+                                Fields("cmbPeriod", "Custom", "ddFromMonth", "1", "ddFromDay", "1", "ddFromYear", "2025", "ddToMonth", "1", "ddToDay", "31", "ddToYear", "2025"),
+                                Sub() Img(b, Named(b, "imgDelete"))) ' the first row: Thursday, newest first
         Assert.DoesNotContain("ON THURSDAY", log)
         Assert.Contains("ON TUESDAY", log)
         Assert.Contains("DAY FIRST", log)
@@ -412,17 +419,9 @@ Public Class SettingsTests
     <Fact>
     Public Sub Logviewer_DeleteKeepsAnotherEntryOfTheSameSecond()
         Dim b = LoginWithEventLog()
-        Dim february = Regex.Replace(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single(), "_\d+\.txt$", "_22025.txt")
-        File.WriteAllText(february, "2/3/2025 9:00:00 AM~ö~SUPERVISOR~ö~Project~ö~Delete~ö~PROJ ONE~ö~" & vbLf & "2/3/2025 9:00:00 AM~ö~SUPERVISOR~ö~Project~ö~Delete~ö~PROJ TWO~ö~" & vbLf)
-        Dim log As String
-        Try
-            b.Get("Logviewer.aspx")
-            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Custom", "ddFromMonth", "2", "ddFromDay", "1", "ddFromYear", "2025", "ddToMonth", "2", "ddToDay", "28", "ddToYear", "2025"))
-            Img(b, Regex.Match(b.Html, "<td>PROJ TWO</td>.*?(\w+\$ctl\d+\$imgDelete)", RegexOptions.Singleline).Groups(1).Value)
-            log = File.ReadAllText(february)
-        Finally
-            File.Delete(february)
-        End Try
+        Dim log = WithLogOf2025(b, 2, {"2/3/2025 9:00:00 AM~ö~SUPERVISOR~ö~Project~ö~Delete~ö~PROJ ONE~ö~", "2/3/2025 9:00:00 AM~ö~SUPERVISOR~ö~Project~ö~Delete~ö~PROJ TWO~ö~"},
+                                Fields("cmbPeriod", "Custom", "ddFromMonth", "2", "ddFromDay", "1", "ddFromYear", "2025", "ddToMonth", "2", "ddToDay", "28", "ddToYear", "2025"),
+                                Sub() Img(b, Regex.Match(b.Html, "<td>PROJ TWO</td>.*?(\w+\$ctl\d+\$imgDelete)", RegexOptions.Singleline).Groups(1).Value))
         Assert.DoesNotContain("PROJ TWO", log)
         Assert.Contains("PROJ ONE", log)
     End Sub
@@ -445,15 +444,9 @@ Public Class SettingsTests
     <Fact>
     Public Sub Logviewer_WeekShowsEveryDayOfTheWeek()
         Dim b = LoginWithEventLog()
-        Dim log = Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single()
-        Dim january = Regex.Replace(log, "_\d+\.txt$", "_12025.txt") ' the log of January 2025: Monday 13 to Friday 17 of one week
-        File.WriteAllText(january, "1/13/2025 9:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON MONDAY~ö~" & vbLf & "1/17/2025 10:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON FRIDAY~ö~" & vbLf)
-        Try
-            b.Get("Logviewer.aspx")
-            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Week", "ddFromMonth", "1", "ddFromDay", "13", "ddFromYear", "2025"))
-        Finally
-            File.Delete(january)
-        End Try
+        ' the log of January 2025: Monday 13 to Friday 17 of one week
+        WithLogOf2025(b, 1, {"1/13/2025 9:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON MONDAY~ö~", "1/17/2025 10:00:00 AM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON FRIDAY~ö~"},
+                      Fields("cmbPeriod", "Week", "ddFromMonth", "1", "ddFromDay", "13", "ddFromYear", "2025"))
         Assert.Contains("<td>ON MONDAY</td>", b.Html)
         Assert.Contains("<td>ON FRIDAY</td>", b.Html)
     End Sub
@@ -461,14 +454,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub Logviewer_YearShowsItsLastDay()
         Dim b = LoginWithEventLog()
-        Dim december = Regex.Replace(Directory.GetFiles(Session.DataFolder(Site), "*_Log_WS2010_*.txt").Single(), "_\d+\.txt$", "_122025.txt")
-        File.WriteAllText(december, "12/31/2025 3:00:00 PM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON NEW YEARS EVE~ö~" & vbLf)
-        Try
-            b.Get("Logviewer.aspx")
-            b.PostBack("cmbPeriod", fields:=Fields("cmbPeriod", "Year", "ddFromYear", "2025"))
-        Finally
-            File.Delete(december)
-        End Try
+        WithLogOf2025(b, 12, {"12/31/2025 3:00:00 PM~ö~SUPERVISOR~ö~Settings~ö~Modify~ö~ON NEW YEARS EVE~ö~"}, Fields("cmbPeriod", "Year", "ddFromYear", "2025"))
         Assert.Contains("<td>ON NEW YEARS EVE</td>", b.Html)
     End Sub
 
